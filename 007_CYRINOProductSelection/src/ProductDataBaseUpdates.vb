@@ -1,0 +1,91 @@
+''' <summary>
+''' Keeps the update-check schedule in the INI file's "productselection" section.
+''' </summary>
+Public Class ProductDataBaseUpdates
+    Public cDataBase As ProductDataBase
+    Public Sub New(ByVal cDB As ProductDataBase)
+        cDataBase = cDB
+    End Sub
+    ''' <summary>
+    ''' A blank last-check date fails Date conversion on the next read, so the next check always
+    ''' reports due.
+    ''' </summary>
+    Private Sub DefaultRegistry()
+        Dim regNOW As New clsINIFile(ProductDataBase.AppDataINIFile)
+        Dim pRegSection As String = "productselection"
+        Try
+            regNOW.WriteString(pRegSection, "ChkProductUpdatesLast", "")
+            regNOW.WriteString(pRegSection, "ChkProductUpdatesIncrement", "7")
+        Catch ex As Exception
+        End Try
+    End Sub
+    Private Sub SetNextCheckDate(ByVal dt As Date)
+        Try
+            Dim regNOW As New clsINIFile(ProductDataBase.AppDataINIFile)
+            Dim pRegSection As String = "productselection"
+            ' Written in the current culture's short date format. A culture change before it is
+            ' read back can misparse or throw, and a throw resets the schedule and reports due.
+            regNOW.WriteString(pRegSection, "ChkProductUpdatesLast", dt.ToShortDateString)
+        Catch ex As Exception
+            MsgBox("Cannot update ini file. SRC: CYRINO.ProductUpdates")
+        End Try
+    End Sub
+    Public Function IsUpdateScheduled() As Boolean
+        Dim dboReg As Boolean = True
+        Dim regNOW As New clsINIFile(ProductDataBase.AppDataINIFile)
+        Dim pRegSection As String = "productselection"
+
+        Try
+            Dim lastChk As Date = regNOW.GetString(pRegSection, "ChkProductUpdatesLast", "")
+            Dim incr As Integer = regNOW.GetString(pRegSection, "ChkProductUpdatesIncrement", "7")
+            ' For example, a last check on 1 March with an increment of 7 gives 7 March, so the
+            ' check is due from then on.
+            Dim nextChkDate As Date = lastChk.AddDays(incr - 1)
+            If nextChkDate > Now Then
+                dboReg = False
+            End If
+            regNOW = Nothing
+        Catch ex As Exception
+            DefaultRegistry()
+            dboReg = True
+        End Try
+        Return dboReg
+    End Function
+    ''' <summary>
+    ''' Without WaitForComplete, the form is shown modeless, the ByRef values are not updated, and
+    ''' False is returned.
+    ''' </summary>
+    Public Function ShowDialog(ByVal brandAcronm As String, ByVal StartDownloads As Boolean, ByVal Silent As Boolean, ByVal WaitForComplete As Boolean, ByRef ReminderInDays As Integer, ByRef Title As String, Optional ByRef UseCloudData As Boolean = False) As Boolean
+        Dim frm As New frmProductDownloads
+        If StartDownloads Then
+            frm.UpdateMode = frmProductDownloads.UpdateModes.Auto
+        ElseIf Silent Then
+            frm.UpdateMode = frmProductDownloads.UpdateModes.Silent
+        Else
+            frm.UpdateMode = frmProductDownloads.UpdateModes.Manual
+        End If
+        ' Checked again so that Silent overrides StartDownloads.
+        If Silent Then
+            frm.UpdateMode = frmProductDownloads.UpdateModes.Silent
+        End If
+        frm.ReminderInDays = ReminderInDays
+        frm.SelectedBrand = brandAcronm
+        frm.UseCloudData = UseCloudData
+        frm.cDataBase = Me.cDataBase
+        If Not Title = "" Then
+            frm.Title = Title
+        End If
+        If WaitForComplete Then
+            Dim res = frm.ShowDialog
+            ReminderInDays = frm.ReminderInDays
+            UseCloudData = frm.UseCloudData
+            frm.Dispose()
+            Return res = Windows.Forms.DialogResult.OK
+        Else
+            frm.Show()
+        End If
+    End Function
+    Public Function CheckAndShowUpdates() As Boolean
+
+    End Function
+End Class

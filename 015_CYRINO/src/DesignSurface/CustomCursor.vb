@@ -1,0 +1,31 @@
+Imports System.IO
+
+Namespace DesignSurface
+Public Class CustomCursor
+    Private Declare Unicode Function LoadCursorFromFile Lib "user32.dll" Alias "LoadCursorFromFileW" (ByVal filename As String) As IntPtr
+
+    Public Function CursorFromResource(ByVal cursorResource As Byte()) As Cursor
+        Try
+            Dim tempPath = Path.GetRandomFileName()
+            Dim tempFile = New FileInfo(tempPath)
+
+            Dim tempStream = tempFile.Create()
+            tempStream.Write(cursorResource, 0, cursorResource.Length)
+            tempStream.Close()
+
+            ' LoadCursorFromFile only takes a file path, so the bytes are written to a temporary
+            ' file first.
+            Dim cursorHandle = LoadCursorFromFile(tempPath)
+            Dim loadedCursor = New Cursor(cursorHandle)
+
+            tempFile.Delete()
+
+            Return loadedCursor
+        Catch
+        End Try
+
+        ' Any failure returns Nothing.
+        Return Nothing
+    End Function
+End Class
+End Namespace

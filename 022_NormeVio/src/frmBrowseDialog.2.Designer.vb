@@ -1,0 +1,56 @@
+Partial Class frmBrowseDialog
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents btnOK As System.Windows.Forms.Button
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Friend WithEvents lblFiles As System.Windows.Forms.Label
+    Friend WithEvents FolderPanel As System.Windows.Forms.SplitContainer
+    Friend WithEvents Status1 As System.Windows.Forms.Label
+    Friend WithEvents lnkClearAll As System.Windows.Forms.LinkLabel
+    Friend WithEvents Button3 As System.Windows.Forms.Button
+    Friend WithEvents ergerg As System.Windows.Forms.Button
+    Friend WithEvents FolderTree2 As System.Windows.Forms.TreeView
+    Friend WithEvents txtFiles As System.Windows.Forms.TextBox
+    Friend WithEvents ButtonItem2 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents btnSearch3 As DevComponents.DotNetBar.ButtonX
+    Friend WithEvents brandUpdatePanel As CYRINO.Controls.PanelEX
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents btnDownloadNow As DevComponents.DotNetBar.ButtonX
+    Friend WithEvents btnUpdateAll2 As DevComponents.DotNetBar.ButtonX
+    Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
+    Friend WithEvents ABLLogo As System.Windows.Forms.PictureBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents lnkProdLinks As System.Windows.Forms.LinkLabel
+    Friend WithEvents FileBannerPanel As CYRINO.Controls.PanelEX
+    Friend WithEvents ButtonX2 As DevComponents.DotNetBar.ButtonX
+    Friend WithEvents pnlPreview As CYRINO.Controls.PanelEX
+    Friend WithEvents tmrUpdates As System.Windows.Forms.Timer
+    Friend WithEvents tmrActivate As System.Windows.Forms.Timer
+    Friend WithEvents WarningBox1 As DevComponents.DotNetBar.Controls.WarningBox
+    Friend WithEvents LoadingCircle1 As DevComponents.DotNetBar.Controls.CircularProgress
+    Friend WithEvents OT8 As DevComponents.DotNetBar.Controls.ComboBoxEx
+    Friend WithEvents OT7 As DevComponents.DotNetBar.Controls.ComboBoxEx
+    Friend WithEvents OT6 As DevComponents.DotNetBar.Controls.ComboBoxEx
+    Friend WithEvents OT5 As DevComponents.DotNetBar.Controls.ComboBoxEx
+    Friend WithEvents OT4 As DevComponents.DotNetBar.Controls.ComboBoxEx
+    Friend WithEvents OT3 As DevComponents.DotNetBar.Controls.ComboBoxEx
+    Friend WithEvents OT2 As DevComponents.DotNetBar.Controls.ComboBoxEx
+    Friend WithEvents OT1 As DevComponents.DotNetBar.Controls.ComboBoxEx
+    Friend WithEvents OT0 As DevComponents.DotNetBar.Controls.ComboBoxEx
+    Friend WithEvents btnClearFilters As DevComponents.DotNetBar.ButtonX
+    Friend WithEvents AdvTree1 As DevComponents.AdvTree.AdvTree
+    Friend WithEvents Node1 As DevComponents.AdvTree.Node
+    Friend WithEvents ElementStyle1 As DevComponents.DotNetBar.ElementStyle
+    Friend WithEvents lnkShowUpdateSettings As System.Windows.Forms.LinkLabel
+    Friend WithEvents btnSettings As DevComponents.DotNetBar.ButtonX
+    Public WithEvents itPnlThumbnails As DevComponents.DotNetBar.ItemPanel
+    Friend WithEvents pnlBrowsePanel As System.Windows.Forms.Panel
+    Friend WithEvents BrowseList As DevComponents.DotNetBar.Controls.ListViewEx
+    Friend WithEvents swCloudSwitcher As DevComponents.DotNetBar.Controls.SwitchButton
+    Friend WithEvents txtCloudSearch As DevComponents.DotNetBar.Controls.TextBoxX
+    Friend WithEvents tmr_Progress As System.Windows.Forms.Timer
+    Friend WithEvents ItemContainer1 As DevComponents.DotNetBar.ItemContainer
+    Friend WithEvents galleryItem As DevComponents.DotNetBar.LabelItem
+    Friend WithEvents ButtonItem1 As DevComponents.DotNetBar.ButtonItem
+End Class

@@ -1,0 +1,10 @@
+Public Class clsImportVSL
+
+    ''' <summary>
+    ''' This function has no body, so it always returns False.
+    ''' </summary>
+    Public Function OpenVSLPrintData(Filename As String) As Boolean
+
+    End Function
+
+End Class

@@ -1,0 +1,49 @@
+Partial Class frmMain
+    Inherits DevComponents.DotNetBar.Office2007RibbonForm
+
+    Friend WithEvents sPanel1 As DevComponents.DotNetBar.LabelItem
+    Friend WithEvents sPanel3 As DevComponents.DotNetBar.LabelItem
+    Friend WithEvents LabelItem11 As DevComponents.DotNetBar.LabelItem
+    Friend WithEvents galUserTemplates As DevComponents.DotNetBar.GalleryContainer
+    Friend WithEvents ButtonItem10 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents LabelItem12 As DevComponents.DotNetBar.LabelItem
+    Friend WithEvents galUserNotes As DevComponents.DotNetBar.GalleryContainer
+    Friend WithEvents ButtonItem15 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents galUserTitleBlocks1 As DevComponents.DotNetBar.GalleryContainer
+    Friend WithEvents LabelItem14 As DevComponents.DotNetBar.LabelItem
+    Friend WithEvents ButtonItem22 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents btnSave3 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem8 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem6 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents btnPrintApplyAll As System.Windows.Forms.CheckBox
+    Friend WithEvents ButtonItem44 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents StyleManager1 As DevComponents.DotNetBar.StyleManager
+    Friend WithEvents groupPages As DevComponents.DotNetBar.RibbonBar
+    Friend WithEvents ButtonItem7 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents LabelItem1 As DevComponents.DotNetBar.LabelItem
+    Friend WithEvents GalleryContainer1 As DevComponents.DotNetBar.GalleryContainer
+    Friend WithEvents btnPageAddBlank As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem36 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem37 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem11 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem17 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents btnPageClear As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents btnPageDelete As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents btnProjectRefresh As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents WarningBox3 As DevComponents.DotNetBar.Controls.WarningBox
+    Friend WithEvents btnPrint2 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents btnZoomAllFromRibbon As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents groupSettings As DevComponents.DotNetBar.RibbonBar
+    Friend WithEvents ButtonItem9 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem12 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem46 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents btnTitleBlock2 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents LabelItem15 As DevComponents.DotNetBar.LabelItem
+    Friend WithEvents galUserTitleBlocks2 As DevComponents.DotNetBar.GalleryContainer
+    Friend WithEvents ItemContainer1 As DevComponents.DotNetBar.ItemContainer
+    Friend WithEvents galViews2 As DevComponents.DotNetBar.GalleryContainer
+    Friend WithEvents ButtonItem31 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem50 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem51 As DevComponents.DotNetBar.ButtonItem
+    Friend WithEvents ButtonItem52 As DevComponents.DotNetBar.ButtonItem
+End Class

@@ -1,0 +1,53 @@
+Partial Class frmMain
+  Inherits DevComponents.DotNetBar.Office2007RibbonForm
+
+  Friend WithEvents pagesList As DevComponents.DotNetBar.ItemPanel
+  Friend WithEvents ItemContainer9 As DevComponents.DotNetBar.ItemContainer
+  Friend WithEvents tmrMonitorCheck As System.Windows.Forms.Timer
+  Friend WithEvents SuperTabControlPanel3 As DevComponents.DotNetBar.SuperTabControlPanel
+  Friend WithEvents SuperTabControlPanel4 As DevComponents.DotNetBar.SuperTabControlPanel
+  Friend WithEvents SuperTabControlPanel2 As DevComponents.DotNetBar.SuperTabControlPanel
+  Friend WithEvents SuperTabControlPanel1 As DevComponents.DotNetBar.SuperTabControlPanel
+  Friend WithEvents ButtonItem5 As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents ButtonItem53 As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents ButtonItem54 As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents ButtonItem55 As DevComponents.DotNetBar.ButtonItem
+  Private WithEvents labelX6 As DevComponents.DotNetBar.LabelX
+  Private WithEvents itemPanel2 As DevComponents.DotNetBar.ItemPanel
+  Private WithEvents ButtonItem23 As DevComponents.DotNetBar.ButtonItem
+  Private WithEvents ButtonItem56 As DevComponents.DotNetBar.ButtonItem
+  Private WithEvents ButtonItem57 As DevComponents.DotNetBar.ButtonItem
+  Private WithEvents panelEx1 As DevComponents.DotNetBar.PanelEx
+  Private WithEvents recentDocsItemPane As DevComponents.DotNetBar.ItemPanel
+  Private WithEvents labelX1 As DevComponents.DotNetBar.LabelX
+  Friend WithEvents txtExportFileName As DevComponents.DotNetBar.Controls.TextBoxX
+  Private WithEvents labelX5 As DevComponents.DotNetBar.LabelX
+  Private WithEvents labelX4 As DevComponents.DotNetBar.LabelX
+  Private WithEvents LabelX3 As DevComponents.DotNetBar.LabelX
+  Friend WithEvents chkPrintSelectAll As System.Windows.Forms.CheckBox
+  Friend WithEvents listPrintPages As System.Windows.Forms.ListView
+  Public WithEvents btnExportNow As DevComponents.DotNetBar.ButtonX
+  Public WithEvents btnExportFileName As DevComponents.DotNetBar.ButtonX
+  Friend WithEvents circleExport As DevComponents.DotNetBar.Controls.CircularProgress
+  Friend WithEvents numPrintCopies As DevComponents.Editors.IntegerInput
+  Friend WithEvents btnPrintNow As DevComponents.DotNetBar.ButtonX
+  Friend WithEvents AppCommandWebLink As DevComponents.DotNetBar.Command
+  Friend WithEvents ButtonItem24 As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents btnProjRefresh As DevComponents.DotNetBar.ButtonItem
+  Private WithEvents LabelX2 As DevComponents.DotNetBar.LabelX
+  Friend WithEvents btnTemplateSet As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents btnSaveOBJ2 As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents btnSaveOBJ1 As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents btnAddImage As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents btnInsertImage As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents btnModifyImage As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents btnClearImage As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents btnProductImages As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents bSendToFront As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents bSendToBack As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents bLockItem As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents bProperties As DevComponents.DotNetBar.ButtonItem
+  Friend WithEvents ItemContainer23 As DevComponents.DotNetBar.ItemContainer
+  Friend WithEvents itemContainer3 As DevComponents.DotNetBar.ItemContainer
+  Friend WithEvents comboFont As DevComponents.DotNetBar.ComboBoxItem
+End Class

@@ -1,0 +1,920 @@
+using IXRARIX.BaseDesigner.BaseDesignerUILibrary;
+using System.Reflection;
+using System.Linq;
+using System;
+using System.Collections.Generic;
+using IXRARIX.Project;
+using IXRARIX.BaseDesigner.Information;
+using IXRARIX.BaseDesigner.Drawing;
+using IXRARIX.BaseDesigner.Products;
+using IXRARIX.Common;
+
+
+namespace IXRARIX.BaseDesigner.EntityManager
+{
+    public class RoomManager
+    {
+        private EntityManager EntMgr;
+        //keys are the Room entities and the values are the Text entities drawn inside them
+        private Dictionary<Room, Text> Lookup = new Dictionary<Room, Text>();
+
+        public RoomManager(EntityManager entmgr)
+        {
+            EntMgr = entmgr;
+        }
+
+        private RoomManager() { }
+
+        //determines if the room labels are shown
+        public bool ShowRoomNames { get; set; }
+
+        public void SetEntityManager(EntityManager entmgr)
+        {
+            EntMgr = entmgr;
+            RebuildLookup();   
+        }
+
+        private void RebuildLookup()
+        {
+            Dictionary<Room, Text> newLookup = new Dictionary<Room, Text>();
+            // Rooms and labels are matched to the new entity manager by id. A pair drops out if
+            // either id is no longer found there.
+            foreach (Room r in Lookup.Keys) //these are the old room entities
+            {
+                Room newRoom = (Room)EntMgr.GetEntity(r.ID);
+                Text newText = (Text)EntMgr.GetEntity(Lookup[r].ID);
+                // Both entities must resolve, or a label would stay linked to a room it can no
+                // longer draw in.
+                if (newRoom != null && newText != null) //the id numbers match otherwise
+                {
+                    newLookup.Add(newRoom, newText);    
+                }
+
+            }
+
+            Lookup.Clear();
+            Lookup = newLookup;
+        }
+
+        /// <summary>
+        /// Connect any room entities modified with their Text labels, and update their colors. This will synchronize any changes made to the
+        /// room labels. If ShowRoomNames is false, all room labels are simply hidden. 
+        /// </summary>
+        /// <param name="modified"></param>
+        /// <returns></returns>
+        public EntityChanges SyncLabels(IList<Entity> modified = null)
+        {
+            //connect any room entities modified with their Text labels
+            List<Text> modify = new List<Text>();
+            if(modified != null)
+            {
+                foreach (Entity ent in modified)
+                {
+                    // Only text that is already a room label is collected; other text in the list
+                    // is ignored.
+                    if (ent is Text && Lookup.Values.Contains(ent))
+                    {
+                        modify.Add(ent as Text); 
+                    }
+                }
+            }
+
+            EntityChanges changes = new EntityChanges();
+            //don't let changing room visibility keep modified room label changes
+            changes.ShiftRepeatsToModified = false;
+
+            if (ShowRoomNames)
+            {
+                //ensure all room labels are visible
+                changes.ModifiedEnts(EntMgr.SetVisibilityState(Lookup.Values.ToArray(), true));
+
+                Dictionary<int, Room> rooms = EntMgr.GetRoomDictionary();
+                List<Room> remove = new List<Room>(); //rooms with no entity found
+                foreach (Room key in Lookup.Keys)
+                {
+                    if (rooms.ContainsKey(key.ID)) //if not, the room no longer exists
+                    {
+                        if (EntMgr.GetEntity(Lookup[key].ID) != null) //also check this for safety
+                        {
+                            if (rooms[key.ID].Color != Lookup[key].Color)
+                            {
+                                Lookup[key].Color = rooms[key.ID].Color;
+                                changes.ModifiedEnt(Lookup[key]);
+                            }
+                            if (rooms[key.ID].Label != Lookup[key].Content)
+                            {
+                                //this means the result that should finally be applied here is a change to 
+                                //room.Label and not text.Content
+                                if (modified != null && modified.Contains(Lookup[key]))
+                                {
+                                    rooms[key.ID].Label = Lookup[key].Content;
+                                    changes.ModifiedEnt(key);
+                                }
+                                else
+                                {
+                                    Lookup[key].Content = key.Label;
+                                    changes.ModifiedEnt(Lookup[key]);
+                                }
+                            }
+
+                            //ensure the text is still placed in the room
+                            if (!GeometryUtilities.IsPointInPolygon(key.Vertices, Lookup[key].Basepoint))
+                            {
+                                // A label that has left its room's outline is moved back to the
+                                // room bounds basepoint, which puts it back inside for ordinary
+                                // room shapes.
+                                Lookup[key].Basepoint = key.GetBounds().Basepoint;
+                            }
+                        }
+                    }
+                    else
+                    {
+                        // Labels of rooms that no longer exist are deleted. The keys are gathered
+                        // and removed after the loop, because changing the dictionary during the
+                        // loop would throw.
+                        changes.RemovedEnt(Lookup[key]);
+                        EntMgr.RemoveEntity(Lookup[key].ID);
+                        remove.Add(key);
+                    }
+                }
+
+                foreach (Room key in remove)
+                {
+                    Lookup.Remove(key);
+                }
+
+                foreach (Room r in rooms.Values)
+                {
+                    // Any room without a label gets a new centred one, so each room shown has
+                    // exactly one label.
+                    if (!Lookup.ContainsKey(r))
+                    {
+                        Vector3 bp = r.GetBounds().Basepoint;
+                        Text t = EntMgr.CreateText(bp, r.Label, r.Color, EntMgr.ProductLabelHeight, Text.HAlign.Center, Text.VAlign.Center);
+                        t.Layer = r.Layer;
+                        t.HasWipeout = true;
+                        Lookup.Add(r, t);
+                        changes.AddedEnt(t);
+                    }
+                }
+            }
+            else
+            {
+                //ensure all room labels are hidden
+                changes.RemovedEnts(EntMgr.SetVisibilityState(Lookup.Values.ToArray(), false));
+            }
+
+            return changes;
+        }
+
+        public EntityChanges MoveSync(IList<Entity> moved, Vector3 distance)
+        {
+            EntityChanges changes = new EntityChanges();
+
+            foreach (Entity ent in moved)
+            {
+                if (ent is Room && Lookup.ContainsKey(ent as Room))
+                {
+                    Text room = Lookup[ent as Room];
+                    // If the label was itself in the selection it has already been transformed, so
+                    // moving it here would apply the change twice.
+                    if (!moved.Contains(room))
+                    {
+                        room.Move(distance);
+                        changes.ModifiedEnt(room);
+                    }
+                }
+            }
+
+            return changes;
+        }
+
+        public EntityChanges RotateSync(IList<Entity> rotated, Vector3 basepoint, double angle)
+        {
+            EntityChanges changes = new EntityChanges();
+
+            foreach (Entity ent in rotated)
+            {
+                if (ent is Room && Lookup.ContainsKey(ent as Room))
+                {
+                    Text room = Lookup[ent as Room];
+                    if (!rotated.Contains(room))
+                    {
+                        // The label basepoint is rotated around the same basepoint and angle as
+                        // the room, then the label is moved by the difference. Its text
+                        // orientation does not change.
+                        Point p = new Point(room.Basepoint, -1); //Point class does have a rotate method
+                        p.Rotate(basepoint, angle);
+                        room.Move(p.Location - room.Basepoint);
+                        changes.ModifiedEnt(room);
+                    }
+                }
+            }
+
+            return changes;
+        }
+
+        public EntityChanges ScaleSync(IList<Entity> scaled, Vector3 basepoint, double xScale, double yScale)
+        {
+            EntityChanges changes = new EntityChanges();
+
+            foreach (Entity ent in scaled)
+            {
+                if (ent is Room && Lookup.ContainsKey(ent as Room))
+                {
+                    Text room = Lookup[ent as Room];
+                    if (!scaled.Contains(room))
+                    {
+                        // Only the label's position follows the scale; the label is moved, never
+                        // resized.
+                        Point p = new Point(room.Basepoint, -1); //Point class does have a scale method
+                        p.Scale(basepoint, xScale, yScale);
+                        room.Move(p.Location - room.Basepoint);
+                        changes.ModifiedEnt(room);
+                    }
+                }
+            }
+
+            return changes;
+        }
+
+        //because users are guaranteed to have room labels when they copy or array rooms anyway,
+        //we don't have to deal with the happens before syncs with this, just the happens after syncs 
+        //CopySync and ArraySync
+
+        public EntityChanges CopySync(Dictionary<Entity, Entity> copied)
+        {
+            //connect all rooms with labels 
+            EntityChanges changes = new EntityChanges();
+            foreach(Entity key in copied.Keys)
+            {
+                if(key is Room && Lookup.ContainsKey(key as Room))
+                {
+                    Room original = key as Room;
+
+                    //get the place where the text was with respect to its room
+                    Vector3 bdiff = Lookup[original].Basepoint - original.Vertices[0];
+
+                    //copy the text and add it to the dictionary
+                    Room copyRoom = copied[key] as Room;
+
+                    Vector3 bp = copyRoom.Vertices[0] + bdiff;
+                    Text t = EntMgr.CreateText(bp, copyRoom.Label, copyRoom.Color, EntMgr.ProductLabelHeight, Text.HAlign.Center, Text.VAlign.Center);
+                    t.Layer = copyRoom.Layer;
+                    t.HasWipeout = true;
+                    // Copied labels follow the current show setting instead of the original
+                    // label's visibility.
+                    t.Visible = ShowRoomNames;
+                    Lookup.Add(copyRoom, t);
+                    changes.AddedEnt(t);
+                }
+            }
+
+            return changes;
+        }
+
+        public EntityChanges ArraySync(IList<Entity> source, IList<Entity> created)
+        {
+            EntityChanges changes = new EntityChanges();
+            IEnumerable<Entity> sourceRooms = source.Where(x => x is Room);
+            IEnumerable<Entity> createdRooms = created.Where(x => x is Room);
+
+            // Where never returns null, so this check never stops the loop; empty lists just
+            // produce no changes.
+            if (sourceRooms != null && createdRooms != null)
+            {
+                foreach(Entity ent in sourceRooms)
+                {
+                    if (ent is Room && Lookup.ContainsKey(ent as Room))
+                    {
+                        Room original = ent as Room;
+                        Vector3 bdiff = Lookup[original].Basepoint - original.Vertices[0];
+                        //copy the labels
+                        foreach (Entity e in createdRooms)
+                        {
+                            Room copyRoom = e as Room;
+                            // Copies are matched to a source room only by equal label. Sources
+                            // that share a label each add a label to the same copies, and adding a
+                            // copy to the lookup twice throws.
+                            if (copyRoom.Label == original.Label)
+                            {
+                                Vector3 bp = copyRoom.Vertices[0] + bdiff;
+                                Text t = EntMgr.CreateText(bp, copyRoom.Label, copyRoom.Color, EntMgr.ProductLabelHeight, Text.HAlign.Center, Text.VAlign.Center);
+                                t.Layer = copyRoom.Layer;
+                                t.HasWipeout = true;
+                                t.Visible = ShowRoomNames;
+                                Lookup.Add(copyRoom, t);
+                                changes.AddedEnt(t);
+                            }
+                        }
+                    }
+                }   
+            }
+
+            return changes;
+        }
+
+        public RoomManager DeepCopy()
+        {
+            //recreate the dictionary
+            RoomManager copy = new RoomManager(EntMgr);
+            copy.ShowRoomNames = ShowRoomNames;
+            foreach(Room key in Lookup.Keys)
+            {
+                // Rooms and texts are deep copied, so the copy's keys are new objects and no
+                // longer reach the original's entities by reference.
+                copy.Lookup.Add((Room)key.DeepCopy(), (Text)Lookup[key].DeepCopy());
+            }
+            return copy;
+        } 
+
+        public Entity[] AreRoomLabels(IList<Entity> copied)
+        {
+            List<Entity> rooms = new List<Entity>();
+            foreach(Entity ent in copied)
+            {
+                if(ent is Text)
+                {
+                    Text t = ent as Text;
+                    // Returns the room label texts found in the list, not the rooms.
+                    if (Lookup.ContainsValue(t))
+                    {
+                        rooms.Add(t);
+                    }
+                }
+            }
+
+            return rooms.ToArray();
+        }
+    }
+
+    
+    public class SensorPatternManager2
+    {
+        private EntityManager EntMgr;
+        private ProductManager Schedule;
+
+        public bool PatternsVisible { get; set; }
+        private bool userings;
+        public bool UseRings
+        {
+            get { return userings; }
+            // Cached patterns are built in either ring or field-of-view style, so switching styles
+            // clears them to be rebuilt.
+            set { userings = value; ResetPatterns(); }
+        }
+
+        //indexes: product id, plotting height (rounded down), and block definition follows
+        private Dictionary<int, Dictionary<int, BlockDefinition>> PatternDefinitions; //we could just save the blockdefinitions in the main productBlocks dictionary
+        private Dictionary<int, BlockDefinition> BaseSymbols;  //base symbols to check for changes to the symbol
+
+        public double BaseBlkDefScale
+        {
+            get => baseBlkDefScale;
+            set
+            {
+                baseBlkDefScale = value;
+
+                // Base symbols depend on the scale, so they are dropped and every scheduled
+                // product's symbol is created again.
+                BaseSymbols.Clear();
+                CreateAllLayoutProductBlocks();
+            }
+        }
+        double baseBlkDefScale = 1;
+
+        public SensorPatternManager2(EntityManager EntMgr, ProductManager Schedule)
+        {
+            this.EntMgr = EntMgr;
+            this.Schedule = Schedule;
+
+            PatternDefinitions = new Dictionary<int, Dictionary<int, BlockDefinition>>();
+            BaseSymbols = new Dictionary<int, BlockDefinition>();
+        }
+
+        private SensorPatternManager2()
+        {
+            PatternDefinitions = new Dictionary<int, Dictionary<int, BlockDefinition>>();
+            BaseSymbols = new Dictionary<int, BlockDefinition>();
+        }
+
+        public void SetEntMgrAndProdMgr(EntityManager EntMgr, ProductManager Schedule)
+        {
+            this.EntMgr = EntMgr;
+            this.Schedule = Schedule;
+        }
+
+        public void ResetPatterns()
+        {
+            PatternDefinitions.Clear();
+        }
+
+        public void ClearSavedProductSymbol(int productID)
+        {
+            if (PatternDefinitions.ContainsKey(productID))
+            {
+                PatternDefinitions.Remove(productID);
+            }
+            
+            if (BaseSymbols.ContainsKey(productID))
+            {
+                BaseSymbols.Remove(productID);
+            }
+        }
+
+        /// <summary>
+        /// This forces the manager to treat the entities in the supplied list as the base symbol for the 
+        /// given product ID. Only use this when you are using an unusual public key for a product symbol.
+        /// </summary>
+        /// <param name="productID"></param>
+        /// <param name="symbol"></param>
+        public void AddBaseSymbol(int productID, BlockDefinition symbol)
+        {
+            // Cached patterns were built from the old base symbol, so they are cleared before the
+            // new one is stored.
+            ClearSavedProductSymbol(productID);
+            BaseSymbols[productID] = symbol;
+        }
+
+        public BlockDefinition GetSymbolPattern(BlockDefinition symbol, ProductInsert instance, Product product)
+        {
+            EntityChanges changes = new EntityChanges();
+            // Each call records the given symbol as the product's base, even when patterns are
+            // hidden.
+            BaseSymbols[product.ID] = symbol;
+
+            if (PatternsVisible)
+            {
+                if (product.GetProperty<OccupancySensorProperties>() == null)
+                {
+                    //no pattern, just return the given symbol
+                    return symbol;
+                }
+
+                bool created = false;
+                BlockDefinition block = GetBlock(instance, product, out created);
+
+                return block;
+            }
+            else
+            {
+                return symbol;
+            }
+        }
+
+        public void CreateAllLayoutProductBlocks()
+        {
+            EntMgr.SymbolType = ProductManager.SymbolVariation.Plan;
+            IList<Product> schedule = Schedule.GetSchedule();
+            foreach (Product product in schedule)
+            {
+                EntMgr.CreateProductBlock(product);
+            }
+        }
+
+        private BlockDefinition GetBlock(ProductInsert instance, Product product, out bool Created)
+        {
+            return GetBlock(product, instance.Basepoint.Z, out Created);
+        }
+
+        public BlockDefinition GetBlock(Product product, double insertHeight, out bool created, bool forcePatternsOn = false)
+        {
+            // Heights are cached by their integer part, so 8.0 and 8.9 share one pattern block
+            // while the ring label still shows the actual height.
+            int height = (int)insertHeight;
+
+            created = false;
+
+            if (PatternsVisible || forcePatternsOn)
+            {
+                if (PatternDefinitions.ContainsKey(product.ID) && PatternDefinitions[product.ID].ContainsKey(height))
+                {
+                    return PatternDefinitions[product.ID][height];
+                }
+                else
+                {
+                    BlockDefinition baseBlock = GetProductBlockDef(product.ID);
+                    if (baseBlock == null)
+                    {
+                        // With no base symbol the product block is created here, and its layer
+                        // follows the product type: receptacles and switches 5, luminaires 4,
+                        // others 1.
+                        baseBlock = EntMgr.CreateProductBlock(product);
+                        created = true;
+                        if (product.Type == Product.ObjectType.Receptacle || product.Type == Product.ObjectType.Switch)
+                        {
+                            baseBlock.Layer = 5;
+                        }
+                        else if (product.Type == Product.ObjectType.Luminaire)
+                        {
+                            baseBlock.Layer = 4;
+                        }
+                        else
+                        {
+                            baseBlock.Layer = 1;
+                        }
+                    }
+
+
+                    Entity[] ring = DetermineRing(UseRings, insertHeight, product); //may be nothing if its not a sensor
+                    if (ring != null)
+                    {
+                        // The base symbol and the pattern are merged into one block on layer 5 and
+                        // cached per product and height. With no pattern, the base block is
+                        // returned and nothing is cached.
+                        baseBlock = EntMgr.CreateBlock(CombineSymbols(baseBlock.Symbol, ring), false);
+                        baseBlock.Layer = 5;
+
+                        if (!PatternDefinitions.ContainsKey(product.ID))
+                        {
+                            PatternDefinitions[product.ID] = new Dictionary<int, BlockDefinition>();
+                        }
+                        PatternDefinitions[product.ID][height] = baseBlock;
+                        created = true;
+                    }
+                    // Every block returned is registered by id with the entity manager's product
+                    // blocks.
+                    EntMgr.productBlocks[baseBlock.ID] = baseBlock;
+                    return baseBlock;
+                }
+            }
+            else
+            {
+                if (BaseSymbols.ContainsKey(product.ID))
+                {
+                    return BaseSymbols[product.ID];
+                }
+                else
+                {
+                    BlockDefinition baseBlock = EntMgr.CreateProductBlock(product);
+                    if (product.Type == Product.ObjectType.Receptacle || product.Type == Product.ObjectType.Switch)
+                    {
+                        baseBlock.Layer = 5;
+                    }
+                    else if (product.Type == Product.ObjectType.Luminaire)
+                    {
+                        baseBlock.Layer = 4;
+                    }
+                    else
+                    {
+                        baseBlock.Layer = 1;
+                    }
+                    BaseSymbols[product.ID] = baseBlock;
+                    EntMgr.productBlocks[baseBlock.ID] = baseBlock;
+                    created = true;
+                    return baseBlock;
+                }
+            }
+        }
+
+        public EntityChanges UpdatePatterns(IList<Entity> selected)
+        {
+            EntityChanges changes = new EntityChanges();
+
+            if (selected != null)
+            {
+                foreach (Entity ent in selected)
+                {
+                    if (ent is InstanceInfo || ent is ProductInsert)
+                    {
+                        ProductInsert instance = null;
+                        if (ent is InstanceInfo)
+                        {
+                            instance = EntMgr.GetProductInstance(ent.ID);
+                        }
+                        else
+                        {
+                            instance = ent as ProductInsert;
+                        }
+
+                        // An InstanceInfo whose instance is not found leaves the instance null,
+                        // and this line then throws.
+                        Product product = Schedule.GetProduct(instance.ProductID);
+
+                        if (product != null)
+                        {
+                            double height = instance.Basepoint.Z;
+                            BlockDefinition block = GetBlock(instance, product, out bool created);
+
+
+                            // The same block id means only the reference is refreshed; a different
+                            // block is a change to report, and a block that was newly created is
+                            // also reported as added.
+                            if (block != null && block.ID == instance.BlockID)
+                            {
+                                instance.BlockReference = block;
+                            }
+                            else if (block != null)
+                            {
+                                //the block needs to be recreated
+                                instance.BlockReference = block;
+                                instance.refreshSymbol = false;
+                                changes.ModifiedEnt(instance);
+
+                                if (created)
+                                {
+                                    changes.AddedEnt(instance.BlockReference);
+                                }
+                            }
+                        }
+                    }
+                }
+            }
+
+            return changes;
+        }
+
+        public BlockDefinition GetProductBlockDef(int productID)
+        {
+            if (BaseSymbols != null && BaseSymbols.ContainsKey(productID))
+            {
+                return BaseSymbols[productID];
+            }
+            else
+            {
+                return null;
+            }
+        }
+
+        internal static Entity[] CombineSymbols(IList<Entity> one, IList<Entity> two)
+        {
+            Dictionary<int, Entity> newEnts = new Dictionary<int, Entity>();
+            List<Entity> modify = new List<Entity>();
+            foreach (Entity ent in one)
+            {
+                // On a duplicate id the entity seen first keeps it; the later one is queued for
+                // renumbering rather than dropped.
+                if (newEnts.ContainsKey(ent.ID))
+                {
+                    modify.Add(ent);
+                }
+                else
+                {
+                    newEnts.Add(ent.ID, ent);
+                }
+            }
+            foreach (Entity ent in two)
+            {
+                if (newEnts.ContainsKey(ent.ID))
+                {
+                    modify.Add(ent);
+                }
+                else
+                {
+                    newEnts.Add(ent.ID, ent);
+                }
+            }
+
+            // Ids already in either list keep their entity; each clash gets the next id above the
+            // largest kept, e.g. kept ids 1..7 and two clashes become 8 and 9. Throws if both
+            // lists are empty, because Max has no keys.
+            int nextID = newEnts.Keys.Max() + 1;
+            foreach (Entity ent in modify)
+            {
+                ent.ID = nextID;
+                nextID++;
+                newEnts[ent.ID] = ent;
+            }
+
+            return newEnts.Values.ToArray();
+        }
+
+        public static Entity[] DetermineRing(bool ring, double height, Product aProduct)
+        {
+            OccupancySensorProperties props = aProduct.GetProperty<OccupancySensorProperties>();
+            if (props != null)
+            {
+                // When rings are requested but the sensor has none, no field of view is drawn
+                // either; the method returns null.
+                if (ring && props.RingSymbols != null)
+                {
+                    int key = NearestKey(height, props.RingSymbols.Keys.ToArray());
+                    if (key > -1)
+                    {
+                        // The ring is looked up by the nearest defined height, e.g. keys 8 and 10
+                        // with an insert at 9.4 pick 10.
+                        return AddRingLable(key, props.RingSymbols[key], height);
+                    }
+                }
+                else if (props.FieldOfViewSymbols != null)
+                {
+                    List<Entity> viewEntities = new List<Entity>();
+                    // Keys 0 and 1 are the only field-of-view sets read, and either may be missing
+                    // or null.
+                    if (props.FieldOfViewSymbols.ContainsKey(0) && props.FieldOfViewSymbols[0] != null)
+                    {
+                        viewEntities.AddRange(props.FieldOfViewSymbols[0]); //the actual field of view entities
+                    }
+                    if (props.FieldOfViewSymbols.ContainsKey(1) && props.FieldOfViewSymbols[1] != null)
+                    {
+                        viewEntities.AddRange(props.FieldOfViewSymbols[1]); //the actual field of view entities
+                    }
+
+                    List<Entity> adjustedViewEnts = new List<Entity>();
+                    //move the view entities slightly below the symbol
+                    foreach (Entity ent in viewEntities)
+                    {
+                        // Each view entity is deep copied before the move, so the sensor's stored
+                        // field-of-view symbols keep their position.
+                        Entity adjustedEnt = ent.DeepCopy();
+                        adjustedEnt.Move(new Vector3(0, 0, -11));
+                        adjustedViewEnts.Add(adjustedEnt);
+                    }
+
+                    return adjustedViewEnts.ToArray();
+
+                }
+            }
+
+            return null;
+        }
+
+        /// <summary>
+        /// Adds a text entity directly north east west and south of the given ring, 
+        /// and basepoint at the given height. This edits the given ring.
+        /// </summary>
+        /// <param name="height"></param>
+        /// <param name="ring"></param>
+        /// <returns></returns>
+        private static Entity[] AddRingLable(int height, Entity[] ring, double actualHeight)
+        {
+
+            // A zero or negative key, a null ring or a ring with no arc returns the ring
+            // unchanged, so no height labels are added.
+            if (height > 0 && ring != null)
+            {
+                double rad = 0;
+                int maxid = 1;
+                List<Entity> newEnts = new List<Entity>();
+                foreach(Entity ent in ring)
+                {
+                    if (ent != null)
+                    {
+                        if (ent is Arc)
+                        {
+                            Arc a = (Arc)ent;
+                            rad = a.Radius;
+                            newEnts.Add(a.DeepCopy());
+
+                            //restart the scale of the sensor
+                            if (a.ShapeScale != 1)
+                            {
+                                // This resets the arc in the shared ring definition; the copy
+                                // added above keeps its scale as it was.
+                                a.Scale(a.Basepoint, 1, 1);
+                            }
+                        }
+
+                        if (ent.ID > maxid)
+                        {
+                            maxid = ent.ID;
+                        }
+                    }
+                }
+
+                if(rad > 0)
+                {
+                    // All four labels take the same id, one above the largest in the ring. The
+                    // caller's CombineSymbols renumbers them when they meet the base symbol's ids.
+                    maxid++;
+                    //add the text in each one of the cardinal directions
+                    Vector3[] locs = new Vector3[]
+                    {
+                        new Vector3(rad, 0, height),
+                        new Vector3(-rad, 0, height),
+                        new Vector3(0, rad, height),
+                        new Vector3(0, -rad, height)
+                    };
+
+                    foreach(Vector3 loc in locs)
+                    {
+                        // The label shows the insert height with at most two decimals, e.g. 9.456
+                        // becomes "9.46" and 9 becomes "9".
+                        Text lable = new Text(maxid, string.Format("{0:0.##}", actualHeight));
+                        lable.Basepoint = loc;
+                        lable.Font = new System.Drawing.Font("Arial", 1); ;
+                        lable.HorizontalAlignment = Text.HAlign.Center;
+                        lable.VerticalAlignment = Text.VAlign.Center;
+                        lable.HasWipeout = true;
+                        newEnts.Add(lable);
+                    }
+
+                    //move the entities slightly below the symbol
+                    foreach (Entity ent in newEnts)
+                    {
+                        // The same 11 unit drop is used for field-of-view entities, so rings and
+                        // view patterns sit at one depth under the symbol.
+                        ent.Move(new Vector3(0, 0, -11));
+                    }
+
+
+                    return newEnts.ToArray();
+                }
+            }
+
+            return ring;
+        }
+
+        private static int NearestKey(double height, IList<int> keys)
+        {
+            // Starts above any real distance so the first key always wins; on equal distances the
+            // earlier key is kept. Returns -1 for an empty key list, which DetermineRing treats as
+            // no ring.
+            double previous = double.MaxValue;
+            int closest = -1;
+            foreach(int k in keys)
+            {
+                if(Math.Abs(k - height) < previous)
+                {
+                    previous = Math.Abs(k - height);
+                    closest = k;
+                }
+            }
+            return closest;
+        }
+
+        public Dictionary<int, BlockDefinition> GetProductBaseSymbols()
+        {
+            if (BaseSymbols.Count == 0)
+            {
+                CreateAllLayoutProductBlocks();
+            }
+            return BaseSymbols;
+        }
+
+        public Dictionary<int, BlockDefinition> GetProductSymbols()
+        {
+            // With field-of-view patterns, each product uses one cached height; FirstOrDefault
+            // takes the first height in the dictionary, which is not always the lowest. Ring mode
+            // uses base symbols, because ring labels differ by height.
+            if (PatternsVisible && !userings)
+            {
+                //take all the first patterns, then add the base symbol for anything without a pattern
+                //pattern definitions is indexed product id, height, 
+                Dictionary<int, BlockDefinition> b = new Dictionary<int, BlockDefinition>();
+
+                foreach (int key in PatternDefinitions.Keys)
+                {
+                    if (PatternDefinitions[key].Keys.Count > 0)
+                    {
+                        int height = PatternDefinitions[key].Keys.FirstOrDefault();
+                        b.Add(key, PatternDefinitions[key][height]);
+                    }
+                }
+
+                foreach (KeyValuePair<int, BlockDefinition> pair in BaseSymbols)
+                {
+                    if (!b.ContainsKey(pair.Key))
+                    {
+                        b.Add(pair.Key, pair.Value);
+                    }
+                }
+
+                SyncExpectedAttributes(b);
+
+                return b;
+            }
+            else
+            {
+                SyncExpectedAttributes(BaseSymbols);
+                return BaseSymbols;
+            }
+        }
+
+        /// <summary>
+        /// Set the expected attributes on each symbol, placed relative to its base symbol. 
+        /// </summary>
+        /// <param name="symbols"></param>
+        private void SyncExpectedAttributes(Dictionary<int, BlockDefinition> symbols)
+        {
+            foreach (KeyValuePair<int, BlockDefinition> pair in symbols)
+            {
+                //product catalog
+                BlockAttribute att1 = new BlockAttribute("Tag", "", EntMgr.ProductLabelHeight, BlockDefinition.DetermineLabelLocationOnBounds(BlockAttribute.Position.Top, BaseSymbols[pair.Key]), Text.HAlign.Center, Text.VAlign.Bottom,  BlockAttribute.Position.Top);
+                pair.Value.Attributes["Tag"] = att1;
+                att1.Wipeout = true;
+
+                //catalog number
+                BlockAttribute att2 = new BlockAttribute("Catalog", "", EntMgr.ProductLabelHeight, BlockDefinition.DetermineLabelLocationOnBounds(BlockAttribute.Position.Bottom, BaseSymbols[pair.Key]), Text.HAlign.Center, Text.VAlign.Top, BlockAttribute.Position.Bottom);
+                pair.Value.Attributes["Catalog"] = att2;
+                att2.Wipeout = true;
+
+                //zone label
+                BlockAttribute att3 = new BlockAttribute("Zone", "", EntMgr.ProductLabelHeight, BlockDefinition.DetermineLabelLocationOnBounds(BlockAttribute.Position.Bottom, BaseSymbols[pair.Key]), Text.HAlign.Center, Text.VAlign.Top, BlockAttribute.Position.Bottom);
+                //move the position slightly to make up for the wipeout
+                att3.Basepoint -= new Vector3(0, 1.33 * EntMgr.ProductLabelHeight, 0);
+                pair.Value.Attributes["Zone"] = att3;
+                att3.Wipeout = true;
+
+                //center label
+                BlockAttribute att4 = new BlockAttribute("Label", "", EntMgr.ProductLabelHeight, BlockDefinition.DetermineLabelLocationOnBounds(BlockAttribute.Position.Center, BaseSymbols[pair.Key]), Text.HAlign.Center, Text.VAlign.Center, BlockAttribute.Position.Center);
+                pair.Value.Attributes["Label"] = att4;
+
+            }
+        }
+
+    }
+
+
+
+}

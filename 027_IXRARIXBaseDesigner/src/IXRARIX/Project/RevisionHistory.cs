@@ -1,0 +1,255 @@
+namespace IXRARIX.Project
+{
+    using System;
+    using System.Drawing.Design;
+    using System.Xml;
+    using System.Collections.Generic;
+    using System.Linq;
+    using IXRARIX.Common;
+
+
+
+
+    [Serializable]
+    public class RevisionHistory
+    {
+        /// <summary>
+        /// Left out of serialization, so a deserialized log has no project until one is assigned,
+        /// and methods that use project fail until then.
+        /// </summary>
+        [NonSerialized]
+        public Project project;
+        public List<RevisionItem> Revisions { get; set; }
+         
+        public RevisionHistory(Project myProject)
+        {
+            this.project = myProject;
+            this.Revisions = new List<RevisionItem>();
+        }
+        /// <summary>
+        /// This constructor leaves Revisions null; it must be set, for example by Open, before any
+        /// method that reads the list.
+        /// </summary>
+        public RevisionHistory()
+        {
+        }
+
+        
+        public void AddHistory(string summary)
+        {
+
+            RevisionItem RevisionItem = new RevisionItem();
+            // The ID is the count before adding, so IDs run 0, 1, 2 only while nothing has been
+            // removed; after a removal the next ID can repeat an existing one.
+            RevisionItem.ID = this.Revisions.Count;
+            RevisionItem.Rev = this.GetRevFromID(RevisionItem.ID);
+            RevisionItem.Date = System.DateTime.Now;
+            RevisionItem.By = this.project.Properties.CurrentUser;
+            RevisionItem.Summary = summary;
+            this.Revisions.Add(RevisionItem);
+        }
+
+        public void AppendHistoryStateDuringSave()
+        {
+            // Creator and creation time are set only on the first save, when CreatedBy is still
+            // null or empty; later saves leave them as they are.
+            if (string.IsNullOrEmpty(this.project.Properties.CreatedBy))
+            {
+                this.project.Properties.CreatedBy = this.project.Properties.CurrentUser;
+                this.project.Properties.Created = System.DateTime.Now;
+                this.project.Properties.CreatedBy = this.project.Properties.CreatedBy;
+            }
+            RevisionItem RevisionItem = new RevisionItem();
+
+            RevisionItem.ID = this.Revisions.Count;
+            RevisionItem.Rev = this.GetRevFromID(RevisionItem.ID);
+            RevisionItem.Date = System.DateTime.Now;
+            RevisionItem.By = this.project.Properties.CurrentUser;
+            RevisionItem.Summary = "File Saved";
+            this.Revisions.Add(RevisionItem);
+        }
+
+        public string GetCurrentRev()
+        {
+            if (this.Revisions.Count > 0)
+            {
+                // With no entries this returns "A", the same letter the first entry gets from
+                // GetRevFromID.
+                return this.Revisions[this.Revisions.Count-1].Rev;
+            }
+            else
+                return "A";
+        }
+
+        public RevisionItem GetCurrentRevisionItem()
+        {
+            if (this.Revisions.Count > 0)
+            {
+                // Null when the log is empty; callers must check before use.
+                return this.Revisions.Last();
+            }
+            else
+                return null ;
+        }
+
+
+        public void RemoveRevision(int id)
+        {
+            // Goes through project.History rather than this instance, so the call acts on the
+            // project's log even when called on another RevisionHistory. Only the first entry with
+            // a matching ID is removed, and break stops the loop right after Remove so the
+            // enumeration is not continued over the changed list.
+            foreach (RevisionItem RevisionItem in this.project.History.Revisions)
+            {
+                if (RevisionItem.ID == id)
+                { 
+                    this.project.History.Revisions.Remove(RevisionItem);
+                    break;
+                }
+            }
+        }
+
+        public void UpdateSummary(int id, string summary)
+        {
+            foreach (RevisionItem RevisionItem in this.project.History.Revisions)
+            {
+                if (RevisionItem.ID == id)
+                { 
+                    RevisionItem.Summary = summary;
+                    break;
+                }
+            }
+        }
+
+        public RevisionItem UpdateSummary(int id, string rev, string date , string by , string summary)
+        {
+            foreach (RevisionItem RevisionItem in this.project.History.Revisions)
+            {
+                if (RevisionItem.ID == id)
+                {
+                    RevisionItem.Rev = rev;
+                    RevisionItem.By = by;
+                    RevisionItem.Summary = summary;
+                    System.DateTime resultdate = new System.DateTime();
+                    // If the date text does not parse, the old date is kept while rev, by and
+                    // summary are still replaced.
+                    if (System.DateTime.TryParse(date, out resultdate))
+                    {
+                        RevisionItem.Date = resultdate;
+                    }
+                    return RevisionItem;
+                }
+            }
+            // Null means no entry has this ID, and nothing was changed.
+            return null;
+        }
+
+        public void Save(string fileName)
+        {
+            using (XmlWriter writer = XmlWriter.Create(fileName))
+            {
+                writer.WriteStartDocument();
+
+                writer.WriteStartElement("revisionhistory");
+                writer.WriteStartElement("revisions");
+                foreach (RevisionItem RevisionItem in this.Revisions)
+                {
+                    writer.WriteStartElement("revision");
+                    writer.WriteElementString("id", RevisionItem.ID.ToString());
+                    writer.WriteElementString("rev", RevisionItem.Rev);
+                    // The date is written as a long date string, so the time of day is not kept in
+                    // the file and reading it back gives midnight of that day.
+                    writer.WriteElementString("date", RevisionItem.Date.ToLongDateString());
+                    writer.WriteElementString("by", RevisionItem.By);
+                    writer.WriteElementString("summary", RevisionItem.Summary);
+                    writer.WriteEndElement();
+                }
+
+                writer.WriteEndElement();
+
+                writer.WriteEndElement();
+                writer.WriteEndDocument();
+            }
+        }
+        public void Open(string fileName)
+        {
+            // The list is replaced before the file check, so a missing file leaves an empty log
+            // rather than the previous one.
+            this.Revisions = new List<RevisionItem>();
+            if (System.IO.File.Exists(fileName))
+            {
+                XmlDocument document = new XmlDocument();
+                // With no resolver, external entities and DTDs named in the file are not fetched
+                // while loading.
+                document.XmlResolver = null;
+                document.Load(fileName);
+                XmlElement results = (XmlElement)document.SelectSingleNode("//revisionhistory");
+                XmlNodeList xmlNodeList = XMLHelper.GetChildNode(results, "revisions");
+                foreach (XmlNode childNode in xmlNodeList)
+                {
+                    RevisionItem RevisionItem = new RevisionItem();
+                    RevisionItem.ID = XMLHelper.GetIntFromChildNode(childNode, "id");
+                    RevisionItem.Rev = XMLHelper.GetStringFromChildNode(childNode, "rev");
+                    RevisionItem.Date = XMLHelper.GetDateFromChildNode(childNode, "date");
+                    RevisionItem.By = XMLHelper.GetStringFromChildNode(childNode, "by");
+                    RevisionItem.Summary = XMLHelper.GetStringFromChildNode(childNode, "summary");
+                    this.Revisions.Add(RevisionItem);
+                }
+
+            }
+        }
+        //重置
+        public void ClearHistory()//重置
+        {
+            // Emptying CreatedBy makes the next save record a new creator and creation time.
+            project.Properties.CreatedBy = "";
+            project.Properties.Created = System.DateTime.Now;
+            Revisions.Clear();
+        }
+        protected string GetRevFromID(int id)
+        {
+            // Maps an entry index to one letter: 0 gives "A", 1 gives "B", 25 gives "Z". Any id of
+            // 26 or more, or below 0, gives an empty string.
+            string text = "";
+            int num = 0;
+            int num2 = 65;
+            while (num2 <= 90)
+            {
+                if (num == id)
+                {
+                    text += ((char)num2).ToString();
+                    break;
+                }
+                num2++;
+                num++;
+            }
+            return text;
+        }
+        [Serializable]
+        public class RevisionItem
+        {
+            public int ID;
+            public string Rev;
+            public string By;
+            public System.DateTime Date;
+            public string Summary;
+            public RevisionItem()
+            {
+            }
+        }
+        #region
+        internal class ChangeHistoryUITypeEditor : UITypeEditor
+        {
+            public override System.Drawing.Design.UITypeEditorEditStyle GetEditStyle(System.ComponentModel.ITypeDescriptorContext context)
+            {
+                return System.Drawing.Design.UITypeEditorEditStyle.Modal;
+            }
+            public override object EditValue(System.ComponentModel.ITypeDescriptorContext context, IServiceProvider provider, object value)
+            {
+                return "B";
+            }
+        }
+        #endregion
+
+    }
+}

@@ -1,0 +1,10 @@
+namespace IXRARIX.BaseDesigner.ScheduleDesigner
+{
+	class SpecSheetRenderControl
+	{
+		public SpecSheetRenderControl()
+		{
+
+		}
+	}
+}
