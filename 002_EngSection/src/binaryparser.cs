@@ -19,11 +19,9 @@ namespace Eng_Section
         }
         public string ReadRLEString()
         {
-            // The length prefix counts chars, not bytes, so it reads back what WriteRLEString
-            // wrote only when every char of the name is one UTF-8 byte.
+            // The length prefix counts UTF-8 bytes, as WriteRLEString writes it.
             int length = this.ReadInt32();
-            char[] data = this.ReadChars(length);
-            return new string(data); 
+            return Encoding.UTF8.GetString(this.ReadBytes(length));
         }
 
         /// <summary>

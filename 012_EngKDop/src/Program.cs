@@ -650,9 +650,7 @@ namespace Eng_KDop
 
         private static void WriteBinaryFile(string outputFilePath, IEnumerable<SolidStruct> kDopOutput)
         {
-            // OpenOrCreate does not truncate. A longer, older output file would keep its extra
-            // trailing bytes after this write.
-            using (FileStream fs = new FileStream(outputFilePath, FileMode.OpenOrCreate))
+            using (FileStream fs = new FileStream(outputFilePath, FileMode.Create))
             {
                 using (BinaryWriter writer = new BinaryWriter(fs))
                 {

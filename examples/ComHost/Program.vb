@@ -10,6 +10,7 @@ Module Program
             End Try
         Next
         Select Case If(args.Length > 0, args(0).ToLowerInvariant(), "")
+            Case "clip" : ClipExample.Run(args)
             Case Else
                 Console.WriteLine("usage: ComHost.exe <subcommand> [args]")
         End Select

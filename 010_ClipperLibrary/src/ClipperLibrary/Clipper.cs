@@ -74,9 +74,9 @@ namespace ClipperLibrary
                 if (ok)
                 {
                     var result2D = new List<List<Vector2>>();
-                    // Walks every node in the tree, outers and holes alike, producing a flat list
-                    // of contours.
-                    for (ClipperLib.PolyNode polyNode = polyTree.GetFirst(); polyNode != null; polyNode = polyNode.GetNext())
+                    // ResolvePolyNode already takes in each node's holes and nested outers, so only
+                    // the top-level nodes are walked here.
+                    foreach (ClipperLib.PolyNode polyNode in polyTree.Childs)
                     {
                         result2D.AddRange(ClipperHelper.ResolvePolyNode(polyNode));
                     }
