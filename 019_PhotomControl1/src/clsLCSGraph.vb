@@ -143,7 +143,7 @@ Friend Class clsLCSGraph
     Private Sub DrawTextLabel(ByVal ang As Single, ByVal txt As String, ByVal lu As Single, ByVal perc As Single)
         Dim pt As Point = PointFromCenter(ang, gPlotrect.Width / 2, New Point(gCenterX, gCenterY))
         Dim pt2 As Point = PointFromCenter(ang, (gPlotrect.Width / 2) * 0.25, New Point(gCenterX, gCenterY))
-        txt &= vbNewLine & Math.Round(lu, 1) & " " & LumenAbbrev & vbNewLine & perc & "%"
+        txt &= vbNewLine & Math.Round(lu, 1) & " " & DC.Report.LumenAbbrev & vbNewLine & perc & "%"
         Dim strF As New StringFormat
         strF.Alignment = StringAlignment.Center
         ' Right-side labels extend rightward and left-side labels leftward, away from the circle.
@@ -214,7 +214,7 @@ Friend Class clsLCSGraph
         strF.Alignment = StringAlignment.Near
         g.DrawString("Back Light", gdTitleFont, ss.Brush_Text, 5, gPlotrect.Y + gPlotrect.Height, strF)
         g.DrawString("Scale = Max LCS %", gdLegFont, ss.Brush_Text, 5, gPlotrect.Y + gPlotrect.Height + 35, strF)
-        txt = "Trapped Light: " & Math.Round(DC.OutDoor.LCS.TL, 1) & LumenAbbrev & ", " & DC.OutDoor.LCS.TLPercent & "%"
+        txt = "Trapped Light: " & Math.Round(DC.OutDoor.LCS.TL, 1) & DC.Report.LumenAbbrev & ", " & DC.OutDoor.LCS.TLPercent & "%"
         If ShowTrappedLight Then
             Dim r As New Rectangle(5, gPlotrect.Y + gPlotrect.Height + 58, 9, 9)
             g.DrawEllipse(MyTrappedPen, r)

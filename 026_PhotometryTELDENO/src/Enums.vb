@@ -28,6 +28,7 @@ Public Class Enums
         UnSymmetrical
         Symmetrical
         QuadSymmetrical
+        Asymmetrical = UnSymmetrical
     End Enum
     ''' <summary>
     ''' Symmetry2 repeats the members of Symmetry in the same order, but the two are separate types
@@ -67,6 +68,11 @@ Public Class Enums
         None
         Full
         MaxCd
+        Vertical
+        EasyByCandelas
+        Horizontal_BelowPlot
+        NEMA
+        Centered
     End Enum
 
     Public Enum FloodAngleTypes
@@ -85,6 +91,7 @@ Public Class Enums
         IXRARIX
         Eulumdat
         OWLPhotometry
+        IESNA91 = IXRARIX
     End Enum
     Public Enum FileFormatTypes
         Format2002
@@ -114,6 +121,15 @@ Public Class Enums
         TypeC
         TypeB
         TypeBAxial
+        [Default]
+        noquad
+    End Enum
+
+    Public Enum PhotometryType
+        [Ctype] = FormatTypes.TypeC
+    End Enum
+    Public Enum PhotometryTypes
+        Reflector = FormatTypes.TypeC
     End Enum
 
     Public Enum HorTypes
@@ -131,6 +147,7 @@ Public Class Enums
     Public Enum RoadwayPlaneTypes
         Street
         House
+        InFront = Street
     End Enum
     Public Enum LuminousOpeningTypes
         PointSource

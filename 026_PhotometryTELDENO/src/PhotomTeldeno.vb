@@ -4,8 +4,8 @@ Option Strict On
 
 Imports System.Drawing
 Imports System.IO
-Imports PhotometryTELDENO.Photometry
-Imports PhotometryTELDENO.Photometry.Enums
+Imports Photometry = PhotometryTELDENO
+Imports PhotometryTELDENO.Enums
 
 ''' <summary>
 ''' This class is the public entry point. It holds one DataClass per parsed file, the session
@@ -53,7 +53,7 @@ Public Class PhotomTeldeno
         ' The DataClass setter has just made InitOK True for the new, empty object. Reset it so
         ' plots and reports stay disabled until the parse reports success.
         InitOK = False
-        Dim objFileParse As New PhotometryTELDENO.Photometry.clsFileParse(DataClass)
+        Dim objFileParse As New PhotometryTELDENO.clsFileParse(DataClass)
         Dim Ret As String = objFileParse.OpenFile(FileName, ParseComplete, "", ApplyCdMultFactor)
         ' OpenFile returns an empty string on success. Any other text is the error message, which
         ' goes back to the caller unchanged.
@@ -76,19 +76,19 @@ Public Class PhotomTeldeno
         InitOK = False
 
         If FileType = Photometry.Enums.FileTypes.IESNA91 Then
-            Dim objFileParse As New PhotometryTELDENO.Photometry.clsFileParse(DataClass)
+            Dim objFileParse As New PhotometryTELDENO.clsFileParse(DataClass)
             ret = objFileParse.OpenFileFromString(Text, ParseComplete, "", ApplyCdMultFactor, FileName)
         ElseIf FileType = Photometry.Enums.FileTypes.Eulumdat Then
-            Dim efile As New PhotometryTELDENO.Photometry.clsFileEulumdat(DataClass)
+            Dim efile As New PhotometryTELDENO.clsFileEulumdat(DataClass)
             ret = efile.OpenFileFromString(Text, ParseComplete, "", ApplyCdMultFactor, FileName)
             ext = ".ldt"
         ElseIf FileType = Enums.FileTypes.OWLPhotometry Then
-            Dim o As New PhotometryTELDENO.Photometry.clsFileOWL(DataClass)
+            Dim o As New PhotometryTELDENO.clsFileOWL(DataClass)
             ret = o.OpenFileFromString(Text, ParseComplete, "", ApplyCdMultFactor, FileName)
             ext = ".pho"
         End If
 
-        Dim hp As New PhotometryTELDENO.Photometry.clsFileHelper()
+        Dim hp As New PhotometryTELDENO.clsFileHelper()
         ' A name is derived only when the caller gave none. The order is the LUMCAT keyword, then
         ' TEST, then "PhotometricFile", normalized, with the extension of the parsed format added.
         ' For example, an empty LUMCAT and a TEST of "A1" on a Eulumdat file give
@@ -118,13 +118,13 @@ Public Class PhotomTeldeno
         MyDeBug = ""
         Me.DataClass = New Photometry.DataClass(Me)
         InitOK = False
-        Dim objFileParse As New PhotometryTELDENO.Photometry.clsFileParse(DataClass)
+        Dim objFileParse As New PhotometryTELDENO.clsFileParse(DataClass)
 
         ret = objFileParse.OpenFileFromString(Text, ParseComplete, "", ApplyCdMultFactor, "")
 
 
         Dim FileName As String = Me.DataClass.KeyWords.LUMCAT
-        Dim hp As New PhotometryTELDENO.Photometry.clsFileHelper()
+        Dim hp As New PhotometryTELDENO.clsFileHelper()
         If String.IsNullOrEmpty(FileName) Then FileName = Me.DataClass.KeyWords.TEST
         If String.IsNullOrEmpty(FileName) Then FileName = "PhotometricFile"
         Me.DataClass.Filename = hp.NormalizeTextForFileName(FileName) & ".ixrarix"
@@ -171,7 +171,7 @@ Public Class PhotomTeldeno
     ''' </summary>
     Public Function SearchFile(ByVal File As String, ByVal SearchText As String) As String
         Me.DataClass = New Photometry.DataClass(Me)
-        Dim objFileParse As New PhotometryTELDENO.Photometry.clsFileParse(DataClass)
+        Dim objFileParse As New PhotometryTELDENO.clsFileParse(DataClass)
         Return objFileParse.OpenFile(File, False, SearchText, True)
     End Function
 
@@ -179,9 +179,9 @@ Public Class PhotomTeldeno
     ''' Err.Raise throws, so nothing below runs without a licence. CoordType is converted to
     ''' clsFileBuild.CoordSystem by numeric value, so both enums must keep matching values.
     ''' </summary>
-    Public Function SaveFile(ByVal FileName As String, ByVal CoordType As PhotometryTELDENO.Photometry.Enums.CoordSystemTypes, Optional ByVal MeasureUnit As PhotometryTELDENO.Photometry.Enums.DistanceTypes = Photometry.Enums.DistanceTypes.Feet) As Boolean
+    Public Function SaveFile(ByVal FileName As String, ByVal CoordType As PhotometryTELDENO.Enums.CoordSystemTypes, Optional ByVal MeasureUnit As PhotometryTELDENO.Enums.DistanceTypes = Photometry.Enums.DistanceTypes.Feet) As Boolean
         If Not IsValidated Then Err.Raise(&H80040000, "PhotomTELDENO.UserLicense", "This feature is not supported by the current user license scheme.")
-        Dim FileBuild As New PhotometryTELDENO.Photometry.clsFileBuild(Me.DataClass)
+        Dim FileBuild As New PhotometryTELDENO.clsFileBuild(Me.DataClass)
         Dim sFile As String = FileBuild.BuildFile_IXRARIX(CType(CoordType, Photometry.clsFileBuild.CoordSystem), MeasureUnit)
         ' StreamWriter(path) creates or overwrites the file and writes UTF-8 without a byte order
         ' mark.
@@ -198,7 +198,7 @@ Public Class PhotomTeldeno
     ''' </summary>
     Public Function SaveFile(ByVal FileName As String) As Boolean
         If Not IsValidated Then Err.Raise(&H80040000, "PhotomTELDENO.UserLicense", "This feature is not supported by the current user license scheme.")
-        Dim FileBuild As New PhotometryTELDENO.Photometry.clsFileBuild(Me.DataClass)
+        Dim FileBuild As New PhotometryTELDENO.clsFileBuild(Me.DataClass)
         Dim sFile As String = FileBuild.BuildFile_IXRARIX(CType(Me.DataClass.PhotometryType, Photometry.clsFileBuild.CoordSystem), Me.DataClass.UOM)
         Dim Writer As New StreamWriter(FileName)
         Writer.Write(sFile)
@@ -212,7 +212,7 @@ Public Class PhotomTeldeno
     ''' </summary>
     Public Function SaveFileAsString() As String
         If Not IsValidated Then Err.Raise(&H80040000, "PhotomTELDENO.UserLicense", "This feature is not supported by the current user license scheme.")
-        Dim FileBuild As New PhotometryTELDENO.Photometry.clsFileBuild(Me.DataClass)
+        Dim FileBuild As New PhotometryTELDENO.clsFileBuild(Me.DataClass)
         Dim sFile As String = FileBuild.BuildFile_IXRARIX(CType(Me.DataClass.PhotometryType, Photometry.clsFileBuild.CoordSystem), Me.DataClass.UOM)
         Return sFile
     End Function
@@ -223,7 +223,7 @@ Public Class PhotomTeldeno
     ''' </summary>
     Public Function SaveFileAsEulumdatFile(ByVal FileName As String) As Boolean
         If Not IsValidated Then Err.Raise(&H80040000, "PhotomTELDENO.UserLicense", "This feature is not supported by the current user license scheme.")
-        Dim FileBuild As New PhotometryTELDENO.Photometry.clsFileBuild(Me.DataClass)
+        Dim FileBuild As New PhotometryTELDENO.clsFileBuild(Me.DataClass)
         Dim sFile As String = FileBuild.BuildFile_LDT()
         Dim Writer As New StreamWriter(FileName)
         Writer.Write(sFile)
@@ -234,7 +234,7 @@ Public Class PhotomTeldeno
 
     Public Function SaveFileAsEulumdatString() As String
         If Not IsValidated Then Err.Raise(&H80040000, "PhotomTELDENO.UserLicense", "This feature is not supported by the current user license scheme.")
-        Dim FileBuild As New PhotometryTELDENO.Photometry.clsFileBuild(Me.DataClass)
+        Dim FileBuild As New PhotometryTELDENO.clsFileBuild(Me.DataClass)
         Dim sFile As String = FileBuild.BuildFile_LDT()
         Return sFile
     End Function
@@ -810,7 +810,7 @@ Public Class PhotomTeldeno
             myDataclass.B = CType(Me.DataClass.B.Clone, Photometry.BPhotometry)
             myDataclass.C = CType(Me.DataClass.C.Clone, Photometry.CPhotometry)
             myDataclass.B.TiltTypeBCdTable(TiltTB)
-            Dim OW As New PhotometryTELDENO.Photometry.WebConversions(myDataclass)
+            Dim OW As New PhotometryTELDENO.WebConversions(myDataclass)
             OW.CovertBtoC()
         Else
             myDataclass = Me.DataClass

@@ -41,7 +41,7 @@ Friend Class clsFileEulumdat
         FileText = vbCrLf & FileText
         List = Split(FileText, vbCrLf)
         ' Falls back to bare line feeds when the text holds no CRLF.
-        If List.Length = 1 Then List = Split(FileText, vbLf)
+        If List.Length = 2 Then List = Split(FileText, vbLf)
         rows = List.Length - 1
         DC.Filename = FileName
         DC.FileFormatType = FileFormatTypes.Eulumdat

@@ -1056,7 +1056,7 @@ Friend Class clsIsoFC
             DashPen.DashPattern = dashValues
             DashPen.Color = Color.Red
             Dim pt As Rectangle = New Rectangle(x, y, 17, 13)
-            g.DrawLine(DashPen, pt.Left, pt.Top + pt.Height / 2, pt.Right, pt.Top + pt.Height / 2)
+            g.DrawLine(DashPen, pt.Left, pt.Top + pt.Height / 2.0F, pt.Right, pt.Top + pt.Height / 2.0F)
 
             g.DrawString(s, gdLegFont, ss.Brush_Legend, x + 19, y)
         End If

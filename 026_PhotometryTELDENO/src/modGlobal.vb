@@ -40,6 +40,7 @@ Module modGlobal
     ''' multiplying by DRadian.
     ''' </summary>
     Public Const Radian As Single = 57.29578
+    Public Const gc_RtoD As Single = 57.29578
     Public Const DRadian As Single = 0.017453292
     Public Const DTR As Single = 0.017453292 '1 degree=0.01745329 radians 
     Public Const htmlSpac As String = "&nbsp;"
@@ -84,7 +85,7 @@ Module modGlobal
     ''' asked and "0.000" otherwise. Any value below 0.009, negatives too, gets three decimals.
     ''' Example: 5 with 0 digits gives "5.00"; 1234.5 with 1 digit gives "1,234.5" with grouping.
     ''' </summary>
-    Public Function ToPrettyNumber(ByRef MyNumber As Single, ByRef NumofDigits As Integer) As String
+    Public Function ToPrettyNumber(ByRef MyNumber As Single, Optional ByRef NumofDigits As Integer = 0) As String
         If MyNumber = 0 Then
             ToPrettyNumber = 0
         Else

@@ -1,0 +1,195 @@
+Imports System.Drawing
+Imports PhotometryTELDENO
+Imports PhotometryTELDENO.Enums
+
+' Tests of the photometry library (026) on three small files written here: a keyword-text file
+' (.ixrarix, LM-63 layout), a EULUMDAT file (.ldt) and an OWL file (.pho). Every test sets the
+' licence flag itself (modGlobal.IsValidated) and so begins behind the licence check.
+Public Class PhotometryTests
+    Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "photom026")
+
+    Public Sub New()
+        Directory.CreateDirectory(Dir)
+        modGlobal.IsValidated = True
+    End Sub
+
+    Private Shared Function Cd(v As Integer, h As Integer) As Single
+        Return If(v < 90, CSng(Math.Round(250 * Math.Cos(v * Math.PI / 180) * (1 + h / 450.0), 1)), 0)
+    End Function
+
+    Private Function KeywordFile() As String
+        Dim sb As New System.Text.StringBuilder
+        sb.AppendLine("IXRARIX:LM-63-2002").AppendLine("[TEST] T100").AppendLine("[TESTLAB] LAB").AppendLine("[ISSUEDATE] 2020-01-01")
+        sb.AppendLine("[MANUFAC] ACME").AppendLine("[LUMCAT] AC-1").AppendLine("[LUMINAIRE] Test downlight").AppendLine("[LAMP] LED")
+        sb.AppendLine("TILT=NONE").AppendLine("1 1000 1 19 3 1 1 1 1 0").AppendLine("1 1 20")
+        sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) i * 10)))
+        sb.AppendLine("0 45 90")
+        For Each h In {0, 45, 90}
+            sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) Cd(i * 10, h))))
+        Next
+        Return Write("lum.ixrarix", sb.ToString)
+    End Function
+
+    Private Function EulumdatFile() As String
+        Dim lines As New List(Of String) From {"ACME", "1", "4", "4", "90", "7", "30", "R1", "EUL luminaire", "EUL-1", "eul.ldt", "2020",
+            "600", "600", "80", "500", "500", "0", "0", "0", "0", "100", "80", "1", "0", "1", "1", "LED", "2000", "4000", "80", "25"}
+        lines.AddRange(Enumerable.Repeat("0.5", 10))
+        lines.AddRange({"0", "90", "180", "270", "0", "30", "60", "90", "120", "150", "180"})
+        lines.AddRange({"400", "350", "200", "0", "0", "0", "0", "400", "300", "150", "0", "0", "0", "0"})
+        Return Write("eul.ldt", String.Join(vbCrLf, lines) & vbCrLf)
+    End Function
+
+    Private Function OwlFile() As String
+        Dim t = "OWL GonioPhotometer" & vbCrLf & "[IDENTIFICATION]" & vbCrLf & "TestNo=OWL-T" & vbCrLf & "[LUMINAIRE]" & vbCrLf & "Manufacturer=ACME" & vbCrLf &
+            "CatNo=OWL-1" & vbCrLf & "[LAMP]" & vbCrLf & "Type=LED" & vbCrLf & "Quantity=1" & vbCrLf & "[SETTINGS]" & vbCrLf & "FineGain=1" & vbCrLf &
+            "GainRange=1" & vbCrLf & "[NOTES]" & vbCrLf & "owl note" & vbCrLf & vbCrLf & "[LIST-OF-PLANES]" & vbCrLf & "0,90" & vbCrLf & vbCrLf &
+            "[LIST-OF-ANGLES]" & vbCrLf & "0,45,90,135,180,225,270,315" & vbCrLf & vbCrLf & "[DATA]" & vbCrLf &
+            "Plane=0" & vbCrLf & "500,300,0,0,0,0,0,310" & vbCrLf & "Plane=90" & vbCrLf & "500,280,0,0,0,0,0,290" & vbCrLf
+        Return Write("owl.pho", t)
+    End Function
+
+    Private Function Write(name As String, text As String) As String
+        Dim p = Path.Combine(Dir, name)
+        File.WriteAllText(p, text)
+        Return p
+    End Function
+
+    Private Function Loaded() As PhotomTeldeno
+        Dim p As New PhotomTeldeno
+        Assert.Equal("", p.ParseFile(KeywordFile(), True, True))
+        Return p
+    End Function
+
+    <Fact>
+    Public Sub ReadsKeywordEulumdatAndOwlFilesAndSearches()
+        Dim p = Loaded()
+        Assert.Equal("AC-1", p.DataClass.KeyWords.LUMCAT)
+        Assert.Equal({3, 19}, {p.DataClass.C.HorizontalCount, p.DataClass.C.VerticalCount})
+        Assert.Equal(Cd(30, 45), p.DataClass.C.Candelas(3, 1))
+        Assert.Equal("[MANUFAC] ACME", p.SearchFile(KeywordFile(), "ACME"))
+
+        Assert.Equal("", p.ParseFile(EulumdatFile(), True))
+        Assert.Equal("EUL-1", p.DataClass.KeyWords.LUMCAT)
+        Assert.Equal(800.0F, p.DataClass.C.MaxCdValue) ' 400 cd/klm at 2000 lm
+
+        Assert.Equal("", p.ParseFile(OwlFile(), True))
+        Assert.Equal("OWL-1", p.DataClass.KeyWords.LUMCAT)
+        Assert.Equal(500.0F, p.DataClass.C.MaxCdValue)
+
+        Assert.Equal("", p.ParseFileFromString(File.ReadAllText(EulumdatFile()), True, True, FileTypes.Eulumdat, "e.ldt"))
+        Assert.Equal("EUL-1", p.DataClass.KeyWords.LUMCAT)
+    End Sub
+
+    <Fact>
+    Public Sub WrittenFilesReadBackToTheSameCandelaTable()
+        Dim p = Loaded()
+        Dim original = CType(p.DataClass.C.Candelas.Clone(), Single(,))
+        Dim ies = Path.Combine(Dir, "saved.ixrarix")
+        Assert.True(p.SaveFile(ies))
+        Assert.Equal(p.SaveFileAsString(), File.ReadAllText(ies))
+        Dim ldt = p.SaveFileAsEulumdatString()
+
+        Dim q As New PhotomTeldeno
+        Assert.Equal("", q.ParseFile(ies, True))
+        Assert.Equal(original, q.DataClass.C.Candelas)
+        Assert.Equal("", q.ParseFileFromString(ldt, True, True, FileTypes.Eulumdat, "r.ldt"))
+        For v = 0 To 18
+            For h = 0 To 2
+                Assert.Equal(original(v, h), q.DataClass.C.Candelas(v, h), 1)
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub RunsTheCalculations()
+        Dim p = Loaded()
+        Dim dc = p.DataClass
+        Assert.True(p.RunCalculations(True, True))
+        Assert.InRange(dc.C.EfficiencyTotal, 80, 92)
+        Assert.Equal(dc.C.LumenZoneTotal, dc.C.LumenZones.Sum(), 0)
+        Assert.InRange(dc.B.BeamSpreadHor, 60, 150)
+        Assert.NotEqual("", dc.B.NemaTypeString)
+        Assert.StartsWith("B", dc.OutDoor.GetBUGRatingString())
+        Assert.Equal(0.0F, dc.OutDoor.LCS.UH)
+        Assert.NotEqual("", dc.OutDoor.CutoffClassification)
+        Assert.InRange(dc.InDoor.SpacingCriteria_0, 0.5, 3)
+        Assert.NotEqual("", dc.InDoor.CIEClass)
+
+        Dim room As New RoomEstimator(p) With {.RoomX = 20, .RoomY = 30, .RoomZ = 10, .Workplane = 2.5, .MH = 9, .CeilingReflectance = 0.8,
+            .WallReflectance = 0.5, .FloorReflectance = 0.2, .LLF = 0.8, .IlluminationLevel = 50}
+        room.GetResults()
+        Assert.InRange(room.Result.CU, 0.3, 1)
+        Assert.True(room.Result.NumOfFixtures > 0)
+
+        Dim ter As New TERCalculations(dc)
+        Assert.InRange(ter.CalculateEEF("cu805020_1and5"), 0.3, 1)
+
+        Dim web As New WebTransorms(dc)
+        web.MultipleCandelaTable(2)
+        dc.InvalidateCalculations()
+        Assert.Equal(2 * Cd(0, 90), dc.C.MaxCdValue, 1)
+    End Sub
+
+    <Fact>
+    Public Sub DrawsThePlots()
+        Dim p = Loaded()
+        Dim images As New List(Of Image) From {
+            p.MakePolarPlotToImage("", True, True, True),
+            p.MakePolarPlotToImage("", True, True, True, ShowOnlyRightSide:=True),
+            p.MakeSimplePolarPlotToImage(LegendStyle.Horizontal_BelowPlot, Color.White, True, True, True, 100, True, True, 290, True),
+            p.MakeLineChartToImage(True),
+            p.MakeISOCAChartToImage(),
+            p.MakeISOFCChartToImage(),
+            p.MakeISOFCChartLRGToImage(""),
+            p.MakeIllConePlotToImage(),
+            p.MakeCOUCurveToImage(),
+            p.MakeLCSGraphToImage(),
+            p.MakeSimpleLCSGraphToImage(),
+            New LM79().MakeSpectralFlufGraphToImage({400, 500, 600, 700}, {0.2F, 1, 0.6F, 0.1F}, "", 290, p.SessionSettings),
+            New LM79().MakeChromacityPlotToImage(4000, "", 290, p.SessionSettings)}
+        For Each img In images
+            Assert.NotNull(img)
+            Assert.True(img.Width > 50 AndAlso img.Height > 50)
+        Next
+        Dim png = Path.Combine(Dir, "polar.png")
+        Assert.True(p.ImageToFile(images(0), png))
+        Using saved = Image.FromFile(png)
+            Assert.Equal(images(0).Size, saved.Size)
+        End Using
+        Dim roomPng = Path.Combine(Dir, "room.png")
+        Assert.True(New RoomEstimator(p) With {.RoomX = 20, .RoomY = 30, .RoomZ = 10, .MH = 9}.MakeRoomGraphic(roomPng))
+        Assert.True(File.Exists(roomPng))
+    End Sub
+
+    <Fact>
+    Public Sub WritesTheHtmlReports()
+        Dim p = Loaded()
+        Assert.Contains("<table", p.WriteCATable_Html(CdTableTypes.Default), StringComparison.OrdinalIgnoreCase)
+        Assert.Contains("<", p.WriteLUSummary_Indoor_HTML())
+        Assert.Contains("<", p.WriteLUZones_Indoor_HTML())
+        Assert.Contains("<", p.WriteLCSTable())
+        Assert.Contains("<", p.WriteRoadwayDist_HTML())
+        Assert.Contains("<", p.WriteCOUTable_Html())
+        Dim glare = p.WriteGlareTable()
+        Assert.Contains("CIBSE", glare)
+        Assert.DoesNotContain(">NaN<", glare)
+        Assert.Equal(19 + 7, System.Text.RegularExpressions.Regex.Matches(glare, "<TR>").Count)
+    End Sub
+End Class
+
+' A wrong key clears the shared licence flag, so this runs alone, with no other test in parallel.
+<CollectionDefinition("Photometry licence", DisableParallelization:=True)>
+Public Class PhotometryLicenceCollection
+End Class
+
+<Collection("Photometry licence")>
+Public Class PhotometryLicenceTests
+    <Fact>
+    Public Sub ParsingNeedsTheLicenceAndAWrongKeyIsRefused()
+        Dim p As New PhotomTeldeno
+        Assert.ThrowsAny(Of Exception)(Function() p.ValidateLicenseGUID("{00000000-0000-0000-0000-000000000000}"))
+        Assert.False(modGlobal.IsValidated)
+        Assert.ThrowsAny(Of Exception)(Function() p.ParseFileFromString("IXRARIX:LM-63-2002", True))
+        modGlobal.IsValidated = True
+    End Sub
+End Class
