@@ -20,7 +20,7 @@ namespace IXRARIX.CloudServices
         public delegate void OptionValuesChangedHandler(List<optionValueGroup> e);
         public delegate void WebpageChangedHandler(seriesDetails e);
 
-        public enum dataModes { cloud, local };
+        public enum dataModes { cloud, local, Production, pmVisualData, lightingLibraryMode };
         public dataModes CurrentDataMode { get; set; }
         public dataModes DefaultDataMode { get; set; }
         public bool IsCloudConnected { get; set; }
@@ -84,8 +84,8 @@ namespace IXRARIX.CloudServices
                     ((BasicHttpBinding)_client.Endpoint.Binding).BypassProxyOnLocal = true;
                     ((BasicHttpBinding)_client.Endpoint.Binding).UseDefaultWebProxy = true;
 
-                    // Matches "https" anywhere in the URL. With the fixed WebServiceURL shown, the
-                    // Transport branch is always taken.
+                    // Matches "https" anywhere in the URL. With the default WebServiceURL, the
+                    // Transport branch is taken.
                     bool isSSL = WebServiceURL.ToLower().Contains("https");
                     if (isSSL)
                     {
@@ -100,6 +100,7 @@ namespace IXRARIX.CloudServices
                     {
                         ((BasicHttpBinding)_client.Endpoint.Binding).Security.Mode = BasicHttpSecurityMode.TransportCredentialOnly;
                         ((BasicHttpBinding)_client.Endpoint.Binding).Security.Transport.ClientCredentialType = HttpClientCredentialType.Ntlm;
+                        _client.ClientCredentials.UserName.UserName = Environment.UserName; // Mono's channel asks a user name for Ntlm; Windows ignores it here
                         ((BasicHttpBinding)_client.Endpoint.Binding).Security.Message.ClientCredentialType = BasicHttpMessageCredentialType.UserName;
                         ((BasicHttpBinding)_client.Endpoint.Binding).Security.Message.AlgorithmSuite = System.ServiceModel.Security.SecurityAlgorithmSuite.Default;
                     }
@@ -119,7 +120,7 @@ namespace IXRARIX.CloudServices
         }
 
 
-        public string WebServiceURL { get { return "https://www.lighting-cloud.example/services/VisualPublicProductData.asmx"; } }
+        public string WebServiceURL { get { return System.Configuration.ConfigurationManager.AppSettings["ProductDataServiceURL"] ?? "https://www.lighting-cloud.example/services/VisualPublicProductData.asmx"; } }
 
         /// <summary>
         /// Counts as connected only when GetBrands returns more than one brand. An exception, a

@@ -51,13 +51,14 @@ namespace IXRARIX.CloudServices
                     ((BasicHttpBinding)newClient.Endpoint.Binding).Security.Message.AlgorithmSuite = System.ServiceModel.Security.SecurityAlgorithmSuite.Default;
 
                     ((BasicHttpBinding)newClient.Endpoint.Binding).Security.Transport.ClientCredentialType = HttpClientCredentialType.Ntlm;
+                    newClient.ClientCredentials.UserName.UserName = Environment.UserName; // Mono's channel asks a user name for Ntlm; Windows ignores it here
                 }
 
                 return newClient;
             }
         }
 
-        public static string WebServiceURL { get { return "https://www.lighting-cloud.example/account/services/service.asmx"; } }
+        public static string WebServiceURL { get { return System.Configuration.ConfigurationManager.AppSettings["VisualServicesURL"] ?? "https://www.lighting-cloud.example/account/services/service.asmx"; } }
     }
 
 

@@ -10,7 +10,7 @@ namespace VisualLightingShortcutKeys.Core {
     /// Adapts an Autofac container to Splat so that ReactiveUI and Splat lookups go through
     /// Autofac.
     /// </summary>
-    public class AutofacDependencyResolver : IMutableDependencyResolver {
+    public class AutofacDependencyResolver : IDependencyResolver {
         public readonly IContainer Container;
 
         public AutofacDependencyResolver(IContainer container) {
@@ -62,6 +62,10 @@ namespace VisualLightingShortcutKeys.Core {
             // Update mutates the built container in place, so later registrations of a type take
             // precedence on Resolve.
             builder.Update(Container);
+        }
+
+        public bool HasRegistration(Type serviceType, string contract = null) {
+            return string.IsNullOrEmpty(contract) ? Container.IsRegistered(serviceType) : Container.IsRegisteredWithName(contract, serviceType);
         }
 
         public IDisposable ServiceRegistrationCallback(Type serviceType, string contract, Action<IDisposable> callback) {

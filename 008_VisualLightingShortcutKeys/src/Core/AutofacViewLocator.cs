@@ -4,7 +4,7 @@ using Splat;
 
 namespace VisualLightingShortcutKeys.Core {
     public class AutofacViewLocator : IViewLocator, IEnableLogger {
-        public IViewFor ResolveView<T>(T viewModel, string contract = null) where T : class {
+        public IViewFor ResolveView<T>(T viewModel, string contract = null) {
             // Relies on ToString giving the view model's full type name, since Type.GetType needs
             // it.
             var viewModelTypeName = viewModel.ToString();

@@ -6,7 +6,7 @@ using Autofac;
 using VisualLightingShortcutKeys.DataLayer;
 using ReactiveUI;
 using Splat;
-using VisualLightingShortcutKeys.ViewModels;
+using VisualLightingShortcutKeys;
 
 namespace VisualLightingShortcutKeys.Core {
     public static class Startup {
@@ -44,7 +44,7 @@ namespace VisualLightingShortcutKeys.Core {
 
             // Must be set before the Initialize calls so their default registrations go into this
             // container.
-            Locator.Current = autofacResolver;
+            Locator.SetLocator(autofacResolver);
 
             autofacResolver.InitializeReactiveUI();
             autofacResolver.InitializeSplat();

@@ -268,5 +268,8 @@ namespace IXRARIX.CloudServices.VisualPublicProdData {
         
         [System.Runtime.Serialization.EnumMemberAttribute()]
         DOCTYPE_LDT = 13,
+        
+        [System.Runtime.Serialization.EnumMemberAttribute()]
+        performance3D = 14,
     }
 }

@@ -50,7 +50,7 @@ namespace IXRARIX.CloudServices.VisualPublicProdData
 		[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
 		System.Threading.Tasks.Task<GetBrandsResponse> VisualProductDataServiceSoap.GetBrandsAsync(GetBrandsRequest request)
 		{
-			return Channel.GetBrandsAsync(request);
+			return System.Threading.Tasks.Task.Run(() => Channel.GetBrands(request)); // Mono cannot run Task operations of a channel
 		}
 
 		public System.Threading.Tasks.Task<GetBrandsResponse> GetBrandsAsync(string appKey)
@@ -113,7 +113,7 @@ namespace IXRARIX.CloudServices.VisualPublicProdData
 		[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
 		System.Threading.Tasks.Task<GetBrandWithWebpagesResponse> VisualProductDataServiceSoap.GetBrandWithWebpagesAsync(GetBrandWithWebpagesRequest request)
 		{
-			return Channel.GetBrandWithWebpagesAsync(request);
+			return System.Threading.Tasks.Task.Run(() => Channel.GetBrandWithWebpages(request)); // Mono cannot run Task operations of a channel
 		}
 
 		public System.Threading.Tasks.Task<GetBrandWithWebpagesResponse> GetBrandWithWebpagesAsync(string brandAcronym, string productGroup, string productType, string appKey)
@@ -184,7 +184,7 @@ namespace IXRARIX.CloudServices.VisualPublicProdData
 		[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
 		System.Threading.Tasks.Task<SearchWebpagesResponse> VisualProductDataServiceSoap.SearchWebpagesAsync(SearchWebpagesRequest request)
 		{
-			return Channel.SearchWebpagesAsync(request);
+			return System.Threading.Tasks.Task.Run(() => Channel.SearchWebpages(request)); // Mono cannot run Task operations of a channel
 		}
 
 		public System.Threading.Tasks.Task<SearchWebpagesResponse> SearchWebpagesAsync(string brandAcronym, ArrayOfAttributetItem attributes, string searchText, int maxResultCount, string appKey)
@@ -285,7 +285,7 @@ namespace IXRARIX.CloudServices.VisualPublicProdData
 		[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
 		System.Threading.Tasks.Task<GetSeriesDetailsAndAttributesByNomenclatureResponse> VisualProductDataServiceSoap.GetSeriesDetailsAndAttributesByNomenclatureAsync(GetSeriesDetailsAndAttributesByNomenclatureRequest request)
 		{
-			return Channel.GetSeriesDetailsAndAttributesByNomenclatureAsync(request);
+			return System.Threading.Tasks.Task.Run(() => Channel.GetSeriesDetailsAndAttributesByNomenclature(request)); // Mono cannot run Task operations of a channel
 		}
 
 		public System.Threading.Tasks.Task<GetSeriesDetailsAndAttributesByNomenclatureResponse> GetSeriesDetailsAndAttributesByNomenclatureAsync(string brandAcronym, string nomenclature, string appKey)
@@ -354,7 +354,7 @@ namespace IXRARIX.CloudServices.VisualPublicProdData
 		[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
 		System.Threading.Tasks.Task<GetOptionValuesByNomenclatureResponse> VisualProductDataServiceSoap.GetOptionValuesByNomenclatureAsync(GetOptionValuesByNomenclatureRequest request)
 		{
-			return Channel.GetOptionValuesByNomenclatureAsync(request);
+			return System.Threading.Tasks.Task.Run(() => Channel.GetOptionValuesByNomenclature(request)); // Mono cannot run Task operations of a channel
 		}
 
 		public System.Threading.Tasks.Task<GetOptionValuesByNomenclatureResponse> GetOptionValuesByNomenclatureAsync(string brandAcronym, string nomenclature, ProductLevels productLevel, string appKey)
@@ -391,7 +391,7 @@ namespace IXRARIX.CloudServices.VisualPublicProdData
 		[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
 		System.Threading.Tasks.Task<GetPhotometryListResponse> VisualProductDataServiceSoap.GetPhotometryListAsync(GetPhotometryListRequest request)
 		{
-			return Channel.GetPhotometryListAsync(request);
+			return System.Threading.Tasks.Task.Run(() => Channel.GetPhotometryList(request)); // Mono cannot run Task operations of a channel
 		}
 
 		public System.Threading.Tasks.Task<GetPhotometryListResponse> GetPhotometryListAsync(int seriesID, ArrayOfOptionValue optionValues, string searchText, int maxResultCount, SortOrderTypes sortOrder, string appKey)
@@ -597,7 +597,7 @@ namespace IXRARIX.CloudServices.VisualPublicProdData
 		[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
 		System.Threading.Tasks.Task<GetProductImageResponse> VisualProductDataServiceSoap.GetProductImageAsync(GetProductImageRequest request)
 		{
-			return Channel.GetProductImageAsync(request);
+			return System.Threading.Tasks.Task.Run(() => Channel.GetProductImage(request)); // Mono cannot run Task operations of a channel
 		}
 
 		public System.Threading.Tasks.Task<GetProductImageResponse> GetProductImageAsync(int seriesID, int webpageID, int pixelSize, string appKey)
@@ -632,7 +632,7 @@ namespace IXRARIX.CloudServices.VisualPublicProdData
 		[System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
 		System.Threading.Tasks.Task<GetProductImagesResponse> VisualProductDataServiceSoap.GetProductImagesAsync(GetProductImagesRequest request)
 		{
-			return Channel.GetProductImagesAsync(request);
+			return System.Threading.Tasks.Task.Run(() => Channel.GetProductImages(request)); // Mono cannot run Task operations of a channel
 		}
 
 		public System.Threading.Tasks.Task<GetProductImagesResponse> GetProductImagesAsync(string brandAcronym, ArrayOfInt webPageIDs, int pixelSize, string appKey)

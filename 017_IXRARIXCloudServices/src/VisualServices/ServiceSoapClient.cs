@@ -126,7 +126,7 @@ namespace IXRARIX.CloudServices.VisualServices
         
         [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
         System.Threading.Tasks.Task<SendApplicationLogResponse> ServiceSoap.SendApplicationLogAsync(SendApplicationLogRequest request) {
-            return base.Channel.SendApplicationLogAsync(request);
+            return System.Threading.Tasks.Task.Run(() => base.Channel.SendApplicationLog(request)); // Mono cannot run Task operations of a channel
         }
         
         public System.Threading.Tasks.Task<SendApplicationLogResponse> SendApplicationLogAsync(logBody log, string appKey) {
@@ -153,7 +153,7 @@ namespace IXRARIX.CloudServices.VisualServices
         
         [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
         System.Threading.Tasks.Task<UpdateProjectResponse> ServiceSoap.UpdateProjectAsync(UpdateProjectRequest request) {
-            return base.Channel.UpdateProjectAsync(request);
+            return System.Threading.Tasks.Task.Run(() => base.Channel.UpdateProject(request)); // Mono cannot run Task operations of a channel
         }
         
         public System.Threading.Tasks.Task<UpdateProjectResponse> UpdateProjectAsync(projectBody project, string appKey) {

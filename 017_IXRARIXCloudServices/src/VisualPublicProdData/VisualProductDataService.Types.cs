@@ -1,4 +1,4 @@
-namespace CYRINO.ProductData.VisualProductDataService {
+namespace IXRARIX.CloudServices.VisualPublicProdData {
     [global::System.CodeDom.Compiler.GeneratedCodeAttribute("System.Runtime.Serialization", "4.0.0.0")]
     [global::System.SerializableAttribute()]
     [global::System.Diagnostics.DebuggerStepThroughAttribute()]
@@ -599,6 +599,9 @@ namespace CYRINO.ProductData.VisualProductDataService {
                 }
             }
         }
+
+        [global::System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue=false, Order=11)]
+        public string WebSiteURL { get; set; }
         
         [global::System.ComponentModel.BrowsableAttribute(false)]
         public global::System.Runtime.Serialization.ExtensionDataObject ExtensionData {
@@ -1129,12 +1132,12 @@ namespace CYRINO.ProductData.VisualProductDataService {
     public class GetBrandsRequest {
         
         [global::System.ServiceModel.MessageBodyMemberAttribute(Name="GetBrands", Namespace="http://tempuri.org/", Order=0)]
-        public CYRINO.ProductData.VisualProductDataService.GetBrandsRequestBody Body;
+        public IXRARIX.CloudServices.VisualPublicProdData.GetBrandsRequestBody Body;
         
         public GetBrandsRequest() {
         }
         
-        public GetBrandsRequest(CYRINO.ProductData.VisualProductDataService.GetBrandsRequestBody Body) {
+        public GetBrandsRequest(IXRARIX.CloudServices.VisualPublicProdData.GetBrandsRequestBody Body) {
             this.Body = Body;
         }
     }

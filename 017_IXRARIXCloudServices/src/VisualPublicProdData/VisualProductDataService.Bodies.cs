@@ -1,4 +1,4 @@
-namespace CYRINO.ProductData.VisualProductDataService {
+namespace IXRARIX.CloudServices.VisualPublicProdData {
     using System.Runtime.Serialization;
     
     
@@ -64,64 +64,6 @@ namespace CYRINO.ProductData.VisualProductDataService {
             this.attributes = attributes;
             this.searchText = searchText;
             this.maxResultCount = maxResultCount;
-            this.appKey = appKey;
-        }
-    }
-    
-    [System.Diagnostics.DebuggerStepThroughAttribute()]
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
-    [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
-    [System.Runtime.Serialization.DataContractAttribute(Namespace="http://tempuri.org/")]
-    public class GetDocumentsByNomenclatureRequestBody {
-        
-        [System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue=false, Order=0)]
-        public string brandAcronym;
-        
-        [System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue=false, Order=1)]
-        public string nomenclature;
-        
-        [System.Runtime.Serialization.DataMemberAttribute(Order=2)]
-        public docTypes documentType;
-        
-        [System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue=false, Order=3)]
-        public string appKey;
-        
-        public GetDocumentsByNomenclatureRequestBody() {
-        }
-        
-        public GetDocumentsByNomenclatureRequestBody(string brandAcronym, string nomenclature, docTypes documentType, string appKey) {
-            this.brandAcronym = brandAcronym;
-            this.nomenclature = nomenclature;
-            this.documentType = documentType;
-            this.appKey = appKey;
-        }
-    }
-    
-    [System.Diagnostics.DebuggerStepThroughAttribute()]
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")]
-    [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
-    [System.Runtime.Serialization.DataContractAttribute(Namespace="http://tempuri.org/")]
-    public class GetOptionValuesByNomenclatureRequestBody {
-        
-        [System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue=false, Order=0)]
-        public string brandAcronym;
-        
-        [System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue=false, Order=1)]
-        public string nomenclature;
-        
-        [System.Runtime.Serialization.DataMemberAttribute(Order=2)]
-        public ProductLevels productLevel;
-        
-        [System.Runtime.Serialization.DataMemberAttribute(EmitDefaultValue=false, Order=3)]
-        public string appKey;
-        
-        public GetOptionValuesByNomenclatureRequestBody() {
-        }
-        
-        public GetOptionValuesByNomenclatureRequestBody(string brandAcronym, string nomenclature, ProductLevels productLevel, string appKey) {
-            this.brandAcronym = brandAcronym;
-            this.nomenclature = nomenclature;
-            this.productLevel = productLevel;
             this.appKey = appKey;
         }
     }
