@@ -17,6 +17,7 @@ namespace LightLossFactorForm
         public LampLumens()
         {
             InitializeComponent();
+            LM80Selected += () => btnLM80_Click(this, EventArgs.Empty);
 
             // Needs InitializeComponent first, because it fills listLamps.
             bindLampTypes();

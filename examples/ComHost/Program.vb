@@ -11,6 +11,7 @@ Module Program
         Next
         Select Case If(args.Length > 0, args(0).ToLowerInvariant(), "")
             Case "clip" : ClipExample.Run(args)
+            Case "llf" : LightLossExample.Run(args)
             Case Else
                 Console.WriteLine("usage: ComHost.exe <subcommand> [args]")
         End Select
