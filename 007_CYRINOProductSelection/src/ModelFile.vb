@@ -1,4 +1,5 @@
 Imports CYRINO.CHelpers
+Imports System
 Imports System.Security
 
 Public Class ModelFile

@@ -95,7 +95,7 @@ Public Class ProductDataBase
     ''' Only an exact match with one of the listed names returns True, so names with padding or
     ''' other spelling return False.
     ''' </summary>
-    Public Function isSOLDEDORBrand(ByVal brandName As String) As Boolean
+    Public Function isABLBrand(ByVal brandName As String) As Boolean
         Dim ret As Boolean = False
         Select Case brandName
             Case "American Electric Lighting"
@@ -211,8 +211,13 @@ Public Class ProductDataBase
     ''' fileKey is appended as it is, so it must already be URL-safe.
     ''' </summary>
     Public Function CreateDownloadURL(ByVal fileKey As String) As String
-        Return "https://www.productinfo.example/Tools/ProductInfo.aspx?get=file&name=" & fileKey
+        Return ProductInfoURL & "?get=file&name=" & fileKey
     End Function
+    ''' <summary>
+    ''' Address of the product-info service (update script, brand downloads, spec sheets): the
+    ''' appSettings key "ProductInfoURL" of the program's .config file, else this machine.
+    ''' </summary>
+    Public Shared Property ProductInfoURL As String = If(System.Configuration.ConfigurationManager.AppSettings("ProductInfoURL"), "http://127.0.0.1:8080/Tools/ProductInfo.aspx")
 
     ''' <summary>
     ''' Returns Nothing and sets HasDbConnError when the database is incompatible. Any other
@@ -568,7 +573,7 @@ Public Class ProductDataBase
                         ' Family is changed only after cacheDir is built, so the cache path is
                         ' unaffected.
                         Family = RemoveInvalidURLChars(Family, False)
-                        gotURL = "https://www.productinfo.example/Tools/ProductInfo.aspx?get=specsheet&url=" & fileReader("URL").ToString & "&source=4&brand=" & BrandName & "&family=" & Family & "&version=" & prgVer
+                        gotURL = ProductInfoURL & "?get=specsheet&url=" & fileReader("URL").ToString & "&source=4&brand=" & BrandName & "&family=" & Family & "&version=" & prgVer
                     Else
                         gotURL = fileReader("URL").ToString
                     End If

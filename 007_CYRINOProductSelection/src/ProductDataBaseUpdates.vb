@@ -53,9 +53,10 @@ Public Class ProductDataBaseUpdates
     End Function
     ''' <summary>
     ''' Without WaitForComplete, the form is shown modeless, the ByRef values are not updated, and
-    ''' False is returned.
+    ''' False is returned. Called with the brand alone, it waits for a Manual dialog with no
+    ''' reminder choice (ReminderInDays -1 hides it).
     ''' </summary>
-    Public Function ShowDialog(ByVal brandAcronm As String, ByVal StartDownloads As Boolean, ByVal Silent As Boolean, ByVal WaitForComplete As Boolean, ByRef ReminderInDays As Integer, ByRef Title As String, Optional ByRef UseCloudData As Boolean = False) As Boolean
+    Public Function ShowDialog(ByVal brandAcronm As String, Optional ByVal StartDownloads As Boolean = False, Optional ByVal Silent As Boolean = False, Optional ByVal WaitForComplete As Boolean = True, Optional ByRef ReminderInDays As Integer = -1, Optional ByRef Title As String = "", Optional ByRef UseCloudData As Boolean = False) As Boolean
         Dim frm As New frmProductDownloads
         If StartDownloads Then
             frm.UpdateMode = frmProductDownloads.UpdateModes.Auto

@@ -1,4 +1,5 @@
 Imports CYRINO.CHelpers
+Imports System
 Imports System.IO
 Imports System.Drawing
 Imports System.Drawing.Drawing2D
@@ -269,7 +270,8 @@ Public Class frmProductDownloads
                 dlItem.dlFileName = tempDir & n.Attributes("dlname").Value
                 If Not IsInsideFolder(tempDir, dlItem.dlFileName) Then Continue For
                 Dim sPath As String = cDataBase.DBDirectory
-                dlItem.dlParam = n.Attributes("param").Value & " /DIR=" & Chr(34) & sPath & Chr(34)
+                ' The folder goes without its closing backslash, which would escape the closing quote.
+                dlItem.dlParam = n.Attributes("param").Value & " /DIR=" & Chr(34) & sPath.TrimEnd("\"c) & Chr(34)
                 Dim sDateModified As String = n.Attributes("datemodified").Value
                 If Not String.IsNullOrEmpty(sDateModified) Then dlItem.LatestDate = sDateModified
 
@@ -325,6 +327,8 @@ Public Class frmProductDownloads
 
             Next
             .EndUpdate()
+            ' Mono's ListView raises no ItemChecked for items added checked, so OK is set from the checks here.
+            UpdateListViewChecks()
             node = Nothing
 
             Try

@@ -1,0 +1,51 @@
+Imports System.Net
+Imports System.Threading
+Imports CYRINO.ProductSelection
+
+Public Class ProductDownloadsTests
+    ''' <summary>
+    ''' Auto update: the dialog reads the update script (a local file), finds the brand not
+    ''' installed, downloads its installer from 127.0.0.1 and runs it with the script's parameters.
+    ''' </summary>
+    <Fact>
+    Public Sub UpdateDialogReadsScriptDownloadsAndRunsInstaller()
+        Dim root As String = Path.Combine(Path.GetTempPath(), "pdu" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(root)
+        ' The installer: a small program writing its arguments to a file, padded past two 4 KB reads.
+        Dim setup As String = Path.Combine(root, "setup.exe"), marker As String = Path.Combine(root, "installed.txt")
+        Dim src As String = "class P { static string pad = """ & New String("x"c, 9000) & """; static void Main(string[] a) { System.IO.File.WriteAllText(@""" & marker & """, string.Join("" "", a)); } }"
+        Dim built = New Microsoft.CSharp.CSharpCodeProvider().CompileAssemblyFromSource(New CodeDom.Compiler.CompilerParameters With {.GenerateExecutable = True, .OutputAssembly = setup}, src)
+        Assert.False(built.Errors.HasErrors)
+
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Using listener As New HttpListener
+            listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+            listener.Start()
+            Dim served As String = Nothing
+            Dim server = Tasks.Task.Run(Sub()
+                                            Dim ctx = listener.GetContext()
+                                            served = ctx.Request.Url.AbsolutePath
+                                            Dim bytes = File.ReadAllBytes(setup)
+                                            ctx.Response.ContentLength64 = bytes.Length
+                                            ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                                            ctx.Response.Close()
+                                        End Sub)
+            Dim script As String = Path.Combine(root, "script.xml")
+            File.WriteAllText(script, "<brands><brand name=""BrandA"" acronym=""BA"" url=""http://127.0.0.1:" & port & "/setup.exe"" dlname=""BrandA_setup.exe"" param=""/VERYSILENT"" datemodified=""2024-05-01"" /></brands>")
+            ProductDataBase.ProductInfoURL = New Uri(script).AbsoluteUri
+
+            Dim ok As Boolean
+            Dim ui As New Thread(Sub() ok = New ProductDataBaseUpdates(New ProductDataBase(root)).ShowDialog("BA", True, False, True, 7, "")) With {.IsBackground = True}
+            ui.SetApartmentState(ApartmentState.STA)
+            ui.Start()
+            Assert.True(ui.Join(60000), "dialog did not finish")
+            Assert.True(ok)
+            Assert.Equal("/setup.exe", served)
+            Assert.StartsWith("/VERYSILENT /DIR=" & root, File.ReadAllText(marker))
+        End Using
+        Directory.Delete(root, True)
+    End Sub
+End Class
