@@ -309,6 +309,8 @@ Public Class ErrorReport
         Denied = 0
         Exclaim = 1
         Information = 2
+        Mechanical = 3
+        [Error] = 4
     End Enum
 
 

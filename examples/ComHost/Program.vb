@@ -12,6 +12,7 @@ Module Program
         Select Case If(args.Length > 0, args(0).ToLowerInvariant(), "")
             Case "clip" : ClipExample.Run(args)
             Case "llf" : LightLossExample.Run(args)
+            Case "dialog" : DialogExample.Run(args.Skip(1).ToArray())
             Case Else
                 Console.WriteLine("usage: ComHost.exe <subcommand> [args]")
         End Select
