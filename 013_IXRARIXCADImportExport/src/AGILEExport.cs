@@ -97,17 +97,17 @@ namespace IXRARIX.CADImportExport
             // throws.
             switch (grouping)
             {
-                case ProductManager.SortingType.DESIGN:
+                case ProductManager.SortingType.ByDesign:
                     schGrouping = schedule.GetProjectQuantitiesByDesignGrouped(includedDesigns, writeControls, writeLuminaires, writeWires);
                     break;
-                case ProductManager.SortingType.FLAT:
+                case ProductManager.SortingType.ByProduct:
                     isFlatGrouping = true;
                     schGrouping = schedule.GetProjectQuantitiesGrouped(includedDesigns, writeControls, writeLuminaires, writeWires);
                     break;
-                case ProductManager.SortingType.ROOM:
+                case ProductManager.SortingType.ByRoom:
                     schGrouping = schedule.GetProjectQuantitiesByRoomGrouped(includedDesigns, writeControls, writeLuminaires, writeWires);
                     break;
-                case ProductManager.SortingType.ZONE:
+                case ProductManager.SortingType.ByZone:
                     schGrouping = schedule.GetProjectQuantitiesByZoneGrouped(includedDesigns, writeControls, writeLuminaires, writeWires);
                     break;
             }
@@ -119,7 +119,7 @@ namespace IXRARIX.CADImportExport
             {
                 // Each non-flat group starts with an empty GRP line as a separator, then a GRP
                 // line carrying the group key as its description.
-                if (grouping != ProductManager.SortingType.FLAT)
+                if (grouping != ProductManager.SortingType.ByProduct)
                 {
                     writer.WriteStartElement("QUOTELINE");
                     writer.WriteElementString("LABELTYPE", "GRP");
@@ -167,7 +167,7 @@ namespace IXRARIX.CADImportExport
                     if (productsWritten.Contains(productCount.product.ID))
                         continue;//product already written, probably in an assembly
 
-                    if (grouping == ProductManager.SortingType.FLAT)//duplicate products only allowed if designs are differentiated
+                    if (grouping == ProductManager.SortingType.ByProduct)//duplicate products only allowed if designs are differentiated
                         productsWritten.Add(productCount.ProductID);
 
                     if (productCount.IsParentProduct)
@@ -216,7 +216,7 @@ namespace IXRARIX.CADImportExport
                             }
                             foreach (var uniq in uniqueChildren)//for each child part in this assembly
                             {
-                                if (grouping == ProductManager.SortingType.FLAT)//duplicate products only allowed if designs are differentiated
+                                if (grouping == ProductManager.SortingType.ByProduct)//duplicate products only allowed if designs are differentiated
                                     productsWritten.Add(uniq.Value.ProductID);
 
                                 writer.WriteStartElement("QUOTELINE");
@@ -351,7 +351,7 @@ namespace IXRARIX.CADImportExport
         }
         private bool isControl(Product product)
         {
-            return product.Type == Product.ObjectType.CONTROL;
+            return product.Type == Product.ObjectType.Control;
         }
 
         /// <summary>

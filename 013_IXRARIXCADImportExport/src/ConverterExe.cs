@@ -29,13 +29,15 @@ namespace IXRARIX.CADImportExport
             get
             {
                 // If either registry value is missing, null concatenates as empty, so the result
-                // can be partial or empty.
-                return (string)Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Acuity Brands\\Visual Lighting 2020\\RealDWG", "InstallPath", null) + (string)Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Acuity Brands\\Visual Lighting 2020\\RealDWG", "ConverterTool", null);
+                // can be partial or empty. The REALDWG_CONVERTER environment variable, when set, names the converter instead.
+                return Environment.GetEnvironmentVariable("REALDWG_CONVERTER") ?? (string)Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Acuity Brands\\Visual Lighting 2020\\RealDWG", "InstallPath", null) + (string)Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Acuity Brands\\Visual Lighting 2020\\RealDWG", "ConverterTool", null);
             }
         }
 
         public static string GetLocation(string VisualVersion)
         {
+            if (Environment.GetEnvironmentVariable("REALDWG_CONVERTER") != null)
+                return Environment.GetEnvironmentVariable("REALDWG_CONVERTER");
             string locationFonund = "";
             int dotPos = VisualVersion.LastIndexOf(".");
             if (dotPos > 0)

@@ -299,7 +299,7 @@ namespace IXRARIX.CADImportExport
 
             if (temp != null)
             {
-                if (temp.ColorMode == Layer.ColorModes.LayerDefined)
+                if (temp.ColorMode == Layer.ColorModes.ByLayer)
                 {
                     BinaryFileWriter.WriteColor(bw, ent.Color, false, false, true, exportACADBlack);
                 }
@@ -492,12 +492,12 @@ namespace IXRARIX.CADImportExport
                 //Write the Layer ID
                 BinaryFileWriter.WriteInt(bw, l.ID);
                 //Write the Color
-                BinaryFileWriter.WriteColor(bw, l.Color, false, l.ColorMode != Layer.ColorModes.UserDefined, true, false);
+                BinaryFileWriter.WriteColor(bw, l.Color, false, l.ColorMode != Layer.ColorModes.ByLayer, true, false);
                 //Write Mode
-                BinaryFileWriter.WriteBool(bw, l.Mode != Layer.Modes.On);
-                // Both flags are stored inverted: the first is true when the layer is not On, and
-                // the second is true when it is not Frozen.
-                BinaryFileWriter.WriteBool(bw, l.Mode != Layer.Modes.Frozen); //Frozen Layer Option
+                BinaryFileWriter.WriteBool(bw, l.Mode != Layer.Modes.Editable);
+                // Both flags are stored inverted: the first is true when the layer is not Editable
+                // (on), and the second is true when it is not Hidden (frozen).
+                BinaryFileWriter.WriteBool(bw, l.Mode != Layer.Modes.Hidden); //Frozen Layer Option
             }
         }
 
@@ -761,7 +761,7 @@ namespace IXRARIX.CADImportExport
 
             //Shift the text by a fraction of the font size vertically and horizontally, along the text orientation.
 
-            if (txt.VerticalAlignment != Text.VAlign.Middle)
+            if (txt.VerticalAlignment != Text.VAlign.Center)
             {
                 if (txt.VerticalAlignment == Text.VAlign.Top)
                 {
@@ -792,7 +792,7 @@ namespace IXRARIX.CADImportExport
             {
                 if (txt.VerticalAlignment == Text.VAlign.Bottom)
                     return 6;
-                if (txt.VerticalAlignment == Text.VAlign.Middle)
+                if (txt.VerticalAlignment == Text.VAlign.Center)
                     return 9;
                 if (txt.VerticalAlignment == Text.VAlign.Top)
                     return 12;
@@ -801,7 +801,7 @@ namespace IXRARIX.CADImportExport
             {
                 if (txt.VerticalAlignment == Text.VAlign.Bottom)
                     return 7;
-                if (txt.VerticalAlignment == Text.VAlign.Middle)
+                if (txt.VerticalAlignment == Text.VAlign.Center)
                     return 10;
                 if (txt.VerticalAlignment == Text.VAlign.Top)
                     return 13;
@@ -810,7 +810,7 @@ namespace IXRARIX.CADImportExport
             {
                 if (txt.VerticalAlignment == Text.VAlign.Bottom)
                     return 8;
-                if (txt.VerticalAlignment == Text.VAlign.Middle)
+                if (txt.VerticalAlignment == Text.VAlign.Center)
                     return 11;
                 if (txt.VerticalAlignment == Text.VAlign.Top)
                     return 14;
@@ -831,7 +831,7 @@ namespace IXRARIX.CADImportExport
                 case Text.VAlign.Bottom:
                     mTextAlign = 1;
                     break;
-                case Text.VAlign.Middle:
+                case Text.VAlign.Center:
                     mTextAlign = 4;
                     break;
                 case Text.VAlign.Top:
@@ -1216,7 +1216,7 @@ namespace IXRARIX.CADImportExport
                 else if (blk.Layer != 0 && fileLayerDict.ContainsKey(blk.Layer)) //doesn't have overide color, use the layer color
                 {
                     Layer actualLayer = fileLayerDict[blk.Layer];
-                    if (actualLayer.ColorMode == Layer.ColorModes.UserDefined)
+                    if (actualLayer.ColorMode == Layer.ColorModes.ByLayer)
                         txt.Color = actualLayer.Color;
                 }
 

@@ -781,7 +781,7 @@ namespace IXRARIX.CADImportExport
                             height,
                             alignH,
                             alignV,
-                            xDBText.EntProperties.LayerID, EntityManager.Bucket.Draw);
+                            xDBText.EntProperties.LayerID, EntityManager.Bucket.Background);
 
                         if (isMtext && xDBText.Width > 0)
                         {
@@ -859,15 +859,15 @@ namespace IXRARIX.CADImportExport
                     break;
                 case 4: // L
                     h = BaseDesigner.Drawing.Text.HAlign.Left;
-                    v = BaseDesigner.Drawing.Text.VAlign.Middle;
+                    v = BaseDesigner.Drawing.Text.VAlign.Center;
                     break;
                 case 5: // C
                     h = BaseDesigner.Drawing.Text.HAlign.Center;
-                    v = BaseDesigner.Drawing.Text.VAlign.Middle;
+                    v = BaseDesigner.Drawing.Text.VAlign.Center;
                     break;
                 case 6: // R
                     h = BaseDesigner.Drawing.Text.HAlign.Right;
-                    v = BaseDesigner.Drawing.Text.VAlign.Middle;
+                    v = BaseDesigner.Drawing.Text.VAlign.Center;
                     break;
                 case 7: // BL
                     h = BaseDesigner.Drawing.Text.HAlign.Left;
@@ -910,7 +910,7 @@ namespace IXRARIX.CADImportExport
                     break;
                 case 4: // Center Middle
                     h = BaseDesigner.Drawing.Text.HAlign.Center;
-                    v = BaseDesigner.Drawing.Text.VAlign.Middle;
+                    v = BaseDesigner.Drawing.Text.VAlign.Center;
                     location = dtext.AlignmentPoint;
                     break;
                 case 5:
@@ -933,17 +933,17 @@ namespace IXRARIX.CADImportExport
                     break;
                 case 9:
                     h = BaseDesigner.Drawing.Text.HAlign.Left;
-                    v = BaseDesigner.Drawing.Text.VAlign.Middle;
+                    v = BaseDesigner.Drawing.Text.VAlign.Center;
                     location = dtext.AlignmentPoint;
                     break;
                 case 10:
                     h = BaseDesigner.Drawing.Text.HAlign.Center;
-                    v = BaseDesigner.Drawing.Text.VAlign.Middle;
+                    v = BaseDesigner.Drawing.Text.VAlign.Center;
                     location = dtext.AlignmentPoint;
                     break;
                 case 11:
                     h = BaseDesigner.Drawing.Text.HAlign.Right;
-                    v = BaseDesigner.Drawing.Text.VAlign.Middle;
+                    v = BaseDesigner.Drawing.Text.VAlign.Center;
                     break;
                 case 12:
                     h = BaseDesigner.Drawing.Text.HAlign.Left;
@@ -983,13 +983,13 @@ namespace IXRARIX.CADImportExport
             {
                 LayerCounter = LayerCounter++;
                 System.Drawing.Color TempColor = GetLayerColor(LayerGroupList[i].EntColor.TrueColor, true);
-                Layer.ColorModes cm = Layer.ColorModes.Solid;
+                Layer.ColorModes cm = Layer.ColorModes.ByEntity;
                 Layer.Modes m = LayerState(LayerGroupList[i]);
-                // A group whose colour is not set explicitly gets a random colour mode. Child
-                // layers are always solid.
+                // Groups and child layers all keep their entities' own colours (ByEntity); the
+                // designer has no random or solid layer colour mode.
                 if (LayerGroupList[i].EntColor.IsByColor == 0)
                 {
-                    cm = Layer.ColorModes.Random;
+                    cm = Layer.ColorModes.ByEntity;
                 }
                 Layer ParentLayer = new Layer(LayerCounter, LayerGroupList[i].LayerGroupName, TempColor, cm, m, false);
                 this.importedLayers.Add(ParentLayer);
@@ -998,14 +998,14 @@ namespace IXRARIX.CADImportExport
                     if (LayerGroupList[i].LayerGroupName == LayerList[j].LayerGroupName)
                     {
                         TempColor = GetLayerColor(LayerList[j].EntColor.TrueColor, true);
-                        cm = Layer.ColorModes.Solid;
+                        cm = Layer.ColorModes.ByEntity;
                         m = LayerState(LayerList[j]);
                         Layer ChildLayer = new Layer(LayerCounter, LayerList[j].LayerName, TempColor, cm, m, false);
                         ChildLayer.FullName = LayerList[j].FullLayerName;
                         ParentLayer.AddChild(ChildLayer);
                     }
                 }
-                ParentLayer.Mode = Layer.Modes.Parent;
+                ParentLayer.Mode = Layer.Modes.ByLayer;
             }
 
             // Layers are registered with the entity manager parent first, so each child can be
@@ -1113,15 +1113,15 @@ namespace IXRARIX.CADImportExport
             // hidden.
             if (xLayer.IsVisible == 0)
             {
-                return BaseDesigner.Drawing.Layer.Modes.HideFromLayersMenu;
+                return BaseDesigner.Drawing.Layer.Modes.Hidden;
             }
             else if (xLayer.IsEditable == 0)
             {
-                return BaseDesigner.Drawing.Layer.Modes.LockedRetainsAppearanceInRenderMenu;
+                return BaseDesigner.Drawing.Layer.Modes.Locked;
             }
             else
             {
-                return BaseDesigner.Drawing.Layer.Modes.FullyVisible;
+                return BaseDesigner.Drawing.Layer.Modes.Editable;
             }
         }
 

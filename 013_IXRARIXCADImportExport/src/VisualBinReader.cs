@@ -104,7 +104,7 @@ namespace IXRARIX.CADImportExport
 
                 Dictionary<int, int> convertedLayerIDs = new Dictionary<int, int>();
 
-                Layer visualLayer = entMgr.Layers.AddLayer("Visual File", Drawing.Color.Black, Layer.ColorModes.Layer, Layer.Modes.Parent_Only);
+                Layer visualLayer = entMgr.Layers.AddLayer("Visual File", Drawing.Color.Black, Layer.ColorModes.ByEntity, Layer.Modes.ByLayer);
                 foreach (var l in this.importedLayers)
                 {
                     // Add the layer
@@ -140,14 +140,14 @@ namespace IXRARIX.CADImportExport
             int visualID = BinaryFileReader.ReadLong(br);
             string layerName = BinaryFileReader.ReadRLEChars(br);
             int visualColor = BinaryFileReader.ReadLong(br);
-            Layer.ColorModes colorMode = Layer.ColorModes.Custom;
+            Layer.ColorModes colorMode = Layer.ColorModes.ByLayer;
 
             // For whatever reason, -1 equals "By Layer" in Visual
             // SPECRA equivalent LayerColorMode = 0
             Drawing.Color layerColor = Drawing.Color.Black;
             if (visualColor == -1)
             {
-                colorMode = Layer.ColorModes.Layer;
+                colorMode = Layer.ColorModes.ByEntity;
             }
             else
             {
@@ -168,8 +168,8 @@ namespace IXRARIX.CADImportExport
             // We select "Parent Only" for the layer mode, based on if 
             // Visual think it has children, but if we need to change it
             // based on reality
-            if (!l.HasChildren && l.Mode == Layer.Modes.Parent_Only)
-                l.Mode = Layer.Modes.Visible;
+            if (!l.HasChildren && l.Mode == Layer.Modes.ByLayer)
+                l.Mode = Layer.Modes.Editable;
 
             return l;
         }
@@ -179,15 +179,15 @@ namespace IXRARIX.CADImportExport
             int layerOn = BinaryFileReader.ReadLong(br);
             int layerVisible = BinaryFileReader.ReadLong(br);
             if (layerOn == 0)
-                return Layer.Modes.Invisible;
+                return Layer.Modes.Hidden;
 
             if (layerVisible == 0)
-                return Layer.Modes.Layer_Off;
+                return Layer.Modes.Hidden;
 
             if (layerOn == -1)
-                return Layer.Modes.Parent_Only;
+                return Layer.Modes.ByLayer;
 
-            return Layer.Modes.Visible;
+            return Layer.Modes.Editable;
         }
 
         private void readArc(BinaryReader br)
@@ -305,13 +305,13 @@ namespace IXRARIX.CADImportExport
                 if (access == "Floor")
                 {
                     // Room Solids
-                    Room r = entMgr.CreateRoom(vertices, roomName, layerColor, new LineStyle(2, LineStyle.openGLStyles.SolidLine));
+                    Room r = entMgr.CreateRoom(vertices, roomName, layerColor, new LineStyle(2, LineStyle.openGLStyles.SOLID));
                     r.Layer = ignoreLayer ? layerOverride : layer;
                     importEnts.Add(r);
                 }
                 else
                 {
-                    Polyline pl = entMgr.CreateLine(vertices, layerColor, new LineStyle(2, LineStyle.openGLStyles.SolidLine));
+                    Polyline pl = entMgr.CreateLine(vertices, layerColor, new LineStyle(2, LineStyle.openGLStyles.SOLID));
                     pl.Layer = ignoreLayer ? layerOverride : layer;
                     pl.Closed = true;
                     importEnts.Add(pl);
@@ -408,7 +408,7 @@ namespace IXRARIX.CADImportExport
                         {
                             Polyline p = new Polyline(0, childModel.layers[l].polylines[pl]);
                             p.Color = layerColor;
-                            p.Style = new LineStyle(1, LineStyle.openGLStyles.SolidLine);
+                            p.Style = new LineStyle(1, LineStyle.openGLStyles.SOLID);
                             modelEnts.Add(p);
                         }
 
@@ -416,7 +416,7 @@ namespace IXRARIX.CADImportExport
                         {
                             Polyline p = new Polyline(0, childModel.layers[l].polygons[poly]);
                             p.Color = layerColor;
-                            p.Style = new LineStyle(1, LineStyle.openGLStyles.SolidLine);
+                            p.Style = new LineStyle(1, LineStyle.openGLStyles.SOLID);
                             p.Closed = true;
                             modelEnts.Add(p);
                         }
@@ -425,7 +425,7 @@ namespace IXRARIX.CADImportExport
                         {
                             Polyline p = new Polyline(0, childModel.layers[l].filledPolygons[fpoly]);
                             p.Color = layerColor;
-                            p.Style = new LineStyle(1, LineStyle.openGLStyles.SolidLine);
+                            p.Style = new LineStyle(1, LineStyle.openGLStyles.SOLID);
                             p.Closed = true;
                             modelEnts.Add(p);
                         }
@@ -455,6 +455,7 @@ namespace IXRARIX.CADImportExport
                 }
                 else
                 {
+                    lProp = parentLumType.GetProperty<LuminaireProperties>(); // the scheduled copy's, not the original's
                     lProp.PhotoFileBase64 = ReadFileIntoBase64(this.scratchFolderPath + childPhotoFile);
                     lProp.VisualProductGUID = visualProductID;
                     lProp.IsVisualSensor = isVisualSensor;
@@ -545,13 +546,13 @@ namespace IXRARIX.CADImportExport
             switch (vertJust)
             {
                 case 0:
-                    return Text.VAlign.Baseline;    // vslVJustBase
+                    return Text.VAlign.Bottom;    // vslVJustBase
                 case 1:
                     return Text.VAlign.Top;			// vslVJustTop
                 case 2:
                     return Text.VAlign.Bottom;		// vslVJustBottom
                 default:
-                    return Text.VAlign.Baseline;    // vslVJustBase
+                    return Text.VAlign.Bottom;    // vslVJustBase
             }
         }
 

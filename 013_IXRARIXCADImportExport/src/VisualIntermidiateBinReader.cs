@@ -187,7 +187,7 @@ namespace IXRARIX.CADImportExport
             var ID = br.ReadInt32();
             var Name = readRLEChars(br);
             var col = br.ReadInt32();
-            var ColorMode = Layer.ColorModes.ByColor;
+            var ColorMode = Layer.ColorModes.ByLayer;
             var color = Color.Black;
 
             // A stored colour of -1 means ByLayer. The colour then stays Black and is not decoded.
@@ -202,20 +202,19 @@ namespace IXRARIX.CADImportExport
         }
 
         /// <summary>
-        /// The frozen flag is checked first, so a layer with both flags at zero comes back Frozen,
-        /// not Hidden. Any non-zero value counts as set.
+        /// A frozen (flag zero) or invisible layer comes back Hidden. Any non-zero value counts as set.
         /// </summary>
         public Layer.Modes readLayerMode(BinaryReader br) {
             var isFrozen = br.ReadInt32();
             var isVisible = br.ReadInt32();
 
             if (isFrozen == 0)
-                return Layer.Modes.Frozen;
+                return Layer.Modes.Hidden;
 
             if (isVisible == 0)
                 return Layer.Modes.Hidden;
 
-            return Layer.Modes.Display;
+            return Layer.Modes.Editable;
         }
 
         /// <summary>

@@ -391,7 +391,7 @@ namespace IXRARIX.BaseDesigner
         /// Note the order: this method takes title before message, but MessageBoxEx.Show takes
         /// message before title. The box is owned by the project's MDI form.
         /// </summary>
-        public System.Windows.Forms.DialogResult ShowMessageBox(string title, string message, System.Windows.Forms.MessageBoxButtons buttons, System.Windows.Forms.MessageBoxIcon icon, System.Windows.Forms.MessageBoxDefaultButton defaultbutton)
+        public System.Windows.Forms.DialogResult ShowMessageBox(string title, string message, System.Windows.Forms.MessageBoxButtons buttons, System.Windows.Forms.MessageBoxIcon icon, System.Windows.Forms.MessageBoxDefaultButton defaultbutton = System.Windows.Forms.MessageBoxDefaultButton.Button1)
         {
             return DevComponents.DotNetBar.MessageBoxEx.Show(this.project.MDIForm, message, title, buttons, icon, defaultbutton);
         }
@@ -415,7 +415,7 @@ namespace IXRARIX.BaseDesigner
         /// <param name="commandName">The name of the command as it appears in the option link</param>
         /// <param name="style">The style of notication. Determines the background display color and icon used</param>
         /// <param name="priority">High priority notes are shown before all queued notes</param>
-        public void ShowNotificationBar(string msg, string command, string commandName, AppUIController.MessageStyle style, AppUIController.Priority priority)
+        public void ShowNotificationBar(string msg, string command, string commandName, AppUIController.MessageStyle style, AppUIController.Priority priority = AppUIController.Priority.Normal)
         {
             Notification note = new Notification { Message = msg, CommandString = command, CommandName = commandName, Style = style, Priority = priority };
 

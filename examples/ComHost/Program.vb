@@ -13,6 +13,7 @@ Module Program
             Case "clip" : ClipExample.Run(args)
             Case "llf" : LightLossExample.Run(args)
             Case "dialog" : DialogExample.Run(args.Skip(1).ToArray())
+            Case "license" : LicenseExample.Run(args)
             Case Else
                 Console.WriteLine("usage: ComHost.exe <subcommand> [args]")
         End Select

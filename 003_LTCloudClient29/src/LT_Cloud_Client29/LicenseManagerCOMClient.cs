@@ -7,6 +7,7 @@ using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using System.Xml.Serialization;
 using static LT_Cloud_Base.License;
+using License = LT_Cloud_Base.License;
 
 namespace LT_Cloud_Client29
 {

@@ -56,7 +56,7 @@ public class UserLogin_Client
     public string LicenseFile {
         // A non-empty CommonDataPath always takes precedence. The setter only changes the fallback
         // path, which is used while CommonDataPath is empty.
-        get => string.IsNullOrEmpty(CommonDataPath) ? _LicenseFile : CYRINO.CHelpers.FileIO.AddBackSlash(CommonDataPath) + "License.lic";
+        get => string.IsNullOrEmpty(CommonDataPath) ? _LicenseFile : Path.Combine(CommonDataPath, "License.lic");
         set => _LicenseFile = value;
     }
 
@@ -695,7 +695,7 @@ public class UserLogin_Client
             try
             {
                 File.Delete(LicenseFile);
-                File.Delete(_LicenseFileXML);
+                File.Delete(Path.Combine(Path.GetDirectoryName(LicenseFile), "license.xml"));
             }
             catch (Exception)
             {

@@ -28,7 +28,7 @@ namespace LT_Cloud_Client29
 
         private void WriteLicUseXML(bool track, string folder, string licNumber, int SubID)
         {
-            string fileName = folder + "\\license.xml";
+            string fileName = Path.Combine(folder, "license.xml");
 
 
             try

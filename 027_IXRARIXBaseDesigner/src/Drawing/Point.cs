@@ -28,6 +28,8 @@ namespace IXRARIX.BaseDesigner.Drawing
             Style = PointStyle.FILLEDSQUARE;
         }
 
+        private Point() { }
+
         public Vector3 Location { get; set; }
 
         public PointStyle Style { get; set; }

@@ -1039,7 +1039,7 @@ namespace IXRARIX.BaseDesigner.Drawing
         private float GetTextHeight(Font afont)
         {
             GraphicsPath tempGp = new GraphicsPath();
-            Point sp1 = new Point(0, 0);
+            System.Drawing.Point sp1 = new System.Drawing.Point(0, 0);
             StringFormat sFormat1 = new StringFormat();
 
             // The page unit is switched to inches only during the measurement and set back to

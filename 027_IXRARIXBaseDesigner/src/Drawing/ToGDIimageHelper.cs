@@ -13,7 +13,7 @@ namespace IXRARIX.BaseDesigner.Drawing
         /// Returns null for no entities or a size that is not positive. When rescale is above 1, it
         /// draws at size*rescale and then shrinks the result to size.
         /// </summary>
-        public static Bitmap CreateEntityImage(Entity[] ents, int size, Color c, int rescale = 1)
+        public static Bitmap CreateEntityImage(Entity[] ents, int size, Color c = default(Color), int rescale = 1)
         {
 
             if (ents == null || ents.Length == 0 || size <= 0)

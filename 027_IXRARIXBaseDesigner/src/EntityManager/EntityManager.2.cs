@@ -1,4 +1,3 @@
-using IXRARIX.BaseDesigner.BaseDesignerUILibrary;
 using System.Reflection;
 using System.Linq;
 using System;

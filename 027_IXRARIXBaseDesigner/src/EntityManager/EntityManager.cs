@@ -12,6 +12,8 @@ using ProtoBuf;
 using ProtoBuf.Meta;
 using IXRARIX.Project;
 using IXRARIX.Common;
+using Point = IXRARIX.BaseDesigner.Drawing.Point;
+using Rectangle = IXRARIX.BaseDesigner.Drawing.Rectangle;
 
 namespace IXRARIX.BaseDesigner.EntityManager
 {
@@ -1310,7 +1312,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
         public List<ProductInsert> GetInsertsThatCanHaveMultipleChildren()
         {
             List<ProductInsert> mCProd = new List<ProductInsert>();
-            Product[] mCProducts = ProjectProducts.GetProductsSupportMultipleChildren();
+            Product[] mCProducts = ProjectProducts.GetProductsSupportMultipleChildren().ToArray();
             foreach (Product p in mCProducts)
             {
                 mCProd.AddRange(GetProductsByProductID(p.ID));
@@ -1479,7 +1481,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
             return null;
         }
 
-        public Entity GetProductInstance(int ID)
+        public ProductInsert GetProductInstance(int ID)
         {
             if (products.ContainsKey(ID))
             {
@@ -1612,7 +1614,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
         /// </summary>
         /// <param name="layerID"></param>
         /// <param name="RemoveEntities">Determines whether or not to also remove the attached entities from within the manager</param>
-        public Entity[] RemoveLayer(int layerID, bool RemoveLayerEntities, bool isChild = false)
+        public Entity[] RemoveLayer(int layerID, bool RemoveLayerEntities = true, bool isChild = false)
         {
             Layer rLayer = this.Layers.GetLayer(layerID);
             if (rLayer != null)
@@ -1822,7 +1824,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
 
         public Entity[] SyncProductBlocks()
         {
-            PatternDifferential diff = this.SensorPatternMgr.UpdatePatterns(this.Products);
+            EntityChanges diff = this.SensorPatternMgr.UpdatePatterns(this.Products);
             return diff.Added;
         }
 
@@ -2669,6 +2671,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
                 // cannot map those System.Drawing types directly.
                 model.Add(typeof(System.Drawing.Color), false).SetSurrogate(typeof(ProtoColor));
                 model.Add(typeof(System.Drawing.Font), false).SetSurrogate(typeof(ProtoFont));
+                model.Add(typeof(System.Drawing.Image), false).SetSurrogate(typeof(ProtoImage));
                 MetaType v3 = model.Add(typeof(Vector3), false);
                 v3.Add(1, "X");
                 v3.Add(2, "Y");
@@ -2748,6 +2751,26 @@ namespace IXRARIX.BaseDesigner.EntityManager
                 // A null Font becomes a ProtoFont with all default fields. Together with the
                 // reverse conversion above, this is the only path that produces the fallback font.
                 return (f!=null)?new ProtoFont {  name = f.Name, style = f.Style, size = f.Size }: new ProtoFont();
+            }
+        }
+
+        /// <summary>
+        /// An image (PDF.File) is stored as PNG bytes; protobuf-net has no serializer for Image.
+        /// </summary>
+        [ProtoContract]
+        private struct ProtoImage
+        {
+            [ProtoMember(1)]
+            public byte[] png;
+            public static implicit operator Image(ProtoImage i)
+            {
+                if (i.png == null) return null;
+                using (MemoryStream ms = new MemoryStream(i.png)) using (Image img = Image.FromStream(ms)) return new Bitmap(img);
+            }
+            public static implicit operator ProtoImage(Image i)
+            {
+                if (i == null) return new ProtoImage();
+                using (MemoryStream ms = new MemoryStream()) { i.Save(ms, System.Drawing.Imaging.ImageFormat.Png); return new ProtoImage { png = ms.ToArray() }; }
             }
         }
 

@@ -3,6 +3,7 @@ using System.Linq;
 
 namespace IXRARIX.BaseDesigner.EntityManager
 {
+    using BaseDesigner = IXRARIX.BaseDesigner;
     /// <summary>
     /// Collects added, modified and removed entities, grouped by designer ID, so that several
     /// designs can be updated from one change set.

@@ -10,7 +10,6 @@ using IXRARIX.BaseDesigner.EntityManager;
 
 using IXRARIX.Common;
 using System.Linq.Expressions;
-using IXRARIX.BaseDesigner.DialogHelpers;
 using DevComponents.DotNetBar.Layout;
 
 namespace IXRARIX.BaseDesigner.GridDesigner

@@ -1114,7 +1114,7 @@ namespace IXRARIX.BaseDesigner.Information
 							// Retries once with the products and wires in reverse order.
 							// CanTryReverse=false stops a second retry, and the error message is
 							// kept so it can add to the first error.
-							var reverseChain = products.Reverse();
+							var reverseChain = Enumerable.Reverse(products);
 							// List.Reverse changes the caller's list in place, so after the retry
 							// the caller sees the wires in reverse order.
 							wires.Reverse();
@@ -1160,7 +1160,7 @@ namespace IXRARIX.BaseDesigner.Information
 					{
 						if (CanTryReverse)
 						{
-							var reverseChain = products.Reverse();
+							var reverseChain = Enumerable.Reverse(products);
 							wires.Reverse();
 							return AddConnections2(reverseChain.ToArray(),
 															 wires, drawingID, WireProductID,
@@ -2634,7 +2634,7 @@ namespace IXRARIX.BaseDesigner.Information
 			{
 				ConnectionNode[] roots = this.GetConnectionNodesByDrawingID( drawingID );
 				ProductInsert[] p
-					 = d.designManager.Entities.GetInsertsThatCanHaveMultipleChildren();
+					 = d.designManager.Entities.GetInsertsThatCanHaveMultipleChildren().ToArray();
 				foreach ( var prod in p )
 				{
 					ConnectionNode node = this.FindProductConnection( prod.ID, drawingID );
@@ -3031,7 +3031,7 @@ namespace IXRARIX.BaseDesigner.Information
 		/// The returned quantity for each ProductCount is used to report the
 		/// total length of cable
 		/// </summary>
-		public List<ProductCount> WireSchedule2(bool cat5Only, bool AllowUserLengths, 
+		public List<ProductCount> WireSchedule2(bool cat5Only = false, bool AllowUserLengths = true, 
 												double multiplier = 1.0, int DrawingID = -1 )
 		{
 			var retval = new List<ProductCount>();
@@ -3223,7 +3223,7 @@ namespace IXRARIX.BaseDesigner.Information
 				// to the larger one, a value equal to a length keeps that length, and a value
 				// above 300 returns 300 so the caller loops on the remainder.
 				if ( val > len ) retVal = len;
-				else if ( val < len )
+				else if ( val <= len )
 					return len;
 			}
 			return retVal;

@@ -6,7 +6,6 @@ using System.Linq;
 using System.Xml.Linq;
 using IXRARIX.BaseDesigner.Drawing;
 using IXRARIX.BaseDesigner.Products;
-using IXRARIX.BaseDesigner.Products.SolidParameters;
 using IXRARIX.Common;
 using IXRARIX.Project;
 using Newtonsoft.Json.Linq;

@@ -27,7 +27,10 @@ namespace IXRARIX.BaseDesigner.Information
         {
             Control = 0,
             Luminaire,
-            Wire
+            Wire,
+            Device,
+            Receptacle,
+            Switch
         }
 
         string _label;

@@ -2,7 +2,7 @@ using System.Windows.Forms;
 using System.Data;
 
 
-namespace IXRARIX.BaseDesigner.Project
+namespace IXRARIX.Project
 {
     /// <summary>
     /// One column of the space configuration table, supplying both its grid column and its data

@@ -1,6 +1,6 @@
 using System;
 
-namespace IXRARIX.BaseDesigner.Project
+namespace IXRARIX.Project
 {
     /// <summary>
     /// Raised when user input has been received.

@@ -1,7 +1,7 @@
 using System.Drawing.Design;
 using IXRARIX.BaseDesigner.Drawing;
 
-namespace IXRARIX.BaseDesigner.Project
+namespace IXRARIX.Project
 {
     /// <summary>
     /// The kind of input a command step asks for.

@@ -6,6 +6,7 @@ using DevComponents.DotNetBar.Controls;
 
 using IXRARIX.BaseDesigner.Drawing;
 using System.Drawing;
+using Point = System.Drawing.Point;
 
 namespace IXRARIX.BaseDesigner.PropertyPanel
 {

@@ -1288,9 +1288,9 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
 
       xcelApp.Quit();
       // Releasing the COM objects after Quit lets the Excel process end.
-      Marshal.ReleaseComObject(xcelApp);
-      Marshal.ReleaseComObject(workbook);
-      Marshal.ReleaseComObject(xlWorkSheet);
+      if (Marshal.IsComObject(xcelApp)) Marshal.ReleaseComObject(xcelApp);
+      if (Marshal.IsComObject(workbook)) Marshal.ReleaseComObject(workbook);
+      if (Marshal.IsComObject(xlWorkSheet)) Marshal.ReleaseComObject(xlWorkSheet);
     }
 
     private void btnExcel_Click(object sender, EventArgs e)

@@ -1,5 +1,3 @@
-using IXRARIX.BaseDesigner.Information.Actions;
-using IXRARIX.BaseDesigner.Information.Agglomerations;
 using System.Collections.Generic;
 
 namespace IXRARIX.BaseDesigner.SidePanels

@@ -116,7 +116,7 @@ namespace IXRARIX.Print
 
         public void ForceArchEPaperSize(ref System.Drawing.Printing.PrintDocument doc)
         {
-            if ((doc != null) && (doc.PrinterSettings != null) && (doc.PrinterSettings.PaperSizes != null))
+            if ((doc != null) && (doc.PrinterSettings != null) && doc.PrinterSettings.IsValid && (doc.PrinterSettings.PaperSizes != null))
             {
                 foreach (PaperSize ps in doc.PrinterSettings.PaperSizes)
                 {

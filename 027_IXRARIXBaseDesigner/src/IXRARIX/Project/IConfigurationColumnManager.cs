@@ -2,7 +2,6 @@ using System.Collections.Generic;
 
 using System.Windows.Forms;
 
-using IXRARIX.BaseDesigner.Project;
 
 namespace IXRARIX.Project
 {

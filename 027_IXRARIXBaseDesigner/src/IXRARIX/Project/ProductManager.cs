@@ -572,7 +572,7 @@ namespace IXRARIX.Project
         /// <summary>
         /// A null kind returns every product. If schedule is null, this throws on ToArray.
         /// </summary>
-        public Information.Product[] GetSchedule(Information.Product.ObjectType? kind)
+        public Information.Product[] GetSchedule(Information.Product.ObjectType? kind = null)
         {
             if (schedule != null && kind != null)
             {
@@ -680,7 +680,7 @@ namespace IXRARIX.Project
             return fillProducts;
         }
 
-        public enum SymbolVariation { Plan, Schematic, Image }
+        public enum SymbolVariation { Plan, Schematic, Image, Layout }
         /// <summary>
         /// Return the product symbol, defaulting to "out of date" symbol if 2d is not available
         /// </summary>
@@ -1059,7 +1059,7 @@ namespace IXRARIX.Project
         /// </summary>
         private BlockDefinition CreateWireSymbol(LineStyle style, Color color)
         {
-            Polyline p = new Polyline(1, new Vector3(0, 0, 0), new Vector3(1, 1, 0));
+            Polyline p = new Polyline(1, new Vector3[] { new Vector3(0, 0, 0), new Vector3(1, 1, 0) });
             p.Style = style;
             p.Color = color;
             return new BlockDefinition(-1, new Entity[] { p });
@@ -1070,7 +1070,7 @@ namespace IXRARIX.Project
         /// that name already exists in the library, a duplicate name is chosen, and the same name
         /// is used in both places. A manual sheet clears the URL.
         /// </summary>
-        public bool SetManualSpecSheet(Information.Product product, string filename, bool maintainFilename)
+        public bool SetManualSpecSheet(Information.Product product, string filename, bool maintainFilename = false)
         {
             if (File.Exists(filename) && product != null && !string.IsNullOrEmpty(product.DataPath))
             {
@@ -2403,7 +2403,7 @@ namespace IXRARIX.Project
                                     ShortDescription = $"{key}' Pre terminated cable"
                                 },
                                 p.QuantityDetail[key]);
-                            wl.AddRoom(new Room(-1, "CAT5 Estimate"));
+                            wl.AddRoom(new Room(-1, "CAT5 Estimate", new Vector3[0]));
                             CAT5.Add(wl);
                         }
                     }

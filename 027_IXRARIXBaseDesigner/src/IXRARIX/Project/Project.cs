@@ -5,7 +5,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
-using IXRARIX.BaseDesigner.Export.Types;
 using System.IO;
 using IXRARIX.Common;
 using System.ComponentModel;

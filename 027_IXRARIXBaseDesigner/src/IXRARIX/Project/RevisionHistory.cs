@@ -184,7 +184,7 @@ namespace IXRARIX.Project
                 document.XmlResolver = null;
                 document.Load(fileName);
                 XmlElement results = (XmlElement)document.SelectSingleNode("//revisionhistory");
-                XmlNodeList xmlNodeList = XMLHelper.GetChildNode(results, "revisions");
+                XmlNodeList xmlNodeList = XMLHelper.GetChildNode(results, "revisions").ChildNodes;
                 foreach (XmlNode childNode in xmlNodeList)
                 {
                     RevisionItem RevisionItem = new RevisionItem();

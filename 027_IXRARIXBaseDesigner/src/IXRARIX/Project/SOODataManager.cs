@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using IXRARIX.BaseDesigner;
 using IXRARIX.BaseDesigner.Drawing;
 using IXRARIX.BaseDesigner.EntityManager;
-using IXRARIX.BaseDesigner.Project;
 using IXRARIX.Project;
 using ProtoBuf;
 using ProtoBuf.Meta;

@@ -1,0 +1,54 @@
+using System.Collections.Generic;
+using System.Linq;
+using IXRARIX.BaseDesigner.Drawing;
+using IXRARIX.BaseDesigner.Information;
+using IXRARIX.BaseDesigner.Products;
+using IXRARIX.Project;
+using Xunit;
+
+namespace CYRINO.Tests.BaseDesigner
+{
+    [Collection("IXRARIX.BaseDesigner")]
+    public class ConnectionTests
+    {
+        [Fact]
+        public void WiredControlsGiveCableScheduleAndAudit()
+        {
+            Project project = TestProject.Create(TestProject.NewFolder());
+            var layout = TestProject.AddLayout(project, 3, 33);
+            ProductManager pm = project.ProductSchedule;
+            Product a = pm.AddNewScheduleItem(pm.CreateControl("A"));
+            Product b = pm.AddNewScheduleItem(pm.CreateControl("B"));
+            a.Catalog = "NCM 9";
+            b.Catalog = "NPODM";
+            var em = layout.EntManager;
+            ProductInsert pa = em.AddProductLocation(new Vector3(0, 0, 9), a);
+            ProductInsert pb = em.AddProductLocation(new Vector3(30, 40, 9), b);
+            int cat5 = pm.GetDefaultWireType().ID;
+            var wires = new List<Spline> { em.CreateSplineWire(pa.Basepoint, pb.Basepoint, true, 1, null) };
+            var reversed = new List<Entity>();
+
+            ConnectionNode node = project.Connections.AddConnections2(new[] { pa, pb }, wires, layout.DesignerID, cat5, ref reversed);
+
+            Assert.Equal(pa.ID, node.Parent.Product.ID);
+            Assert.Equal(50, node.LinearDistance, 6);
+            ProductCount cable = project.Connections.WireSchedule2(true).Single();
+            Assert.Equal(50, cable.QuantityDetail.Keys.Single());
+            List<AuditMessage> audit = new ConnectionAudit(project).PerformAudit();
+            Assert.Contains(audit, m => m.Title == "Low Power");
+        }
+
+        [Fact]
+        public void ConnectivityRulesFollowTheCatalog()
+        {
+            Project project = TestProject.Create(TestProject.NewFolder());
+            Product bridge = project.ProductSchedule.CreateControl("BR");
+            bridge.Type = Product.ObjectType.Device;
+            bridge.Manufacturer = "nLight";
+            bridge.Catalog = "NBRG 8";
+            DetermineConnectivityProperties.ForProduct(bridge);
+            Assert.Equal(7, bridge.GetProperty<ConnectivityProperties>().MaxChildren);
+            Assert.True(bridge.IsNetworkLevel());
+        }
+    }
+}

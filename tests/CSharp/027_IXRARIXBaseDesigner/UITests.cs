@@ -1,0 +1,67 @@
+using System.ComponentModel;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using IXRARIX.BaseDesigner.PropertyPanel;
+using IXRARIX.BaseDesigner.SidePanels;
+using IXRARIX.BaseDesigner.Drawing;
+using IXRARIX.BaseDesigner.Information;
+using IXRARIX.BaseDesigner.ScheduleDesigner;
+using IXRARIX.Project;
+using Xunit;
+
+namespace CYRINO.Tests.BaseDesigner
+{
+    [Collection("IXRARIX.BaseDesigner")]
+    public class UITests
+    {
+        class Schedule : BaseScheduleDesigner
+        {
+            public Schedule(Project p) : base("Schedule", "", 66, null, p) { }
+            public void Export(string file) { ExcelExport(file, false); }
+        }
+
+        [Fact]
+        public void ScheduleDesignerBuildsAndExportsToExcel()
+        {
+            string root = TestProject.NewFolder();
+            Project project = TestProject.Create(root);
+            var layout = TestProject.AddLayout(project, 6, 67);
+            Product lum = project.ProductSchedule.AddNewScheduleItem(project.ProductSchedule.CreateLuminaire("L1"));
+            lum.Catalog = "DOWN-6";
+            lum.Manufacturer = "Lights Inc";
+            layout.EntManager.AddProductLocation(new Vector3(1, 1, 9), lum);
+            layout.EntManager.AddProductLocation(new Vector3(4, 1, 9), lum);
+
+            using (var schedule = new Schedule(project))
+            {
+                Assert.Equal("schedule", schedule.DesignerName);
+                Assert.Equal(16, schedule.DesignerIcon16.Width);
+                schedule.Export(root + "schedule.xls");
+            }
+            string xml = File.ReadAllText(root + "schedule.xls");
+            Assert.Contains("DOWN-6", xml);
+            Assert.Contains("Lights Inc", xml);
+            Assert.Contains("ss:Type=\"Number\">2<", xml);
+        }
+    
+        [Fact]
+        public void CoordinateRowWritesTypedValueToEntity()
+        {
+            Project project = TestProject.Create(TestProject.NewFolder());
+            var layout = TestProject.AddLayout(project, 7, 77);
+            project.settings = new ApplicationSettings(layout, project.UI);
+            var pt = layout.EntManager.CreatePoint(new Vector3(1, 2, 3), IXRARIX.BaseDesigner.Drawing.Point.PointStyle.DOT);
+            layout.PropertyPanel = new BasePropertiesPanel(layout) { SelectedEntities = new Entity[] { pt } };
+
+            var row = new CoordProperty(layout, TypeDescriptor.GetProperties(pt)["Location"], pt);
+            row.RenderPropertyValue(pt.Location, true);
+            TextBox[] boxes = row.Controls.Find("txtX", true).Concat(row.Controls.Find("txtY", true))
+                .Cast<SubValueTextBox>().Select(b => b.textBox).ToArray();
+            Assert.Equal("1", boxes[0].Text);
+            boxes[1].Text = "7.5";
+            Assert.True(row.HasPropertyChanges(false));
+            Assert.Equal(new Vector3(1, 7.5, 3), pt.Location);
+        }
+    }
+}
