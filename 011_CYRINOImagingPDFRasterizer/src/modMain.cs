@@ -125,7 +125,7 @@ namespace CYRINO.Imaging.PDFRasterizer
             Dialog.AllPagesVisible = false;
             Dialog.HideScaleUI = true;
             Dialog.TopMost = true;
-            if (Dialog.OpenFromDialog(null, null, "", InitialBrowseDir, true, FileTypeString, PDFResolution, true, ref PDFPageNumber))
+            if (Dialog.OpenFromDialog(null, null, "", InitialBrowseDir, true, FileTypeString, PDFResolution, true, out PDFPageNumber, 96))
             {
                 // export to selected image file
                 try

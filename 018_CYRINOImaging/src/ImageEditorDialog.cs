@@ -78,6 +78,8 @@ namespace CYRINO.Imaging
         public ImageEditorDialog()
         {
             InitializeComponent();
+            // Without a window manager (Mono under Xvfb) no Activated comes, so the first load also starts on Shown.
+            Shown += ImageEditorDialog_Activated;
         }
 
         public Exception MyException { get; set; }
@@ -242,7 +244,7 @@ namespace CYRINO.Imaging
             bOK.Enabled = false;
             btnCrop.Visible = !hideUI;
             btnRotate1.Visible = false;
-            btnRotate2.Visible = false;
+            btnRotate2.Visible = true;
             btnReset.Visible = !hideUI;
             btnClear.Visible = !hideUI;
             btnScale.Visible = hideUI;
@@ -1431,6 +1433,15 @@ namespace CYRINO.Imaging
 
             UpdateFormText();
             Application.DoEvents();
+        }
+
+        /// <summary>
+        /// Repaints the caption and the status label at once, so they show before long work on the UI thread.
+        /// </summary>
+        private void UpdateFormText()
+        {
+            lblFileName.Refresh();
+            Refresh();
         }
 
         private void mClear_Click(object sender, EventArgs e)

@@ -251,7 +251,7 @@ namespace CYRINO.Imaging
 
         /// <summary>
         /// Bitmap format returns the stored image itself, not a copy. For a metafile it makes a new
-        /// full-size canvas, but the metafile is drawn only into a 30×30 area at the top left.
+        /// full-size canvas and draws the metafile over all of it.
         /// </summary>
         public Image ToBitmap()
         {
@@ -261,7 +261,7 @@ namespace CYRINO.Imaging
             {
                 Bitmap bmp = new Bitmap(m_inputMetaFile.Width, m_inputMetaFile.Height);
                 Graphics g = Graphics.FromImage(bmp);
-                g.DrawImage(m_inputMetaFile, 0, 0, 30, 30);
+                g.DrawImage(m_inputMetaFile, 0, 0, bmp.Width, bmp.Height);
                 g.Dispose();
                 return bmp;
             }
@@ -301,12 +301,11 @@ namespace CYRINO.Imaging
 
         /// <summary>
         /// Only 180 and 270 are matched; any other value, 0 included, rotates 90° clockwise. The
-        /// result is always written back as JPEG under the same name, whatever the original
-        /// extension.
+        /// result is written back under the same name, in the format its extension names.
         /// </summary>
         public static void RotateAndOverwrite(string filename, int rotation)
         {
-            using (Image img = Image.FromFile(filename))
+            using (Image img = GetImageFromFile(filename))
             {
                 switch (rotation)
                 {
@@ -320,9 +319,8 @@ namespace CYRINO.Imaging
                         img.RotateFlip(RotateFlipType.Rotate90FlipNone);
                         break;
                 }
-                // Saving over the source file while Image.FromFile still holds it open can fail in
-                // GDI+ with a generic error.
-                img.Save(filename, ImageFormat.Jpeg);
+                // GetImageFromFile keeps no handle on the file, so it can be saved over.
+                img.Save(filename, IronPdfHelper.GetImageFormatFromExtension(filename));
             }
         }
 

@@ -99,8 +99,8 @@ namespace CYRINO.Imaging
                 outputs = pdfDocument.ToPngImages(outputFile, new List<int>() { pageNumber }, horizontalResolution, null, 300);
                 if (outputs.Length > 0)
                 {
-                    // The sum can reach 360 or more; anything other than 180 or 270 rotates 90°.
-                    rotation90 += GetPageRotation(pdfDocument.Pages[pageNumber]);
+                    // The sum is taken modulo 360, so 270 plus a 90 flag is no turn.
+                    rotation90 = (rotation90 + GetPageRotation(pdfDocument.Pages[pageNumber])) % 360;
                     if (rotation90 != 0) ImagingUtility.RotateAndOverwrite(outputs[0], rotation90);
                     return outputs[0];
                 }
@@ -136,7 +136,7 @@ namespace CYRINO.Imaging
             {
                 foreach (int pageNumber in pageNumbers)
                 {
-                    rtn[pageNumber] = (new SizeF((float)pdfDocument.Pages[pageNumber + 1].PrintWidth, (float)pdfDocument.Pages[pageNumber + 1].PrintHeight));
+                    rtn[pageNumber] = (new SizeF((float)pdfDocument.Pages[pageNumber].PrintWidth, (float)pdfDocument.Pages[pageNumber].PrintHeight));
                 }
             }
 
@@ -194,9 +194,8 @@ namespace CYRINO.Imaging
             using (PdfDocument pdfDocument = PdfDocument.FromFile(sourceFile))
             {
                 int totalPages = Math.Min(pdfDocument.PageCount, maxPages);
-                // Builds the list as 1 up to N, so numbering starts at 1 here while other methods
-                // start at 0.
-                List <int>pageNumbers=  Enumerable.Range(1, totalPages).ToList();
+                // Page indexes 0 up to N-1, as in the other methods.
+                List <int>pageNumbers=  Enumerable.Range(0, totalPages).ToList();
                 return pdfDocument.ToBitmap(horizontalResolution, null, pageNumbers, horizontalResolution).ToList();
             }
         }

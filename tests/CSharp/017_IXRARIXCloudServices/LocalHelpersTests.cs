@@ -8,6 +8,8 @@ using Xunit;
 
 namespace CYRINO.Tests.CloudServices
 {
+    using Imaging = IXRARIX.CloudServices.Common.Imaging;
+
     public class LocalHelpersTests
     {
         [Fact]

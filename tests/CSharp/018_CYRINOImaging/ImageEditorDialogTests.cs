@@ -13,38 +13,44 @@ namespace CYRINO.Tests.Imaging
     {
         private readonly string dir = TestFiles.Dir();
 
-        private PictureBox shownPicture;
-
         // Presses OK (the dialog's accept button) a tick after the dialog shows its file (the load itself runs
         // DoEvents, which may tick this timer); cancels after 30 s.
-        private void PressOkWhenLoaded(ImageEditorDialog dlg)
+        private static void PressOkWhenLoaded(ImageEditorDialog dlg, string clickFirst = null)
         {
+            var picture = dlg.Controls.OfType<PictureBox>().Single();
             var timer = new Timer { Interval = 300 };
             DateTime end = DateTime.Now.AddSeconds(30);
             bool seen = false;
             timer.Tick += (s, e) =>
             {
-                shownPicture = dlg.Controls.OfType<PictureBox>().Single();
-                if (seen) { timer.Stop(); dlg.AcceptButton.PerformClick(); }
-                else if (dlg.Visible && shownPicture.Image != null) seen = true;
+                if (seen)
+                {
+                    timer.Stop();
+                    if (clickFirst != null) // the toolbar's items show as ToolStrip items
+                        dlg.Controls.OfType<Control>().SelectMany(c => c.Controls.OfType<ToolStrip>()).SelectMany(t => t.Items.Cast<ToolStripItem>())
+                            .First(i => i.Text == clickFirst && i.Available).PerformClick();
+                    dlg.AcceptButton.PerformClick();
+                }
+                else if (dlg.Visible && picture.Image != null) seen = true;
                 else if (DateTime.Now > end) { timer.Stop(); dlg.Close(); }
             };
             timer.Start();
         }
 
         [Fact]
-        public void HiddenUiRendersThePdfPageAtTheOutputDpiOnOk()
+        public void HiddenUiRendersThePdfPageAtTheOutputDpiTurnedByRotateOnOk()
         {
             using (var dlg = new ImageEditorDialog())
             {
-                PressOkWhenLoaded(dlg);
+                PressOkWhenLoaded(dlg, "Rotate");
                 Assert.True(dlg.OpenFromDialog(null, null, TestFiles.Pdf(dir), "", false, "pdf", 72, true, out int page, 48));
                 Assert.Equal(0, page);
                 Assert.Equal(48, dlg.GetScaleFactor);
                 using (var bmp = new Bitmap(dlg.PDFImageFileResult))
                 {
-                    Assert.Equal(new Size(72, 144), bmp.Size);
-                    Assert.True(TestFiles.Near(Color.Red, bmp.GetPixel(5, 70)));
+                    Assert.Equal(new Size(144, 72), bmp.Size);
+                    Assert.True(TestFiles.Near(Color.Red, bmp.GetPixel(70, 5)));
+                    Assert.True(TestFiles.Near(Color.White, bmp.GetPixel(70, 66)));
                 }
             }
         }
