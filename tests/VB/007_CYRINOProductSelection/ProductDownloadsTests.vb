@@ -1,5 +1,6 @@
 Imports System.Net
 Imports System.Threading
+Imports System.Windows.Forms
 Imports CYRINO.ProductSelection
 
 Public Class ProductDownloadsTests
@@ -38,7 +39,20 @@ Public Class ProductDownloadsTests
             ProductDataBase.ProductInfoURL = New Uri(script).AbsoluteUri
 
             Dim ok As Boolean
-            Dim ui As New Thread(Sub() ok = New ProductDataBaseUpdates(New ProductDataBase(root)).ShowDialog("BA", True, False, True, 7, "")) With {.IsBackground = True}
+            ' Mono's WindowsFormsSynchronizationContext posts to a control of the thread that made the process's
+            ' first control (another test's, if it ran first), so the dialog's BackgroundWorkers post here instead.
+            Dim ui As New Thread(Sub()
+                                     Dim here As New Control, auto As Boolean = WindowsFormsSynchronizationContext.AutoInstall
+                                     here.CreateControl()
+                                     SynchronizationContext.SetSynchronizationContext(New ControlContext(here))
+                                     WindowsFormsSynchronizationContext.AutoInstall = False
+                                     Try
+                                         ok = New ProductDataBaseUpdates(New ProductDataBase(root)).ShowDialog("BA", True, False, True, 7, "")
+                                     Finally
+                                         WindowsFormsSynchronizationContext.AutoInstall = auto
+                                         here.Dispose()
+                                     End Try
+                                 End Sub) With {.IsBackground = True}
             ui.SetApartmentState(ApartmentState.STA)
             ui.Start()
             Assert.True(ui.Join(60000), "dialog did not finish")
@@ -48,4 +62,15 @@ Public Class ProductDownloadsTests
         End Using
         Directory.Delete(root, True)
     End Sub
+
+    Private Class ControlContext
+        Inherits SynchronizationContext
+        Private ReadOnly target As Control
+        Public Sub New(c As Control)
+            target = c
+        End Sub
+        Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
+            target.BeginInvoke(d, state)
+        End Sub
+    End Class
 End Class
