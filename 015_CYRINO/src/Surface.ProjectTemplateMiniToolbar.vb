@@ -1,6 +1,7 @@
 Imports CYRINO.GraphicObjects.Enums
 Public Class frmTemplateSave
     Public surface As CYRINO.DesignSurface.DesignSurface
+    Public img As CYRINO.GraphicObjects.ImageGraphic
     Public selectedPixelValue As Single
     Public actualSizeInInches As Single
     Private selectionLineIn As Single
@@ -27,9 +28,9 @@ Public Class frmTemplateSave
             ' shows: 2 becomes 24.
             Dim value = CDbl(Me.TextBox1.Text) * 12 ' convert ft -> inches
             ' Ratio of displayed width to image pixel width, e.g. 800 / 1600 = 0.5.
-            Dim dpi As Single = (Surface.img.Width * 1 / surface.img.Image.Width)
-            Dim pixelValueCm As Single = surface.img.Width * 1 * dpi
-            Dim selectionInPixles As Single = surface.img.Width
+            Dim dpi As Single = (img.Width * 1 / img.Image.Width)
+            Dim pixelValueCm As Single = img.Width * 1 * dpi
+            Dim selectionInPixles As Single = img.Width
             Dim pixleValuePxAdjusted As Single = selectedPixelValue * dpi
             ' dpi cancels out, so factor is img.Width / selectedPixelValue: 800 / 200 = 4, and 2
             ' ft gives 24 * 4 = 96.

@@ -2,9 +2,9 @@
 ''' Holds a fixed list of named drawing layers, one per LayerTypes value, each with its own
 ''' visibility, and tracks the current layer.
 ''' </summary>
-Public Class VSLLayers
+<Serializable()> Public Class VSLLayers
 
-    Public Class Layer
+    <Serializable()> Public Class Layer
         Public Name As String
         Public Type As CYRINO.DesignSurface.Drawing.DrawData.LayerTypes
         Public Visible As Boolean = True

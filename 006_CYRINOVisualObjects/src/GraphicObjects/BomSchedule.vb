@@ -7,6 +7,7 @@ Imports CYRINO.CHelpers.StringUtil
 Imports CYRINO.GraphicObjects.Utility
 Imports System.Environment
 Imports CYRINO.CHelpers
+Imports System
 
 
 Namespace GraphicObjects

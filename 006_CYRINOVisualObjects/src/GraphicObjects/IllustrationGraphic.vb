@@ -20,7 +20,9 @@ Namespace GraphicObjects
 
         Protected WithEvents threadWorker As System.ComponentModel.BackgroundWorker
 
-        Private Declare Function timeGetTime Lib "winmm.dll" () As Long
+        Private Function timeGetTime() As Long
+            Return Environment.TickCount
+        End Function
 
         Public CalcZones As New Illustration_CalcZones
         Public ProjectResources As IllustrationGraphicResources
@@ -152,12 +154,23 @@ Namespace GraphicObjects
             SE
             SW
             Custom
+            Illustration_HiddenHidden
+            ' Names the Print Editor uses for the views above.
+            GnlHorizon = NW
+            NorthEast = NE
+            SouthEast = SE
+            SouthWest = SW
+            Template = Custom
         End Enum
 
         Public Enum ScaleModes
             fromSize
             fromScaleValue
             fromZoom
+            ' Names the Print Editor uses: fit to the item's size, or keep the chosen scale.
+            Normal = fromSize
+            FitToView = fromSize
+            FrontBack = fromScaleValue
         End Enum
 
         Protected m_ScaleInches As String = "1"
@@ -240,19 +253,19 @@ Namespace GraphicObjects
             SetTextandIcon(m_View)
         End Sub
 
-        Public Overrides ReadOnly Property Name() As String
+        Public Overrides ReadOnly Property Name() As String Implements IGraphicObject.Name
             Get
                 Return "Drawing"
             End Get
         End Property
 
-        Public Overrides ReadOnly Property IconImage() As Image
+        Public Overrides ReadOnly Property IconImage() As Image Implements IGraphicObject.IconImage
             Get
                 Return m_IconImage
             End Get
         End Property
 
-        Public Overrides ReadOnly Property HasEditor() As Boolean
+        Public Overrides ReadOnly Property HasEditor() As Boolean Implements IGraphicObject.HasEditor
             Get
                 Return True
             End Get
@@ -626,7 +639,7 @@ Namespace GraphicObjects
             Get
                 ' The value is stored in inches; metric surfaces see it in millimetres rounded to
                 ' a whole number. Example: 0.5 in shows as 13 (12.7 rounded).
-                If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+                If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                     Return Math.Round(m_ScaleToNoZoom * 25.4, 0)
                 Else
                     Return m_ScaleToNoZoom
@@ -635,7 +648,7 @@ Namespace GraphicObjects
             Set(ByVal Value As Single)
                 ' Setting 13 on a metric surface stores about 0.512 in. Both fields get the same
                 ' value, and UpdateViewSystem later divides m_ScaleTo by the canvas zoom.
-                If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+                If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                     Value = Value / 25.4 ' convert from mm to inches.
                 End If
                 m_ScaleTo = Value
@@ -1112,9 +1125,9 @@ Namespace GraphicObjects
         End Sub
         Public Overrides Sub CreateGripperSet()
             GripperItems.Clear()
-            GripperItems.Add(New GripperItem(Me, Enums.GripTypes.gtMove))
-            GripperItems.Add(New GripperItem(Me, Enums.GripTypes.gtResize))
-            GripperItems.Add(New GripperItem(Me, Enums.GripTypes.gtRotate))
+            GripperItems.Add(New GripperItem(Me, Enums.GripTypes.Move))
+            GripperItems.Add(New GripperItem(Me, Enums.GripTypes.Size_SE))
+            GripperItems.Add(New GripperItem(Me, Enums.GripTypes.Editor))
         End Sub
         ''' <summary>
         ''' Children such as the title label are tested first, so they take precedence over the
@@ -1143,7 +1156,7 @@ Namespace GraphicObjects
             Return Nothing
         End Function
 
-        Public Overrides Function ShowEditor() As System.Windows.Forms.DialogResult
+        Public Overrides Function ShowEditor() As System.Windows.Forms.DialogResult Implements IGraphicObject.ShowEditor
             IsEditing = True
 
             ' Reuses the current editor when there is one.
@@ -1168,7 +1181,7 @@ Namespace GraphicObjects
         ''' refreshes for the canvas zoom. Nothing changes while m_Updating is set, without a
         ''' DesignSurface, with an infinite width, or for fromZoom before the item is initialized.
         ''' </summary>
-        Public Sub UpdateViewSystem(ShowProgress As Boolean, ScaleMode As ScaleModes, Optional AutoSetRenderMode As Boolean = True)
+        Public Sub UpdateViewSystem(Optional ShowProgress As Boolean = True, Optional ScaleMode As ScaleModes = ScaleModes.fromSize, Optional AutoSetRenderMode As Boolean = True)
 
             If m_Updating Then Return
             If IsNothing(DesignSurface) Then Exit Sub
@@ -1262,7 +1275,7 @@ Namespace GraphicObjects
                     If Me.m_HasScale And m_ShowScale And ScaleMode = ScaleModes.fromSize Then
                         m_ScaleTo = CSng(m_MaxExtents / (m_Width / PaddingFactor))
                         m_ScaleTo = Math.Round(m_ScaleTo, 0)
-                        If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+                        If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                             'Convert to MM
                             m_ScaleTo = CSng(m_ScaleTo * 1.54844)
                         End If
@@ -1288,7 +1301,7 @@ Namespace GraphicObjects
                         ' snapped value once and is then cleared to -1.
                         If m_ClosestScaleMatch > 0 Then
                             m_ScaleTo = m_ClosestScaleMatch / m_CanvasZoom
-                            If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+                            If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                                 'Convert to MM
                                 m_ScaleTo = CSng(m_ClosestScaleMatch / 25.4 / m_CanvasZoom)
                             End If
@@ -1296,7 +1309,7 @@ Namespace GraphicObjects
                         End If
                         m_ScaleToNoZoom = m_ScaleTo * m_CanvasZoom
 
-                        If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+                        If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                             'Convert to MM
                             m_ScaleTo = CSng(m_ScaleTo * 0.64581)
 
@@ -1340,7 +1353,7 @@ Namespace GraphicObjects
                             ScaleValue = CSng(vals(i))
                             Dim width As Single = CSng(r.Width / ScaleValue * PaddingFactor)
                             Dim height As Single = CSng(r.Height / ScaleValue * PaddingFactor)
-                            If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+                            If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                                 'Convert to MM
                                 width = CSng(r.Width * 1000 / ScaleValue / 25.4 * PaddingFactor)
                                 height = CSng(r.Height * 1000 / ScaleValue / 25.4 * PaddingFactor)
@@ -1354,7 +1367,7 @@ Namespace GraphicObjects
                             End If
                         Next
                         ScaleValue = CSng(vals(index))
-                        If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+                        If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                             'Convert to MM
                             ScaleValue = vals(index) / 25.4
                         End If
@@ -1364,7 +1377,7 @@ Namespace GraphicObjects
                         m_Width = zoomWidth / m_CanvasZoom
                     ElseIf Me.m_HasScale Then
                         m_ScaleTo = m_ScaleToNoZoom / m_CanvasZoom
-                        If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+                        If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                             'Convert to MM
                             m_ScaleTo = CSng(m_ScaleTo * 0.64581)
                         End If
@@ -1406,7 +1419,7 @@ Namespace GraphicObjects
                     If ShownScale > 1 Then
                         ShownScale = Math.Round(ShownScale, 0)
                     End If
-                    If Me.DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+                    If Me.DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                         Seperator = ""
                         UOM = ""
                         ShownScale = CSng(m_ScaleToNoZoom * 25.4)
@@ -1784,7 +1797,7 @@ Namespace GraphicObjects
         ''' the same reason. No update runs here.
         ''' </summary>
         Public Overrides Sub FromXMLNode(ByVal xmlNode As System.Xml.XmlNode, _
-                                         ByVal xU As CYRINO.GraphicObjects.Utility.FromXMLUtility)
+                                         ByVal xU As CYRINO.GraphicObjects.Utility.FromXMLUtility) Implements IGraphicObject.FromXMLNode
 
 
             m_Updating = True
@@ -1950,7 +1963,7 @@ Namespace GraphicObjects
             m_Updating = False
 
         End Sub
-        Public Overrides Function ToXMLNode(ByVal xmlDocument As Xml.XmlDocument, ByVal xU As Utility.ToXMLUtility, ByVal Mode As Enums.XMLSaveModes) As Xml.XmlNode
+        Public Overrides Function ToXMLNode(ByVal xmlDocument As Xml.XmlDocument, ByVal xU As Utility.ToXMLUtility, ByVal Mode As Enums.XMLSaveModes) As Xml.XmlNode Implements IGraphicObject.ToXMLNode
             Dim Element As Xml.XmlElement = xmlDocument.CreateElement(TypeName.ToLower)
             xU.AddAttribute(Element, "datasource", DataSource)
             xU.AddAttribute(Element, "fieldname", FieldName)
@@ -2983,16 +2996,16 @@ Namespace GraphicObjects
             sf.Alignment = StringAlignment.Center
             sf.LineAlignment = StringAlignment.Center
 
-            Dim selectColor As Color = Me.DesignSurface.DrawingHelper.GetSelectionColor(DrawGDIHelper.colorTypes.Border)
+            Dim selectColor As Color = Me.DesignSurface.DrawingHelper.GetSelectionColor(DrawGDIHelper.colorTypes.Selected)
             Dim sep As String = Chr(34)
             Dim uom As String = "ft"
-            If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+            If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                 sep = ""
                 uom = ""
             End If
 
             Dim t As String = "Scale: " & Me.m_ScaleFromText & sep & " = "
-            Dim myColor As Color = DesignSurface.DrawingHelper.GetSelectionColor(DrawGDIHelper.colorTypes.Border)
+            Dim myColor As Color = DesignSurface.DrawingHelper.GetSelectionColor(DrawGDIHelper.colorTypes.Selected)
 
             Dim Size As SizeF = g.MeasureString(t, font, New PointF(0, 0), sf)
             Dim r As New Rectangle(CInt(Me.X + 1), CInt(Me.Y - (Size.Height + 8)), CInt(Size.Width + 10), CInt(Size.Height + 4))
@@ -3019,7 +3032,7 @@ Namespace GraphicObjects
 
                 Dim blackPen As Pen
                 Dim RedPen As Pen
-                If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.uomMetric Then
+                If DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
                     x = CSng(x * 25.4)
                     AbsScale = CSng(AbsScale * 25.4)
 
@@ -3077,8 +3090,8 @@ Namespace GraphicObjects
 
                 Next
 
-                blackPen = DesignSurface.DrawingHelper.SelectionPen(DesignSurface.DrawingHelper.GetSelectionColor(DrawGDIHelper.colorTypes.Border), 1, 2)
-                RedPen = New Pen(DesignSurface.DrawingHelper.GetSelectionColor(DrawGDIHelper.colorTypes.Border), 2)
+                blackPen = DesignSurface.DrawingHelper.SelectionPen(DesignSurface.DrawingHelper.GetSelectionColor(DrawGDIHelper.colorTypes.Selected), 1, 2)
+                RedPen = New Pen(DesignSurface.DrawingHelper.GetSelectionColor(DrawGDIHelper.colorTypes.Selected), 2)
                 g.DrawLine(blackPen, Me.X - 1, Me.Y - 2, Me.X + iw + 1, Me.Y - 2)
 
                 g.DrawLine(RedPen, Me.X + iw + 1, Me.Y - 3, Me.X + iw + 1, Me.Y + 2)

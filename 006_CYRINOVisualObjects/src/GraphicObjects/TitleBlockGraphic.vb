@@ -105,13 +105,13 @@ Namespace GraphicObjects
       End Set
     End Property
 
-    Public Overrides ReadOnly Property IconImage As Image
+    Public Overrides ReadOnly Property IconImage As Image Implements IGraphicObject.IconImage
       Get
         Return My.Resources.Print_TitleBlock
       End Get
     End Property
 
-    Public Overrides ReadOnly Property HasEditor() As Boolean
+    Public Overrides ReadOnly Property HasEditor() As Boolean Implements IGraphicObject.HasEditor
       Get
         Return True
       End Get
@@ -697,13 +697,13 @@ Namespace GraphicObjects
       g.Transform = prevTransform
       Return rtnBitmap
     End Function
-    Public Overrides Function ShowEditor() As System.Windows.Forms.DialogResult
+    Public Overrides Function ShowEditor() As System.Windows.Forms.DialogResult Implements IGraphicObject.ShowEditor
       isEditing = True
       Editor = New TitleBlockEditor(Me, DesignSurface)
       Editor.Show()
       Return Windows.Forms.DialogResult.OK
     End Function
-    Public Overrides ReadOnly Property Name() As String
+    Public Overrides ReadOnly Property Name() As String Implements IGraphicObject.Name
       Get
         Return "Title Block"
       End Get
@@ -713,11 +713,11 @@ Namespace GraphicObjects
       Dim xml = New TitleBlockGraphicXML(Me)
       Return xml.CopyFieldsToTitleBlock(ThisTB, NewTB)
     End Function
-    Public Overrides Sub FromXMLNode(ByVal xmlNode As System.Xml.XmlNode, ByVal xU As CYRINO.GraphicObjects.Utility.FromXMLUtility)
+    Public Overrides Sub FromXMLNode(ByVal xmlNode As System.Xml.XmlNode, ByVal xU As CYRINO.GraphicObjects.Utility.FromXMLUtility) Implements IGraphicObject.FromXMLNode
       Dim xml = New TitleBlockGraphicXML(Me)
       xml.FromXMLNode(xmlNode, xU, Me)
     End Sub
-    Public Overrides Function ToXMLNode(ByVal xmlDocument As System.Xml.XmlDocument, ByVal xU As CYRINO.GraphicObjects.Utility.ToXMLUtility, ByVal Mode As CYRINO.GraphicObjects.Enums.XMLSaveModes) As System.Xml.XmlNode
+    Public Overrides Function ToXMLNode(ByVal xmlDocument As System.Xml.XmlDocument, ByVal xU As CYRINO.GraphicObjects.Utility.ToXMLUtility, ByVal Mode As CYRINO.GraphicObjects.Enums.XMLSaveModes) As System.Xml.XmlNode Implements IGraphicObject.ToXMLNode
       Dim xmlNode As XmlElement = xmlDocument.CreateElement(Me.TypeName.ToLower())
       xU.AddAttribute(xmlNode, "fieldname", Me.FieldName)
       Dim tmpID As Integer = Me.Id

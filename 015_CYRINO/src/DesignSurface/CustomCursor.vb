@@ -13,10 +13,9 @@ Public Class CustomCursor
             tempStream.Write(cursorResource, 0, cursorResource.Length)
             tempStream.Close()
 
-            ' LoadCursorFromFile only takes a file path, so the bytes are written to a temporary
+            ' The cursor is loaded from a file path, so the bytes are written to a temporary
             ' file first.
-            Dim cursorHandle = LoadCursorFromFile(tempPath)
-            Dim loadedCursor = New Cursor(cursorHandle)
+            Dim loadedCursor = New Cursor(tempPath)
 
             tempFile.Delete()
 

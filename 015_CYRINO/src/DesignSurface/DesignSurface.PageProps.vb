@@ -14,7 +14,7 @@ Namespace DesignSurface
 
     Private _Name As String = "New Page"
     Private _ShowTitleBlock As Boolean = True
-    Private _BorderColor As System.Drawing.Color = Drawing.Color.Black
+    Private _BorderColor As System.Drawing.Color = System.Drawing.Color.Black
     Private _BorderWidth As Integer = 2
     Private _InitialBrowseDir As String
     Private _GridSpacing As Single = 0.5

@@ -7,6 +7,7 @@ Imports CYRINO.DesignSurface.Drawing
 Imports CYRINO.ApplicationHelper
 Imports CYRINO.GraphicObjects.FocusObject
 Imports CYRINO.CHelpers
+Imports System ' so that Windows.Forms also resolves beside the namespace CYRINO.CHelpers.Windows
 
 Namespace DesignSurface
 <Serializable()> Public Class DesignSurface
@@ -47,7 +48,9 @@ Namespace DesignSurface
     Private lstPoint As Point
     Private m_FocusedObject As GraphicObject
 
-    Private Declare Function timeGetTime Lib "winmm.dll" () As Long
+    Private Function timeGetTime() As Long
+        Return Environment.TickCount
+    End Function
 #End Region
 
 #Region "   Initialize "
@@ -901,6 +904,8 @@ Namespace DesignSurface
 
     Private Sub DesignSurface_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) _
         Handles Me.KeyDown
+        _Shift = e.Shift
+        _Control = e.Control
     End Sub
     Private Sub DesignSurface_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) _
     Handles Me.KeyUp
@@ -919,6 +924,9 @@ Namespace DesignSurface
             Using binaryStream As New System.IO.FileStream(FileStr, IO.FileMode.Open)
                 m_drawingObjects = DirectCast(binaryFormatter.Deserialize(binaryStream), GraphicObjectCollection)
             End Using
+            ' The surface itself is not serialized, so the loaded items are joined to it again.
+            m_drawingObjects.DesignSurface = Me
+            For Each o As GraphicObject In m_drawingObjects : o.DesignSurface = Me : Next
             SelectedObject = Nothing
             RaiseEvent StatusUpdate(Me, New StatusUpdateEventArgs(StatusUpdateType.FileLoaded, Nothing, String.Format("file {0} loaded into the Graphic Surface", fileName), Nothing, Nothing))
             Me.Invalidate()
@@ -1573,7 +1581,9 @@ Namespace DesignSurface
     Private SelectionStart As Point
     Private SelectionDragHitLine As Boolean
 
-    Public Declare Function LockWindowUpdate Lib "user32" (ByVal hwndLock As Long) As Long
+    Public Function LockWindowUpdate(ByVal hwndLock As Long) As Long
+        Return 1
+    End Function
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         If m_Updating Then Exit Sub

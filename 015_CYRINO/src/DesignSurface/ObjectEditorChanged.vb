@@ -27,6 +27,19 @@ Public Class ObjectEditorChanged
         ShowPropertyUI
         Scrolling
         Notification
+        Cancel_Tool_Edit
+        CommitChanges
+        EndChanges
+        New_Item_Created
+        PropertyChanged
+        Selected
+        TextMessage
+        UserCancel
+        UserComplete
+        UserHover
+        beginChanges
+        objectUpdated
+        showDialog
     End Enum
 
     ''' <summary>

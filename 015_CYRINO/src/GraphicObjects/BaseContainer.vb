@@ -7,7 +7,7 @@ Namespace GraphicObjects
     ''' A shape that owns child objects. Whenever the container moves, each child is re-placed from
     ''' its own TranslateOutContainer offset.
     ''' </summary>
-    Public MustInherit Class BaseContainer
+    <Serializable()> Public MustInherit Class BaseContainer
         Inherits BaseShape
 
         Public Sub New()

@@ -6,7 +6,7 @@ Namespace GraphicObjects
     ''' Label shape that adds text content, font, colour and alignment to BaseShape. A new label
     ''' starts as a 150 by 150 box at (10, 10).
     ''' </summary>
-    Public MustInherit Class BaseLabel
+    <Serializable()> Public MustInherit Class BaseLabel
         Inherits BaseShape
         ''' <summary>
         ''' Each new label creates its own default Verdana 9-point font object.

@@ -6,7 +6,7 @@ Namespace GraphicObjects
     ''' Line between two snapped points. Each end keeps an absolute position and an offset from its
     ''' container's origin, so the line can be rebuilt when the container moves.
     ''' </summary>
-    Public MustInherit Class BaseLine
+    <Serializable()> Public MustInherit Class BaseLine
         Inherits GraphicObject
         ''' <summary>
         ''' The offset fields start equal to the absolute points. The StartPoint and EndPoint

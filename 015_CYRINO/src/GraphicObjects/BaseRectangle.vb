@@ -5,7 +5,7 @@ Namespace GraphicObjects
     ''' Rectangular item. Size and position appear in surface units but are stored in pixels.
     ''' Position is relative to the container, and a caption rectangle moves with the item.
     ''' </summary>
-    Public MustInherit Class BaseRectangle
+    <Serializable()> Public MustInherit Class BaseRectangle
         Inherits GraphicObject
         Protected m_CaptionAttach As Point
         Protected m_CaptionRectangle As Rectangle

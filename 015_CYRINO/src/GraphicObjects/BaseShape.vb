@@ -6,7 +6,7 @@ Namespace GraphicObjects
 ''' <summary>
 ''' Abstract shape that adds border, fill and opacity settings to BaseRectangle.
 ''' </summary>
-Public MustInherit Class BaseShape : Inherits BaseRectangle
+<Serializable()> Public MustInherit Class BaseShape : Inherits BaseRectangle
     ''' <summary>
     ''' Starts at 255, the fully opaque end of the range.
     ''' </summary>

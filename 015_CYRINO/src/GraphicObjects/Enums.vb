@@ -6,6 +6,7 @@ Namespace GraphicObjects
         Enum FillStyles
             None = 0
             Fill = 1
+            Solid = 1
         End Enum
 
         Enum BorderStyles
@@ -32,6 +33,8 @@ Namespace GraphicObjects
             NotUsed = 0
             Finished = 1
             OnGoing = 2
+            Exiting = 3
+            Exited = 4
         End Enum
         ''' <summary>
         ''' PlaceNew is -1, below None, so it is the only negative grip type. The rest run from 0 to
@@ -85,6 +88,10 @@ Namespace GraphicObjects
             Square = 3
             Star = 4
             X = 5
+            Point_and_Cross = 6
+            Target = 7
+            BoundCircle = 8
+            ArcTarget = 9
         End Enum
         ''' <summary>
         ''' Center is 1 and Right is 2, even though Right is declared first. Code that casts or
@@ -94,6 +101,10 @@ Namespace GraphicObjects
             Left = 0
             Right = 2
             Center = 1
+            Middle = 1
+            CenterCenter = 1
+            taLeft = 0
+            taCenter = 1
         End Enum
         Enum TextFormats
             Text = 0
@@ -113,16 +124,36 @@ Namespace GraphicObjects
             Feet = 1
             Millimeters = 2
             Meters = 3
+            English = Inches
+            Metric = Millimeters
         End Enum
         Enum VerticalAlignments
             Near = 0
             Center = 1
             Far = 2
+            Top = 0
+            Middle = 1
+            Bottom = 2
+            vtTop = 0
+            vtMiddle = 1
         End Enum
         Enum XMLSaveModes
             Full = 0
             Template = 1
             SerializeOnly = 2
+            SaveAs = 3
+            RoundTrip = 4
+            Clipboard = 5
+            Copy = 6
+            CopyPaste = 7
+            File = 8
+            PageFull = 9
+            PageOnly = 10
+            Painting = 11
+            UNDO = 12
+        End Enum
+        Enum Orientations
+            Horizontal = 0
         End Enum
         Enum controlStates
             Normal = 0

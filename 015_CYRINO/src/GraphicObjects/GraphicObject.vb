@@ -18,7 +18,7 @@ Namespace GraphicObjects
     ''' coordinates in m_X/m_Y, with the offset from the immediate container kept in
     ''' m_XinContainer/m_YinContainer.
     ''' </summary>
-    Public MustInherit Class GraphicObject
+    <Serializable()> Public MustInherit Class GraphicObject
         Implements ICloneable
 
 #Region "Declarations"
@@ -40,7 +40,7 @@ Namespace GraphicObjects
         Protected m_AutoSize As Boolean = False
         Protected m_Container As GraphicObject
         Protected m_ParentCollection As GraphicObjectCollection
-        Protected m_DesignSurface As CYRINO.DesignSurface.DesignSurface
+        <NonSerialized()> Protected m_DesignSurface As CYRINO.DesignSurface.DesignSurface
         Protected m_Visible As Boolean = True
         Protected m_Locked As Boolean = False
         Protected m_ID As Integer
@@ -54,7 +54,7 @@ Namespace GraphicObjects
         Protected m_GripperItems As New GripperCollection
         Protected m_IgnoreSnap As Boolean
         Protected m_IsResizing As Boolean
-        Protected m_Editor As IObjectEditor
+        <NonSerialized()> Protected m_Editor As IObjectEditor
 
     Protected m_IsMoveable As Boolean = True
         'Invalidate and drawing.

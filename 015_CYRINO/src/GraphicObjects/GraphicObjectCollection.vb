@@ -13,7 +13,7 @@ Namespace GraphicObjects
     Inherits System.Collections.CollectionBase
 
 #Region " Class Level Declarations "
-    Protected m_DesignSurface As CYRINO.DesignSurface.DesignSurface
+    <NonSerialized()> Protected m_DesignSurface As CYRINO.DesignSurface.DesignSurface
     Protected m_Container As GraphicObject
 #End Region
 
@@ -335,7 +335,9 @@ NewTry:
         Time2 = timeGetTime
     End Sub
 
-    Private Declare Function timeGetTime Lib "winmm.dll" () As Long
+    Private Function timeGetTime() As Long
+        Return Environment.TickCount
+    End Function
 
 
     ''' <summary>

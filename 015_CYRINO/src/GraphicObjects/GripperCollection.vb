@@ -5,7 +5,7 @@ Namespace GraphicObjects
     ''' <remarks>
     ''' GripperCollection objects provide a strongly typed collection of GripperItem objects
     ''' </remarks>
-    Public Class GripperCollection
+    <Serializable()> Public Class GripperCollection
         Inherits System.Collections.CollectionBase
 
 

@@ -5,11 +5,12 @@ Namespace GraphicObjects
 ''' A handle drawn around one page item (the owner). The renderer picks gripper, button or checkbox
 ''' drawing, and the grip type picks cursor, status text and placement.
 ''' </summary>
-Public Class GripperItem
+<Serializable()> Public Class GripperItem
     Public Enum renderTypes
         Gripper
         Button
         CheckBox
+        TextOrImage_Square
     End Enum
     Public Bounds As Rectangle 'Bounding rect for gripper on canvas
 

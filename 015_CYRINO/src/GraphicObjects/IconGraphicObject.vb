@@ -3,7 +3,7 @@ Imports XMLUtility = CYRINO.GraphicObjects.Utility.FromXMLUtility
 Imports ToUtility = CYRINO.GraphicObjects.Utility.ToXMLUtility
 
 Namespace GraphicObjects
-Public Class IconGraphicObject
+<Serializable()> Public Class IconGraphicObject
     Inherits ImageGraphic
     Public Sub New()
         Height = 200

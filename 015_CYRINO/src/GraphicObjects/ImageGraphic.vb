@@ -49,14 +49,14 @@ Partial Public Class ImageGraphic
         End Set
     End Property
 
-    Private m_Image As Image
+    Protected m_Image As Image
     ''' <summary>
     ''' This is a display-size rendering rebuilt by UpdateImageView, and it is replaced by the print
     ''' bitmap while printing.
     ''' </summary>
     Private m_Image2 As Image
-    Private m_ImageRef As String
-    Private m_ImageIsReadonly As Boolean = False
+    Protected Friend m_ImageRef As String
+    Protected m_ImageIsReadonly As Boolean = False
 
     ''' -----------------------------------------------------------------------------
     ''' <summary>
@@ -127,7 +127,7 @@ Partial Public Class ImageGraphic
     '''   Text font type.
     ''' </summary>
     ' ----------------------------------------------------------------------
-    Private m_TextFont As Font = New Font("Verdana", 9, FontStyle.Regular, GraphicsUnit.Point)
+    Protected m_TextFont As Font = New Font("Verdana", 9, FontStyle.Regular, GraphicsUnit.Point)
     <System.ComponentModel.Category("Appearance")> _
     <System.ComponentModel.Browsable(True)> _
     <System.ComponentModel.ReadOnly(False)> _
@@ -156,7 +156,7 @@ Partial Public Class ImageGraphic
     '''   Text foreground color.
     ''' </summary>
     ' ----------------------------------------------------------------------
-    Private m_TextColor As Color = Color.Black
+    Protected m_TextColor As Color = Color.Black
     <System.ComponentModel.Category("Appearance")> _
     <System.ComponentModel.Browsable(True)> _
     <System.ComponentModel.ReadOnly(False)> _
@@ -186,7 +186,7 @@ Partial Public Class ImageGraphic
     '''   Text placement within the object.
     ''' </summary>
     ' ----------------------------------------------------------------------
-    Private m_TextAlign As Enums.TextAlignments = Enums.TextAlignments.Left
+    Protected m_TextAlign As Enums.TextAlignments = Enums.TextAlignments.Left
     <System.ComponentModel.Category("Appearance")> _
     <System.ComponentModel.Browsable(True)> _
     <System.ComponentModel.ReadOnly(False)> _
@@ -219,7 +219,7 @@ Partial Public Class ImageGraphic
     '''   The property is used to show text over the object.
     ''' </remarks>
     ' ----------------------------------------------------------------------
-    Private m_Text As String = ""
+    Protected m_Text As String = ""
     <System.ComponentModel.Category("Content")> _
     <System.ComponentModel.Browsable(True)> _
     <System.ComponentModel.ReadOnly(False)> _
@@ -354,7 +354,7 @@ Partial Public Class ImageGraphic
     '''   Aspect ratio.
     ''' </summary>
     ' ----------------------------------------------------------------------
-    Private m_Ratio As Single = 1
+    Protected Friend m_Ratio As Single = 1
     <System.ComponentModel.Category("Position")> _
     <System.ComponentModel.Browsable(False)> _
     <System.ComponentModel.ReadOnly(True)> _
@@ -803,7 +803,7 @@ Partial Public Class ImageGraphic
                 ErrorText = "Insert Image Here"
                 ErrorColor = Color.Blue
             Else
-                g.DrawRectangle(New Pen(Color.Red, 1), Me.X, Me.Y, Me.Width, Me.Height)
+                g.DrawRectangle(New Pen(Color.Red, 1), CSng(Me.X), CSng(Me.Y), CSng(Me.Width), CSng(Me.Height))
             End If
 
             g.DrawString(ErrorText, SystemFonts.CaptionFont, New SolidBrush(ErrorColor), errorRect, sF2)
@@ -1123,7 +1123,7 @@ Partial Public Class ImageGraphic
     'when defining a scale this is the number of feet that 1/8 in represents.
 
     Private m_ScaleText As String = ""
-    Private m_ClosestScaleMatch As Single = -1
+    Friend m_ClosestScaleMatch As Single = -1
 
     ''' <summary>
     ''' This is the width at the last scale set or load, and it is the ruler's baseline.
@@ -1785,7 +1785,7 @@ Partial Public Class ImageGraphic
     '''   Crop settings of the image.
     ''' </summary>
     ''' -----------------------------------------------------------------------------
-    Private m_CropData As CYRINO.DesignSurface.Drawing.Common.cropData = New CYRINO.DesignSurface.Drawing.Common.cropData
+    Public m_CropData As CYRINO.DesignSurface.Drawing.Common.cropData = New CYRINO.DesignSurface.Drawing.Common.cropData
 
     <System.ComponentModel.Category("")> _
     <System.ComponentModel.Browsable(False)> _

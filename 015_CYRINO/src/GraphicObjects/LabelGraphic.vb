@@ -10,7 +10,7 @@ Namespace GraphicObjects
 ''' on, every Draw resizes its height to fit the text. The text can also be turned 90 or 270
 ''' degrees.
 ''' </summary>
-Public Class LabelGraphic
+<Serializable()> Public Class LabelGraphic
     Inherits BaseLabel
     Implements IGraphicObject
 

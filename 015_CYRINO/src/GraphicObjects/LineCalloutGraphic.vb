@@ -9,7 +9,7 @@ Namespace GraphicObjects
 ''' Line from one point to another. The far end carries a filled text box sized to its text, and the
 ''' near end carries a point marker.
 ''' </summary>
-Public Class LineCalloutGraphic
+<Serializable()> Public Class LineCalloutGraphic
     Inherits BaseLine
     Implements IGraphicObject
 

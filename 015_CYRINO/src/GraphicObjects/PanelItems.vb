@@ -6,7 +6,7 @@ Namespace GraphicObjects
     ''' <summary>
     ''' A single line in the tool panel.
     ''' </summary>
-    Public Class PanelItems
+    <Serializable()> Public Class PanelItems
 
         Protected m_Cells() As TableCell = New TableCell(0) {}
         Protected m_ID As Integer

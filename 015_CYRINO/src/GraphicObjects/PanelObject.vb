@@ -195,14 +195,14 @@ Partial Public Class PanelObject
 
     Public Overrides Sub FromXMLNode(ByVal xmlNode As System.Xml.XmlNode, ByVal xU As CYRINO.GraphicObjects.Utility.FromXMLUtility) Implements IGraphicObject.FromXMLNode
         ' fieldname, id and lock must be present; a missing attribute makes .Value throw.
-        Me.FieldName = xmlNode.Attributes.Item("fieldname").Value
+        Me.FieldName = xmlNode.Attributes("fieldname").Value
 
 
-        Me.Id = xU.GetInteger(xmlNode.Attributes.Item("id").Value)
+        Me.Id = xU.GetInteger(xmlNode.Attributes("id").Value)
         ' ToXMLNode writes id 0 in non-default modes, so such a load gets a new id here.
         If Me.Id = 0 Then Me.Id = Me.CreateNewId
 
-        Me.Locked = xU.GetBoolean(xmlNode.Attributes.Item("lock").Value)
+        Me.Locked = xU.GetBoolean(xmlNode.Attributes("lock").Value)
         Me.SizeMode = xU.GetInteger(xU.GetElementValue("sizemode", xmlNode))
         Me.SetPosition(xU.GetPoint(xU.GetElementValue("location", xmlNode)))
         Me.SetSize(xU.GetSize(xU.GetElementValue("size", xmlNode)))

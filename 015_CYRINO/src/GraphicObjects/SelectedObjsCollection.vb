@@ -164,9 +164,8 @@ Public Class SelectedObjsCollection
 
     End Sub
     Public Sub ClearSelectionsNotFocused()
-        ' The clone is taken before the list is cleared, because clearing also resets
-        ' m_FocusedObject. Afterwards the selection holds the clone, not the original item.
-        Dim ObjClone As GraphicObject = DirectCast(m_FocusedObject.Clone, GraphicObject)
+        ' The focused item is kept before the list is cleared and is then the only item selected.
+        Dim ObjClone As GraphicObject = m_FocusedObject
         Dim objLine As GraphicObject
         For Each objLine In Me
             objLine.IsFocused = False

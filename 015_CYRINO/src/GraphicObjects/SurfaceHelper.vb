@@ -112,7 +112,7 @@ Namespace GraphicObjects
         ''' Horizontal text is edited in place in TextBox1. Any other orientation is forced to the
         ''' dialog style, which uses TextBox2 inside PanelEditor1.
         ''' </summary>
-        Public Sub SetTextEditor(ByVal obj As GraphicObject, ByVal txt As String, ByVal fnt As Drawing.Font, ByVal InnerBounds As Rectangle, ByVal Align As Enums.TextAlignments, ByVal vAlign As Enums.VerticalAlignments, ByVal Orientation As Enums.TextOrientations, _
+        Public Sub SetTextEditor(ByVal obj As GraphicObject, ByVal txt As String, ByVal fnt As Font, ByVal InnerBounds As Rectangle, ByVal Align As Enums.TextAlignments, ByVal vAlign As Enums.VerticalAlignments, ByVal Orientation As Enums.TextOrientations, _
                                  Optional ByVal EditStyle As EditorTypes = EditorTypes.SimpleText, _
                                  Optional ByVal EditTitle As String = "", Optional ByVal EditorWidth As Integer = 200, Optional ByVal EditorHeight As Integer = 200, Optional ByVal EditorTop As Integer = 0)
             Dim lstBox As TextBox = ds.TextBox1

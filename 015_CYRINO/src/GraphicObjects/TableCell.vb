@@ -5,7 +5,7 @@ Imports CYRINO.CHelpers
 
 Namespace GraphicObjects
 <AttributeUsage(AttributeTargets.All), System.ComponentModel.DefaultProperty("Text")>
-Public Class TableCell
+<Serializable()> Public Class TableCell
 
     ''' <summary>
     ''' TopCenter and Center share the value 2, so a stored anchor cannot tell them apart.

@@ -8,7 +8,7 @@ Namespace GraphicObjects
     ''' One header cell. DrawHeaders in TableColumns sets Bounds and GroupBounds, and the hit tests
     ''' read them, so both hold the layout from the last draw.
     ''' </summary>
-    Public Class TableColumn
+    <Serializable()> Public Class TableColumn
         'Class_Params--------------------------------------------------------------
         Protected m_ColumnKey As String
         Protected m_ColumnWidth As Single = 50

@@ -7,7 +7,7 @@ Namespace GraphicObjects
     ''' Ordered collection of header columns. Index order is left-to-right drawing order, whether or
     ''' not columns are hidden.
     ''' </summary>
-    Public Class TableColumns
+    <Serializable()> Public Class TableColumns
         Inherits CollectionBase
         'Params---------------------------------------------
         Protected m_ColumnFont As New System.Drawing.Font("Verdana", 7, FontStyle.Bold, GraphicsUnit.Point)

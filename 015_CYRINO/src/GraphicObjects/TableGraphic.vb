@@ -309,6 +309,7 @@ Namespace GraphicObjects
             ColumnSizeChanged
             RowCountChanged
             Scrolling
+            ListMode
         End Enum
         <CategoryAttribute("Misc"), Browsable(False), Bindable(False), DesignOnly(False), [ReadOnly](False), DefaultValue("True")>
         <Description("")>
@@ -1591,11 +1592,11 @@ Namespace GraphicObjects
         End Function
         Public Overrides Sub FromXMLNode(xmlNode As XmlNode, xU As Utility.FromXMLUtility) Implements IGraphicObject.FromXMLNode
 
-            DataSource = xmlNode.Attributes.Item("datasource").Value
-            Id = xU.GetInteger(xmlNode.Attributes.Item("id").Value)
+            DataSource = xmlNode.Attributes("datasource").Value
+            Id = xU.GetInteger(xmlNode.Attributes("id").Value)
             ' Template saves write id 0, so loading a template always produces a new id.
             If Id = 0 Then Id = Me.CreateNewId()
-            Locked = xU.GetBoolean(xmlNode.Attributes.Item("lock").Value)
+            Locked = xU.GetBoolean(xmlNode.Attributes("lock").Value)
             SetPosition(xU.GetPoint(xU.GetElementValue("location", xmlNode)))
             SetSize(xU.GetSize(xU.GetElementValue("size", xmlNode)))
             m_Scale = CSng(Math.Round(xU.GetSingle(xU.GetElementValue("scale", xmlNode)), 2))
@@ -1658,33 +1659,33 @@ Namespace GraphicObjects
 
             Dim node As XmlNode = xU.GetNodeFromName("columns", xmlNode, -1)
             Try
-                m_HasBoundColumns = CType(node.Attributes.Item("databound").Value, Boolean)
+                m_HasBoundColumns = CType(node.Attributes("databound").Value, Boolean)
             Catch ex As Exception
                 m_HasBoundColumns = False
             End Try
             For Each xn As XmlNode In node
                 Dim newcol As New TableColumn
-                newcol.HeaderText = xn.Attributes.Item("text").Value
-                newcol.GroupName = xn.Attributes.Item("group").Value
-                newcol.ColumnKey = xn.Attributes.Item("key").Value
+                newcol.HeaderText = xn.Attributes("text").Value
+                newcol.GroupName = xn.Attributes("group").Value
+                newcol.ColumnKey = xn.Attributes("key").Value
                 Try
-                    newcol.DataBound = xU.GetBoolean(xn.Attributes.Item("bound").Value)
-                    newcol.ReadOnly = xU.GetBoolean(xn.Attributes.Item("readonly").Value)
+                    newcol.DataBound = xU.GetBoolean(xn.Attributes("bound").Value)
+                    newcol.ReadOnly = xU.GetBoolean(xn.Attributes("readonly").Value)
                 Catch ex As Exception
 
                 End Try
 
                 ' The width is written with CStr and read with CSng, and both use the current
                 ' culture.
-                newcol.ColumnWidth = CSng(xn.Attributes.Item("width").Value)
-                newcol.Visible = xU.GetBoolean(xn.Attributes.Item("visible").Value)
-                newcol.HeaderAlign = CType(xn.Attributes.Item("headeralign").Value, TextAlignments)
+                newcol.ColumnWidth = CSng(xn.Attributes("width").Value)
+                newcol.Visible = xU.GetBoolean(xn.Attributes("visible").Value)
+                newcol.HeaderAlign = CType(xn.Attributes("headeralign").Value, TextAlignments)
                 Columns.Add(newcol)
             Next
 
             node = xU.GetNodeFromName("rows", xmlNode, -1)
             ' Unlike the columns node, the rows node must have a databound attribute.
-            m_HasBoundRows = CType(node.Attributes.Item("databound").Value, Boolean)
+            m_HasBoundRows = CType(node.Attributes("databound").Value, Boolean)
             For Each xn As XmlNode In node
                 Dim newRow As New TableRow(Columns.Count, Me.TextFont, Rows)
                 Rows.Add(CreateRowFromXMLNode(newRow, xn, xU))
@@ -1745,18 +1746,18 @@ Namespace GraphicObjects
         'This function will create a row from the given Xml Node.
         Private Function CreateRowFromXMLNode(NewRow As TableRow, RowNode As XmlNode, xU As Utility.FromXMLUtility) As TableRow
             Dim colIndex As Integer = 0
-            NewRow.ID = CInt(RowNode.Attributes.Item("id").Value)
-            NewRow.Template = RowNode.Attributes.Item("template").Value
-            NewRow.Visible = xU.GetBoolean(RowNode.Attributes.Item("visible").Value)
+            NewRow.ID = CInt(RowNode.Attributes("id").Value)
+            NewRow.Template = RowNode.Attributes("template").Value
+            NewRow.Visible = xU.GetBoolean(RowNode.Attributes("visible").Value)
             'the following block will only exist for older versions of the 3D table.
             Try
                 ' Template saves leave out parentid, so this Try stops at that read. ParentID,
                 ' Hidden and Expanded then keep their defaults, and only BeginGroup is taken from
                 ' the file.
-                NewRow.BeginGroup = xU.GetBoolean(RowNode.Attributes.Item("begingroup").Value)
-                NewRow.ParentID = CInt(RowNode.Attributes.Item("parentid").Value)
-                NewRow.Hidden = xU.GetBoolean(RowNode.Attributes.Item("hidden").Value)
-                NewRow.Expanded = xU.GetBoolean(RowNode.Attributes.Item("expanded").Value)
+                NewRow.BeginGroup = xU.GetBoolean(RowNode.Attributes("begingroup").Value)
+                NewRow.ParentID = CInt(RowNode.Attributes("parentid").Value)
+                NewRow.Hidden = xU.GetBoolean(RowNode.Attributes("hidden").Value)
+                NewRow.Expanded = xU.GetBoolean(RowNode.Attributes("expanded").Value)
             Catch ex As Exception
 
             End Try

@@ -5,7 +5,7 @@ Namespace GraphicObjects
 ''' One row of a table. It holds one TableCell per column, the row's grouping and visibility state,
 ''' and the height from the last measure.
 ''' </summary>
-Public Class TableRow
+<Serializable()> Public Class TableRow
     ''' <summary>
     ''' Starts with one slot; both constructors resize the array to the column count.
     ''' </summary>
@@ -365,7 +365,7 @@ End Class
 ''' Typed list of TableRow. HasRowGrouping turns on once any added row has a group name. Only Clear
 ''' turns it off; Remove does not.
 ''' </summary>
-Public Class TableRows
+<Serializable()> Public Class TableRows
     Inherits CollectionBase
 
     Protected m_RowGrouping As Boolean

@@ -20,7 +20,7 @@ Namespace GraphicObjects.Editors
 
     Protected m_Image As IllustrationGraphic
     Protected m_ClickBounce As Boolean = False
-    Protected capState As controlStates = controlStates.masterDefault
+    Protected capState As controlStates = controlStates.Normal
 
     Protected EditMode As IllustrationGraphicEditor.EditModes = EditModes.None
     Protected tempCrop As Rectangle
@@ -37,7 +37,7 @@ Namespace GraphicObjects.Editors
     Public cropPenColor As Color = Color.Black
     Public cropPenColor2 As Color = Color.Wheat
 
-    Sub New(Obj As GraphicObject, DS As DesignSurface.DesignSurface)
+    Sub New(Obj As GraphicObject, DS As Global.CYRINO.DesignSurface.DesignSurface)
       MyBase.New(Obj, DS)  'Passes back the original object to create the base editor
       ToolTip = ""
       m_Image = CType(GraphicObject, IllustrationGraphic)
@@ -173,13 +173,13 @@ Namespace GraphicObjects.Editors
     End Sub
 
     Public Overrides Function MouseMove(e As System.Windows.Forms.MouseEventArgs, dragPoint As Point) As Boolean
-      ' Once a click has taken the caption (currentPointer), hovering no longer changes capState.
-      If Not capState = controlStates.currentPointer Then
+      ' Once a click has taken the caption (Down), hovering no longer changes capState.
+      If Not capState = controlStates.Down Then
         ' Uses the same factor as MouseClick, so hover and click agree on the caption area.
         If ImageOBJ.CaptionHitTest(dragPoint, 1.04F) Then
-          capState = controlStates.masterPickup
+          capState = controlStates.Hot
         Else
-          capState = controlStates.masterDefault
+          capState = controlStates.Normal
         End If
       End If
 
@@ -204,9 +204,9 @@ Namespace GraphicObjects.Editors
     Public Overrides Sub Draw(g As Graphics)
       MyBase.Draw(g)
       If ImageOBJ.CaptionRectangle.Width > 0 Then
-        If Not capState = controlStates.currentPointer Then
-          If capState = controlStates.masterPickup Then
-            DesignSurface.DrawingHelper.DrawSelectionRectangle(g, ImageOBJ.CaptionRectangle, DesignSurface.Zoom, DrawGDIHelper.colorTypes.colorPrimary, -1)
+        If Not capState = controlStates.Down Then
+          If capState = controlStates.Hot Then
+            DesignSurface.DrawingHelper.DrawSelectionRectangle(g, ImageOBJ.CaptionRectangle, DesignSurface.Zoom, DrawGDIHelper.colorTypes.Hovered, -1)
           End If
         End If
       End If
@@ -237,9 +237,9 @@ Namespace GraphicObjects.Editors
       ' release the caption.
       If m_ClickBounce Then
         If ImageOBJ.CaptionHitTest(dragPoint, 1.04F) Then
-          capState = controlStates.currentPointer
+          capState = controlStates.Down
         Else
-          capState = controlStates.masterDefault
+          capState = controlStates.Normal
         End If
       Else
         If IsNothing(ImageOBJ.Image) Then

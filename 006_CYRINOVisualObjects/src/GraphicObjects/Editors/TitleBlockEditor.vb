@@ -20,7 +20,7 @@ Namespace GraphicObjects.Editors
     Protected m_ClickBounce As Boolean
     Protected m_TitleBlock As TitleBlockGraphic
 
-    Sub New(Obj As GraphicObject, DS As DesignSurface.DesignSurface)
+    Sub New(Obj As GraphicObject, DS As Global.CYRINO.DesignSurface.DesignSurface)
       MyBase.New(Obj, DS)  'Passes back the original object to create the base editor
       ' The tooltip matches txtBox_KeyUp, where SHIFT+ENTER ends the edit.
       ToolTip = "Press SHIFT+ENTER to complete or click on outter area."

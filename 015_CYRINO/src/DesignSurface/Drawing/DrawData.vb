@@ -3,7 +3,7 @@ Imports CYRINO.GraphicObjects
 
 Namespace DesignSurface.Drawing
 
-    Public Class DrawData
+    <Serializable()> Public Class DrawData
         Implements ICloneable
 
         Private mcls_UDT_PointCollection As New UDT_PointCollection 'instantiate the point collection
@@ -30,6 +30,31 @@ Namespace DesignSurface.Drawing
             AxisTick = 12
             CalcRectangle = 13
             Text = 14
+            nil = 0
+            AimLine = 15
+            AxisLine = 16
+            CallPoint = 17
+            Grid = 18
+            GridElevation = 19
+            Lamps = 20
+            LightCoverage = 21
+            LumLabel = 22
+            LuminairePolar = 23
+            MaskZone = 24
+            ModelElement = 25
+            ModelGridAxis = 26
+            ModelGridLine = 27
+            Outline = 28
+            PolyLine = 29
+            PolyLineLabel = 30
+            Sketch = 31
+            SourceCenterlineBack = 32
+            SourceFootprint = 33
+            SourceLabelLoc = 34
+            SourceNode = 35
+            SourcePath = 36
+            Symbol = 37
+            ZoneOutline = 38
         End Enum
         Enum LayerTypes
             Illustration = 0
@@ -51,6 +76,18 @@ Namespace DesignSurface.Drawing
             Lightlevelstatistics = 16
             Powerstatistics = 17
             Tables = 18
+            CalcPoints = 19
+            CalcSurfaces = 20
+            Calc_Paths = 21
+            Events = 22
+            Geometry = 23
+            ModelElements = 24
+            ModelGrid = 25
+            Sketch = 26
+            Solids = 27
+            StatisticalLayer = 28
+            Surfaces = 29
+            Zones = 30
 
         End Enum
         Enum LineStyles
@@ -95,9 +132,9 @@ Namespace DesignSurface.Drawing
 
         End Function
         Protected m_stackLine As Integer = 0
-        Dim rn As New Random()
-        Dim gCon As Drawing2D.GraphicsContainer = Nothing
-        Dim myMatrix As Drawing2D.Matrix = Nothing
+        Shared rn As New Random()
+        <NonSerialized()> Dim gCon As Drawing2D.GraphicsContainer = Nothing
+        <NonSerialized()> Dim myMatrix As Drawing2D.Matrix = Nothing
 
         Public Sub SetUpAntiAlias()
             m_IsHighQuality = True
@@ -191,11 +228,12 @@ Namespace DesignSurface.Drawing
 
         Public Function LoadGeometryFile(ByVal Filename As String) As Boolean
 
-            Dim xcls_DrawDataFileOpen As New DrawDataFileOpen 'setup file open class
+            ' The loader lives in CYRINO.VisualObjects, which builds on this assembly, so it is reached by name.
+            Dim xcls_DrawDataFileOpen As Object = Activator.CreateInstance(Array.Find(Reflection.Assembly.Load("CYRINO.VisualObjects").GetTypes(), Function(t) t.Name = "DrawDataFileOpen")) 'setup file open class
             Dim ll_Return As Boolean = False
             ' Any exception from the loader is swallowed and reported as False.
             Try
-                ll_Return = xcls_DrawDataFileOpen.LoadGeometryFile(Me, Filename) 'open the file
+                ll_Return = xcls_DrawDataFileOpen.LoadGeometryFile(Me, Filename, Nothing, Nothing) 'open the file
             Catch ex As Exception
 
             End Try
@@ -324,7 +362,7 @@ Namespace DesignSurface.Drawing
             End Set
         End Property
 
-        Structure hpRectangle
+        <Serializable()> Structure hpRectangle
 
             Dim X As Double
 

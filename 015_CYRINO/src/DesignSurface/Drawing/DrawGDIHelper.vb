@@ -162,7 +162,7 @@ Public Class DrawGDIHelper
     End Sub
 
     Public Sub DrawRoundedRectangle(g As Graphics, rect As Rectangle, BorderColor As Color, BorderWidth As Integer, _
-        BackColor1 As Color, BackColor2 As Color, DrawGradients As Boolean, Mode As Drawing2D.LinearGradientMode)
+        BackColor1 As Color, BackColor2 As Color, Optional DrawGradients As Boolean = False, Optional Mode As Drawing2D.LinearGradientMode = Drawing2D.LinearGradientMode.Vertical)
 
         Dim myPen As Pen = New Pen(BorderColor, BorderWidth)
 

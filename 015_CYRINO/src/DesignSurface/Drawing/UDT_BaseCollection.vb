@@ -1,12 +1,12 @@
 Imports CYRINO.GraphicObjects
 
 Namespace DesignSurface.Drawing
-    Public MustInherit Class UDT_BaseCollection
+    <Serializable()> Public MustInherit Class UDT_BaseCollection
         Protected ml_NumberCollections As Integer 'number of total polylines
         Protected ml_CurrentCollection As Integer 'number of active polylines
         Protected mudt_ViewSystem As New ViewSystem
-        Protected myPen As New Pen(Color.Black, 1) 'drawing pen
-        Protected myBrush As New SolidBrush(Color.LightBlue) ' drawing brush
+        <NonSerialized()> Protected myPen As New Pen(Color.Black, 1) 'drawing pen
+        <NonSerialized()> Protected myBrush As New SolidBrush(Color.LightBlue) ' drawing brush
         Protected m_CropData As Common.cropData
 
         Public MustOverride Function ItemCount() As Integer
@@ -24,6 +24,7 @@ Namespace DesignSurface.Drawing
             lsHidden
             lsPhantom
             lsWideDot
+            Mixed
         End Enum
 
         ''' <summary>
@@ -145,8 +146,8 @@ Namespace DesignSurface.Drawing
                 'use this function during draw to translate the coordinates from the real world to the
                 'viewport. new X=(oldX + translationX) * mapping scale
                 MapToViewport = New POINTAPI With {
-                .X = (logicalPoint.X + .VPCenter.X) * .ScaleFactor,
-                .Y = (logicalPoint.Y - .VPCenter.Y) * -.ScaleFactor
+                .X = (logicalPoint.X + viewSystem.VPCenter.X) * viewSystem.ScaleFactor,
+                .Y = (logicalPoint.Y - viewSystem.VPCenter.Y) * -viewSystem.ScaleFactor
             }
                 ' new Y=(oldY - translationY) * mapping scale *-1 'y axis is inverted on screen
 
@@ -157,6 +158,12 @@ Namespace DesignSurface.Drawing
 
         Protected Sub New()
             MyBase.New()
+        End Sub
+
+        ''' <summary>Pens and brushes are not serialized; a loaded collection gets new ones.</summary>
+        <Runtime.Serialization.OnDeserialized()> Private Sub RestoreTools(ByVal context As Runtime.Serialization.StreamingContext)
+            myPen = New Pen(Color.Black, 1)
+            myBrush = New SolidBrush(Color.LightBlue)
         End Sub
 
     End Class

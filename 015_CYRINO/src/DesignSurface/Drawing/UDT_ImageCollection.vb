@@ -11,7 +11,7 @@ Namespace DesignSurface.Drawing
     ''' mudt_Collection.Count, because every loop here runs to ml_NumberCollections - 1 and indexes
     ''' the list.
     ''' </summary>
-    Public Class UDT_ImageCollection
+    <Serializable()> Public Class UDT_ImageCollection
         Inherits UDT_BaseCollection
         Implements ICloneable
 
@@ -25,7 +25,7 @@ Namespace DesignSurface.Drawing
         '
         'internal structure for one image on the drawing surface
         '
-        Public Class type_ImageCollection
+        <Serializable()> Public Class type_ImageCollection
             Public LayerID As Integer
             Public Image As Image
             Public CropImage As Image   'this image is used when Actual size screen ratio < image ratio!

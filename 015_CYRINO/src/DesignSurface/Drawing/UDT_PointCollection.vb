@@ -1,6 +1,6 @@
 Imports System.Drawing.Drawing2D
 Namespace DesignSurface.Drawing
-    Public Class UDT_PointCollection
+    <Serializable()> Public Class UDT_PointCollection
         Inherits UDT_BaseCollection
         Implements ICloneable
 
@@ -9,7 +9,7 @@ Namespace DesignSurface.Drawing
         ''' One marker set: its style, size, color and layer, with the 3D source points and their
         ''' projected 2D counterparts kept index for index.
         ''' </summary>
-        Public Class type_PointCollection
+        <Serializable()> Public Class type_PointCollection
             Public Visible As Boolean
             Public LayerID As Integer
             Public EntityID As Integer
@@ -57,7 +57,7 @@ Namespace DesignSurface.Drawing
         ''' four points on every use, so its contents hold only until the next call.
         ''' </summary>
         Private mudt_PointPolylines() As Common.POINTAPI = New Common.POINTAPI(0) {}
-        Private path As System.Drawing.Drawing2D.GraphicsPath = New Drawing2D.GraphicsPath
+        <NonSerialized()> Private path As System.Drawing.Drawing2D.GraphicsPath = New Drawing2D.GraphicsPath
 #End Region
 
 #Region " Properties "

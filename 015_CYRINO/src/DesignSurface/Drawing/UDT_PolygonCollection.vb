@@ -6,7 +6,7 @@ Namespace DesignSurface.Drawing
 ''' Holds polygon and rectangle outlines. Each shape keeps 3D points, their projection and the
 ''' clipped points used for drawing.
 ''' </summary>
-Public Class UDT_PolygonCollection
+<Serializable()> Public Class UDT_PolygonCollection
     Inherits UDT_BaseCollection
     Implements ICloneable
     ''' <summary>
@@ -214,7 +214,7 @@ Public Class UDT_PolygonCollection
         Next j
 
     End Sub
-    Private Shared Function ReadCount(br As BinaryReader, bytesPerItem As Integer) As Integer
+    Friend Shared Function ReadCount(br As BinaryReader, bytesPerItem As Integer) As Integer
         Dim count As Integer = br.ReadInt32
         If count < 0 Then Throw New InvalidDataException("Invalid item count in drawing data.")
         ' The product is done in Long, so a huge count such as 1,000,000,000 vertices × 12 bytes
@@ -258,7 +258,7 @@ Public Class UDT_PolygonCollection
     ''' This is a class, so entries read from mudt_Collection are edited in place. Changes made
     ''' through With or a local variable reach the list without writing back.
     ''' </summary>
-    Public Class type_PolygonCollection
+    <Serializable()> Public Class type_PolygonCollection
         Public Visible As Boolean
         Public LayerID As Integer
         Public EntityID As Integer
@@ -312,7 +312,7 @@ Public Class UDT_PolygonCollection
         End Function
     End Class
 
-    Public Sub AddRectangle(rect As Rectangle, xl_Color As Color, xl_LineWidth As Integer, xl_Layer As Integer)
+    Public Sub AddRectangle(rect As Rectangle, xl_Color As Color, xl_LineWidth As Integer, Optional xl_Layer As Integer = -1)
         ' No fill, no fill colour and opacity 255.
         AddRectangle(rect, xl_Color, xl_LineWidth, Enums.FillStyles.None, Nothing, 255, xl_Layer)
     End Sub
@@ -387,7 +387,7 @@ Public Class UDT_PolygonCollection
                               ByVal isCropped As Boolean, ByVal cropRect As Rectangle, EnableDrawingLayers As Boolean, Layers As VSLLayers)
         Draw(g, False, isCropped, cropRect, EnableDrawingLayers, Layers)
     End Sub
-    Public Sub Draw(ByVal g As Graphics, Fast As Boolean, ByVal isCropped As Boolean,
+    Public Overloads Sub Draw(ByVal g As Graphics, Fast As Boolean, ByVal isCropped As Boolean,
                     ByVal cropRect As Rectangle, EnableDrawingLayers As Boolean, Layers As VSLLayers)
         Dim j As Integer ' Collection counter
         Dim udt_PolyColl As type_PolygonCollection

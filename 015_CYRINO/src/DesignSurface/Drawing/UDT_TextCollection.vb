@@ -2,7 +2,7 @@ Imports System.Drawing.Drawing2D
 Imports CYRINO.GraphicObjects
 
 Namespace DesignSurface.Drawing
-Partial Public Class UDT_TextCollection
+<Serializable()> Partial Public Class UDT_TextCollection
     Inherits UDT_BaseCollection
     Implements System.ICloneable
 
@@ -10,7 +10,7 @@ Partial Public Class UDT_TextCollection
     ''' One text block. s_Text, Points3D and Points2D are parallel arrays indexed by line, and
     ''' l_NumberTexts counts the entries added.
     ''' </summary>
-    Public Class type_TextCollection
+    <Serializable()> Public Class type_TextCollection
         Public Visible As Boolean
         Public isCropped As Boolean
         Public LayerID As Integer
@@ -82,7 +82,7 @@ Partial Public Class UDT_TextCollection
     ''' as the one Clear leaves.
     ''' </summary>
     Protected mudt_Collection() As type_TextCollection
-    Private frm As New StringFormat
+    <NonSerialized()> Private frm As New StringFormat
     Private bIsWidthReversed As Boolean = False
 
     ''' <summary>
@@ -266,7 +266,7 @@ Partial Public Class UDT_TextCollection
 
     End Sub
 
-    Public Sub Draw(ByVal g As System.Drawing.Graphics, ByVal scale As Single, ByVal x As Integer, ByVal y As Integer, ByVal EnableDrawingLayers As Boolean, ByVal Layers As VSLLayers)
+    Public Overloads Sub Draw(ByVal g As System.Drawing.Graphics, ByVal scale As Single, ByVal x As Integer, ByVal y As Integer, ByVal EnableDrawingLayers As Boolean, ByVal Layers As VSLLayers)
         Dim l_index As Integer
         Dim udt_Temp As type_TextCollection
         Dim b_DrawItem As Boolean = True

@@ -7,7 +7,7 @@ Namespace DesignSurface.Drawing
 ''' Holds the projection state: horizontal and vertical view angles with their cached cosine and
 ''' sine, the scale and size factors, the 3D centre and the viewport centre.
 ''' </summary>
-Public Class ViewSystem
+<Serializable()> Public Class ViewSystem
     Private m_CosH As Double = 1.0
     Private m_CosV As Double = 1.0
     Private m_SinH As Double

@@ -79,7 +79,7 @@ Optional ByVal IData As Object = Nothing) As Boolean
                 CancelEdit()
                 Table.InvalidateObject()
                 Me.DesignSurface.Invalidate()
-                Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(DesignSurface.ObjectEditorChanged.StatusTypes.Changed, Me.GraphicObject, "", False))
+                Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(ObjectEditorChanged.StatusTypes.Changed, Me.GraphicObject, "", False))
                 CancelEdit()
                 Table.DesignSurface.Surface.CancelTextEditor(False)
                 ' Marks the table's column set as modified by the user.
@@ -99,7 +99,7 @@ Optional ByVal IData As Object = Nothing) As Boolean
                     Table.SelectedCell = Nothing
                     Table.SelectedColumn = Nothing
                 End If
-                Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(DesignSurface.ObjectEditorChanged.StatusTypes.Changed, Me.GraphicObject, "", False))
+                Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(ObjectEditorChanged.StatusTypes.Changed, Me.GraphicObject, "", False))
                 Table.InvalidateObject()
                 Me.DesignSurface.Invalidate()
             Else
@@ -131,7 +131,7 @@ Optional ByVal IData As Object = Nothing) As Boolean
                         End If
                         RefreshEditor()
                         Table.InvalidateObject()
-                        Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(DesignSurface.ObjectEditorChanged.StatusTypes.Changed, Me.GraphicObject, "", False))
+                        Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(ObjectEditorChanged.StatusTypes.Changed, Me.GraphicObject, "", False))
                         Return True
 
                     Case "movecolright"
@@ -622,7 +622,7 @@ Optional ByVal IData As Object = Nothing) As Boolean
                 If RetVal Then
                     RefreshEditor()
 
-                    Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(DesignSurface.ObjectEditorChanged.StatusTypes.Changed, Me.GraphicObject, "", False))
+                    Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(ObjectEditorChanged.StatusTypes.Changed, Me.GraphicObject, "", False))
                     Table.InvalidateObject()
                     Me.DesignSurface.Invalidate()
                 End If
@@ -896,7 +896,7 @@ ByRef InitialBrowseDir As String)
                 End Try
             End If
 
-            Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(DesignSurface.ObjectEditorChanged.StatusTypes.Updating, Me.GraphicObject, sAction, True))
+            Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(ObjectEditorChanged.StatusTypes.Updating, Me.GraphicObject, sAction, True))
             Me.DesignSurface.Invalidate()
             Return RetVal
         End Function
@@ -983,7 +983,7 @@ ByRef InitialBrowseDir As String)
                 ' clear it again.
                 m_ClickBounce = True
                 If RetVal Then
-                    Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(DesignSurface.ObjectEditorChanged.StatusTypes.Changed, Me.GraphicObject, "", False))
+                    Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(ObjectEditorChanged.StatusTypes.Changed, Me.GraphicObject, "", False))
 
                 End If
 
@@ -1168,7 +1168,7 @@ ByRef InitialBrowseDir As String)
         ''' Raises Started with the tooltip text, and the editor counts as visible.
         ''' </summary>
         Public Overrides Function Show() As System.Windows.Forms.DialogResult
-            Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(DesignSurface.ObjectEditorChanged.StatusTypes.Started, Me.GraphicObject, Me.ToolTip, False))
+            Me.DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(ObjectEditorChanged.StatusTypes.Started, Me.GraphicObject, Me.ToolTip, False))
             m_Visible = True
 
             Return Windows.Forms.DialogResult.OK

@@ -127,13 +127,13 @@ Namespace GraphicObjects.Utility
                             End If
                             ' A selected container takes precedence over AddToSurface. With no
                             ' container and AddToSurface False, the object is returned but added
-                            ' to no collection.
+                            ' to no collection. Mouse-placed objects are added by InjectNewItem.
                             If Not IsNothing(b) Then
                                 g.ParentCollection = b.ObjectCollection
                                 g.ContainerObject = b
                                 b.ObjectCollection.Add(g)
                             Else
-                                If AddToSurface Then
+                                If AddToSurface AndAlso Not MouseLocate Then
                                     g.ParentCollection = DS.Objects
                                     DS.Objects.Add(g)
                                 End If
@@ -143,7 +143,7 @@ Namespace GraphicObjects.Utility
                             If g.DataSource <> "" Then
                                 RaiseStatusEvent(oName & " - Loading data source...")
                                 Try
-                                    g.LoadDataSet()
+                                    g.LoadDataSet(False)
                                 Catch ex As Exception
                                     Throw New Exception("Cannot load dataset. " & ex.Message)
                                 End Try

@@ -1,0 +1,78 @@
+Imports System.Drawing
+Imports CYRINO.DesignSurface.Drawing
+Imports CYRINO.DesignSurface.Drawing.Common
+Imports CYRINO.GraphicObjects
+
+Namespace CYRINO015
+    <Collection("CYRINO015")>
+    Public Class DrawDataTests
+        Private Shared Function Vertices(ParamArray xyz As Single()) As BinaryReader
+            Dim ms As New MemoryStream
+            Dim bw As New BinaryWriter(ms)
+            bw.Write(xyz.Length \ 3)
+            For Each v In xyz : bw.Write(v) : Next
+            ms.Position = 0
+            Return New BinaryReader(ms)
+        End Function
+
+        <Fact>
+        Public Sub ViewSystemProjectsTheVerticesAndMapsThemToTheViewport()
+            Dim dd As New DrawData(True)
+            dd.CollectionPolygon.AddSingleFromStream(Vertices(1, 2, 0, 3, 4, 0, 5, 6, 5), &HFF, 1, 0, False, 0, 1, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+            Dim vs As New ViewSystem With {.HorizontalAngle = 90, .VerticalAngle = 0, .ScaleFactor = 2, .VPCenter = Assign2D(10, 5)}
+            dd.ViewSystem3D = vs
+            dd.UpdateViewSystem(Rectangle.Empty)
+            Dim pts = dd.CollectionPolygon.PolygonCollection(0).DrawingPoints
+            ' Turned 90 degrees, (x, y) projects to (-y, x): (1, 2) to (-2, 1), then ((-2 + 10) * 2, (1 - 5) * -2).
+            Assert.Equal(16.0F, pts(0).X, 3)
+            Assert.Equal(8.0F, pts(0).Y, 3)
+            Assert.Equal(Color.Red.ToArgb(), dd.CollectionPolygon.PolygonCollection(0).Linecolor.ToArgb())
+        End Sub
+
+        <Fact>
+        Public Sub AClippingRegionCutsLinesAtItsEdgeAndOpensCutPolygons()
+            Dim dd As New DrawData(True)
+            dd.CollectionPolyline.AddLine(Assign3D(-50, 50, 0), Assign3D(50, 50, 0), Color.Black, 1, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+            dd.CollectionPolygon.AddSingleFromStream(Vertices(-20, 20, 0, 20, 20, 0, 20, 80, 0, -20, 80, 0), 0, 1, 0, False, 0, 2, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+            dd.ViewSystem3D = New ViewSystem With {.HorizontalAngle = 0, .VerticalAngle = 0, .VPCenter = Assign2D(0, 100)}
+            dd.UpdateViewSystem(New Rectangle(0, 0, 100, 100))
+            Assert.Equal({New PointF(0, 50), New PointF(50, 50)}, dd.CollectionPolyline.PolylineCollection(0).DrawingPoints)
+            Assert.True(dd.CollectionPolygon.PolygonCollection(0).isBrokenLine)
+            Assert.Equal(1, dd.CollectionPolyline.NumberPolylineCollections)
+            Assert.Equal(2, dd.GeometryCount)
+        End Sub
+
+        <Fact>
+        Public Sub LoadGeometryFileReachesTheLoaderOfVisualObjectsByName()
+            Dim dd As New DrawData(True)
+            dd.CollectionPolyline.AddLine(New Point(0, 0), New Point(5, 5), Color.Black, 1, 0)
+            Dim f As String = Path.GetTempFileName()
+            File.WriteAllBytes(f, BitConverter.GetBytes(3))
+            ' Module type 3 is none of project, source or result: the loader clears the drawing and reads no more.
+            Assert.True(dd.LoadGeometryFile(f))
+            Assert.Equal(0, dd.CollectionPolyline.ItemCount)
+            Assert.False(dd.LoadGeometryFile(f & ".missing"))
+            File.Delete(f)
+        End Sub
+
+        <Fact>
+        Public Sub DrawPaintsShapesPointsAndTextButSkipsHiddenLayers()
+            Dim dd As New DrawData(False)
+            dd.CollectionPolygon.AddRectangle(New Rectangle(10, 10, 30, 30), Color.Blue, 1, Enums.FillStyles.Fill, Color.Blue, 255)
+            dd.CollectionPoint.AddSingle(New Point(80, 20), Color.Green, 9, Enums.PointStyles.Point, 1)
+            Dim layers As New VSLLayers
+            Using bmp As New Bitmap(150, 120), g = Graphics.FromImage(bmp)
+                dd.CollectionText.AddPlainText("Tx", New Rectangle(60, 60, 60, 30), New Font("Verdana", 14), Color.Black, Enums.TextAlignments.Left, Enums.VerticalAlignments.Near, 0, 0, g)
+                g.Clear(Color.White)
+                dd.Draw(g, 0, 0)
+                Assert.Equal(Color.Blue.ToArgb(), bmp.GetPixel(25, 25).ToArgb())
+                Assert.Equal(Color.Green.ToArgb(), bmp.GetPixel(80, 20).ToArgb())
+                Assert.True(Enumerable.Range(60, 30).Any(Function(x) bmp.GetPixel(x, 70).R < 128))
+                g.Clear(Color.White)
+                layers.m_LayersList.First(Function(l) l.Type = DrawData.LayerTypes.Illustration).Visible = False
+                dd.Draw(g, 0, 0, EnableDrawingLayers:=True, Layers:=layers)
+                Assert.Equal(Color.White.ToArgb(), bmp.GetPixel(25, 25).ToArgb())
+            End Using
+        End Sub
+    End Class
+End Namespace
