@@ -25,7 +25,7 @@ Namespace DesignSurface.Drawing
             RaiseEvent StatusChanged(msg, ProgressCount, ProgressTotal)
         End Sub
 
-        Public Function LoadGeometryFile(ByRef dd As DrawData, ByVal GeoFile As String, ByVal CalcZones As Illustration_CalcZones, ByRef ProjectResources As IllustrationGraphicResources) As Boolean
+        Public Function LoadGeometryFile(ByRef dd As DrawData, ByVal GeoFile As String, ByRef CalcZones As Illustration_CalcZones, ByRef ProjectResources As IllustrationGraphicResources) As Boolean
             CalcZones = New Illustration_CalcZones
 
             ' A missing file returns False before dd is touched.
