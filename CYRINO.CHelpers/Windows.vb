@@ -25,4 +25,15 @@ Namespace Windows
             Marshal.ThrowExceptionForHR(SetCurrentProcessExplicitAppUserModelID(appId))
         End Sub
     End Class
+
+    ''' <summary>
+    ''' A raw window handle as an IWin32Window, so it can own a dialog.
+    ''' </summary>
+    Public Class WindowWrapper
+        Implements System.Windows.Forms.IWin32Window
+        Public Sub New(ByVal handle As IntPtr)
+            Me.Handle = handle
+        End Sub
+        Public ReadOnly Property Handle As IntPtr Implements System.Windows.Forms.IWin32Window.Handle
+    End Class
 End Namespace

@@ -141,9 +141,7 @@ Public Class PageProperties
                 End If
             Next
 
-            ' Orientation goes to the printer's default page settings, not to OutPageSettings
-            ' itself.
-            OutPageSettings.PrinterSettings.DefaultPageSettings.Landscape = Me.PageOrientation = PageProperties.PageOrients.LandScape
+            OutPageSettings.Landscape = Me.PageOrientation = PageProperties.PageOrients.LandScape
 
         Catch ex As Exception
             ' The error is reported and the partly updated settings are still returned.

@@ -333,6 +333,7 @@ Public Class clsBackStage_Export
                 With fMain.pnlExportPreview
                     .Style.BackgroundImage = img2
                     .Text = ""
+                    .Visible = True
                 End With
             Catch ex As Exception
             End Try

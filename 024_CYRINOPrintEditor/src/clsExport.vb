@@ -140,7 +140,7 @@ Public Class clsExport
                 Case ".wmf" 'Windows metafile
                     ds.SaveAsUtility.SaveAsMetafile(ds, Filename, EmfType.EmfPlusDual)
                 Case Else
-                    ErrorHandle("Cannot export file as type '" & strExtension & "'.", , "Type does not exist")
+                    ErrorHandle("Cannot export file as type '" & strExtension & "'.", Nothing, "Type does not exist")
                     Progress.EndProgress()
             End Select
         Catch ex As Exception
@@ -287,6 +287,8 @@ Public Class clsExport
         filetypes.Add(createType(6, "JPeg Image", ".jpg", 0))
         filetypes.Add(createType(7, "PNG Image", ".png", 0))
         filetypes.Add(createType(8, "Bitmap Image", ".bmp", 0))
+        filetypes.Add(createType(9, "GIF Image", ".gif", 0))
+        filetypes.Add(createType(10, "Tiff Image", ".tif", 0))
         Return filetypes
     End Function
     Private Function createType(ByVal index As Integer, ByVal name As String, ByVal ext As String, ByVal cadEnum As Integer) As FileType

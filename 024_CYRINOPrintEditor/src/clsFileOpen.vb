@@ -10,7 +10,7 @@ Public Class clsFileOpen
 
 
     Private Sub StatusTextChanged(ByVal sender As Object, ByVal e As CYRINO.DesignSurface.StatusTextEventArgs)
-        CYRINO.Controls.Progress.ProgressUpdate(e.Text)
+        Progress.ProgressUpdate(e.Text)
     End Sub
 
 
@@ -52,7 +52,7 @@ Public Class clsFileOpen
             xu.WorkingDirectory = fMain.ProjectDirectory
             xu.ApplicationDirectory = fMain.ApplicationPath
 
-            CYRINO.Controls.Progress.ProgressStart("Loading Project", "Creating project...")
+            Progress.ProgressStart("Loading Project", "Creating project...")
             fMain.Panel1("Loading Project...")
 
             xml.Load(FileName)
@@ -106,7 +106,7 @@ Public Class clsFileOpen
                         Dim p As frmLayout.Page
                         PCount = PCount + 1
                         p = fMain.PageForm.Page_CreateBlankPage()
-                        CYRINO.Controls.Progress.ProgressUpdate("Creating page " & PCount & " of " & xn.ChildNodes.Count)
+                        Progress.ProgressUpdate("Creating page " & PCount & " of " & xn.ChildNodes.Count)
 
                         ' UpdateProductData resolves every path through the selected page's
                         ' working directory. It therefore runs only once a page exists, and only
@@ -205,14 +205,14 @@ Public Class clsFileOpen
 
         fMain.stageIsActive = True
 
-        CYRINO.Controls.Progress.UpdateStatus("Updating views...")
+        Progress.UpdateStatus("Updating views...")
         fMain.ToolBox.BuildViewsGallery()
-        CYRINO.Controls.Progress.UpdateStatus("Updaing product data...")
+        Progress.UpdateStatus("Updaing product data...")
         fMain.ToolBox.BuildProductImagesSpecSheets()
-        CYRINO.Controls.Progress.UpdateStatus("Updaing project folder...")
+        Progress.UpdateStatus("Updaing project folder...")
         CleanProjectFolder(fMain.ProjectDirectory & "resource\")
         CleanProjectFolder(fMain.ProjectDirectory & "import\")
-        CYRINO.Controls.Progress.UpdateStatus("")
+        Progress.UpdateStatus("")
 
         Return ActivePageIndex
     End Function
@@ -253,7 +253,7 @@ Public Class clsFileOpen
     ''' </summary>
     Public Sub RefreshProjectFromData()
 
-        CYRINO.Controls.Progress.ProgressStart("Reloading Project", "Updating product data...")
+        Progress.ProgressStart("Reloading Project", "Updating product data...")
 
         UpdateProductData()
         LoadGeometryFile()
@@ -467,7 +467,7 @@ Public Class clsFileOpen
                     If xn2.Name = "row" Then
                         Dim ProductFilename As String
 
-                        CYRINO.Controls.Progress.ProgressUpdate("Updating photometry " & RowCounter + 1 & " of " & totalCount)
+                        Progress.ProgressUpdate("Updating photometry " & RowCounter + 1 & " of " & totalCount)
                         Try
                             ' When there is no filename element this line throws, and the iesfile
                             ' element is read instead.
@@ -732,7 +732,7 @@ Public Class clsFileOpen
 
 
     Private Sub cOpenDrawData_StatusChanged(ByVal msg As String, ByVal Progress As Integer, ByVal ProgressTotal As Integer) Handles cOpenDrawData.StatusChanged
-        CYRINO.Controls.Progress.ProgressUpdate("Loading " & msg)
+        Global.CYRINO.PrintEditor.Progress.ProgressUpdate("Loading " & msg)
     End Sub
 
 End Class

@@ -175,6 +175,8 @@ SubError:
     Public Function IsConnected(printerName As String) As Boolean
         Dim bRet As Boolean = False
         Dim lAns As Long
+        ' Without winspool (Mono on Linux) the printer is asked through CUPS by PrinterSettings.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Return New Drawing.Printing.PrinterSettings With {.PrinterName = printerName}.IsValid
         hPrinter = OpenThePrinter(printerName)
         If hPrinter > 0 Then
             'Possible PrinterStatus values are:

@@ -12,6 +12,7 @@ Imports VGO = CYRINO.VisualObjects.GraphicObjects
 Imports HC = CYRINO.Util.ColorsAndConversions
 Imports System.Drawing.Imaging
 Imports System.Drawing.Drawing2D
+Imports Rectangle = System.Drawing.Rectangle
 Imports CYRINO.Imaging
 #Region "CAD Utilities Class: clsCADUtilities"
 Partial Public Class clsRealDWGExport
@@ -207,7 +208,7 @@ Partial Public Class clsRealDWGExport
             entMnglayerID = GetEntMngLayerID(ds.Layers.CurrentLayer.Type)
 
             'convert all underlying image objects to bitmaps for CAD export
-            Dim imgCollections As UDT_ImageCollection = drw.CollectionImage
+            Dim imgCollections As DesignSurface.Drawing.UDT_ImageCollection = drw.CollectionImage
             Dim imgCollectionCount = imgCollections.NumberImageCollections
 
             critter = $"Exporting {obj.Name} with {imgCollections.ItemCount} Images..."

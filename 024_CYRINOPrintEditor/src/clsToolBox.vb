@@ -228,7 +228,7 @@ Public Class clsToolBox
         If IO.Directory.Exists(productsPath) Then
             For Each productDirectory In IO.Directory.GetDirectories(productsPath)
                 Dim productFound As Boolean = False
-                For Each dir In productsDir
+                For Each dir As String In productsDir
                     If dir = productDirectory Then productFound = True
                 Next
                 If productFound = False Then
@@ -1146,10 +1146,10 @@ Public Class clsToolBox
                 Dim form = New Imaging.ImageEditorDialog
                 form.ShowRenderTimes = False
                 form.HideScaleUI = True
-                ok = form.OpenFromDialog(fMain, Nothing, Filename, fMain.DefDir, True, "")
+                ok = form.OpenFromDialog(fMain, Nothing, Filename, fMain.InitialBrowseDir, True, "")
                 If ok Then
                     If Not IsNothing(form.MyImage) Then
-                        fMain.DefDir = form.LastPathBrowsed
+                        fMain.InitialBrowseDir = form.LastPathBrowsed
                         Filename = form.MyFileName
                         Dim isPDF = form.IsPDF
                         pageNumber = form.SelectedPage
@@ -1200,7 +1200,7 @@ Public Class clsToolBox
                         ' the source file over the target.
                         If Not newFullName.Contains("\Products\") Or IsPdfCame Then
                             IsNew = True
-                            img.Image.Save(newFullName, System.Drawing.Imaging.ImageFormat.Png)
+                            CYRINO.Imaging.ImagingUtility.SaveImageAsPNG(newFullName, img.Image)
                         End If
                     Catch
                         If IsNew Then

@@ -767,7 +767,7 @@ Public Class frmLayout
                 ' When the property grid or a surface text box has focus, the keystroke is
                 ' sent to that control, so text is copied with the control's own clipboard
                 ' handling instead of copying objects.
-                If fMain.PropertiesTELDENO.isFocused() Then
+                If fMain.PropertiesTELDENO.isFocused Then
                     SendKeys.Send("^C")
                 ElseIf fMain.SelectedPage.DS.TextBox1.Focused Or fMain.SelectedPage.DS.TextBox2.Focused Then
                     SendKeys.Send("^C")
@@ -777,7 +777,7 @@ Public Class frmLayout
             Case "copy2"
                 SelectedPage.DS.CopyAndPlaceObject()
             Case "cut"
-                If fMain.PropertiesTELDENO.isFocused() Then
+                If fMain.PropertiesTELDENO.isFocused Then
                     SendKeys.Send("^X")
                 ElseIf fMain.SelectedPage.DS.TextBox1.Focused Or fMain.SelectedPage.DS.TextBox2.Focused Then
                     SendKeys.Send("^X")
@@ -785,7 +785,7 @@ Public Class frmLayout
                     ObjectCopy(True)
                 End If
             Case "paste"
-                If fMain.PropertiesTELDENO.isFocused() Then
+                If fMain.PropertiesTELDENO.isFocused Then
                     SendKeys.Send("^V")
                 ElseIf fMain.SelectedPage.DS.TextBox1.Focused Or fMain.SelectedPage.DS.TextBox2.Focused Then
                     SendKeys.Send("^V")
@@ -1266,6 +1266,8 @@ skipSet:
 
                     .DS.DragType = -1
 
+                    ' A drawing views gallery item passes its IllustrationViews value as sData.
+                    If IsNumeric(sData) Then ill.View = CType(CInt(sData), IllustrationGraphic.IllustrationViews)
                     If sData = "" Or sData = "0" Then
                         sData = fMain.ProjectDirectory & fMain.GeometryFile
                     End If

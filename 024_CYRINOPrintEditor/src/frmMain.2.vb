@@ -439,7 +439,10 @@ Partial Public Class frmMain
             LockWindowUpdate(0)
         Catch ex As Exception
         End Try
-        Application.Exit()
+        ' Application.Exit raises FormClosing again, which calls this a second time; that call must
+        ' not exit again (Mono's Application.Exit, unlike .NET's, is not guarded against it).
+        If Not isExiting Then isExiting = True : Application.Exit()
         Return True
     End Function
+    Private isExiting As Boolean
 End Class

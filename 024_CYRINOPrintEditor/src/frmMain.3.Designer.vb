@@ -572,7 +572,7 @@ Partial Class frmMain
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(11.0!, 28.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.AutoSize = True
+        Me.AutoSize = False
         Me.BackColor = System.Drawing.Color.White
         Me.ClientSize = New System.Drawing.Size(1512, 1012)
         Me.Controls.Add(Me.SuperTabControl1)

@@ -13,9 +13,6 @@ Imports DevComponents
 Partial Public Class frmMain
     Inherits DevComponents.DotNetBar.Office2007RibbonForm
 
-    Private _isDirtyPrintPreview As Boolean
-    Private _isDirtyExportPreview As Boolean
-
     ''' <summary>
     ''' Shows a file picker when no name is given and returns -1 if it is cancelled; otherwise it
     ''' returns whatever OpenProject returns.
@@ -569,8 +566,8 @@ Partial Public Class frmMain
                 End If
             Next i
         End If
-        ' If the default printer is not in the list, the first installed printer is used.
-        If cmbPrintersSelect.SelectedIndex = -1 Then cmbPrintersSelect.SelectedIndex = 0
+        ' If the default printer is not in the list, the first installed printer is used (when there is one).
+        If cmbPrintersSelect.SelectedIndex = -1 AndAlso cmbPrintersSelect.Items.Count > 0 Then cmbPrintersSelect.SelectedIndex = 0
 
         Me.cmbPrintersSelect.SuspendLayout()
 

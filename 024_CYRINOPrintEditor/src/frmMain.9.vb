@@ -42,7 +42,6 @@ Partial Public Class frmMain
 
 #Region "Public Structure"
 
-    Private Const SWP_NOACTIVATE As Integer = 16
 
 #End Region
 
@@ -446,7 +445,14 @@ Module modMain
     Public fMain As frmMain
     Public DBug As Boolean = False
     Public isTestDirectory As Boolean = False
-    Declare Function LockWindowUpdate Lib "user32" (ByVal hwndLock As Long) As Long
+    Private Declare Function LockWindowUpdateWin32 Lib "user32" Alias "LockWindowUpdate" (ByVal hwndLock As Long) As Long
+    ''' <summary>
+    ''' user32 is there only on Windows; elsewhere (Mono on Linux) painting is not held and 0 is returned.
+    ''' </summary>
+    Public Function LockWindowUpdate(ByVal hwndLock As Long) As Long
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return 0
+        Return LockWindowUpdateWin32(hwndLock)
+    End Function
     Public Sub ErrorHandle(ByVal MyMessage As String, ByVal ex As Exception, Optional ByVal AdditionalText As String = "", Optional ByVal Source As String = "", Optional ByVal ForceClose As Boolean = False, Optional ByVal AllowEndProgram As Boolean = True)
         Dim eForm As New CYRINO.ErrorHandler.ErrorReport(ex)
         ' The busy flag is cleared before the modal report is shown.

@@ -7,12 +7,14 @@ Partial Public Class frmMain
     Inherits DevComponents.DotNetBar.Office2007RibbonForm
 
     ''' <summary>
-    ''' Declare statements are implicitly Shared, so this can be called as frmMain.LockWindowUpdate
-    ''' without an instance. Win32 stops painting the given window until it is called again with a
+    ''' Shared, so this can be called as frmMain.LockWindowUpdate without an instance; it hands on
+    ''' to modMain.LockWindowUpdate (user32 on Windows only). Win32 stops painting the given window until it is called again with a
     ''' zero handle. Only one window can be locked at a time, so the lock should be released before
     ''' another window is locked.
     ''' </summary>
-    Public Declare Function LockWindowUpdate Lib "user32" (hwndLock As Long) As Long
+    Public Shared Function LockWindowUpdate(hwndLock As Long) As Long
+        Return modMain.LockWindowUpdate(hwndLock)
+    End Function
 
 
     ''' <summary>
@@ -167,10 +169,10 @@ Partial Public Class frmMain
 
     Private components As System.ComponentModel.IContainer
 
-    Private WithEvents ribbonControl1 As DevComponents.DotNetBar.RibbonControl
+    Friend WithEvents ribbonControl1 As DevComponents.DotNetBar.RibbonControl
     Private WithEvents layoutRibbon As DevComponents.DotNetBar.RibbonPanel
-    Private WithEvents pageRibbonTab As DevComponents.DotNetBar.RibbonTabItem
-    Private WithEvents ButtonFile As DevComponents.DotNetBar.Office2007StartButton
+    Friend WithEvents pageRibbonTab As DevComponents.DotNetBar.RibbonTabItem
+    Friend WithEvents ButtonFile As DevComponents.DotNetBar.Office2007StartButton
     Private WithEvents AppCommandTheme As DevComponents.DotNetBar.Command
     Private WithEvents buttonChangeStyle As DevComponents.DotNetBar.ButtonItem
     Private WithEvents buttonStyleOffice2007Blue As DevComponents.DotNetBar.ButtonItem
@@ -203,10 +205,10 @@ Partial Public Class frmMain
     ''' Handles-bound handlers to the new selector.
     ''' </summary>
     Public WithEvents TableSizeSelector1 As TableSizeSelector
-    Private WithEvents groupAddGeneral As DevComponents.DotNetBar.RibbonBar
+    Friend WithEvents groupAddGeneral As DevComponents.DotNetBar.RibbonBar
     Public WithEvents btnToolsTable As DevComponents.DotNetBar.ButtonItem
     Public WithEvents btnTemplates As DevComponents.DotNetBar.ButtonItem
-    Private WithEvents groupViews As DevComponents.DotNetBar.RibbonBar
+    Friend WithEvents groupViews As DevComponents.DotNetBar.RibbonBar
 
     Public WithEvents cmColumnHideGroup As DevComponents.DotNetBar.ButtonItem
 
@@ -216,7 +218,7 @@ Partial Public Class frmMain
     Private WithEvents OreintPanel As System.Windows.Forms.GroupBox
     Public WithEvents Label6 As System.Windows.Forms.Label
     Private WithEvents status2 As DevComponents.DotNetBar.Bar
-    Private WithEvents status As DevComponents.DotNetBar.Bar
+    Friend WithEvents status As DevComponents.DotNetBar.Bar
     Private WithEvents saveRibbon As DevComponents.DotNetBar.RibbonBar
     Public WithEvents btnShowPropPanel As DevComponents.DotNetBar.ButtonItem
     Public WithEvents ButtonItem32 As DevComponents.DotNetBar.ButtonItem
@@ -268,8 +270,8 @@ Partial Public Class frmMain
     ''' </summary>
     Public WithEvents itemPanelExportLayers As System.Windows.Forms.ListView
     Public WithEvents pnlExportPreview As PanelEx
-    Private WithEvents propGroupFormat As RibbonBar
-    Private WithEvents groupText As RibbonBar
+    Friend WithEvents propGroupFormat As RibbonBar
+    Friend WithEvents groupText As RibbonBar
     Public WithEvents btnResetFonts As ButtonItem
     Public WithEvents btnBold As ButtonItem
     Public WithEvents btnItalic As ButtonItem
@@ -280,10 +282,10 @@ Partial Public Class frmMain
     Private WithEvents groupClipBoard2 As RibbonBar
     Public WithEvents bCut2 As ButtonItem
     Public WithEvents bCopy2 As ButtonItem
-    Private WithEvents groupExport As RibbonBar
-    Private WithEvents groupScaleImage As RibbonBar
-    Private WithEvents groupIllustration As RibbonBar
-    Private WithEvents groupTable As RibbonBar
+    Friend WithEvents groupExport As RibbonBar
+    Friend WithEvents groupScaleImage As RibbonBar
+    Friend WithEvents groupIllustration As RibbonBar
+    Friend WithEvents groupTable As RibbonBar
     Private WithEvents TableBar As ItemContainer
     Public WithEvents btnColumns As ButtonItem
     Public WithEvents btnRows As ButtonItem

@@ -157,13 +157,19 @@ namespace DevComponents.DotNetBar
         public void RecalcLayout() => PerformLayout();
     }
 
+    /// <summary>The manager's bars, also found by name.</summary>
+    public class BarCollection : List<Bar>
+    {
+        public Bar this[string name] => Find(b => b.Name == name);
+    }
+
     public class DotNetBarManager : Component
     {
         public DotNetBarManager() { }
         public DotNetBarManager(IContainer container) { container?.Add(this); }
         public bool ApplyDocumentBarStyle { get; set; }
         public List<eShortcut> AutoDispatchShortcuts { get; } = new List<eShortcut>();
-        public List<Bar> Bars { get; } = new List<Bar>();
+        public BarCollection Bars { get; } = new BarCollection();
         public DockSite BottomDockSite { get; set; }
         public DockSite LeftDockSite { get; set; }
         public DockSite RightDockSite { get; set; }

@@ -60,6 +60,14 @@ namespace DevComponents.DotNetBar
         public Color DisabledBackColor { get; set; }
         public ItemStyle Style { get; } = new ItemStyle();
         public void RefreshStyleSystemColors() { }
+        /// <summary>Style.BackgroundImage is drawn centred; a new Text repaints the panel.</summary>
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            base.OnPaint(e);
+            Image i = Style.BackgroundImage;
+            if (i != null) e.Graphics.DrawImage(i, (Width - i.Width) / 2, (Height - i.Height) / 2, i.Width, i.Height);
+        }
+        protected override void OnTextChanged(EventArgs e) { base.OnTextChanged(e); Invalidate(); }
     }
 
     /// <summary>A panel with a title bar; clicking the title collapses it to the title.</summary>
@@ -144,6 +152,13 @@ namespace DevComponents.DotNetBar.Controls
         public bool FocusCuesEnabled { get; set; }
         public eDotNetBarStyle Style { get; set; }
         public string WatermarkText { get; set; }
+        /// <summary>Owner-drawn items get their text drawn here, as the suite draws them, before DrawItem runs.</summary>
+        protected override void OnDrawItem(DrawItemEventArgs e)
+        {
+            e.DrawBackground();
+            if (e.Index >= 0) TextRenderer.DrawText(e.Graphics, GetItemText(Items[e.Index]), e.Font, e.Bounds, e.ForeColor, TextFormatFlags.VerticalCenter | TextFormatFlags.Left);
+            base.OnDrawItem(e);
+        }
     }
 
     public class CheckBoxX : CheckBox
@@ -210,6 +225,8 @@ namespace DevComponents.DotNetBar.Controls
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();
         public override string Text { get; set; }
         public bool TextVisible { get; set; }
+        /// <summary>A value outside Minimum..Maximum is kept at the nearer end.</summary>
+        public new int Value { get => base.Value; set => base.Value = Math.Max(Minimum, Math.Min(Maximum, value)); }
     }
 
     /// <summary>An on/off switch; a click flips Value.</summary>

@@ -144,6 +144,7 @@ namespace DevComponents.DotNetBar
         public ItemHostControl()
         {
             Items = new SubItemsCollection(this);
+            SetStyle(ControlStyles.SupportsTransparentBackColor, true);
             Controls.Add(Strip);
         }
 

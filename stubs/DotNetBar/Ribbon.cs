@@ -95,6 +95,11 @@ namespace DevComponents.DotNetBar
                 ItemViews.Fill(header.Items, QuickToolbarItems, false);
             }
             header.ResumeLayout(true);
+            // Mono's ToolStrip keeps the height an auto-scaled form gave it, so it is set from the tabs.
+            int h = 0;
+            foreach (ToolStripItem i in header.Items) h = Math.Max(h, i.GetPreferredSize(Size.Empty).Height);
+            header.AutoSize = false;
+            header.Height = h + header.Padding.Vertical + 2;
             if (selected == null || !Items.Contains(selected)) SelectDefault(true);
             else ShowPanels();
         }
@@ -188,6 +193,13 @@ namespace DevComponents.DotNetBar
             Strip.BringToFront();
         }
         protected override void OnTextChanged(EventArgs e) { base.OnTextChanged(e); title.Text = Text; }
+        /// <summary>A group docked in its ribbon panel is as wide as its items or its title.</summary>
+        internal override void Rebuild()
+        {
+            base.Rebuild();
+            if (Dock == DockStyle.Left || Dock == DockStyle.Right)
+                Width = Math.Max(Strip.GetPreferredSize(Size.Empty).Width, TextRenderer.MeasureText(title.Text, title.Font).Width + 8);
+        }
         public bool AutoOverflowEnabled { get; set; }
         public ElementStyle BackgroundMouseOverStyle { get; } = new ElementStyle();
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();

@@ -17,8 +17,6 @@ Namespace DesignSurface
         Undo_StartPoint
         Undo_SavePoint
         Undo_CommitPoint
-        Undo_PrepareUndoPoint
-        Undo_SaveUndoPoint
         ZoomHistoryClear
         ZoomChangedFinished
         ZoomChange
@@ -35,6 +33,8 @@ Namespace DesignSurface
         UpdateThumbPreview
         CancelToolEdit
         AddNewItem
+        Undo_PrepareUndoPoint = Undo_StartPoint
+        Undo_SaveUndoPoint = Undo_SavePoint
     End Enum
 
     Namespace Drawing

@@ -478,6 +478,8 @@ namespace IXRARIX.CloudServices.VisualPublicProdData {
         public int PhotometryCount { get; set; }
         [DataMember(EmitDefaultValue=false, Order=4)]
         public string WebsiteURL { get; set; }
+        [DataMember(EmitDefaultValue=false, Order=5)]
+        public string BrandName { get; set; }
     }
 
     [DataContract(Name="seriesDetails", Namespace="http://www.photometry-data.example/")]

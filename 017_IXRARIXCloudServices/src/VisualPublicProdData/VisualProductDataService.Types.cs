@@ -1006,6 +1006,10 @@ namespace IXRARIX.CloudServices.VisualPublicProdData {
                 }
             }
         }
+
+        /// <summary>Id of the product's CAD model document (022's HTML preview reads it).</summary>
+        [global::System.Runtime.Serialization.DataMemberAttribute(Order=24)]
+        public int CADModelID { get; set; }
         
         [global::System.ComponentModel.BrowsableAttribute(false)]
         public global::System.Runtime.Serialization.ExtensionDataObject ExtensionData {

@@ -68,8 +68,8 @@ namespace IXRARIX.BaseDesigner.Drawing
         [System.ComponentModel.Category("DEBUG")]
         public int ConnectionID { get; set; }
 
-        public enum HAlign { Left, Center, Right }
-        public enum VAlign { Top, Center, Bottom }
+        public enum HAlign { Left, Center, Right, Default = Left }
+        public enum VAlign { Top, Center, Bottom, Default = Bottom }
         public enum TextRotation { None, Vertical90, Vertical270 }
 
         /// <summary>
