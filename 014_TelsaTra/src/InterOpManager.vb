@@ -508,7 +508,7 @@ Public Class InterOpManager
     End Function
     Public Function DowloadRevitModel(ByVal ProductGUID As String, ByVal DestinationFolder As String, ByRef OutputRevitFile As String) As Boolean
         Dim Success As Boolean = False
-        Dim strURLDownloadFile As String = "https://www.vendor.example/Tools/ProductInfo.aspx?get=rfa&photomguid=" & ProductGUID
+        Dim strURLDownloadFile As String = ProductDataBase.ProductInfoURL & "?get=rfa&photomguid=" & ProductGUID
         Dim str = New WebClient()
         ' The download stream is opened before the Try, so a network failure here reaches the
         ' caller without the "Download error" prefix.
@@ -938,24 +938,23 @@ Public Class InterOpManager
             Try
                 Dim aFiles() As String = IO.Directory.GetFiles(folder)
                 For Each aFile As String In aFiles
-                    ' The lowercased path goes into both the list and the delete call. Windows
-                    ' paths ignore case, so the delete still finds the file.
+                    ' The lowercased path goes into the list; the delete uses the path as found.
                     Dim afileLower As String = aFile.ToLower
                     If afileLower.EndsWith(".pdf") Then
                         result &= afileLower & ","
-                        If DeleteFilesNow Then IO.File.Delete(afileLower)
+                        If DeleteFilesNow Then IO.File.Delete(aFile)
                     End If
                     If afileLower.EndsWith(".png") Then
                         result &= afileLower & ","
-                        If DeleteFilesNow Then IO.File.Delete(afileLower)
+                        If DeleteFilesNow Then IO.File.Delete(aFile)
                     End If
                     If afileLower.EndsWith(".jpg") Then
                         result &= afileLower & ","
-                        If DeleteFilesNow Then IO.File.Delete(afileLower)
+                        If DeleteFilesNow Then IO.File.Delete(aFile)
                     End If
                     If afileLower.EndsWith(".dwg") Then
                         result &= afileLower & ","
-                        If DeleteFilesNow Then IO.File.Delete(afileLower)
+                        If DeleteFilesNow Then IO.File.Delete(aFile)
                     End If
                 Next
 
@@ -981,7 +980,7 @@ Public Class InterOpManager
         Dim values(0) As String
         errorMessage = ""
         Try
-            If My.Computer.Network.Ping("www.google.com") Then
+            If My.Computer.Network.Ping(My.MySettings.Default.ConnectionCheckHost) Then
                 Dim g As New CYRINO.Geolocation.Locate
                 values = g.GetLocation(searchString)
             Else

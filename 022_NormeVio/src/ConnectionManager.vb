@@ -110,7 +110,7 @@ Public Class ConnectionManager
     Public Function HasConnection() As Boolean
 
         Try
-            Return My.Computer.Network.Ping("www.google.com")
+            Return My.Computer.Network.Ping(My.MySettings.Default.ConnectionCheckHost)
         Catch ex As Exception
             Return False
         End Try

@@ -11,7 +11,7 @@ Public Class clsMangeFiles
     Private m_SubLicenseID As Integer = 0
 
     Public Function PingWebsite() As Boolean
-        If My.Computer.Network.Ping("www.photometry-site.example", 1000) Then Return True
+        If My.Computer.Network.Ping(My.MySettings.Default.ConnectionCheckHost, 1000) Then Return True
         Return False
     End Function
 
@@ -123,22 +123,22 @@ Public Class clsMangeFiles
 
                     If Not IsNothing(prodData.Documents) Then
                         For Each doc In prodData.Documents
-                            If doc.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.specsheet Then
+                            If doc.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.SPEC_SHEET Then
                                 Dim structDownloads = New clsThreadFileDownload.structDownloads
                                 structDownloads.URL = doc.URL
                                 structDownloads.LocalFile = directoryName & "specsheet.pdf"
                                 m_FileDownloads.Add(structDownloads)
-                            ElseIf doc.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.dwg3d Then
+                            ElseIf doc.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.DOCTYPE_3DMOD Then
                                 Dim structDownloads = New clsThreadFileDownload.structDownloads
                                 structDownloads.URL = doc.URL
                                 structDownloads.LocalFile = directoryName & "model.dwg"
                                 m_FileDownloads.Add(structDownloads)
-                            ElseIf doc.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.dwg2d Then
+                            ElseIf doc.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.DOCTYPE_2DMOD Then
                                 Dim structDownloads = New clsThreadFileDownload.structDownloads
                                 structDownloads.URL = doc.URL
                                 structDownloads.LocalFile = directoryName & "model2d.dwg"
                                 m_FileDownloads.Add(structDownloads)
-                            ElseIf doc.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.reflector Then
+                            ElseIf doc.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.DOCTYPE_RSRMOD Then
                                 If IsPathInsideFolder(directoryName, directoryName & doc.Name) Then
                                     Dim structDownloads = New clsThreadFileDownload.structDownloads
                                     structDownloads.URL = doc.URL

@@ -1,5 +1,5 @@
 Imports System.ComponentModel, System.IO, System.Threading
-Imports NormeVio.frmBrowseDialog
+Imports TelsaTra.frmBrowseDialog
 
 ''' <summary>
 ''' Loads family thumbnails for the current list items on a BackgroundWorker. The database reads

@@ -1,5 +1,5 @@
 Imports System.ComponentModel, System.IO
-Imports NormeVio.frmBrowseDialog
+Imports TelsaTra.frmBrowseDialog
 
 ''' <summary>
 ''' Searches each brand database under a tree node in turn, on the calling thread. It then shows

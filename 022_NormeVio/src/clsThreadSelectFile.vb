@@ -1,5 +1,5 @@
 Imports System.ComponentModel, System.IO
-Imports NormeVio.frmBrowseDialog
+Imports TelsaTra.frmBrowseDialog
 
 ''' <summary>
 ''' Shows the worker's result string in the form's browser control.

@@ -20,6 +20,7 @@ Partial Class frmBrowseDialog
     Friend WithEvents btnUpdateAll2 As DevComponents.DotNetBar.ButtonX
     Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
     Friend WithEvents ABLLogo As System.Windows.Forms.PictureBox
+    Friend WithEvents DalleNia As System.Windows.Forms.PictureBox
     Friend WithEvents Label3 As System.Windows.Forms.Label
     Friend WithEvents lnkProdLinks As System.Windows.Forms.LinkLabel
     Friend WithEvents FileBannerPanel As CYRINO.Controls.PanelEX

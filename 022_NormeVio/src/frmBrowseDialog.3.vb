@@ -740,7 +740,7 @@ Partial Public Class frmBrowseDialog
 
 
 
-    Dim SelectedItems As New List(Of PhotometricItem)
+    Public SelectedItems As New List(Of PhotometricItem)
     Dim cDialog As OpenFileDialog
     Public WithEvents ReportWriter As HTMLReportWriter
 
@@ -748,8 +748,8 @@ Partial Public Class frmBrowseDialog
 
     'navigation
 	Dim isNavInitialized As Boolean = False
-	Dim ColList1 As List(Of Col) = New List(Of Col)
-	Dim ColList2 As List(Of Col) = New List(Of Col)
+	Public ColList1 As List(Of Col) = New List(Of Col)
+	Public ColList2 As List(Of Col) = New List(Of Col)
 	Dim lstNavLevel As NavLevels = NavLevels.Brand
 	Dim lstColumnSorted1 As Integer = 0
 	Dim lstColumnSorted2 As Integer = 0
@@ -769,7 +769,7 @@ Partial Public Class frmBrowseDialog
 
     Dim lastCloudFamName As String = 0
     Dim lastSearch As String = ""
-    Dim lastSort As IXRARIX.CloudServices.VisualPublicProdData.SortOrderTypes = IXRARIX.CloudServices.VisualPublicProdData.SortOrderTypes.CATNO_ASC
+    Dim lastSort As IXRARIX.CloudServices.VisualPublicProdData.SortOrderTypes = IXRARIX.CloudServices.VisualPublicProdData.SortOrderTypes.catalogASC
     Dim fileIndex As Integer = 0
 
 

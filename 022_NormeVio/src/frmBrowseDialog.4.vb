@@ -411,7 +411,7 @@ Partial Public Class frmBrowseDialog
     Public Sub SwitchModes(ByVal cloud As Boolean)
         ' For cloud, mode stays at the enum's zero value; only the local case is set explicitly.
         Dim mode As ProductDataClient.dataModes = Nothing
-        If Not cloud Then mode = ProductDataClient.dataModes.LocalMode
+        If Not cloud Then mode = ProductDataClient.dataModes.local
         UICaptionProgress(True)
         swCloudSwitcher.Enabled = False
         Settings.Items.UseCloudData = cloud
@@ -522,7 +522,7 @@ Partial Public Class frmBrowseDialog
             itPnlThumbnails.LayoutOrientation = DevComponents.DotNetBar.eOrientation.Horizontal
 
 
-            If cloudClient.CurrentDataMode = ProductDataClient.dataModes.CloudMode Then
+            If cloudClient.CurrentDataMode = ProductDataClient.dataModes.cloud Then
                 ' Children tagged with a String are subgroups: each gets its own "Section /
                 ' Subgroup" header. Other children are web pages shown under one section header,
                 ' added for the first child only (c = 0).
@@ -586,7 +586,7 @@ Partial Public Class frmBrowseDialog
         itPnlThumbnails.Items.Clear()
         itPnlThumbnails.BeginUpdate()
         itPnlThumbnails.HorizontalItemAlignment = eHorizontalItemsAlignment.Left
-        If cloudClient.CurrentDataMode = ProductDataClient.dataModes.CloudMode Then
+        If cloudClient.CurrentDataMode = ProductDataClient.dataModes.cloud Then
             For Each nd As Node In selNode.Nodes
                 Dim it As VisualPublicProdData.webPageItem = nd.Tag
                 Dim img As Image = GetProductImage(it.WebpageID, it.BrandAcronym)

@@ -126,12 +126,12 @@ Partial Public Class frmBrowseDialog
         ClearBrowseUI()
         UISetBrowseCaption(ablNode.Text, "")
         SwitchViewTab(Views.Thumbnails)
-        lnkShowUpdateSettings.Visible = cloudClient.CurrentDataMode = ProductDataClient.dataModes.LocalMode
+        lnkShowUpdateSettings.Visible = cloudClient.CurrentDataMode = ProductDataClient.dataModes.local
         itPnlThumbnails.Items.Clear()
         itPnlThumbnails.BeginUpdate()
         itPnlThumbnails.HorizontalItemAlignment = DevComponents.DotNetBar.eHorizontalItemsAlignment.Center
         '######################################################################################################################
-        If cloudClient.CurrentDataMode = ProductDataClient.dataModes.CloudMode Then
+        If cloudClient.CurrentDataMode = ProductDataClient.dataModes.cloud Then
             threadFillStructure.cloudBrandImages.Clear()
             Dim isDataEmtpy As Boolean = threadFillStructure.cloudBrandImages.Count = 0
             itPnlThumbnails.ItemSpacing = 50
@@ -171,7 +171,7 @@ Partial Public Class frmBrowseDialog
     Private Sub SetWebPage_Cloud(wp As VisualPublicProdData.webPageItem)
         SwitchViewTab(Views.Browse)
         itPnlThumbnails.Visible = False
-        lastSortColumn = -1 : lastSort = VisualPublicProdData.SortOrderTypes.ByName
+        lastSortColumn = -1 : lastSort = VisualPublicProdData.SortOrderTypes.defaultSortOrder
 
         ListViewItemComparer.SetSortIcons(BrowseList, -1, -1, lastSort)
         ShowPhotometryListing_Cloud(wp.BrandAcronym, wp.WebpageName, wp.WebpageID, "", Nothing, wp.WebsiteURL)

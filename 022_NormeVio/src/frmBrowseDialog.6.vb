@@ -33,9 +33,9 @@ Partial Public Class frmBrowseDialog
                 Dim FileLoc As String = "n/a"
                 Select Case s(0).ToLower
                     Case "specsheet"
-                        FileLoc = cDataBase.UnPackFileAndCache(s(1).Trim, "SpecSheet" & s(1).Trim, AppDataPath & "temp\", s(2).Trim, s(3),, True)
+                        FileLoc = cDataBase.UnPackFileAndCache(s(1).Trim, "SpecSheet" & s(1).Trim, AppDataPath & "temp\", s(2).Trim, s(3), 0, True)
                     Case "model"
-                        FileLoc = cDataBase.UnPackFileAndCache(s(1).Trim, "Model" & s(1).Trim, AppDataPath & "temp\", s(2).Trim, s(3),, True)
+                        FileLoc = cDataBase.UnPackFileAndCache(s(1).Trim, "Model" & s(1).Trim, AppDataPath & "temp\", s(2).Trim, s(3), 0, True)
                 End Select
                 url = FileLoc
                 ProgressUpdate2("Opening file...")
@@ -74,7 +74,7 @@ Partial Public Class frmBrowseDialog
             'there is an expcetion to look at
             curEx = CType(WarningBox1.Tag, Exception)
             Dim eDialog As New IXRARIX.CloudServices.Dialogs.ErrorDialog
-            eDialog.SetError(WarningBox1.Text, curEx)
+            eDialog.SetError(WarningBox1.Text, curEx, "", Nothing)
             eDialog.Owner = Me
             eDialog.StartPosition = FormStartPosition.CenterScreen
             eDialog.Show(Me)
@@ -278,7 +278,7 @@ Partial Public Class frmBrowseDialog
         fileIndex = 0 'reset the fileDialog. Fixes error with file path not be able to be acccessed sometimes when last folder browsed is not accessible anymore
         justSorting = False
         Me.Cursor = Cursors.Default
-        UpdateStatusMessage()
+        UpdateStatusMessage("")
     End Sub
     Private Async Function GetPhotometryAsync(FamID As Integer, acronym As String, searchText As String, OTs As List(Of optionValue), sortOrder As SortOrderTypes, Optional path As String = "") As Task(Of ArrayOfPhotometryListItem)
         'get a photometry listing from the cloud web service

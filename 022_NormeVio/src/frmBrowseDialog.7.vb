@@ -91,7 +91,7 @@ Partial Public Class frmBrowseDialog
                     connManager.SetConnectionError("brand list", "Error getting brand list. " & resp(0).BrandName, Nothing)
                 Else
                     For Each brand As brandItem In resp
-                        If brand.isAvailableInVisual AndAlso brand.ProductType = ProductTypes.products Then
+                        If brand.isAvailableInVisual AndAlso brand.ProductType = ProductTypes.luminaire Then
                             objBrandNode = New Node(brand.BrandName)
                             objBrandNode.Tag = brand
                             objBrandNode.Image = My.Resources.folder_horizontal

@@ -36,7 +36,7 @@ Partial Public Class frmBrowseDialog
             'setup brand content
             SetBrandGallery(selNode)
             'setup first image file and LTI type preview
-            SetCloudPreview(CType(selNode.Tag, VisualPublicProdData.brandItem), -1)
+            SetCloudPreview(CType(selNode.Tag, VisualPublicProdData.brandItem), -1, Nothing)
             Return
         End If
 
@@ -155,7 +155,7 @@ Partial Public Class frmBrowseDialog
             ' The error is reported and swallowed. If the structure request failed, brandStructure
             ' stays Nothing and the preview below is skipped. If only the image request failed,
             ' the built tree and preview remain.
-            connManager.SetConnectionError("brand structure", , ex)
+            connManager.SetConnectionError("brand structure", "", ex)
         End Try
 
         ' Runs on both paths, so a failure after BeginUpdate still releases the suspended tree.
@@ -169,7 +169,7 @@ Partial Public Class frmBrowseDialog
 
         'setup brand level item preview for 1st brand & webpage in the catalog
         If doProductPreview And Not IsNothing(brandStructure) Then
-            SetCloudPreview(brandStructure, -1)
+            SetCloudPreview(brandStructure, -1, Nothing)
             ' The brand gallery is only set when no saved page was reselected.
             If isCaptionSet = False Then SetBrandGallery(selNode)
         End If

@@ -49,6 +49,7 @@ Partial Class frmBrowseDialog
         Me.lnkShowUpdateSettings = New System.Windows.Forms.LinkLabel()
         Me.Label3 = New System.Windows.Forms.Label()
         Me.ABLLogo = New System.Windows.Forms.PictureBox()
+        Me.DalleNia = New System.Windows.Forms.PictureBox()
         Me.ButtonX2 = New DevComponents.DotNetBar.ButtonX()
         Me.lblFiles = New System.Windows.Forms.Label()
         Me.Status1 = New System.Windows.Forms.Label()
@@ -161,6 +162,7 @@ Partial Class frmBrowseDialog
         Me.FolderPanel.Panel2.Controls.Add(Me.pnlBrowsePanel)
         Me.FolderPanel.Panel2.Controls.Add(Me.FileBannerPanel)
         Me.FolderPanel.Panel2.Controls.Add(Me.ABLLogo)
+        Me.FolderPanel.Panel2.Controls.Add(Me.DalleNia)
         Me.FolderPanel.Panel2.Padding = New System.Windows.Forms.Padding(0, 0, 2, 2)
         Me.FolderPanel.Size = New System.Drawing.Size(1265, 659)
         Me.FolderPanel.SplitterDistance = 176
@@ -677,6 +679,14 @@ Partial Class frmBrowseDialog
         Me.ABLLogo.TabIndex = 50
         Me.ABLLogo.TabStop = False
         Me.ABLLogo.Visible = False
+        '
+        'DalleNia: the brand image of the preview (HTMLReportWriter), where ABLLogo sits
+        '
+        Me.DalleNia.Anchor = Me.ABLLogo.Anchor
+        Me.DalleNia.Bounds = Me.ABLLogo.Bounds
+        Me.DalleNia.Name = "DalleNia"
+        Me.DalleNia.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
+        Me.DalleNia.Visible = False
         '
         'ButtonX2
         '

@@ -362,17 +362,17 @@ Public Class UnpackProducts
                 ' Documents of the same type share one local name, so a later one overwrites an
                 ' earlier one.
                 For Each d As IXRARIX.CloudServices.VisualPublicProdData.documentListItem In pf.Documents
-                    If d.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.Specsheet Then
+                    If d.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.SPEC_SHEET Then
                         Dim webItem As New clsThreadFileDownload.structDownloads
                         webItem.URL = d.URL
                         webItem.LocalFile = prodDirectory & "specsheet.pdf"
                         webDownloads.Add(webItem)
-                    ElseIf d.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.Dimensional Then
+                    ElseIf d.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.DOCTYPE_3DMOD Then
                         Dim webItem As New clsThreadFileDownload.structDownloads
                         webItem.URL = d.URL
                         webItem.LocalFile = prodDirectory & "model.dwg"
                         webDownloads.Add(webItem)
-                    ElseIf d.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.Dimensional2D Then
+                    ElseIf d.DocType = IXRARIX.CloudServices.VisualPublicProdData.docTypes.DOCTYPE_2DMOD Then
                         Dim webItem As New clsThreadFileDownload.structDownloads
                         webItem.URL = d.URL
                         webItem.LocalFile = prodDirectory & "model2d.dwg"

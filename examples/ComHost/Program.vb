@@ -14,6 +14,7 @@ Module Program
             Case "llf" : LightLossExample.Run(args)
             Case "dialog" : DialogExample.Run(args.Skip(1).ToArray())
             Case "license" : LicenseExample.Run(args)
+            Case "browse" : BrowseExample.Run(args)
             Case Else
                 Console.WriteLine("usage: ComHost.exe <subcommand> [args]")
         End Select

@@ -160,7 +160,7 @@ Public Class InterOpManager
     End Function
 
     <System.Diagnostics.DebuggerStepThrough()> Public Function GetLocations(ByVal searchString As String) As String()
-        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetLocations(searchString)
+        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetLocations(searchString, "")
     End Function
 
 

@@ -1,0 +1,2 @@
+' The VB test assembly sets the WSVisual address (My.MySettings) to its own local server.
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("CYRINO.VBTests")>

@@ -1,0 +1,75 @@
+Imports System.Windows.Forms
+Imports DevComponents.AdvTree
+
+' The product browse dialog on the sample brand database (local data): the tree is filled from the brand XML and the
+' database, a family lists its products, and OK writes the chosen product's files into the project. Timers that tick
+' inside the dialog's message loop play the user's part.
+Public Class BrowseDialogTests
+
+    Private Shared Function Find(nodes As IEnumerable, match As Func(Of Node, Boolean)) As Node
+        For Each n As Node In nodes
+            If match(n) Then Return n
+            Dim inner = Find(n.Nodes, match)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    <Fact>
+    Public Sub ChoosingAProductFromTheLocalDatabaseWritesItsFiles()
+        Dim data = SampleDataCopy(), proj = Path.Combine(data, "proj")
+        ' The dialog's settings file: local data, the switch-to-cloud prompt not due.
+        Dim ini As New CYRINO.CHelpers.clsINIFile(CYRINO.ProductSelection.ProductDataBase.AppDataINIFile())
+        ini.WriteString("productselection", "UseCloudData", "False")
+        ini.WriteString("productselection", "LastUpdateNagDate", Date.Now.AddDays(30).ToString())
+        ini.WriteString("productselection", "LastBrand", "")
+
+        Dim listed As New List(Of String), steps = 0
+        Using dlg As New TelsaTra.frmBrowseDialog With {.AppDataPath = data, .ProjectDirectory = proj & "\"}
+            ' Activation builds the HTML report writer, whose constructor validates the photometry licence with the
+            ' caller's placeholder key and fails. The test begins behind that check: it activates the dialog itself with
+            ' a writer made without that constructor (the licensed HTML preview is not part of this test).
+            AddHandler dlg.Load,
+                Sub()
+                    dlg.tmrActivate.Enabled = False
+                    dlg.cDataBase = New CYRINO.ProductSelection.ProductDataBase(data)
+                    dlg.ReportWriter = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(TelsaTra.HTMLReportWriter)), TelsaTra.HTMLReportWriter)
+                    For Each f In {("tempDir", CObj(Path.Combine(data, "temp") & "/")), ("frm", CObj(dlg)), ("m_FormFont", CObj(dlg.Font))}
+                        GetType(TelsaTra.HTMLReportWriter).GetField(f.Item1, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(dlg.ReportWriter, f.Item2)
+                    Next
+                    dlg.cRecent = New TelsaTra.clsRecentFiles(dlg.BrowseList, Path.Combine(data, "recent") & "/")
+                    dlg.cLogging = New TelsaTra.clsLog(data)
+                    dlg.InitNavigation(TelsaTra.frmBrowseDialog.Views.Browse)
+                End Sub
+            Dim t As New Timer With {.Interval = 300}
+            AddHandler t.Tick,
+                Sub()
+                    steps += 1
+                    If steps > 60 Then t.Stop() : dlg.Close() : Return
+                    Dim brand = Find(dlg.AdvTree1.Nodes, Function(n) n.Text = "Northlight")
+                    Dim family = Find(dlg.AdvTree1.Nodes, Function(n) TypeOf n.Tag Is TelsaTra.frmBrowseDialog.LocalFamilyItem)
+                    If family Is Nothing Then
+                        If brand IsNot Nothing Then dlg.AdvTree1.SelectedNode = brand
+                    ElseIf dlg.BrowseList.Items.Count = 0 Then
+                        dlg.AdvTree1.SelectedNode = family
+                    Else
+                        t.Stop()
+                        listed.AddRange(dlg.BrowseList.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+                        dlg.BrowseList.Items(0).Focused = True
+                        dlg.BrowseList.Items(0).Selected = True
+                        dlg.btnOK.PerformClick()
+                    End If
+                End Sub
+            t.Start()
+            dlg.ShowDialog()
+
+            Assert.Equal({"NL-DL6"}, listed)
+            Dim prod = Path.Combine(proj, "products", "NL-DL6")
+            Assert.Equal(Path.Combine(prod, "NL-DL6.ixrarix"), dlg.ReturnedFiles.TrimEnd(";"c).Replace("\", "/"))
+        End Using
+        Dim files = Directory.GetFiles(Path.Combine(proj, "products", "NL-DL6")).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n, StringComparer.Ordinal)
+        Assert.Equal({"NL-DL6.ixrarix", "image.png", "model.vmf", "specsheet.pdf", "thumbnail.png"}, files)
+        Assert.StartsWith("IXRARIX:LM-63-2002", File.ReadAllText(Path.Combine(proj, "products", "NL-DL6", "NL-DL6.ixrarix")))
+        Assert.Contains("<filename>NL-DL6.ixrarix</filename>", File.ReadAllText(Path.Combine(data, "ProductData", "recent", "Recent.xml")))
+    End Sub
+End Class
