@@ -176,7 +176,7 @@ Public Class clsExport
             Application.DoEvents()
 
             ' Example: "C:\out\plan.png" gives "C:\out\plan.tif".
-            Dim FileName As String = IO.Path.GetDirectoryName(thisFileName) & "\" & IO.Path.GetFileNameWithoutExtension(thisFileName) & ".tif"
+            Dim FileName As String = IO.Path.GetDirectoryName(thisFileName) & IO.Path.DirectorySeparatorChar & IO.Path.GetFileNameWithoutExtension(thisFileName) & ".tif"
 
             Dim bmp1 As Bitmap
 

@@ -176,7 +176,14 @@ SubError:
         Dim bRet As Boolean = False
         Dim lAns As Long
         ' Without winspool (Mono on Linux) the printer is asked through CUPS by PrinterSettings.
-        If Environment.OSVersion.Platform = PlatformID.Unix Then Return New Drawing.Printing.PrinterSettings With {.PrinterName = printerName}.IsValid
+        ' An unknown name makes Mono's PrinterSettings throw: that printer is not connected either.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Try
+                Return New Drawing.Printing.PrinterSettings With {.PrinterName = printerName}.IsValid
+            Catch ex As Exception
+                Return False
+            End Try
+        End If
         hPrinter = OpenThePrinter(printerName)
         If hPrinter > 0 Then
             'Possible PrinterStatus values are:

@@ -157,13 +157,15 @@ next_obj:
 			xo.ObjectsFromXMLNode(Container.DS, False, rup.ObjectsXMLNode, True, True)
 
 			Dim found As Boolean = False
+next_redo:
 			For Each go As GraphicObject In Container.DS.Objects
 				found = False
-				For Each od As UndoPoint.ObjectDefinition In rup.ObjectList
+				For Each od As UndoPoint.ObjectDefinition In up.ObjectList
 					If go.Id = od.ID Then found = True : Exit For
 				Next
 				If found = False Then
-					Exit For
+					Container.DS.Objects.Remove(go)
+					GoTo next_redo
 				End If
 			Next
 			.EndUpdate()

@@ -351,7 +351,9 @@ Partial Public Class frmMain
                 ' cast keeps the meaning.
                 answer = CType(MessageBox.Show(Me, "Would you like to save your print project?", AppTitle, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1), MsgBoxResult)
                 If answer = MsgBoxResult.Yes Then
-                    ExecuteCommand("saveclose", False, "")
+                    ' The form is already closing: "saveclose" would close it again inside this close, which under Mono
+                    ' ends the message loop before the cleanup below and leaves the program running without a window.
+                    ExecuteCommand("save", False, "")
                 ElseIf answer = MsgBoxResult.Cancel Then
                     Return False
                 End If

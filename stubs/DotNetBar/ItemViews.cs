@@ -68,6 +68,8 @@ namespace DevComponents.DotNetBar
                     it.RaisePopupOpen(new PopupOpenEventArgs());
                     dd.DropDownItems.Clear();
                     Fill(dd.DropDownItems, it.SubItems, true);
+                    // A control hidden on its form shows in the drop-down that hosts it.
+                    foreach (ToolStripItem x in dd.DropDownItems) if (x is ToolStripControlHost h) h.Control.Visible = true;
                     it.Expanded = true;
                 };
                 dd.DropDownClosed += (s, e) => { it.Expanded = false; it.RaisePopupClose(); };

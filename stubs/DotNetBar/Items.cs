@@ -476,7 +476,6 @@ namespace DevComponents.DotNetBar
         internal override ToolStripItem CreateView(bool inMenu)
         {
             if (control == null) return new ToolStripLabel();
-            control.Visible = true; // a hosted control shows with its item
             return host ?? (host = new ToolStripControlHost(control));
         }
         internal override bool ViewFits(ToolStripItem v, bool inMenu) => control == null ? v is ToolStripLabel : v == host;

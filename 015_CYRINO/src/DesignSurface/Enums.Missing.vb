@@ -21,7 +21,6 @@ Namespace DesignSurface
         ZoomChangedFinished
         ZoomChange
         ZoomWindow
-        MouseRightButtonDown
         StartUpBegin
         StartUpFinished
         IsDirty
@@ -35,6 +34,7 @@ Namespace DesignSurface
         AddNewItem
         Undo_PrepareUndoPoint = Undo_StartPoint
         Undo_SaveUndoPoint = Undo_SavePoint
+        MouseRightButtonDown = ContextMenuPopup
     End Enum
 
     Namespace Drawing

@@ -16,6 +16,7 @@ Public Class ObjectEditorChanged
 
     ''' <summary>
     ''' The callout editor raises Updating on mouse down and Changed after each successful command.
+    ''' The names at the end are the other names the editors and the Print Editor use for those same values.
     ''' </summary>
     Public Enum StatusTypes
         Started
@@ -29,17 +30,17 @@ Public Class ObjectEditorChanged
         Notification
         Cancel_Tool_Edit
         CommitChanges
-        EndChanges
         New_Item_Created
-        PropertyChanged
-        Selected
         TextMessage
         UserCancel
-        UserComplete
-        UserHover
         beginChanges
         objectUpdated
         showDialog
+        UserComplete = Changed
+        UserHover = UpdateStatus
+        Selected = Updating
+        EndChanges = Changed
+        PropertyChanged = Updating
     End Enum
 
     ''' <summary>

@@ -144,13 +144,13 @@ Namespace GraphicObjects
             SaveAs = 3
             RoundTrip = 4
             Clipboard = 5
-            Copy = 6
-            CopyPaste = 7
+            Copy = Clipboard
+            CopyPaste = Clipboard
             File = 8
             PageFull = 9
             PageOnly = 10
             Painting = 11
-            UNDO = 12
+            UNDO = RoundTrip
         End Enum
         Enum Orientations
             Horizontal = 0

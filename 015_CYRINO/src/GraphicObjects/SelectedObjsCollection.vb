@@ -109,6 +109,7 @@ Public Class SelectedObjsCollection
                 ' The event is raised only when focus actually changes, including a change to
                 ' Nothing.
                 m_DesignSurface.RaiseSelectionChanged(value)
+                If value IsNot Nothing Then m_DesignSurface.RaiseObjectEditorChanged(New DesignSurface.ObjectEditorChanged(DesignSurface.ObjectEditorChanged.StatusTypes.Selected, value, "", False))
 
             End If
 

@@ -126,5 +126,30 @@ Namespace GraphicObjects
             If Not forceHeight Then Height = top * m_Scale
             If m_BorderStyle <> CellBorderStyles.None Then DrawData.CollectionPolygon.AddRectangle(New Rectangle(0, 0, tableWidth, CInt(Height / m_Scale)), m_BorderColor, 1, -1)
         End Sub
+
+        ''' <summary>
+        ''' The table as an HTML table for a spreadsheet (the Print Editor writes it into its .xls export): the
+        ''' column headers, then every shown row, one cell (TextToTD) per visible column; it is also put on the
+        ''' clipboard as text.
+        ''' </summary>
+        Public Overrides Function ToClipBoard() As Object
+            Dim html As New System.Text.StringBuilder("<table><tr>")
+            For Each col As TableColumn In Columns
+                If col.Visible Then html.Append(TextToTD(col.HeaderText, col.HeaderAlign, TextFont, 1))
+            Next
+            html.Append("</tr>")
+            For Each row As TableRow In Rows
+                If Not row.Visible OrElse row.Hidden Then Continue For
+                html.Append("<tr>")
+                For c As Integer = 0 To Math.Min(row.Cells.Length, Columns.Count) - 1
+                    Dim cell As TableCell = row.Cells(c)
+                    If Columns(c).Visible AndAlso cell IsNot Nothing AndAlso Not cell.Hidden Then html.Append(TextToTD(cell.Text, cell.TextAlign, If(cell.TextFont, TextFont), cell.ColumnSpan))
+                Next
+                html.Append("</tr>")
+            Next
+            html.Append("</table>")
+            Clipboard.SetDataObject(html.ToString())
+            Return html.ToString()
+        End Function
     End Class
 End Namespace

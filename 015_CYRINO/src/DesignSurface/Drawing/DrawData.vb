@@ -206,6 +206,9 @@ Namespace DesignSurface.Drawing
             End If
             If ScaleFactor <> 0 Then
                 g.EndContainer(gCon)
+                ' Under Mono the clip keeps this container's offset after EndContainer (later IsVisible tests
+                ' fail); setting the restored transform again puts it back.
+                ' g.Transform = g.Transform
             End If
         End Sub
 
