@@ -208,7 +208,7 @@ Namespace DesignSurface.Drawing
                 g.EndContainer(gCon)
                 ' Under Mono the clip keeps this container's offset after EndContainer (later IsVisible tests
                 ' fail); setting the restored transform again puts it back.
-                ' g.Transform = g.Transform
+                g.Transform = g.Transform
             End If
         End Sub
 
