@@ -8,6 +8,9 @@ Imports System.Net.Sockets
 Public Class CloudCallTests
 
     Private Shared Sub HostCalls()
+        ' The wrapper is a form: a WinForms context on this thread would be handed Mono's reply continuations of the
+        ' service calls while the thread waits for them, and a call would then hang until its 25-minute timeout.
+        Windows.Forms.WindowsFormsSynchronizationContext.AutoInstall = False
         Dim iom As New TelsaTra.Interop.InterOpManager
         Assert.True(iom.StartApplicationSession(5, 0, "", "1.0", "") > 0)
         iom.AddLogEntry("opened", "x=1", "browse")

@@ -33,6 +33,7 @@ Friend Module Support
                                                  Dim c = http.GetContext()
                                                  Dim body = New StreamReader(c.Request.InputStream).ReadToEnd() & " " & Uri.UnescapeDataString(c.Request.RawUrl)
                                                  c.Response.ContentType = contentType
+                                                 c.Response.KeepAlive = False ' else Mono may lose the reply when the listener stops
                                                  c.Response.ContentLength64 = reply.Length
                                                  c.Response.OutputStream.Write(reply, 0, reply.Length)
                                                  c.Response.Close()
