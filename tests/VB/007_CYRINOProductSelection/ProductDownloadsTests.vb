@@ -63,7 +63,8 @@ Public Class ProductDownloadsTests
         Directory.Delete(root, True)
     End Sub
 
-    Private Class ControlContext
+    ''' <summary>Posts to the thread of a control (the 024 tests use it too).</summary>
+    Friend Class ControlContext
         Inherits SynchronizationContext
         Private ReadOnly target As Control
         Public Sub New(c As Control)

@@ -202,7 +202,7 @@ Public Class OutputTests
         CYRINO.ProductSelection.ProductDataBase.ProductInfoURL = New Uri(script).AbsoluteUri
         ' Completion of the dialog's download is posted to this thread (see 007's download test).
         Dim auto As Boolean = WindowsFormsSynchronizationContext.AutoInstall, context = SynchronizationContext.Current
-        SynchronizationContext.SetSynchronizationContext(New ControlContext(main))
+        SynchronizationContext.SetSynchronizationContext(New ProductDownloadsTests.ControlContext(main))
         WindowsFormsSynchronizationContext.AutoInstall = False
         Dim listed As String = Nothing
         OnDialog(Function(f)
@@ -222,15 +222,4 @@ Public Class OutputTests
         Assert.Equal("BrandA,True,Not Installed", listed)
         main.Dispose()
     End Sub
-
-    Private Class ControlContext
-        Inherits SynchronizationContext
-        Private ReadOnly target As Control
-        Public Sub New(c As Control)
-            target = c
-        End Sub
-        Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
-            target.BeginInvoke(d, state)
-        End Sub
-    End Class
 End Class
