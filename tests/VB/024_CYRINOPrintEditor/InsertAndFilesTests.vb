@@ -13,12 +13,6 @@ Public Class InsertAndFilesTests
 
     Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
 
-    ''' <summary>A Friend or private member of an object (ribbon items, dialog controls).</summary>
-    Private Shared Function Member(owner As Object, name As String) As Object
-        Dim p = owner.GetType().GetProperty(name, Flags)
-        Return If(p IsNot Nothing, p.GetValue(owner), owner.GetType().GetField(name, Flags).GetValue(owner))
-    End Function
-
     Private Shared Function Descendants(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(k) {k}.Concat(Descendants(k)))
     End Function

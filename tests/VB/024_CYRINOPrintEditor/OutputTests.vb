@@ -10,11 +10,6 @@ Imports CYRINO.PrintEditor
 ''' </summary>
 Public Class OutputTests
 
-    ''' <summary>A control or item of a form, also a Friend one.</summary>
-    Private Shared Function Ctl(owner As Object, name As String) As Object
-        Return owner.GetType().GetProperty(name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(owner)
-    End Function
-
     ''' <summary>Answers the next modal dialog from a timer on this thread: answer runs on each tick until it
     ''' returns True (closes it after 60 s).</summary>
     Private Shared Sub OnDialog(answer As Func(Of Form, Boolean))
@@ -43,14 +38,14 @@ Public Class OutputTests
         Assert.False(String.IsNullOrEmpty(defaultPrinter), "printing needs a CUPS printer (see .ci/run)")
         Dim work As String = Nothing, main = StartOnShippedData(work)
         main.ExecuteCommand("print", True)
-        Dim list As ListView = Ctl(main, "listPrintPages")
+        Dim list As ListView = Member(main, "listPrintPages")
         Assert.Equal({"Page 1 - " & defaultPrinter, "Page 2 - ", "Select All"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
         Assert.True(list.Items(0).Checked)
         Assert.NotNull(main.pnlPrintPreview.Style.BackgroundImage)
         Assert.StartsWith("Printer: " & defaultPrinter, main.lblPrintInfo.Text)
         main.ExecuteCommand("printsetup", False)
         Assert.True(main.btnPrintSetup.Expanded)
-        Assert.Equal(defaultPrinter, CType(Ctl(main, "cmbPrintersSelect"), ComboBox).Text)
+        Assert.Equal(defaultPrinter, CType(Member(main, "cmbPrintersSelect"), ComboBox).Text)
         ' clsPrintAPI asks CUPS here instead of winspool.
         Assert.True(New clsPrintAPI().IsConnected(defaultPrinter))
         Assert.False(New clsPrintAPI().IsConnected("no such printer"))
@@ -60,8 +55,8 @@ Public Class OutputTests
         AddHandler doc.EndPrint, Sub() jobs += 1
         doc.PrinterSettings.PrintToFile = True
         doc.PrinterSettings.PrintFileName = Path.Combine(work, "page1.ps")
-        Ctl(main, "numPrintCopies").Value = 2
-        Click(Ctl(main, "btnPrintNow"))
+        Member(main, "numPrintCopies").Value = 2
+        Click(Member(main, "btnPrintNow"))
         Assert.Equal(2, jobs)
         Dim ps As String() = File.ReadAllLines(doc.PrinterSettings.PrintFileName)
         Assert.StartsWith("%!PS-Adobe", ps(0))
@@ -71,8 +66,8 @@ Public Class OutputTests
         ' printpdf opens frmPrint ("Export To PDF") with the pages and a preview; its Export button closes it.
         Dim seen As String = Nothing
         OnDialog(Function(f)
-                     seen = f.Text & "|" & CType(Ctl(f, "ListViewEx1"), ListView).Items.Count & "|" & (CType(Ctl(f, "PictureBox1"), PictureBox).Image IsNot Nothing)
-                     CType(Ctl(f, "bOK"), Button).PerformClick()
+                     seen = f.Text & "|" & CType(Member(f, "ListViewEx1"), ListView).Items.Count & "|" & (CType(Member(f, "PictureBox1"), PictureBox).Image IsNot Nothing)
+                     CType(Member(f, "bOK"), Button).PerformClick()
                      Return True
                  End Function)
         main.ExecuteCommand("printpdf", False, Path.Combine(work, "out.pdf"))
@@ -90,8 +85,8 @@ Public Class OutputTests
         ' Combo positions of the formats: AutoCAD 2008 DWG, 2000 DXF, JPG, PNG, BMP, GIF, TIFF.
         For Each kind In {0, 3, 5, 6, 7, 8, 9}
             main.cmbExportType.SelectedIndex = kind
-            Dim name As String = Path.Combine(work, "page" & Path.GetExtension(CStr(Ctl(main, "txtExportFileName").Text)))
-            Ctl(main, "txtExportFileName").Text = name
+            Dim name As String = Path.Combine(work, "page" & Path.GetExtension(CStr(Member(main, "txtExportFileName").Text)))
+            Member(main, "txtExportFileName").Text = name
             Click(main.btnExportNow)
             heads(Path.GetExtension(name)) = String.Concat(File.ReadAllBytes(name).Take(4).Select(Function(b) If(b >= 32 AndAlso b < 127, ChrW(b), "."c)))
         Next
@@ -125,7 +120,7 @@ Public Class OutputTests
                        File.WriteAllText(Path.Combine(folder, "cmdfromvisual.txt"), cmd & vbCrLf)
                        WaitFor(Function() Not File.Exists(Path.Combine(folder, "cmdfromvisual.txt")), 20)
                    End Sub
-        Dim bSave As Object = Ctl(main, "bSave")
+        Dim bSave As Object = Member(main, "bSave")
 
         host("projectchanged")
         Assert.True(main.WarningBox1.Visible)
@@ -141,7 +136,7 @@ Public Class OutputTests
 
         ' The lock file is looked for when the save writes "Project Saved" to the status bar.
         Dim lockSeen As Boolean = False, lck As String = Path.Combine(folder, "printeditor.lck")
-        Dim status As ToolStripItem = GetType(DevComponents.DotNetBar.BaseItem).GetField("View", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Ctl(main, "sPanel1"))
+        Dim status As ToolStripItem = GetType(DevComponents.DotNetBar.BaseItem).GetField("View", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Member(main, "sPanel1"))
         AddHandler status.TextChanged, Sub() lockSeen = lockSeen OrElse File.Exists(lck)
         File.SetLastWriteTime(Path.Combine(folder, "Project.xml"), Date.Now.AddDays(-1))
         host("save")
@@ -206,10 +201,10 @@ Public Class OutputTests
         WindowsFormsSynchronizationContext.AutoInstall = False
         Dim listed As String = Nothing
         OnDialog(Function(f)
-                     Dim lv As ListView = Ctl(f, "ListView1")
+                     Dim lv As ListView = Member(f, "ListView1")
                      If lv.Items.Count = 0 Then Return False
                      listed = String.Join(";", lv.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & "," & i.Checked & "," & i.SubItems(1).Text))
-                     CType(Ctl(f, "bCancel"), Button).PerformClick()
+                     CType(Member(f, "bCancel"), Button).PerformClick()
                      Return True
                  End Function)
         Try

@@ -34,10 +34,6 @@ Public Class PagesAndEditTests
         Assert.Empty(queue)
     End Sub
 
-    Private Shared Function Ribbon(Of T)(ByVal main As frmMain, ByVal name As String) As T
-        Return CType(GetType(frmMain).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(main), T)
-    End Function
-
     <Fact>
     Public Sub PageCommandsWorkOnTheShippedProject()
         Dim work As String = Nothing
@@ -102,7 +98,7 @@ Public Class PagesAndEditTests
 
             main.ExecuteCommand("snaptoggle", False)
             Assert.False(ds.Surface.SnapToGrid)
-            Dim snap As DevComponents.DotNetBar.ComboBoxItem = Ribbon(Of DevComponents.DotNetBar.ComboBoxItem)(main, "cmbSnap")
+            Dim snap As DevComponents.DotNetBar.ComboBoxItem = Member(main, "cmbSnap")
             snap.SelectedIndex = snap.Items.Count - 1
             main.ExecuteCommand("changesnap", False)
             Assert.True(ds.Surface.SnapToGrid)
@@ -123,7 +119,7 @@ Public Class PagesAndEditTests
             Dim note As NoteGraphic = items.OfType(Of NoteGraphic).First()
             ds.SelectedObject = note                         ' a click on the note
             Assert.Equal("text", main.ToolBars.LastEditorKey)
-            Assert.Same(Ribbon(Of Object)(main, "propsRibbonTab"), Ribbon(Of DevComponents.DotNetBar.RibbonControl)(main, "ribbonControl1").SelectedRibbonTabItem)
+            Assert.Same(Member(main, "propsRibbonTab"), CType(Member(main, "ribbonControl1"), DevComponents.DotNetBar.RibbonControl).SelectedRibbonTabItem)
             main.ExecuteCommand("setbold", False)
             main.ExecuteCommand("setitalic", False)
             main.ExecuteCommand("alignright", False)

@@ -43,6 +43,13 @@ Public Module PrintEditorRun
         Return main
     End Function
 
+    ''' <summary>A Friend or private member of an object (ribbon items, dialog controls).</summary>
+    Public Function Member(owner As Object, name As String) As Object
+        Const flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
+        Dim p = owner.GetType().GetProperty(name, flags)
+        Return If(p IsNot Nothing, p.GetValue(owner), owner.GetType().GetField(name, flags).GetValue(owner))
+    End Function
+
     ''' <summary>Runs the message loop until the condition holds or the seconds pass.</summary>
     Public Sub WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 30)
         Dim until As Date = Date.Now.AddSeconds(seconds)
