@@ -117,9 +117,10 @@ Public Class frmProductDownloads
         ReminderInDays = iDays
 
     End Sub
-    Private Sub frmProductDownloads_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Activated
+    Private Sub frmProductDownloads_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Activated, Me.Shown
 
         If isActivated = True Then Exit Sub
+        isActivated = True
 
         With ComboBox1
             .Items.Add("Remind me every day")

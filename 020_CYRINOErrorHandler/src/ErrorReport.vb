@@ -327,9 +327,10 @@ Public Class ErrorReport
         End Try
     End Sub
 
-    Private Sub ErrorReport_Activated(sender As Object, e As EventArgs) Handles Me.Activated
-        ' This runs on every activation, not just the first. The text is rebuilt each time, so
-        ' property changes made after the form opens show up the next time it is activated.
+    Private Sub ErrorReport_Activated(sender As Object, e As EventArgs) Handles Me.Activated, Me.Shown
+        ' This runs when the form is first shown (without a window manager no Activated comes) and on
+        ' every activation. The text is rebuilt each time, so property changes made after the form
+        ' opens show up the next time it is activated.
         CreateErrorReport()
         Try
             ' Continue is the AcceptButton, so focusing it lets Enter take the continue path.

@@ -411,7 +411,7 @@ Partial Public Class UK_UGITable
     Private RoomHeight As Single = 2
     Private NumRefl As Integer = 5
     Private CeilingRefl() As Single = {70, 70, 50, 50, 30}
-    Private WallRefl() As Single = {50, 30, 30, 30, 30}
+    Private WallRefl() As Single = {50, 30, 50, 30, 30}
     Private FloorRefl() As Single = {20, 20, 20, 20, 20}
     Private NumLumOrients As Integer = 2
     Private LumOrientation() As Single = {0, 90}

@@ -1581,8 +1581,10 @@ Namespace DesignSurface
     Private SelectionStart As Point
     Private SelectionDragHitLine As Boolean
 
+    Private Declare Function LockWindowUpdateWin32 Lib "user32" Alias "LockWindowUpdate" (ByVal hwndLock As Long) As Long
     Public Function LockWindowUpdate(ByVal hwndLock As Long) As Long
-        Return 1
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return 0
+        Return LockWindowUpdateWin32(hwndLock)
     End Function
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)

@@ -58,6 +58,7 @@ namespace IXRARIX.BaseDesigner.Information
 		public int Quantity 
 		{
 			get { return count; }
+			internal set { count = value; }
 		}
 
 		public int ProductID

@@ -30,8 +30,12 @@ namespace CYRINO.Tests.BaseDesigner
             Product lum = project.ProductSchedule.AddNewScheduleItem(project.ProductSchedule.CreateLuminaire("L1"));
             lum.Catalog = "DOWN-6";
             lum.Manufacturer = "Lights Inc";
+            var layout2 = TestProject.AddLayout(project, 7, 68);
+            layout.EntManager.CreateRoom(new[] { new Vector3(0, 0, 0), new Vector3(9, 0, 0), new Vector3(9, 9, 0), new Vector3(0, 9, 0) }, "Lobby");
             layout.EntManager.AddProductLocation(new Vector3(1, 1, 9), lum);
-            layout.EntManager.AddProductLocation(new Vector3(4, 1, 9), lum);
+            layout2.EntManager.AddProductLocation(new Vector3(4, 1, 9), lum);
+            // IDs are counted per drawing: made after the insert, Hall's ID differs from Lobby's.
+            layout2.EntManager.CreateRoom(new[] { new Vector3(0, 0, 0), new Vector3(9, 0, 0), new Vector3(9, 9, 0), new Vector3(0, 9, 0) }, "Hall");
 
             using (var schedule = new Schedule(project))
             {
@@ -43,6 +47,7 @@ namespace CYRINO.Tests.BaseDesigner
             Assert.Contains("DOWN-6", xml);
             Assert.Contains("Lights Inc", xml);
             Assert.Contains("ss:Type=\"Number\">2<", xml);
+            Assert.Contains("Lobby, Hall", xml);
         }
     
         [Fact]

@@ -38,7 +38,7 @@ Public Class ProductDownloadsTests
             File.WriteAllText(script, "<brands><brand name=""BrandA"" acronym=""BA"" url=""http://127.0.0.1:" & port & "/setup.exe"" dlname=""BrandA_setup.exe"" param=""/VERYSILENT"" datemodified=""2024-05-01"" /></brands>")
             ProductDataBase.ProductInfoURL = New Uri(script).AbsoluteUri
 
-            Dim ok As Boolean
+            Dim ok As Boolean, days As Integer = 7
             ' Mono's WindowsFormsSynchronizationContext posts to a control of the thread that made the process's
             ' first control (another test's, if it ran first), so the dialog's BackgroundWorkers post here instead.
             Dim ui As New Thread(Sub()
@@ -47,7 +47,7 @@ Public Class ProductDownloadsTests
                                      SynchronizationContext.SetSynchronizationContext(New ControlContext(here))
                                      WindowsFormsSynchronizationContext.AutoInstall = False
                                      Try
-                                         ok = New ProductDataBaseUpdates(New ProductDataBase(root)).ShowDialog("BA", True, False, True, 7, "")
+                                         ok = New ProductDataBaseUpdates(New ProductDataBase(root)).ShowDialog("BA", True, False, True, days, "")
                                      Finally
                                          WindowsFormsSynchronizationContext.AutoInstall = auto
                                          here.Dispose()
@@ -57,6 +57,7 @@ Public Class ProductDownloadsTests
             ui.Start()
             Assert.True(ui.Join(60000), "dialog did not finish")
             Assert.True(ok)
+            Assert.Equal(7, days) ' the reminder list was filled and kept its choice
             Assert.Equal("/setup.exe", served)
             Assert.StartsWith("/VERYSILENT /DIR=" & root, File.ReadAllText(marker))
         End Using

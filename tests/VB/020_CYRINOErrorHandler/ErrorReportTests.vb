@@ -49,12 +49,15 @@ Public Class ErrorReportTests
     <InlineData("Yes", DialogResult.Abort)>
     <InlineData("No", DialogResult.OK)>
     Public Sub CloseAsksAndReturnsAbortOnYes(answer As String, expected As DialogResult)
-        Using f As New ErrorReport(New Exception("x"))
+        Using f As New ErrorReport(New Exception("Disk is full"))
+            Dim shown As String = Nothing
             Later(Sub()
+                      shown = f.Controls("txtDetails").Text ' built on Shown: no CreateErrorReport call first, as 022 and 003 do
                       Later(Sub() Press(Application.OpenForms.Cast(Of Form)().Single(Function(o) o.Text = "Close Application"), answer))
                       Press(f, "Close")
                   End Sub)
             Assert.Equal(expected, f.ShowDialog())
+            Assert.Contains("Disk is full", shown)
         End Using
     End Sub
 End Class

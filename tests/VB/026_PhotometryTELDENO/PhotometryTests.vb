@@ -174,6 +174,8 @@ Public Class PhotometryTests
         Assert.Contains("CIBSE", glare)
         Assert.DoesNotContain(">NaN<", glare)
         Assert.Equal(19 + 7, System.Text.RegularExpressions.Regex.Matches(glare, "<TR>").Count)
+        Dim row = System.Text.RegularExpressions.Regex.Matches(glare.Split({"<TR>"}, StringSplitOptions.None)(7), ">([^<H&]+)</TD>")
+        Assert.NotEqual(row(2).Groups(1).Value, row(3).Groups(1).Value) ' the 50/50 and 50/30 columns
     End Sub
 End Class
 

@@ -2164,12 +2164,7 @@ namespace IXRARIX.Project
                         {
                             if (schedule2.ContainsKey(g.Key))
                             {
-                                int pastValue = schedule2[g.Key].Quantity;
-                                // A new count replaces the earlier one, so only the drawing and
-                                // rooms added after this line are kept. Zones and rooms from
-                                // earlier drawings are lost, while Instances carry over only as
-                                // this new object's list.
-                                schedule2[g.Key] = new Information.ProductCount(GetProduct(g.Key), g.Count() + pastValue);
+                                schedule2[g.Key].Quantity += g.Count();
                                 schedule2[g.Key].AddDesign(d);
                                 foreach (ProductInsert pr in g)
                                 {
