@@ -287,8 +287,6 @@ Public Class clsExport
         filetypes.Add(createType(6, "JPeg Image", ".jpg", 0))
         filetypes.Add(createType(7, "PNG Image", ".png", 0))
         filetypes.Add(createType(8, "Bitmap Image", ".bmp", 0))
-        filetypes.Add(createType(9, "GIF Image", ".gif", 0))
-        filetypes.Add(createType(10, "Tiff Image", ".tif", 0))
         Return filetypes
     End Function
     Private Function createType(ByVal index As Integer, ByVal name As String, ByVal ext As String, ByVal cadEnum As Integer) As FileType

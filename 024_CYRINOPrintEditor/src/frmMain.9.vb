@@ -341,6 +341,7 @@ Partial Public Class frmMain
         If ButtonFile.Expanded Then
             If Me.isFirstExpand Then
                 isFirstExpand = False
+                PageForm.UpdatePrinterInfo()
                 ShowPrintStage()
             ElseIf SuperTabControl1.SelectedTab.Name = "PrintStage" Then
                 PrintBackStageClass.UpDateUI(_isDirtyPrintPreview)

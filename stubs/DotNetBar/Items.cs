@@ -210,6 +210,7 @@ namespace DevComponents.DotNetBar
         public event EventHandler PopupClose;
 
         ContextMenuStrip menu;
+        bool opening;
 
         /// <summary>Shows the sub items as a menu at a screen point.</summary>
         public void PopupMenu(Point screen)
@@ -226,6 +227,7 @@ namespace DevComponents.DotNetBar
         }
         internal override void RaisePopupOpen(PopupOpenEventArgs e)
         {
+            opening = true;
             PopupOpen?.Invoke(this, e);
             base.RaisePopupOpen(e);
         }
@@ -233,7 +235,15 @@ namespace DevComponents.DotNetBar
         public override bool Expanded
         {
             get => base.Expanded;
-            set { if (!value && menu != null && menu.Visible) menu.Close(); base.Expanded = value; }
+            set
+            {
+                if (!value && menu != null && menu.Visible) menu.Close();
+                // Set from code (not by its opening popup), it drops the view's items down as a click does.
+                bool show = value && !base.Expanded && !opening && View is ToolStripDropDownItem;
+                opening = false;
+                base.Expanded = value;
+                if (show) ((ToolStripDropDownItem)View).ShowDropDown();
+            }
         }
     }
 

@@ -37,7 +37,7 @@ Public Class OutputTests
         Dim defaultPrinter As String = New PrinterSettings().PrinterName
         Assert.False(String.IsNullOrEmpty(defaultPrinter), "printing needs a CUPS printer (see .ci/run)")
         Dim work As String = Nothing, main = StartOnShippedData(work)
-        main.ExecuteCommand("print", True)
+        Member(main, "ButtonFile").Expanded = True ' the File button
         Dim list As ListView = Member(main, "listPrintPages")
         Assert.Equal({"Page 1 - " & defaultPrinter, "Page 2 - ", "Select All"}, list.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
         Assert.True(list.Items(0).Checked)
@@ -45,6 +45,8 @@ Public Class OutputTests
         Assert.StartsWith("Printer: " & defaultPrinter, main.lblPrintInfo.Text)
         main.ExecuteCommand("printsetup", False)
         Assert.True(main.btnPrintSetup.Expanded)
+        Dim setupView As ToolStripDropDownItem = GetType(DevComponents.DotNetBar.BaseItem).GetField("View", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main.btnPrintSetup)
+        Assert.True(setupView.DropDown.Visible) ' its printer panel
         Assert.Equal(defaultPrinter, CType(Member(main, "cmbPrintersSelect"), ComboBox).Text)
         ' clsPrintAPI asks CUPS here instead of winspool.
         Assert.True(New clsPrintAPI().IsConnected(defaultPrinter))
@@ -82,8 +84,9 @@ Public Class OutputTests
         main.ExecuteCommand("print", True) ' opens the backstage, which fills its export page too
         main.chkOpenExportFile.Checked = False
         Dim heads As New Dictionary(Of String, String)
-        ' Combo positions of the formats: AutoCAD 2008 DWG, 2000 DXF, JPG, PNG, BMP, GIF, TIFF.
-        For Each kind In {0, 3, 5, 6, 7, 8, 9}
+        ' Combo positions of the formats: AutoCAD 2008 DWG, 2000 DXF, JPG, PNG, BMP (the last).
+        Assert.Equal(8, main.cmbExportType.Items.Count)
+        For Each kind In {0, 3, 5, 6, 7}
             main.cmbExportType.SelectedIndex = kind
             Dim name As String = Path.Combine(work, "page" & Path.GetExtension(CStr(Member(main, "txtExportFileName").Text)))
             Member(main, "txtExportFileName").Text = name
@@ -91,8 +94,12 @@ Public Class OutputTests
             heads(Path.GetExtension(name)) = String.Concat(File.ReadAllBytes(name).Take(4).Select(Function(b) If(b >= 32 AndAlso b < 127, ChrW(b), "."c)))
         Next
         ' The converter's stand-in writes DXF text for both.
-        Assert.Equal({"0.SE", "0.SE", "..", ".PNG", "BM", "GIF8", "II*."},
-                     {heads(".dwg"), heads(".dxf"), heads(".jpg").Substring(0, 2), heads(".png"), heads(".bmp").Substring(0, 2), heads(".gif"), heads(".tif")})
+        Assert.Equal({"0.SE", "0.SE", "..", ".PNG", "BM"},
+                     {heads(".dwg"), heads(".dxf"), heads(".jpg").Substring(0, 2), heads(".png"), heads(".bmp").Substring(0, 2)})
+        ' The drawing view's polygons (on its background layer) and its label.
+        Dim dxf As String = File.ReadAllText(Path.Combine(work, "page.dxf"))
+        Assert.Matches("POLYLINE\s+8\s+VSL-Illustration-BackGround\s", dxf)
+        Assert.Matches("\s1\s+Plan View\s", dxf)
 
         ' A table on the page exports as Excel HTML.
         main.ToolBox.InsertNEWToolItem("PowerStatistics", False, "")

@@ -76,18 +76,18 @@ Namespace DesignSurface.Drawing
             Lightlevelstatistics = 16
             Powerstatistics = 17
             Tables = 18
-            CalcPoints = 19
-            CalcSurfaces = 20
-            Calc_Paths = 21
-            Events = 22
-            Geometry = 23
-            ModelElements = 24
-            ModelGrid = 25
-            Sketch = 26
-            Solids = 27
-            StatisticalLayer = 28
-            Surfaces = 29
-            Zones = 30
+            CalcPoints = IllCalcValues
+            CalcSurfaces = IllLuminaires
+            Calc_Paths = IllLuminaires
+            Events = IllCalcValues
+            Geometry = IllBackGround
+            ModelElements = IllBackGround
+            ModelGrid = IllBackGround
+            Sketch = IllBackGround
+            Solids = IllSolids
+            StatisticalLayer = IllCalcValues
+            Surfaces = IllCalcPoints
+            Zones = IllCalcPoints
 
         End Enum
         Enum LineStyles
