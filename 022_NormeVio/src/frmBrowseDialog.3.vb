@@ -353,14 +353,13 @@ Partial Public Class frmBrowseDialog
         fMain = Me
         WarningBox1_VisibleChanged(Nothing, Nothing)
 
-        ' On the first load, the form is moved off-screen by its own size, hidden, closed and
-        ' disposed. Nothing else in Load runs on that pass.
+        ' On the first load, the form is moved off-screen by its own size, hidden and closed (its
+        ' caller disposes it after ShowDialog). Nothing else in Load runs on that pass.
         If Me.IsFirstLoad Then
             Me.StartPosition = FormStartPosition.Manual
             Me.Location = New System.Drawing.Point(0 - Me.Width, 0 - Me.Height)
             Me.Visible = False
             Me.Close()
-            Me.Dispose()
             Exit Sub
         End If
 

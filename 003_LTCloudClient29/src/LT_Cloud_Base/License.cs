@@ -34,7 +34,7 @@ namespace LT_Cloud_Base
 
         public enum paymentMethod { ONLINE, OFFLINE }
 
-        public licenseResults Result { get; set; }
+        public licenseResults Result { get; set; } = licenseResults.LicenseNotFound;
         public licenseTypes LicenseType { get; set; }
         public paymentMethod PaymentMethod { get; set; }
         public string StatusMessage { get; set; } = "";

@@ -156,6 +156,26 @@ namespace CYRINO.Tests.LTCloudClient29
             });
         }
 
+        [Fact]
+        public void HasValidLicense_Async_CheckThrows_DoesNotEndValid()
+        {
+            fx.Run(() =>
+            {
+                // A licence file that decrypts but holds no licence: the check throws on the worker.
+                new BaseEncrytion().ToEncryptedFile("damaged", Path.Combine(Dir, "License.lic"));
+                var client = new LicenseManagerCOMClient();
+                string changed = null;
+                var done = new ManualResetEvent(false);
+                client.LicenseChanged += xml => { changed = xml; done.Set(); };
+                new Thread(() => { var p = WaitForm("frmPrompt"); p.Invoke(new Action(() => Click(p, "btnCancel"))); }).Start();
+                client.HasValidLicense_Async("54", "1.0", false, true, IntPtr.Zero, Dir);
+                Assert.True(done.WaitOne(30000));
+                var lic = new License();
+                lic.FromXML(new BaseEncrytion().FromEncryptedString(changed));
+                Assert.NotEqual(License.licenseResults.Active, lic.Result);
+            });
+        }
+
         private static void Click(Form f, string button) { ((Button)f.Controls.Find(button, true)[0]).PerformClick(); }
 
         private static Form WaitForm(string name)
@@ -224,7 +244,7 @@ namespace CYRINO.Tests.LTCloudClient29
         {
             fx.Run(() =>
             {
-                Store(new License { ProductID = "54", LicenseType = License.licenseTypes.Fixed, DeviceDate = DateTime.Now.ToString(), ExpireDate = DateTime.Now.AddDays(30).ToString() });
+                Store(new License { ProductID = "54", Result = License.licenseResults.Active, LicenseType = License.licenseTypes.Fixed, DeviceDate = DateTime.Now.ToString(), ExpireDate = DateTime.Now.AddDays(30).ToString() });
                 var res = Check("54");
                 Assert.Equal(License.licenseResults.Active, res.License.Result);
                 Assert.False(res.ShowPrompt || res.ShowLogin);
@@ -331,18 +351,20 @@ namespace CYRINO.Tests.LTCloudClient29
         [Fact]
         public void CheckMigrateFromOlderVersion_CopiesLicenseOfEarlierNumberedVersion()
         {
-            string old = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Visual Lighting", "Visual Lighting_v20.02");
-            Directory.CreateDirectory(old);
-            File.WriteAllText(Path.Combine(old, "License.lic"), "old");
-            try
+            fx.Run(() =>
             {
-                string dir = Path.Combine(Path.GetTempPath(), "lic003-" + Guid.NewGuid().ToString("N"), "Visual Lighting_v20.3");
-                Directory.CreateDirectory(dir);
-                CYRINO.CloudClient211.ApplicationUpgrade.CheckMigrateFromOlderVersion(Path.Combine(dir, "License.lic"));
-                Assert.Equal("old", File.ReadAllText(Path.Combine(dir, "License.lic")));
-                Directory.Delete(Path.GetDirectoryName(dir), true);
-            }
-            finally { Directory.Delete(Path.GetDirectoryName(old), true); }
+                // The all-users data folder is the test's own folder.
+                Environment.SetEnvironmentVariable("ProgramData", Dir);
+                try
+                {
+                    string old = Directory.CreateDirectory(Path.Combine(Dir, "Visual Lighting", "Visual Lighting_v20.02")).FullName;
+                    File.WriteAllText(Path.Combine(old, "License.lic"), "old");
+                    string lic = Path.Combine(Directory.CreateDirectory(Path.Combine(Dir, "Visual Lighting_v20.3")).FullName, "License.lic");
+                    CYRINO.CloudClient211.ApplicationUpgrade.CheckMigrateFromOlderVersion(lic);
+                    Assert.Equal("old", File.ReadAllText(lic));
+                }
+                finally { Environment.SetEnvironmentVariable("ProgramData", null); }
+            });
         }
     }
 }

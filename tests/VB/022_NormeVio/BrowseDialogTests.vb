@@ -24,6 +24,17 @@ Public Class BrowseDialogTests
         ini.WriteString("productselection", "LastUpdateNagDate", Date.Now.AddDays(30).ToString())
         ini.WriteString("productselection", "LastBrand", "")
 
+        ' The host preloads the dialog first: a hidden first-load pass on a worker thread, which sets fMain and ends with
+        ' that form closed and disposed, leaving none open. It is waited for, as the host opens the dialog later (two
+        ' dialogs built at once upset Mono's drawing).
+        Dim fMain = GetType(TelsaTra.frmBrowseDialog).Assembly.GetType("TelsaTra.modMain").GetField("fMain")
+        fMain.SetValue(Nothing, Nothing)
+        Call New TelsaTra.Interop.InterOpManager().InitializeDialogs()
+        For i = 1 To 200
+            If fMain.GetValue(Nothing) IsNot Nothing AndAlso CType(fMain.GetValue(Nothing), Form).IsDisposed Then Exit For
+            Threading.Thread.Sleep(50)
+        Next
+        Assert.Empty(Application.OpenForms.OfType(Of TelsaTra.frmBrowseDialog))
         Dim listed As New List(Of String), steps = 0
         Using dlg As New TelsaTra.frmBrowseDialog With {.AppDataPath = data, .ProjectDirectory = proj & "\"}
             ' Activation builds the HTML report writer, whose constructor validates the photometry licence with the

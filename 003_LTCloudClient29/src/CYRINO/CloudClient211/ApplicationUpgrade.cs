@@ -6,6 +6,9 @@ namespace CYRINO.CloudClient211
 {
     public class ApplicationUpgrade
     {
+        // The all-users data folder: %ProgramData% where it is set (as on Windows), else the system's.
+        private static string CommonDataFolder => Environment.GetEnvironmentVariable("ProgramData") ?? Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
+
         /// <summary>
         /// Copies a license from an older install only when LicenseFile does not exist yet, so an
         /// existing license is never overwritten.
@@ -17,32 +20,32 @@ namespace CYRINO.CloudClient211
                 return;
             }
             //for now only worry about the latest version. it's only the last ome activated that matters.
-            string v2020 = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "/Visual Lighting 2020/License.lic";
+            string v2020 = CommonDataFolder + "/Visual Lighting 2020/License.lic";
             // Checks the older folders newest first and stops at the first that has a license.
             if (!File.Exists(v2020))
             {
                 //try again to find the license
-                v2020 = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "/Visual Lighting 2019/License.lic";
+                v2020 = CommonDataFolder + "/Visual Lighting 2019/License.lic";
             }
             if (!File.Exists(v2020))
             {
                 //try again to find the license
-                v2020 = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "/Visual Lighting 2018/License.lic";
+                v2020 = CommonDataFolder + "/Visual Lighting 2018/License.lic";
             }
             if (!File.Exists(v2020))
             {
                 //try again to find the license
-                v2020 = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "/Visual Lighting 2017/License.lic";
+                v2020 = CommonDataFolder + "/Visual Lighting 2017/License.lic";
             }
             if (!File.Exists(v2020))
             {
                 //try again to find the license
-                v2020 = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "/Visual 2016/License.lic";
+                v2020 = CommonDataFolder + "/Visual 2016/License.lic";
             }
             if (!File.Exists(v2020))
             {
                 //try again to find the license
-                v2020 = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "/Visual 2012/License.lic";
+                v2020 = CommonDataFolder + "/Visual 2012/License.lic";
             }
 
             //we are kinda stuck for now since we don't know which versions got updated next (whew!)
@@ -73,7 +76,7 @@ namespace CYRINO.CloudClient211
                 {
                     s = v2020dir.Substring(i + 1, v2020dir.Length - i - 1);
                 }
-                string s2 = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "/Visual Lighting/" + v2020dir.Substring(0, i + 1) + "{0}/License.lic";
+                string s2 = CommonDataFolder + "/Visual Lighting/" + v2020dir.Substring(0, i + 1) + "{0}/License.lic";
                 // When the number parses, the loop overwrites any path found by the fixed list
                 // above, even if no numbered file exists.
                 if (int.TryParse(s, out j))
