@@ -228,7 +228,7 @@ next_redo:
 	Public ReadOnly Property RedoText() As String
 		Get
 			If m_Redo.Count > 0 Then
-				Return String.Format("Undo up to {0} items, next up: {1}", m_Redo.Count, m_Redo.Item(m_Redo.Count - 1).Text)
+				Return String.Format("Redo up to {0} items, next up: {1}", m_Redo.Count, m_Redo.Item(m_Redo.Count - 1).Text)
 			Else
 				Return "Empty"
 			End If

@@ -86,6 +86,8 @@ namespace DevComponents.DotNetBar
             if (v is ToolStripControlHost) return;
             v.Name = it.Name;
             v.Text = Plain(it.Text);
+            // A text that is only the designer's name for a new item (ButtonItem32) is no text: the item shows its image or nothing.
+            if (Regex.IsMatch(v.Text, "^" + it.GetType().Name + @"\d+$", RegexOptions.IgnoreCase)) v.Text = "";
             Image img = null;
             bool top = false;
             Color fore = Color.Empty;
@@ -148,7 +150,16 @@ namespace DevComponents.DotNetBar
             Items = new SubItemsCollection(this);
             SetStyle(ControlStyles.SupportsTransparentBackColor, true);
             Controls.Add(Strip);
+            // Mono lays the overflow drop-down out again over the places the strip's layout just gave the
+            // items that came back from it; one more layout puts them back.
+            Strip.LayoutCompleted += (s, e) =>
+            {
+                if (relayout || !Strip.IsHandleCreated) return;
+                relayout = true;
+                Strip.BeginInvoke((MethodInvoker)(() => { if (!Strip.IsDisposed) Strip.PerformLayout(); relayout = false; }));
+            };
         }
+        bool relayout;
 
         public SubItemsCollection Items { get; }
         public string LicenseKey { get; set; }
@@ -181,7 +192,11 @@ namespace DevComponents.DotNetBar
             pending = true;
             BeginInvoke((MethodInvoker)(() => { if (pending && !IsDisposed) Rebuild(); }));
         }
-        void IItemHost.ItemClicked(BaseItem item) => OnItemClick(item);
+        void IItemHost.ItemClicked(BaseItem item)
+        {
+            Strip.OverflowButton.HideDropDown(); // Mono leaves it open when an item of a drop-down in it is clicked
+            OnItemClick(item);
+        }
         void IItemHost.PopupOpening(BaseItem item, PopupOpenEventArgs e) => OnPopupOpen(item, e);
 
         public event EventHandler ItemClick;

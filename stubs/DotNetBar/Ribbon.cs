@@ -176,6 +176,21 @@ namespace DevComponents.DotNetBar
 
     public class RibbonPanel : Panel
     {
+        /// <summary>Groups in line that don't fit are narrowed from the right, each down to its overflow
+        /// button, so the items they can't hold stay in reach in its drop-down.</summary>
+        protected override void OnLayout(LayoutEventArgs e)
+        {
+            int room = ClientSize.Width - Padding.Horizontal;
+            foreach (Control c in Controls) if (c is RibbonBar b && b.Visible && b.Dock == DockStyle.Left) room -= b.FullWidth;
+            foreach (Control c in Controls)
+                if (c is RibbonBar b && b.Visible && b.Dock == DockStyle.Left)
+                {
+                    int w = Math.Max(Math.Min(b.FullWidth, 40), b.FullWidth + Math.Min(0, room));
+                    room += b.FullWidth - w;
+                    b.Width = w;
+                }
+            base.OnLayout(e);
+        }
         public eDotNetBarStyle ColorSchemeStyle { get; set; }
         public new ElementStyle Style { get; } = new ElementStyle();
         public ElementStyle StyleMouseDown { get; } = new ElementStyle();
@@ -198,8 +213,9 @@ namespace DevComponents.DotNetBar
         {
             base.Rebuild();
             if (Dock == DockStyle.Left || Dock == DockStyle.Right)
-                Width = Math.Max(Strip.GetPreferredSize(Size.Empty).Width, TextRenderer.MeasureText(title.Text, title.Font).Width + 8);
+                Width = FullWidth = Math.Max(Strip.GetPreferredSize(Size.Empty).Width, TextRenderer.MeasureText(title.Text, title.Font).Width + 8);
         }
+        internal int FullWidth;
         public bool AutoOverflowEnabled { get; set; }
         public ElementStyle BackgroundMouseOverStyle { get; } = new ElementStyle();
         public ElementStyle BackgroundStyle { get; } = new ElementStyle();

@@ -529,6 +529,8 @@ Namespace DesignSurface
     Private Sub GraphicsSurface_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) _
     Handles Me.MouseUp
         Dim srcObject As GraphicObject = SelectedObject
+        ' An item an editor injects on this release (a cropped view) keeps the placing InjectNewItem set up.
+        Dim placing As GraphicObject = m_NewObject
         m_MouseButtonDown = False
         Dim delta As Point
         delta.X = startPoint.X - SurfaceBounds.X
@@ -570,6 +572,7 @@ Namespace DesignSurface
                 If Surface.GetCoordDiff(newSize.Width, m_lastSize.Width) < 10 Then
                     If intMouseDown < 300 Then
                         If Not (srcObject.Editor.MouseClick(e, origLocation) OrElse CInt(srcObject.Editor.MouseUp(e, origLocation)) = 0) Then
+                            If m_NewObject IsNot placing Then Exit Sub
                             m_DragType = GripTypes.None
                             m_MouseButtonDown = False
                             m_IsResizing = False
@@ -622,6 +625,7 @@ Namespace DesignSurface
                 End If
             End If
             m_lastSize = New Size(srcObject.Width, srcObject.Height)
+            If m_NewObject IsNot placing Then Exit Sub
         End If
         If m_DragType = GripTypes.PlaceNew Then
             RaiseEvent StatusUpdate(Me, New StatusUpdateEventArgs(StatusUpdateType.NewObjectsLocated, srcObject, "", e.Location, Nothing))

@@ -437,7 +437,8 @@ Namespace GraphicObjects
             newCol.ColumnKey = "column_" & (rnd.Next(10000, 99999).ToString)
             rnd = Nothing
             Columns.Insert(colIndex, newCol)
-            For Each row As TableRow In Me.Rows
+            ' The row templates widen too, so rows added from them match the columns.
+            For Each row As TableRow In Me.Rows.Cast(Of TableRow).Union(RowTemplates.Cast(Of TableRow))
                 Dim ColCount As Integer = 0
                 Dim newCell As TableCell = CType(row.Cells(0).Clone(), TableCell)
                 newCell.Text = ""
@@ -468,7 +469,7 @@ Namespace GraphicObjects
             m_Width = m_Width + newCol.Bounds.Width
         End Sub
         Public Sub DeleteColumn(ByVal colIndex As Integer)
-            For Each row As TableRow In Me.Rows
+            For Each row As TableRow In Me.Rows.Cast(Of TableRow).Union(RowTemplates.Cast(Of TableRow))
                 Dim ColCount As Integer = 0
                 ' Example: [A,B,C] with colIndex 1 becomes [A,C].
                 Dim newCells(row.Cells.Length - 2) As TableCell

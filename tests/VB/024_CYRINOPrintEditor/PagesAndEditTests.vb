@@ -34,6 +34,12 @@ Public Class PagesAndEditTests
         Assert.Empty(queue)
     End Sub
 
+    ''' <summary>A mouse event at a point of the page, as the surface gets it from the mouse.</summary>
+    Private Shared Sub Mouse(ds As CYRINO.DesignSurface.DesignSurface, ev As String, x As Integer, y As Integer, Optional b As MouseButtons = MouseButtons.Left)
+        Dim p As Point = ds.gocTogsc(x + ds.SurfaceBounds.X * 0.96, y + ds.SurfaceBounds.Y * 0.96)
+        GetType(Control).GetMethod(ev, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(ds, {New MouseEventArgs(b, 1, p.X, p.Y, 0)})
+    End Sub
+
     <Fact>
     Public Sub PageCommandsWorkOnTheShippedProject()
         Dim work As String = Nothing
@@ -78,6 +84,7 @@ Public Class PagesAndEditTests
             main.ExecuteCommand("delete", False)            ' the pasted note, selected
             main.ExecuteCommand("undo", False)
             Assert.Equal(4, ds.Objects.Count)
+            Assert.StartsWith("&Redo up to 1 items", CType(Member(main, "bRedo"), DevComponents.DotNetBar.ButtonItem).Text)
             main.ExecuteCommand("redo", False)
             Assert.Equal(3, ds.Objects.Count)
             note = ds.Objects.Cast(Of GraphicObject).First(Function(o) TypeOf o Is NoteGraphic)
@@ -158,15 +165,28 @@ Public Class PagesAndEditTests
             Assert.NotEqual(masks, ill.ShowMasks)
             main.ToolBars.ExecuteCommand("view", True, IllustrationGraphic.IllustrationViews.NE)
             Assert.Equal(IllustrationGraphic.IllustrationViews.NE, ill.View)
+            ' Issue 22: a crop to a new view; the view follows the mouse and drops on the next click.
+            Dim x As Integer = ill.X + ill.Width \ 4, y As Integer = ill.Y + ill.Height \ 4
+            Mouse(ds, "OnMouseDown", x, y) : Mouse(ds, "OnMouseUp", x, y)
+            main.ExecuteCommand("crop2", False)
+            Mouse(ds, "OnMouseDown", x, y) : Mouse(ds, "OnMouseMove", x * 2, y * 2) : Mouse(ds, "OnMouseUp", x * 2, y * 2)
+            Dim cropped As IllustrationGraphic = ds.Objects.OfType(Of IllustrationGraphic).Last()
+            Mouse(ds, "OnMouseMove", 300, 200, MouseButtons.None)
+            Assert.NotEqual(New Point(0, 0), cropped.GetPosition())
+            Mouse(ds, "OnMouseDown", 300, 200) : Mouse(ds, "OnMouseUp", 300, 200)
+            Dim dropped As Point = cropped.GetPosition()
+            Mouse(ds, "OnMouseMove", 50, 50, MouseButtons.None)
+            Assert.Equal(dropped, cropped.GetPosition())
 
             Assert.True(lay.AddObjectFromString("TableGraphic", True, 100, 600, "3,2"))
             Dim table As TableGraphic = CType(ds.SelectedObject, TableGraphic)
             Assert.Equal("table", main.ToolBars.LastEditorKey)
             Dim rows As Integer = table.Rows.Count, cols As Integer = table.Columns.Count
-            main.ExecuteCommand("addrow", False)
             main.ExecuteCommand("columnadd", False)
+            main.ExecuteCommand("addrow", False)
             Assert.Equal(rows + 1, table.Rows.Count)
             Assert.Equal(cols + 1, table.Columns.Count)
+            Assert.All(table.Rows.Cast(Of TableRow), Sub(r) Assert.Equal(table.Columns.Count, r.Cells.Length))
             Answering(Sub() main.ExecuteCommand("fontreset", False), "Yes")
             Assert.Equal(Math.Round(table.TextFont.Size * table.Scale, 1), note.TextFont.Size, 1)
 
