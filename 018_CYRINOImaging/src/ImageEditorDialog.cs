@@ -244,7 +244,7 @@ namespace CYRINO.Imaging
             bOK.Enabled = false;
             btnCrop.Visible = !hideUI;
             btnRotate1.Visible = false;
-            btnRotate2.Visible = true;
+            btnRotate2.Visible = false;
             btnReset.Visible = !hideUI;
             btnClear.Visible = !hideUI;
             btnScale.Visible = hideUI;

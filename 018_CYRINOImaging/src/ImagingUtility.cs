@@ -127,10 +127,9 @@ namespace CYRINO.Imaging
                 }
                 else
                 {
-                    m_inputImage = GetImageFromFile(_inputImagePath);
-                    // The output path is set only on the bitmap branch and keeps the lower-cased
-                    // form.
-                    m_pathOutputImage = _inputImagePath;
+                    m_inputImage = GetImageFromFile(Filename);
+                    // The output path is set only on the bitmap branch.
+                    m_pathOutputImage = Filename;
                     _ImageFormat = ImageTypes.Bitmap;
                 }
                 // Restore the caller's exact spelling; the lower-cased copy was only needed for
@@ -527,19 +526,17 @@ namespace CYRINO.Imaging
 
         /// <summary>
         /// The stored image is saved as PNG. A name not ending in "png" gets ".png" put in place of
-        /// its extension. The path is lower-cased before use, and the path actually written is
-        /// returned.
+        /// its extension (the test ignores case), and the path actually written is returned.
         /// </summary>
         public string SaveImageAsPNG(string FileName)
         {
-            FileName = FileName.ToLower();
             string fileout = FileName;
             try
             {
                 ImageFormat PicFormat = null;
                 PicFormat = ImageFormat.Png;
-                if (!FileName.EndsWith("png"))
-                    fileout = AddBackSlash(Convert.ToString(Path.GetDirectoryName(FileName))) + Path.GetFileNameWithoutExtension(FileName) + ".png";
+                if (!FileName.ToLower().EndsWith("png"))
+                    fileout = Path.ChangeExtension(FileName, ".png");
                 m_inputImage.Save(fileout, PicFormat);
             }
             catch (Exception ex)

@@ -2,10 +2,10 @@
 // 013's RealDWGExport and RealDWGImport start. It does the file work it can from the files it is given and writes no
 // DWG binary format, only DXF text:
 //   -export <bin> <dwg>              reads the intermediate .bin that RealDWGExport writes and writes its layers, arcs,
-//                                    circles, lines/polylines and texts as DXF text to <dwg> (splines, images and
-//                                    blocks are passed over);
+//                                    circles, lines/polylines and texts as DXF text to <dwg>, in the designer's feet
+//                                    ($INSUNITS 2; splines, images and blocks are passed over);
 //   -import <dwg> <geom> [-explode]  reads such a DXF (layers, ARC, CIRCLE, LINE, POLYLINE, TEXT, MTEXT) and writes
-//                                    the GEOM file (version 4) that RealDWGImport reads.
+//                                    the GEOM file (version 4, in inches) that RealDWGImport reads.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -19,6 +19,8 @@ static class Program
     static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
     // RGB of the colour indexes 1 to 9; index 7 stands for both black and white.
     static readonly int[] AciRgb = { -1, 0xFF0000, 0xFFFF00, 0x00FF00, 0x00FFFF, 0x0000FF, 0xFF00FF, 0x000000, 0x808080, 0xC0C0C0 };
+    // Inches in one unit of $INSUNITS 0 to 10 (none, read as inches; in, ft, mi, mm, cm, m, km, microinch, mil, yd).
+    static readonly double[] Inches = { 1, 1, 12, 63360, 1 / 25.4, 1 / 2.54, 1 / 0.0254, 1 / 0.0000254, 1e-6, 1e-3, 36 };
 
     static int Main(string[] args)
     {
@@ -73,6 +75,7 @@ static class Program
             Rle(br);                    // the target file name
             br.ReadBytes(4 * 4 + 4 * 8 + 4); // version, units, dwg/dxf, format, extents, entity count
             int n = br.ReadInt32();
+            g(0, "SECTION"); g(2, "HEADER"); g(9, "$INSUNITS"); g(70, 2); g(0, "ENDSEC"); // 013 reads inches as twelfths: feet
             g(0, "SECTION"); g(2, "TABLES"); g(0, "TABLE"); g(2, "LAYER"); g(70, n + 1);
             var names = new HashSet<string> { "0" };
             g(0, "LAYER"); g(2, "0"); g(70, 0); g(62, 7); g(6, "CONTINUOUS");
@@ -156,10 +159,12 @@ static class Program
         var ents = new List<Rec>();
         string section = null;
         Rec cur = null, poly = null;
+        double k = 1; // inches per drawing unit
         for (int i = 0; i + 1 < lines.Length; i += 2)
         {
             int code = int.Parse(lines[i].Trim(), Inv);
             string v = code == 1 ? lines[i + 1] : lines[i + 1].Trim();
+            if (code == 9 && v == "$INSUNITS") { int u = int.Parse(lines[i + 3].Trim(), Inv); k = u >= 0 && u < Inches.Length ? Inches[u] : 1; }
             if (code == 0)
             {
                 cur = new Rec();
@@ -186,7 +191,7 @@ static class Program
         using (var bw = new BinaryWriter(File.Create(geomFile)))
         {
             Action<int> color = aci => { bw.Write(aci == 0 ? 1 : 0); bw.Write(aci > 0 && aci < 256 ? 1 : 0); bw.Write(aci == 256 ? 1 : 0); bw.Write(aci); };
-            Action<Rec, int> pt = (r, c) => { bw.Write(r.D(c)); bw.Write(r.D(c + 10)); bw.Write(r.D(c + 20)); };
+            Action<Rec, int> pt = (r, c) => { bw.Write(r.D(c) * k); bw.Write(r.D(c + 10) * k); bw.Write(r.D(c + 20) * k); };
             Action<Rec> normal = r => { bw.Write(r.D(210)); bw.Write(r.D(220)); bw.Write(r.D(230, 1)); };
             Action<Rec> props = r =>
             {
@@ -209,18 +214,18 @@ static class Program
             bw.Write(arcs.Count);
             foreach (var r in arcs)
             {
-                props(r); pt(r, 10); bw.Write(r.D(51) * Math.PI / 180); normal(r); bw.Write(r.D(40));
-                bw.Write(r.D(50) * Math.PI / 180); bw.Write(r.D(39));
+                props(r); pt(r, 10); bw.Write(r.D(51) * Math.PI / 180); normal(r); bw.Write(r.D(40) * k);
+                bw.Write(r.D(50) * Math.PI / 180); bw.Write(r.D(39) * k);
             }
             var circles = of("CIRCLE");
             bw.Write(circles.Count);
-            foreach (var r in circles) { props(r); pt(r, 10); normal(r); bw.Write(r.D(40)); bw.Write(r.D(39)); }
+            foreach (var r in circles) { props(r); pt(r, 10); normal(r); bw.Write(r.D(40) * k); bw.Write(r.D(39) * k); }
             bw.Write(0); // faces
             var polys = ents.Where(e => e.Type == "POLYLINE" || e.Type == "LINE").ToList();
             bw.Write(polys.Count);
             foreach (var r in polys)
             {
-                props(r); bw.Write(r.I(70) & 1); normal(r); bw.Write(0); bw.Write(r.D(39));
+                props(r); bw.Write(r.I(70) & 1); normal(r); bw.Write(0); bw.Write(r.D(39) * k);
                 if (r.Type == "LINE") { bw.Write(2); pt(r, 10); pt(r, 11); continue; }
                 bw.Write(r.Vertices.Count);
                 foreach (var v in r.Vertices) pt(v, 10);
@@ -230,7 +235,7 @@ static class Program
             foreach (var r in texts)
             {
                 int h = r.I(72), v = r.I(73);
-                props(r); pt(r, r.S(11) != null ? 11 : 10); bw.Write(r.D(40)); bw.Write(h); bw.Write(h == 0 && v == 0 ? 1 : 0);
+                props(r); pt(r, r.S(11) != null ? 11 : 10); bw.Write(r.D(40) * k); bw.Write(h); bw.Write(h == 0 && v == 0 ? 1 : 0);
                 bw.Write(0); bw.Write(0); bw.Write(h == 0 && v == 0 ? 0 : 6 + (3 - v) * 3 + h); normal(r); bw.Write(r.D(51));
                 pt(r, 10); bw.Write(r.D(50) * Math.PI / 180); Rle(bw, text(r)); bw.Write(v); bw.Write(r.D(41, 1));
             }
@@ -238,9 +243,9 @@ static class Program
             bw.Write(mtexts.Count);
             foreach (var r in mtexts)
             {
-                props(r); pt(r, 10); bw.Write(r.D(40)); bw.Write(0); bw.Write(0); bw.Write(0); bw.Write(0); bw.Write(r.I(71, 1));
+                props(r); pt(r, 10); bw.Write(r.D(40) * k); bw.Write(0); bw.Write(0); bw.Write(0); bw.Write(0); bw.Write(r.I(71, 1));
                 normal(r); bw.Write(0.0); pt(r, 10); bw.Write(r.D(50) * Math.PI / 180); Rle(bw, text(r)); bw.Write(0); bw.Write(1.0);
-                bw.Write(r.D(41));
+                bw.Write(r.D(41) * k);
             }
         }
     }

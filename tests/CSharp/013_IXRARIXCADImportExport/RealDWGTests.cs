@@ -32,15 +32,15 @@ public class RealDWGTests
         EntityManager back = new RealDWGImport().RealDWGImportFile(dir + "plan.dxf", dir, 1.0);
         Directory.Delete(dir, true);
 
-        // A version 4 geometry file is read in inches: every length comes back divided by 12.
+        // The DXF names its units (feet) and the geometry file is in inches: every length comes back as it was.
         Polyline line = Assert.Single(back.GetAllType<Polyline>());
-        Assert.Equal(new[] { 0.0, 10, 10 }, line.Vertices.Select(v => Math.Round(v.X, 6)));
+        Assert.Equal(new[] { 0.0, 120, 120 }, line.Vertices.Select(v => Math.Round(v.X, 6)));
         Assert.Equal(Color.Red.ToArgb(), line.Color.ToArgb());
         Arc[] arcs = back.GetAllType<Arc>().OrderBy(a => a.Radius).ToArray();
-        Assert.Equal(new[] { 0.5, 1.0 }, arcs.Select(a => Math.Round(a.Radius, 6)));
+        Assert.Equal(new[] { 6.0, 12 }, arcs.Select(a => Math.Round(a.Radius, 6)));
         Assert.Equal(360, arcs[0].EndAngle - arcs[0].StartAngle);
         Assert.Equal(90, Math.Round(arcs[1].EndAngle, 6));
-        Assert.Equal(3, Math.Round(arcs[1].Basepoint.Y, 6));
+        Assert.Equal(36, Math.Round(arcs[1].Basepoint.Y, 6));
         Text text = Assert.Single(back.GetAllType<Text>());
         Assert.Equal("Lobby", text.Content);
         Assert.Equal(Text.HAlign.Center, text.HorizontalAlignment);

@@ -15,7 +15,7 @@ namespace CYRINO.Tests.Imaging
 
         // Presses OK (the dialog's accept button) a tick after the dialog shows its file (the load itself runs
         // DoEvents, which may tick this timer); cancels after 30 s.
-        private static void PressOkWhenLoaded(ImageEditorDialog dlg, string clickFirst = null)
+        private static void PressOkWhenLoaded(ImageEditorDialog dlg)
         {
             var picture = dlg.Controls.OfType<PictureBox>().Single();
             var timer = new Timer { Interval = 300 };
@@ -23,14 +23,7 @@ namespace CYRINO.Tests.Imaging
             bool seen = false;
             timer.Tick += (s, e) =>
             {
-                if (seen)
-                {
-                    timer.Stop();
-                    if (clickFirst != null) // the toolbar's items show as ToolStrip items
-                        dlg.Controls.OfType<Control>().SelectMany(c => c.Controls.OfType<ToolStrip>()).SelectMany(t => t.Items.Cast<ToolStripItem>())
-                            .First(i => i.Text == clickFirst && i.Available).PerformClick();
-                    dlg.AcceptButton.PerformClick();
-                }
+                if (seen) { timer.Stop(); dlg.AcceptButton.PerformClick(); }
                 else if (dlg.Visible && picture.Image != null) seen = true;
                 else if (DateTime.Now > end) { timer.Stop(); dlg.Close(); }
             };
@@ -38,19 +31,19 @@ namespace CYRINO.Tests.Imaging
         }
 
         [Fact]
-        public void HiddenUiRendersThePdfPageAtTheOutputDpiTurnedByRotateOnOk()
+        public void HiddenUiRendersThePdfPageAtTheOutputDpiOnOk()
         {
             using (var dlg = new ImageEditorDialog())
             {
-                PressOkWhenLoaded(dlg, "Rotate");
+                PressOkWhenLoaded(dlg);
                 Assert.True(dlg.OpenFromDialog(null, null, TestFiles.Pdf(dir), "", false, "pdf", 72, true, out int page, 48));
                 Assert.Equal(0, page);
                 Assert.Equal(48, dlg.GetScaleFactor);
                 using (var bmp = new Bitmap(dlg.PDFImageFileResult))
                 {
-                    Assert.Equal(new Size(144, 72), bmp.Size);
-                    Assert.True(TestFiles.Near(Color.Red, bmp.GetPixel(70, 5)));
-                    Assert.True(TestFiles.Near(Color.White, bmp.GetPixel(70, 66)));
+                    Assert.Equal(new Size(72, 144), bmp.Size);
+                    Assert.True(TestFiles.Near(Color.Red, bmp.GetPixel(5, 70)));
+                    Assert.True(TestFiles.Near(Color.White, bmp.GetPixel(66, 70)));
                 }
             }
         }

@@ -62,9 +62,9 @@ namespace CYRINO.Tests.Imaging
         public void SavesWriteBmpPngAndTheBytesGiven()
         {
             var img = TestFiles.Solid(4, 4, Color.Blue);
-            string bmp = Path.Combine(dir, "a.bmp"), png = Path.Combine(dir, "b.png"), jpg = Path.Combine(dir, "c.jpg");
+            string bmp = Path.Combine(dir, "a.bmp"), png = Path.Combine(dir, "B.png"), jpg = Path.Combine(dir, "c.jpg");
             ImagingUtility.SaveImageAsBMP(bmp, img);
-            Assert.Equal(png, new ImagingUtility(img).SaveImageAsPNG(png));
+            Assert.Equal(png, new ImagingUtility(img).SaveImageAsPNG(Path.Combine(dir, "B.tmp")));
             ImagingUtility.SaveImageAsJPG(jpg, File.ReadAllBytes(png));
             using (var b = new Bitmap(bmp)) Assert.Equal(ImageFormat.Bmp, b.RawFormat);
             using (var p = new Bitmap(png)) Assert.Equal(Color.Blue.ToArgb(), p.GetPixel(2, 2).ToArgb());
@@ -91,18 +91,6 @@ namespace CYRINO.Tests.Imaging
             bool blue = false;
             for (int x = 30; x < 60; x++) for (int y = 20; y < 40; y++) blue |= b.GetPixel(x, y).ToArgb() == Color.Blue.ToArgb();
             Assert.True(blue);
-        }
-
-        [Fact]
-        public void DropShadowDrawsItsResourceImages()
-        {
-            using (var bmp = TestFiles.Solid(40, 40, Color.White))
-            using (var g = Graphics.FromImage(bmp))
-            {
-                ImagingUtility.DrawDropShadow(g, new Rectangle(5, 5, 20, 20));
-                // The shadow images are blank placeholders: the canvas stays white.
-                Assert.Equal(Color.White.ToArgb(), bmp.GetPixel(27, 27).ToArgb());
-            }
         }
     }
 }

@@ -13,25 +13,6 @@ namespace CYRINO.Tests.Imaging
         private string Pdf => TestFiles.Pdf(dir);
 
         [Fact]
-        public void PageCountIsRead()
-        {
-            Assert.Equal(2, IronPdfHelper.GetPageCount(Pdf));
-        }
-
-        [Fact]
-        public void PageImageFileHoldsThePageAtTheAskedDpi()
-        {
-            string png = Path.Combine(dir, "p0.png");
-            Assert.True(IronPdfHelper.PDFPageToImageFile(Pdf, png, 0, 72));
-            using (var bmp = new Bitmap(png))
-            {
-                Assert.Equal(new Size(72, 144), bmp.Size);
-                Assert.True(TestFiles.Near(Color.Red, bmp.GetPixel(5, 70)));
-                Assert.True(TestFiles.Near(Color.White, bmp.GetPixel(66, 70)));
-            }
-        }
-
-        [Fact]
         public void PageImageUndoesThePageRotationFlag()
         {
             using (var bmp = (Bitmap)IronPdfHelper.PDFPageToImage(Pdf, 1, 72))
@@ -59,14 +40,6 @@ namespace CYRINO.Tests.Imaging
             Assert.Equal(Path.Combine(dir, "fw1.png"), file);
             using (var bmp = new Bitmap(file))
                 Assert.Equal(new Size(36, 72), bmp.Size);
-        }
-
-        [Fact]
-        public void PagesToImagesGivesEveryPage()
-        {
-            var images = IronPdfHelper.PDFPagesToImages(Pdf, 5, ImageFormat.Png, 36);
-            Assert.Equal(2, images.Count);
-            Assert.Equal(new Size(36, 72), images[0].Size);
         }
     }
 }

@@ -12,7 +12,7 @@ namespace CYRINO.Tests.Imaging
     {
         public static string Dir()
         {
-            string d = Path.Combine(Path.GetTempPath(), "img" + Guid.NewGuid().ToString("N"));
+            string d = Path.Combine(Path.GetTempPath(), "Drawings" + Guid.NewGuid().ToString("N")); // capitals, as users' folders have
             Directory.CreateDirectory(d);
             return d;
         }
