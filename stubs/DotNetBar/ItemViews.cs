@@ -68,8 +68,9 @@ namespace DevComponents.DotNetBar
                     it.RaisePopupOpen(new PopupOpenEventArgs());
                     dd.DropDownItems.Clear();
                     Fill(dd.DropDownItems, it.SubItems, true);
-                    // A control hidden on its form shows in the drop-down that hosts it.
-                    foreach (ToolStripItem x in dd.DropDownItems) if (x is ToolStripControlHost h) h.Control.Visible = true;
+                    // A control hidden on its form shows in the drop-down that hosts it. Mono's Clear can leave it out
+                    // of the drop-down's controls (a layout in Clear gives the host its parent back before removing it).
+                    foreach (ToolStripItem x in dd.DropDownItems) if (x is ToolStripControlHost h) { dd.DropDown.Controls.Add(h.Control); h.Control.Visible = true; }
                     it.Expanded = true;
                 };
                 dd.DropDownClosed += (s, e) => { it.Expanded = false; it.RaisePopupClose(); };

@@ -238,6 +238,7 @@ namespace DevComponents.DotNetBar
             set
             {
                 if (!value && menu != null && menu.Visible) menu.Close();
+                if (!value && View is ToolStripDropDownItem d && d.DropDown.Visible) d.HideDropDown();
                 // Set from code (not by its opening popup), it drops the view's items down as a click does.
                 bool show = value && !base.Expanded && !opening && View is ToolStripDropDownItem;
                 opening = false;
@@ -486,9 +487,16 @@ namespace DevComponents.DotNetBar
         internal override ToolStripItem CreateView(bool inMenu)
         {
             if (control == null) return new ToolStripLabel();
-            return host ?? (host = new ToolStripControlHost(control));
+            return host ?? (host = new Host(control));
         }
         internal override bool ViewFits(ToolStripItem v, bool inMenu) => control == null ? v is ToolStripLabel : v == host;
+        /// <summary>Shows the control at its own size; Mono's host takes the control's preferred size, which
+        /// for a control that draws itself (no child controls) is next to nothing.</summary>
+        sealed class Host : ToolStripControlHost
+        {
+            public Host(Control c) : base(c) { }
+            public override Size GetPreferredSize(Size constrainingSize) => Control.Size;
+        }
     }
 
     public class ProgressBarItem : ImageItem

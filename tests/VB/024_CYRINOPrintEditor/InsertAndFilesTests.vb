@@ -116,8 +116,10 @@ Public Class InsertAndFilesTests
         main.ExecuteCommand("notefromfile", False)
         Assert.Equal("All fixtures at 8 ft.", CType(last(), NoteGraphic).Text)
 
-        ' A 3 x 2 pick in the table size selector of the Table button.
+        ' A 3 x 2 pick in the table size selector, which the Table button drops down whole.
         Dim selector As Control = Member(main, "TableSizeSelector1")
+        CType(Member(main, "btnToolsTable"), ButtonItem).Expanded = True
+        Assert.True(selector.Parent.ClientRectangle.Contains(selector.Bounds))
         Click(selector, 57, 38)
         Dim table = CType(last(), TableGraphic)
         Assert.Equal({3, 2}, {table.Columns.Count, table.Rows.Count})

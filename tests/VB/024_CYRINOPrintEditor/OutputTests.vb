@@ -46,7 +46,9 @@ Public Class OutputTests
         main.ExecuteCommand("printsetup", False)
         Assert.True(main.btnPrintSetup.Expanded)
         Dim setupView As ToolStripDropDownItem = GetType(DevComponents.DotNetBar.BaseItem).GetField("View", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main.btnPrintSetup)
-        Assert.True(setupView.DropDown.Visible) ' its printer panel
+        Assert.True(setupView.DropDown.Visible) ' its printer panel, there again when it opens again
+        main.btnPrintSetup.Expanded = False : main.ExecuteCommand("printsetup", False)
+        Assert.Same(setupView.DropDown, CType(Member(main, "pnlPrint"), Control).Parent)
         Assert.Equal(defaultPrinter, CType(Member(main, "cmbPrintersSelect"), ComboBox).Text)
         ' clsPrintAPI asks CUPS here instead of winspool.
         Assert.True(New clsPrintAPI().IsConnected(defaultPrinter))
