@@ -46,6 +46,9 @@ Public Class PagesAndEditTests
         Dim main As frmMain = StartOnShippedData(work)
         Dim lay As frmLayout = main.PageForm
         Try
+            ' Issue 22: Home's groups that don't fit are narrowed to their overflow, so the last (Zoom) lies within the ribbon.
+            Dim zoomGroup As Control = Member(main, "groupZoom")
+            Assert.InRange(zoomGroup.Right, 1, zoomGroup.Parent.ClientSize.Width)
             main.ExecuteCommand("pageadd", False)
             Assert.Equal(3, lay.Pages.Count)
             Assert.NotEmpty(lay.SelectedPage.DS.Objects)      ' the default page template's items
