@@ -262,7 +262,7 @@ namespace LightLossFactorForm
             this.tableLayoutPanel1.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 25F));
             this.tableLayoutPanel1.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 25F));
             this.tableLayoutPanel1.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 25F));
-            this.tableLayoutPanel1.Controls.Add(this.listCleaning, 4, 0);
+            this.tableLayoutPanel1.Controls.Add(this.listCleaning, 3, 0);
             this.tableLayoutPanel1.Controls.Add(this.listVentilation, 2, 0);
             this.tableLayoutPanel1.Controls.Add(this.listEnvironment, 1, 0);
             this.tableLayoutPanel1.Controls.Add(this.listCIE, 0, 0);
