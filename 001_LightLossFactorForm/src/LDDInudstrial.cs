@@ -110,7 +110,8 @@ namespace LightLossFactorForm {
         
         /// <summary>
         /// Reports only when all three lists have a checked item. Category and environment are
-        /// passed as row indexes; the cleaning list passes the month count stored in its Tag.
+        /// passed as row indexes; the cleaning list passes the month count stored in its Tag,
+        /// turned into years.
         /// </summary>
         void CalcLDD() {
             int[] selIndx = new int[3];
@@ -137,7 +138,7 @@ namespace LightLossFactorForm {
             // If any list has no checked item, nothing is reported and the previous value stays
             // with the host. The result is rounded to a whole percent.
             if( count == 3) 
-                FactorSelected( (int) Math.Round( LDD( GetFactors( selIndx[0], selIndx[1]), selIndx[2]+1 ) * 100, 0 ) );
+                FactorSelected( (int) Math.Round( LDD( GetFactors( selIndx[0], selIndx[1]), selIndx[2] / 12.0 ) * 100, 0 ) );
         }
 
         /// <summary>
@@ -156,8 +157,8 @@ namespace LightLossFactorForm {
             return new[]{ factors[environment][category], factors[3][category]};
         }
 
-        protected double LDD( double[] factors, double cleanmonths  ) {
-            return Math.Exp( -factors[0] * Math.Pow( cleanmonths, factors[1] ) );
+        protected double LDD( double[] factors, double cleanyears  ) {
+            return Math.Exp( -factors[0] * Math.Pow( cleanyears, factors[1] ) );
         }
 
         private void listCategory_SelectedIndexChanged_1( object sender, EventArgs e ) {
