@@ -57,7 +57,7 @@ namespace LightLossFactorForm
       foreach (int i in intervals)
       {
         ListViewItem lvi = (i == 1) ? new ListViewItem("Every Month") : new ListViewItem(String.Format("{0} Months", i));
-        // The tag holds the interval in months and is read back as the time value.
+        // The tag holds the interval in months and is read back to give the time value in years.
         lvi.Tag = i;
         listCleaning.Items.Add(lvi);
       }      
@@ -210,7 +210,7 @@ namespace LightLossFactorForm
 
     /// <summary>
     /// Raises FactorSelected only once all three slots are set. Example: category I, Medium, 12
-    /// months gives a = 0.111, b = 0.69, t = 13, so exp(-0.111 * 13^0.69) ≈ 0.521, reported as 52.
+    /// months gives a = 0.111, b = 0.69, t = 1, so exp(-0.111 * 1^0.69) ≈ 0.895, reported as 89.
     /// </summary>
     private void CalcLDD()
     {
@@ -221,7 +221,7 @@ namespace LightLossFactorForm
       }
 
       if (allSelected) 
-        FactorSelected(((int)Math.Round(LDD(GetFactors(selected[0], selected[1]), selected[2]+1) * 100, 0)));
+        FactorSelected(((int)Math.Round(LDD(GetFactors(selected[0], selected[1]), selected[2] / 12.0) * 100, 0)));
     }
 
     /// <summary>
