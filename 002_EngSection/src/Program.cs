@@ -372,9 +372,9 @@ namespace Eng_Section
                         {
                             matrixData[matrixId] = binaryInput.ReadSingle();
                         }
-                        // An all-zero matrix means no transform and is read as identity. Entries
-                        // that cancel to a zero sum are also read as identity.
-                        if (matrixData.Sum() == 0)
+                        // An all-zero matrix means no transform and is read as identity. Any
+                        // non-zero entry keeps the stored matrix.
+                        if (matrixData.All(m => m == 0))
                         {
                             solid.transformToOrigin = Matrix3D.Identity;
                         }
