@@ -105,6 +105,7 @@ namespace Eng_Section
       int j, k;
 
       var norm = XYZ.FindNormalFromVertices(vertexArray);
+      if (double.IsNaN(norm.X) || double.IsNaN(norm.Y) || double.IsNaN(norm.Z)) return 0;
       ax = norm.X > 0 ? norm.X : -norm.X;
       ay = norm.Y > 0 ? norm.Y : -norm.Y;
       az = norm.Z > 0 ? norm.Z : -norm.Z;
@@ -235,9 +236,9 @@ namespace Eng_Section
     }
     public int GetHashCode(XYZ obj)
     {
-      // Absolute values make n and -n hash the same, matching Equals; this only groups normals
-      // that round equally, while Equals allows 0.05 tolerance.
-      return Math.Abs(Math.Round(obj.X, 3)).GetHashCode() + Math.Abs(Math.Round(obj.Y, 3)).GetHashCode() + Math.Abs(Math.Round(obj.Z, 3)).GetHashCode();
+      // Equals allows 0.05 tolerance and treats n and -n as equal, so all normals share one hash
+      // and grouping is decided by Equals alone.
+      return 0;
     }
   }
 }
