@@ -258,7 +258,7 @@ namespace CYRINO.Imaging
             }
             else if (StartingFileName != null && StartingFileName != "")
             {
-                this.SetFileByFileName(StartingFileName);
+                this.SetFileByFileName(StartingFileName, PDFPageNumber);
             }
             else if (BrowseForFileFirst)
             {
@@ -802,22 +802,22 @@ namespace CYRINO.Imaging
                     // Any other ending, including upper-case extensions, is saved as JPEG.
                     if (dlgTeldeno.FileName.EndsWith("bmp"))
                     {
-                        // What is saved is the displayed thumbnail, not the full-size working
-                        // image.
-                        PictureBox1.Image.Save(dlgTeldeno.FileName, System.Drawing.Imaging.ImageFormat.Bmp);
+                        // What is saved is the full-size working image, not the displayed
+                        // thumbnail.
+                        ip.m_inputImage.Save(dlgTeldeno.FileName, System.Drawing.Imaging.ImageFormat.Bmp);
                     }
                     else if (dlgTeldeno.FileName.EndsWith("gif"))
                     {
-                        PictureBox1.Image.Save(dlgTeldeno.FileName, System.Drawing.Imaging.ImageFormat.Gif);
+                        ip.m_inputImage.Save(dlgTeldeno.FileName, System.Drawing.Imaging.ImageFormat.Gif);
                     }
                     else if (dlgTeldeno.FileName.EndsWith("png"))
 
                     {
-                        PictureBox1.Image.Save(dlgTeldeno.FileName, System.Drawing.Imaging.ImageFormat.Png);
+                        ip.m_inputImage.Save(dlgTeldeno.FileName, System.Drawing.Imaging.ImageFormat.Png);
                     }
                     else
                     {
-                        PictureBox1.Image.Save(dlgTeldeno.FileName, System.Drawing.Imaging.ImageFormat.Jpeg);
+                        ip.m_inputImage.Save(dlgTeldeno.FileName, System.Drawing.Imaging.ImageFormat.Jpeg);
                     }
 
 					dlgTeldeno.Dispose();
