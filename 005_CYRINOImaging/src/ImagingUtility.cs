@@ -117,11 +117,10 @@ namespace CYRINO.Imaging
                 if (_inputImagePath.EndsWith(".wmf") || _inputImagePath.EndsWith(".emf"))
                 {
                     #region Load as MetaFileType
-                    // Metafiles are kept only in m_inputMetaFile, so m_inputImage stays null.
-                    // Members that dereference m_inputImage, such as Rotate, Resize, IsMetafile
-                    // and CreateThumbNail, throw NullReferenceException on an instance loaded this
-                    // way.
+                    // The metafile is also stored in m_inputImage, as the Metafile constructor
+                    // does, so members based on m_inputImage work on an instance loaded this way.
                     m_inputMetaFile = new Metafile(Filename);
+                    m_inputImage = m_inputMetaFile;
                     _ImageFormat = ImageTypes.Metafile;
                     #endregion
                 }
@@ -314,9 +313,7 @@ namespace CYRINO.Imaging
         /// <remarks></remarks>
         public bool IsMetafile
         {
-            // This tests the RawFormat of m_inputImage, not _ImageFormat. It throws
-            // NullReferenceException when the image was loaded from a .wmf or .emf path, because
-            // that path leaves m_inputImage null.
+            // This tests the RawFormat of m_inputImage, not _ImageFormat.
             get { return (Equals(m_inputImage.RawFormat, ImageFormat.Wmf) || Equals(m_inputImage.RawFormat, ImageFormat.Emf)); }
         }
         #endregion
@@ -633,13 +630,14 @@ namespace CYRINO.Imaging
             Image o = null;
             try
             {
-                // The file is opened with ReadWrite access, so read-only files fail here even
-                // though they are only read.
-                System.IO.FileStream fs = new System.IO.FileStream(FileName, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite);
-                this.m_inputImage = new Bitmap(fs);
-                // The stream is closed right after the Bitmap is built from it. GDI+ can read a
-                // stream-backed image lazily, so later pixel access may fail. GetImageFromFile
-                // avoids this by returning a clone.
+                // The file is opened for reading only.
+                System.IO.FileStream fs = new System.IO.FileStream(FileName, System.IO.FileMode.Open, System.IO.FileAccess.Read);
+                using (Bitmap src = new Bitmap(fs))
+                {
+                    this.m_inputImage = new Bitmap(src);
+                }
+                // The stream is closed after the pixels are copied into a Bitmap that does not
+                // depend on it.
                 fs.Close();
                 // This computes the same aspect-preserving width as the static height-only
                 // overload, from the freshly loaded m_inputImage.
@@ -795,7 +793,8 @@ namespace CYRINO.Imaging
                     // Path.GetDirectoryName returns null for a root path. Convert.ToString turns
                     // that null into an empty string, so the name then resolves against the
                     // current directory.
-                    OutputFile = this.AddBackSlash(Convert.ToString(System.IO.Path.GetDirectoryName(FileName)))
+                    string dir = Convert.ToString(System.IO.Path.GetDirectoryName(FileName));
+                    OutputFile = (string.IsNullOrEmpty(dir) ? "" : this.AddBackSlash(dir))
                         + Path.GetFileNameWithoutExtension(FileName) + ".png";
                 }
                 #endregion
