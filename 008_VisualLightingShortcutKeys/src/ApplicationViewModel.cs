@@ -206,7 +206,7 @@ namespace VisualLightingShortcutKeys
                     SortOrder = nextSortOrder
                 };
 
-                _keyBindingViewModels.Add(newItem);
+                // Adds the new row through the view, which also stores it in _keyBindingViewModels.
                 // Commits the new row to the view so it shows up grouped and sorted, then makes it
                 // current.
                 GroupedKeyBindingViewModels.AddNewItem(newItem);
@@ -276,10 +276,10 @@ namespace VisualLightingShortcutKeys
                 .ToList();
 
             // Takes rows of commands that have more than one row. Rows are de-duplicated by
-            // DisplayValue across all commands, keeping the first, and unbound rows are dropped.
+            // DisplayValue within each command, keeping the first, and unbound rows are dropped.
             var extraBindings = _keyBindingViewModels
                 .Where(viewModel => _keyBindingViewModels.Count(kb => kb.ID == viewModel.ID) > 1)
-                .GroupBy(kb => kb.DisplayValue)
+                .GroupBy(kb => new { kb.ID, kb.DisplayValue })
                 .Select(group => group.First())
                 .GroupBy(kb => kb.ID)
                 .SelectMany(kb => kb)
