@@ -29,8 +29,9 @@ namespace VisualLightingShortcutKeys.Core {
             }
 
             // With no contract the default registration is resolved, otherwise the named one.
-            // Autofac throws if neither exists.
-            return string.IsNullOrEmpty(contract) ? Container.Resolve(serviceType) : Container.ResolveNamed(contract, serviceType);
+            // Null is returned if neither exists.
+            object instance;
+            return string.IsNullOrEmpty(contract) ? Container.ResolveOptional(serviceType) : (Container.TryResolveNamed(contract, serviceType, out instance) ? instance : null);
         }
 
 
