@@ -186,7 +186,6 @@ namespace VisualLightingShortcutKeys
             // ever comes from DisplayValue.
             PreviewKeyDownCommand = ReactiveCommand.Create<KeyEventArgs, Unit>(evt =>
             {
-                BindingIsCleared = false;
                 evt.Handled = true;
 
                 var key = evt.Key;
@@ -215,7 +214,7 @@ namespace VisualLightingShortcutKeys
                 // The candidate is composed from the pressed key rather than the current
                 // properties, and is applied only when the collision handler returns true; a
                 // declined candidate leaves the existing binding unchanged.
-                _collisionInteraction.Handle(new KeyValuePair<string, string>(ID, ComposeDisplayValue(key, modifiers, BindingIsCleared)))
+                _collisionInteraction.Handle(new KeyValuePair<string, string>(ID, ComposeDisplayValue(key, modifiers, false)))
                 .Subscribe(shouldContinue =>
                 {
                     if (shouldContinue)
