@@ -39,7 +39,18 @@ namespace VisualLightingShortcutKeys
             {
                 if ((modifiers & key) == key)
                 {
-                    keyState[(int)key] = HighBit;
+                    int code = (int)key;
+                    if ((uint)code > 255)
+                    {
+                        code = key == Keys.Shift ? (int)Keys.ShiftKey
+                            : key == Keys.Control ? (int)Keys.ControlKey
+                            : key == Keys.Alt ? (int)Keys.Menu
+                            : -1;
+                    }
+                    if (code >= 0)
+                    {
+                        keyState[code] = HighBit;
+                    }
                 }
             }
 
