@@ -141,10 +141,10 @@ namespace VisualLightingShortcutKeys
             window.Width = finalWindowWidth;
             window.Height = finalWindowHeight;
 
-            // Centring uses the unclamped width and height, not the final values. Example:
+            // Centring uses the final clamped width and height. Example:
             // available 1280, window 800, left edge 0 gives Left 240.
-            window.Left = (availableScreenWidth - dpiAwareWindowWidth) / 2 + screenLeft;
-            window.Top = (availableScreenHeight - dpiAwareWindowHeight) / 2 + screenTop;
+            window.Left = (availableScreenWidth - finalWindowWidth) / 2 + screenLeft;
+            window.Top = (availableScreenHeight - finalWindowHeight) / 2 + screenTop;
 
         }
         // helper function for rounding value to inclusive range
