@@ -66,10 +66,10 @@ namespace ClipperLibrary
             // An all-zero input makes maxAll zero, and the scale becomes infinity.
             double scale = 4.6e18 / maxAll;
 
-            int intScale = (int)scale;
+            double intScale = Math.Floor(scale);
             // Digit count of the truncated scale; for example a maxAll of 1000 gives 4.6e15, which
             // is 16 digits, so the final scale is 1e15.
-            int len = intScale.ToString().Length;
+            int len = intScale >= 1 ? (int)Math.Floor(Math.Log10(intScale)) + 1 : 0;
 
             double finalScale = 1;
             // A scale below 1 means coordinates above 4.6e18, so they are shrunk by a decimal
@@ -233,6 +233,7 @@ namespace ClipperLibrary
         public static bool VerifyPlanarity(List<Path> pathList)
         {
             var listOfNormals = new List<Vector3>();
+            var listOfPoints = new List<Vector3>();
 
             // need to use this because if polyline is made of multiple segments only the startpt is used so a polyline is either 3(CCW) or more(CW) options
             foreach (Path path in pathList)
@@ -241,6 +242,7 @@ namespace ClipperLibrary
                 {
                     var normal = FindNormal(path.polyline);
                     listOfNormals.Add(normal);
+                    listOfPoints.Add(path.polyline.First());
                 }
             }
 
@@ -253,6 +255,16 @@ namespace ClipperLibrary
                     if (!V3EqualTol(listOfNormals[i], listOfNormals[j], 0.001) && !V3EqualTol(listOfNormals[i], -listOfNormals[j], 0.001))
                     {
                         return (false);
+                    }
+
+                    if (!V3EqualTol(listOfPoints[i], listOfPoints[j]))
+                    {
+                        var offset = listOfPoints[j] - listOfPoints[i];
+                        offset.Normalize();
+                        if (Math.Abs(Vector3.Dot(listOfNormals[i], offset)) > 0.001)
+                        {
+                            return (false);
+                        }
                     }
                 }
             }
