@@ -26,10 +26,10 @@ namespace DisplayMath.TorteDex
                 projectedPoint = point;
                 return false;
             }
-            // t is scaled for the raw direction, yet it is applied to the normalized direction
+            // t is scaled for the raw direction, and it is applied to the raw direction
             // below.
             double t = (Vector3.Dot(planeNormal, planeOrigin) - Vector3.Dot(planeNormal, point)) / denominator;
-            projectedPoint = point + Vector3.Normalize(projectionDirection) * t;
+            projectedPoint = point + projectionDirection * t;
             return true;
         }
 
