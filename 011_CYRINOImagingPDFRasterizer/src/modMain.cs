@@ -148,8 +148,12 @@ namespace CYRINO.Imaging.PDFRasterizer
                     OutBit.Dispose();
                     OutBit = null;
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    ErrorHandle("GetBMPFromImageDialog", "Error writing BMP file. " + ex.Message, true);
+                    try { Dialog.MyImage.Dispose(); } catch (Exception) { }
+                    Dialog.Dispose();
+                    return "";
                 }
 
                 // in case a PDF was opened, copy the PDF here
@@ -230,7 +234,7 @@ namespace CYRINO.Imaging.PDFRasterizer
                 string DirPath = Path.GetDirectoryName(OutPutBMP);
 
                 // Creates the output folder, including any missing parents.
-                if (!Directory.Exists(DirPath)) Directory.CreateDirectory(DirPath);
+                if (!string.IsNullOrEmpty(DirPath) && !Directory.Exists(DirPath)) Directory.CreateDirectory(DirPath);
 
                 try
                 {
