@@ -659,9 +659,9 @@ namespace Eng_KDop
             double minDeg = 0;
             Quaternion rotation = new Quaternion(axis, 0);
             List<XYZ[]> modifiedTriList = new List<XYZ[]>();
-            // The search covers whole degrees from -44 to 44. Turning a box 90 degrees brings it
+            // The search covers whole degrees from -44 to 45. Turning a box 90 degrees brings it
             // back to an equal box, so this range covers every distinct angle.
-            for (double deg = -44; deg <= 44; deg = deg + 1)
+            for (double deg = -44; deg <= 45; deg = deg + 1)
             {
                 tempTransform = new Matrix3D();
                 tempTransform.Rotate(new Quaternion(axis, deg));
