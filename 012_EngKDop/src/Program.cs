@@ -175,7 +175,7 @@ namespace Eng_KDop
                     newSolid.id = solid.id;
                     // Only bit 0x0100 is copied from the cached solid, so the reused copy carries
                     // the same clipped marker as the solid it was taken from.
-                    newSolid.statusFlag = (StatusField)((short)solid.statusFlag + ((short)dicSolid.statusFlag & 0x0100));
+                    newSolid.statusFlag = (StatusField)((short)solid.statusFlag | ((short)dicSolid.statusFlag & 0x0100));
 
 
                     newSolid.transformToOrigin = solid.transformToOrigin;
@@ -471,7 +471,7 @@ namespace Eng_KDop
                         else
                         {
                             short addStatus_SECTION_CLIPPED = 0x0100;
-                            newSolid.statusFlag = (StatusField)(addStatus_SECTION_CLIPPED + (short)solid.statusFlag);
+                            newSolid.statusFlag = (StatusField)(addStatus_SECTION_CLIPPED | (short)solid.statusFlag);
                         }
                         
                         // TryAdd keeps the first result for a key. Later solids with the same key
@@ -593,7 +593,7 @@ namespace Eng_KDop
                         }
                         // An all-zero matrix in the file means the solid has no transform, and it
                         // is treated as Identity.
-                        if (values.Sum() == 0)
+                        if (values.All(v => v == 0))
                         {
                             s.transformToOrigin = Matrix3D.Identity;
                         } else
