@@ -226,7 +226,7 @@ namespace Eng_KDop
                         {
                             int nextIndex = (currentIndex + 1) % outVertexArraySet.Count();
 
-                            if (!outVertexArraySet[nextIndex].inside)
+                            if (outVertexArraySet[nextIndex].isIntersectingEdge)
                             {
                                 currentIndex = outVertexArraySet[currentIndex].linkIndex;
 
