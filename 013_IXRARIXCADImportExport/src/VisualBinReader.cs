@@ -118,6 +118,7 @@ namespace IXRARIX.CADImportExport
                         {
                             var childLayer = entMgr.Layers.AddLayer(cl.Name, cl.Color, cl.ColorMode, cl.Mode, appLayer);
                             convertedLayerIDs[cl.ID] = childLayer.ID;
+                            addChildLayers(cl, childLayer, convertedLayerIDs);
                         }
                     }
                 }
@@ -133,6 +134,19 @@ namespace IXRARIX.CADImportExport
             }
 
             return importEnts;
+        }
+
+        private void addChildLayers(Layer parent, Layer appParent, Dictionary<int, int> convertedLayerIDs)
+        {
+            if (!parent.HasChildren)
+                return;
+
+            foreach (var cl in parent.GetChildren)
+            {
+                var childLayer = entMgr.Layers.AddLayer(cl.Name, cl.Color, cl.ColorMode, cl.Mode, appParent);
+                convertedLayerIDs[cl.ID] = childLayer.ID;
+                addChildLayers(cl, childLayer, convertedLayerIDs);
+            }
         }
 
         private Layer readLayer(BinaryReader br)
