@@ -238,12 +238,14 @@ namespace IXRARIX.CloudServices
         /// </summary>
         public void PushLogEntries()
         {
-            foreach (logBody log in logCache.ToList())
+            List<logBody> pending;
+            lock (logCache) pending = logCache.ToList();
+            foreach (logBody log in pending)
             {
                 try
                 {
                     int result = webService.SendApplicationLog(log, "");
-                    logCache.Remove(log);
+                    lock (logCache) logCache.Remove(log);
                 }
                 catch (Exception ex)
                 {
@@ -258,13 +260,15 @@ namespace IXRARIX.CloudServices
         /// </summary>
         private async void PushLogEntriesAsyc(bool appEnding)
         {
-            foreach (logBody log in logCache.ToList())
+            List<logBody> pending;
+            lock (logCache) pending = logCache.ToList();
+            foreach (logBody log in pending)
             {
                 try
                 {
                     SendApplicationLogResponse resp = await webService.SendApplicationLogAsync(log, "").ConfigureAwait(true);
                     int ret = resp.Body.SendApplicationLogResult;
-                    logCache.Remove(log);
+                    lock (logCache) logCache.Remove(log);
                 }
                 catch (Exception ex)
                 {
@@ -286,7 +290,7 @@ namespace IXRARIX.CloudServices
             log.Feature = featureName;
             log.Parameters = extraParameters;
             log.LogDate = DateTime.Now;
-            logCache.Add(log);
+            lock (logCache) logCache.Add(log);
         }
 
         #region Private Methods
