@@ -40,15 +40,15 @@ namespace IXRARIX.CloudServices
             }
             try
             {
-                ManagementObjectSearcher Search = new ManagementObjectSearcher("SELECT MaxCapacity FROM Win32_PhysicalMemoryArray");
+                ManagementObjectSearcher Search = new ManagementObjectSearcher("SELECT TotalPhysicalMemory FROM Win32_ComputerSystem");
                 foreach (ManagementObject WniPART in Search.Get())
                 {
-                    // MaxCapacity is read as kilobytes. For example, 16777216 KB gives 16384 MB
+                    // TotalPhysicalMemory is read as bytes and converted to kilobytes. For example, 16777216 KB gives 16384 MB
                     // and 16 GB, with integer division dropping remainders. One line is written
-                    // per memory array returned.
-                    UInt32 sizeInKilobytes = Convert.ToUInt32(WniPART.Properties["MaxCapacity"].Value);
-                    UInt32 sizeInMB = sizeInKilobytes / 1024;
-                    UInt32 sizeInGB = sizeInMB/1024;
+                    // per computer system returned.
+                    UInt64 sizeInKilobytes = Convert.ToUInt64(WniPART.Properties["TotalPhysicalMemory"].Value) / 1024;
+                    UInt64 sizeInMB = sizeInKilobytes / 1024;
+                    UInt64 sizeInGB = sizeInMB/1024;
                     Console.WriteLine(
                         "Size in KB: {0}, Size in MB: {1}, Size in GB: {2}",
                         sizeInKilobytes, sizeInMB, sizeInGB);
