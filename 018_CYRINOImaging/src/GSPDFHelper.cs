@@ -88,8 +88,10 @@ namespace CYRINO.Imaging
             };
             process.Exited += callback;
             process.Start();
-            // Standard output and error are redirected but never read, so a tool that writes
-            // enough to fill a pipe could block until this timeout kills it.
+            process.BeginOutputReadLine();
+            process.BeginErrorReadLine();
+            // Standard output and error are redirected and drained asynchronously, so a tool that
+            // writes a lot cannot block on a full pipe until this timeout kills it.
             if (!process.WaitForExit(90000))
             {
                 process.Kill();
@@ -166,6 +168,8 @@ namespace CYRINO.Imaging
             };
             process.Exited += callback;
             process.Start();
+            process.BeginOutputReadLine();
+            process.BeginErrorReadLine();
             if (!process.WaitForExit(60000))
             {
                 process.Kill();
