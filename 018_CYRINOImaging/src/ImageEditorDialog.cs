@@ -220,7 +220,8 @@ namespace CYRINO.Imaging
             // A browse reloads from the chosen file. Cached pages and scratch files from the
             // previous file are dropped first.
             IronPdfHelper.SetLicense();
-            OpenFromDialog_Internal(this, LastPath, "");
+            if (!OpenFromDialog_Internal(this, LastPath, ""))
+                return;
             CleanupScratchFiles();
             scratchFilename?.Clear();
             scratchImages?.Clear();
@@ -1252,6 +1253,7 @@ namespace CYRINO.Imaging
             if (cropWidth > 5 && cropHeight > 5)
             {
                 CropImage();
+                cropWidth = 0;
                 isCropping = false;
                 btnCrop.Checked = isCropping;
                 btnReset.Enabled = true;
@@ -1313,6 +1315,7 @@ namespace CYRINO.Imaging
                         // anchor. This keeps the rectangle's size non-negative in every direction.
                         if (e.Y > oCropY)
                         {
+                            cropY = oCropY;
                             cropHeight = Convert.ToInt32(e.Y - cropY);
                         }
                         else
@@ -1323,6 +1326,7 @@ namespace CYRINO.Imaging
 
                         if (e.X > oCropX)
                         {
+                            cropX = oCropX;
                             cropWidth = Convert.ToInt32(e.X - cropX);
                         }
                         else
@@ -1611,10 +1615,13 @@ namespace CYRINO.Imaging
                         {
                             MyException = new Exception("Cannot save PDF temp image." + ex.Message);
                             DialogResult = DialogResult.Abort;
+                            throw MyException;
                         }
                     }
-                    else
+                    else if (!string.IsNullOrEmpty(MyFileName))
                         MyImage = new Bitmap(MyFileName);
+                    else
+                        MyImage = ip.m_inputImage;
                 }
                 else
                     MyImage = ip.m_inputImage;
