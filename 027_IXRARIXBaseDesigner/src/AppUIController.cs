@@ -447,7 +447,8 @@ namespace IXRARIX.BaseDesigner
 
         /// <summary>
         /// Shows the note at the head of the queue, or hides the box when the queue is empty. It
-        /// never removes anything itself; only the two click handlers dequeue.
+        /// never removes anything itself; only the two click handlers and the auto-close handler
+        /// dequeue.
         /// </summary>
         void ShowNextNote()
         {
@@ -466,6 +467,7 @@ namespace IXRARIX.BaseDesigner
                 warningBox.Dock = System.Windows.Forms.DockStyle.Top;
                 warningBox.CloseClick += new System.EventHandler(WarningBox_CloseClick);
                 warningBox.OptionsClick += new System.EventHandler(WarningBox_OptionsClick);
+                warningBox.VisibleChanged += new System.EventHandler(WarningBox_VisibleChanged);
                 // A docked control's layout follows its z-order, so bringing it to the front keeps
                 // it over the designer's own content.
                 warningBox.BringToFront();
@@ -550,6 +552,19 @@ namespace IXRARIX.BaseDesigner
                 this.notesList.RemoveAt(0);
             }
             ShowNextNote();
+        }
+
+        /// <summary>
+        /// The box hides itself when an info or warning note times out; that note is dequeued and
+        /// the next one shown. Hiding because the designer is hidden is ignored.
+        /// </summary>
+        private void WarningBox_VisibleChanged(object sender, System.EventArgs e)
+        {
+            if (!this.warningBox.Visible && this.warningBox.Parent != null && this.warningBox.Parent.Visible && this.notesList.Count > 0)
+            {
+                this.notesList.RemoveAt(0);
+                ShowNextNote();
+            }
         }
     }
 }
