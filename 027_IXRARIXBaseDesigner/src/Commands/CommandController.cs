@@ -110,7 +110,7 @@ namespace IXRARIX.BaseDesigner.Commands
                     }
                     catch (Exception e)
                     {
-                        success = (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetCMDConstructors2());
+                        success = (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetCMDConstructors1());
                     }
 
                     return success;
