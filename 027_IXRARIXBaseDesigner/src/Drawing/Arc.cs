@@ -42,8 +42,8 @@ namespace IXRARIX.BaseDesigner.Drawing
         public Vector3[] GetVerticies()
         {
             // One vertex per whole degree: 0 to 90 gives 90 points, the last at 89. An end angle
-            // below the start gives a negative length and the array allocation throws.
-            var verticies = new Vector3[(int)(EndAngle - StartAngle)];
+            // below the start wraps past 0 degrees, as in ToLine.
+            var verticies = new Vector3[(int)(EndAngle >= StartAngle ? EndAngle - StartAngle : 360 - StartAngle + EndAngle)];
             for(int i = 0; i < verticies.Length; i++)
             {
                 var degree = (StartAngle + i) * degreeToRadian;
