@@ -318,6 +318,7 @@ namespace IXRARIX.BaseDesigner.Drawing
                     //Test for clipped framed blocks first
                     if (bi.ClippingPath != null)
                     {
+                        hasPoints = true;
                         var bounds = bi.ClippingPath.GetBounds();
                         if (bounds.Basepoint.X - bounds.Width / 2 < min.X) min.X = bounds.Basepoint.X - bounds.Width / 2;
                         if (bounds.Basepoint.Y - bounds.Length / 2 < min.Y) min.Y = bounds.Basepoint.Y - bounds.Length / 2;
