@@ -183,7 +183,7 @@ namespace IXRARIX.BaseDesigner.Drawing
 					if (j + 1 == i || j == i + 1)
 						continue;
 					/* Don't check first and last segment if they connect. */
-					if ((j + 1) % (Vertices.Length - 1) == i || (i + 1) % (Vertices.Length - 1) == j)
+					if (((j + 1) % (Vertices.Length - 1) == i || (i + 1) % (Vertices.Length - 1) == j) && Vertices[0] == Vertices[Vertices.Length - 1])
 						continue;
 					/* Finally, do the check. */
 					if (VisualMath.doSegmentsIntersect(Vertices[i], Vertices[i + 1], Vertices[j], Vertices[j + 1]))
@@ -201,8 +201,8 @@ namespace IXRARIX.BaseDesigner.Drawing
 		{
 			if (Vertices.Length > 1)
 			{
-				// Stops at Length - 2, so a repeat between the last two vertices is never removed.
-				for (var i = 0; i < Vertices.Length - 2; i++)
+				// Stops at Length - 1, so a repeat between the last two vertices is removed too.
+				for (var i = 0; i < Vertices.Length - 1; i++)
 				{
 					if (Vertices[i] == Vertices[i + 1])
 					{
