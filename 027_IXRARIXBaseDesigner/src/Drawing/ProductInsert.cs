@@ -319,13 +319,13 @@ namespace IXRARIX.BaseDesigner.Drawing
                     // where J and I are the original dims of the recatangle
                     // make H the new length
 
-                    var w = Math.Abs((Math.Cos(insert.Orientation * Drawing.Entity.degreeToRadian)) * b.Width);
-                    var l = Math.Abs((Math.Sin(insert.Orientation * Drawing.Entity.degreeToRadian)) * b.Length);
+                    var w = Math.Abs((Math.Cos(insert.Orientation * Drawing.Entity.degreeToRadian)) * b.Length);
+                    var l = Math.Abs((Math.Sin(insert.Orientation * Drawing.Entity.degreeToRadian)) * b.Width);
 
-                    // The half extent is the hypotenuse of the two projected sides, not their sum.
-                    // A 4 by 2 box at 90 degrees gives w ≈ 0 and l = 2, so the result is about 1.
-                    l = Math.Abs((w * w) + (l * l));
-                    l = Math.Sqrt(l)/2.0;
+                    // The half extent is half the sum of the two projected sides.
+                    // A 4 by 2 box at 90 degrees gives w ≈ 0 and l = 4, so the result is about 2.
+                    l = Math.Abs(w + l);
+                    l = l / 2.0;
 
                     switch (position)
                     {
