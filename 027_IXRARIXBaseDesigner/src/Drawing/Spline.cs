@@ -40,6 +40,7 @@ namespace IXRARIX.BaseDesigner.Drawing
         public Spline(int id, Vector3[] CombinedKnotandControlPoints)
         {
             ID = id;
+            Tension = 0.5f;
             CombinedKnotsCps = CombinedKnotandControlPoints;
             List<Vector3> knots = new List<Vector3>();
             List<Vector3> ControlPoints = new List<Vector3>();
@@ -310,6 +311,7 @@ namespace IXRARIX.BaseDesigner.Drawing
                     // with control points; for two knots, CreateControlPoints2D always leaves two.
                     CreateControlPoints2D();
                     CreateCombinedKnotsCps();
+                    return;
                 }
                 // Scale is applied to the freshly built combined array each time, so the stored
                 // knots and control points stay unscaled.
@@ -347,10 +349,15 @@ namespace IXRARIX.BaseDesigner.Drawing
             {
                 for (int i = 0; i < CombinedKnotsCps.Length; i++)
                 {
-                    var v1 = Basepoint - CombinedKnotsCps[i];
+                    var v1 = CombinedKnotsCps[i] - Basepoint;
                     CombinedKnotsCps[i] = v1 * ShapeScale + Basepoint;
                 }
             }
+        }
+
+        private Vector3 ScaledPoint(Vector3 point)
+        {
+            return ShapeScale != 1 ? (point - Basepoint) * ShapeScale + Basepoint : point;
         }
 
         /// <summary>
@@ -360,7 +367,7 @@ namespace IXRARIX.BaseDesigner.Drawing
         /// </summary>
         private int FindIndexOfMirrorCP(int cp)
         {
-            Vector3 cpPos = ControlPoints[cp];
+            Vector3 cpPos = ScaledPoint(ControlPoints[cp]);
             int index = -1;
             for (int i = 0; i < CombinedKnotsCps.Length; i++)
             {
@@ -372,7 +379,7 @@ namespace IXRARIX.BaseDesigner.Drawing
             }
             if (index > 0)
             {
-                if (Knots.Contains(CombinedKnotsCps[index - 1]))
+                if (Knots.Select(ScaledPoint).Contains(CombinedKnotsCps[index - 1]))
                 {
 
                     if (cp == 0)
@@ -508,7 +515,7 @@ namespace IXRARIX.BaseDesigner.Drawing
                 ControlPoints[(knotIndex - 1) * 2] += displacement;
             }
 
-            if ((knotIndex - 1) * 2 + 1 < ControlPoints.Length)
+            if (knotIndex > 0 && (knotIndex - 1) * 2 + 1 < ControlPoints.Length)
             {
                 ControlPoints[(knotIndex - 1) * 2 + 1] += displacement;
             }
