@@ -109,9 +109,9 @@ namespace IXRARIX.BaseDesigner.Drawing
 
                         blkClip.Union(blockClipPath);
 
-                        // The clip path is built in unscaled inches (scale 1) and then moved by
-                        // the base point in those same units, not in pixels.
-                        blkClip.Translate((float) entity.Basepoint.X, -(float)entity.Basepoint.Y);
+                        // The clip path is built in pixels (scale 1) and then moved by the base
+                        // point converted to those same pixels.
+                        blkClip.Translate((float) entity.Basepoint.X * drawingScale, -(float)entity.Basepoint.Y * drawingScale);
 
 
                         blockClip = blkClip;
