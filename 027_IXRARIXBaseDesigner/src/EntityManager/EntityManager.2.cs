@@ -292,10 +292,10 @@ namespace IXRARIX.BaseDesigner.EntityManager
                         foreach (Entity e in createdRooms)
                         {
                             Room copyRoom = e as Room;
-                            // Copies are matched to a source room only by equal label. Sources
-                            // that share a label each add a label to the same copies, and adding a
-                            // copy to the lookup twice throws.
-                            if (copyRoom.Label == original.Label)
+                            // Copies are matched to a source room only by equal label. A copy
+                            // that already has a label is skipped, so sources that share a label
+                            // add it only once.
+                            if (copyRoom.Label == original.Label && !Lookup.ContainsKey(copyRoom))
                             {
                                 Vector3 bp = copyRoom.Vertices[0] + bdiff;
                                 Text t = EntMgr.CreateText(bp, copyRoom.Label, copyRoom.Color, EntMgr.ProductLabelHeight, Text.HAlign.Center, Text.VAlign.Center);
@@ -374,9 +374,10 @@ namespace IXRARIX.BaseDesigner.EntityManager
             {
                 baseBlkDefScale = value;
 
-                // Base symbols depend on the scale, so they are dropped and every scheduled
-                // product's symbol is created again.
+                // Base symbols and cached patterns depend on the scale, so they are dropped and
+                // every scheduled product's symbol is created again.
                 BaseSymbols.Clear();
+                ResetPatterns();
                 CreateAllLayoutProductBlocks();
             }
         }
