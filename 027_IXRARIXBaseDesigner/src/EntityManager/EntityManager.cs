@@ -1983,7 +1983,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
                     {
                         itm.Attributes.Remove("Tag");
                     }
-                    if (itm.Attributes.ContainsKey("Catalog"))
+                    if (prod != null && itm.Attributes.ContainsKey("Catalog"))
                     {
                         itm.Attributes["Catalog"].Value = prod.Catalog;
                     }
@@ -2015,13 +2015,13 @@ namespace IXRARIX.BaseDesigner.EntityManager
                     // One new product block is built for each product per call. The other inserts
                     // in the group pick it up through GetProductBlock, which works because
                     // CreateProductBlock registers it with the pattern manager.
-                    if (!addedBlkRefs.ContainsKey(prod.ID))
+                    if (prod != null && !addedBlkRefs.ContainsKey(prod.ID))
                     {
                         itm.BlockReference = CreateProductBlock(this.ProjectProducts.GetProduct( grp.Key));
                         addedBlkRefs[itm.ProductID] = itm.BlockReference;
                         changed.ModifiedEnt(itm.BlockReference);
                     }
-                    else { itm.BlockReference = GetProductBlock(itm.ProductID); }
+                    else if (prod != null) { itm.BlockReference = GetProductBlock(itm.ProductID); }
                     if (prod != null && ShowProductLabels)
                     {
                         AddLabelAttribute(itm,  prod);
@@ -2062,7 +2062,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
                     {
                         itm.Attributes.Remove("Tag");
                     }
-                    if (itm.Attributes.ContainsKey("Catalog"))
+                    if (prod != null && itm.Attributes.ContainsKey("Catalog"))
                     {
                         itm.Attributes["Catalog"].Value = prod.Catalog;
                     }
@@ -2117,6 +2117,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
         public BlockDefinition CreateProductBlock(Product prd)
         {
             var variation = ProjectProducts.GetProductSymbol(prd.ID, this.SymbolType);
+            Entity[] placeholder = null;
             // A product with no symbol for the current variation gets a 2x2 rectangle placeholder,
             // drawn with a thickness-2 line.
             if (variation == null || variation.Symbol.Length == 0)
@@ -2125,9 +2126,12 @@ namespace IXRARIX.BaseDesigner.EntityManager
                 Rectangle r = new Rectangle(1, new Vector3(), 2, 2);
                 r.Style = new LineStyle(2, LineStyle.openGLStyles.SOLID);
                 symbols.Add(r);
-                variation.Symbol = symbols.ToArray();
+                placeholder = symbols.ToArray();
+                if (variation != null) { variation.Symbol = placeholder; }
             }
-            BlockDefinition bef = new BlockDefinition(IdentityManager.GetNewID(), variation.Symbol, variation.Attributes);
+            BlockDefinition bef = variation != null
+                ? new BlockDefinition(IdentityManager.GetNewID(), variation.Symbol, variation.Attributes)
+                : new BlockDefinition(IdentityManager.GetNewID(), placeholder);
             if (this.SymbolType == ProductManager.SymbolVariation.Plan && prd.UseWipeoutPlan)
             {
                 AddWipeOut(bef);
@@ -2789,12 +2793,11 @@ namespace IXRARIX.BaseDesigner.EntityManager
             using (MemoryStream ms = new MemoryStream())
             {
                 try {
-                    // If serialization throws, whatever bytes were already written are returned.
-                    // The result can be empty or partial, so a caller cannot tell success from the
-                    // byte array alone.
+                    // If serialization throws, the exception is passed on to the caller, so an
+                    // empty or partial byte array is never returned.
                     model.Serialize(ms, this);
                 }
-                catch(Exception) { }
+                catch(Exception) { throw; }
 
                 byte[] arr = ms.ToArray();
                 return arr;
@@ -2833,6 +2836,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
                 }
                 catch (Exception)
                 {
+                    throw;
                 }
             }
         }
