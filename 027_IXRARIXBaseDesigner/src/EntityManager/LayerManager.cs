@@ -128,8 +128,9 @@ namespace IXRARIX.BaseDesigner.EntityManager
         public void SetLayers(LayerManager layerMgr)
         {
             // This shares the other manager's list rather than copying it, so later changes show
-            // up in both managers. The lookup is not rebuilt here.
+            // up in both managers. The lookup is rebuilt from the new list.
             this.Layers = layerMgr.Layers;
+            RebuildLookUp();
 
             //This ensures that we have a unique ID for each added layer... 
             this.IdentityManager = new IDManager(this.GetHighestID());
@@ -728,7 +729,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
 
             Dictionary<int, Layer> resultCopy = merged.GetLookup();
             // B's lookup is refreshed first so that the loop below covers all of B's layers.
-            B.GetLookup();
+            B.RebuildLookUp();
             foreach (int idB in B.lookUp.Keys)
             {
                 if (!resultCopy.ContainsKey(idB))
