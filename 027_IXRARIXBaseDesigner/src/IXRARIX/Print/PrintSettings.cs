@@ -55,7 +55,7 @@ namespace IXRARIX.Print
         protected UOMs m_UnitOfMesaure = UOMs.English;
         public UOMs UnitOfMesaure
         {
-            get { return UOMs.English; }
+            get { return m_UnitOfMesaure; }
             set
             {
                 m_UnitOfMesaure = value;
