@@ -557,7 +557,7 @@ namespace IXRARIX.Project
                     LastProjectFolder = generalNode.GetStringFromChildNode("lastprojectfolder", Environment.GetFolderPath(Environment.SpecialFolder.Personal));
                     LastProjectFile = generalNode.GetStringFromChildNode("lastprojectfile", "");
                     DefaultPrintTemplate = generalNode.GetStringFromChildNode("defaultprinttemplate", "");
-                    SyncTitleBlocks = generalNode.GetBoolFromChildNode("SyncTitleBlocks");
+                    SyncTitleBlocks = generalNode.GetBoolFromChildNode("synctitleblocks");
                     UseSelectionFilters = generalNode.GetBoolFromChildNode("useselectionfilters");
                     UseObjectSnap = generalNode.GetBoolFromChildNode("useobjectsnap");
                     GridSnapIncrement = generalNode.GetDoubleFromChildNode("gridsnapincrement");
