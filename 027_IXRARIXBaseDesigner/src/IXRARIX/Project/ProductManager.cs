@@ -402,7 +402,7 @@ namespace IXRARIX.Project
                     s.Model2D = CreateWireSymbol(new LineStyle(2, LineStyle.openGLStyles.SOLID),
                         Color.FromArgb(70, 184, 218));
 
-                Information.Product a = schedule.Where(x => (x.Label == "A4")).FirstOrDefault();
+                Information.Product a = schedule.Where(x => (x.Label == "A4" && x.Type == Information.Product.ObjectType.Wire)).FirstOrDefault();
                 if (a != null && a.Type == Information.Product.ObjectType.Wire)
                     a.Model2D = CreateWireSymbol(new LineStyle(2, LineStyle.openGLStyles.DASHED),
                         Color.FromArgb(251, 131, 250));
@@ -418,7 +418,7 @@ namespace IXRARIX.Project
 
         public void RegenerateAllSymbols()
         {
-            foreach (Information.Product p in schedule)
+            foreach (Information.Product p in schedule.ToArray())
             {
                 RegenerateSymbols(p);
             }
@@ -1002,7 +1002,7 @@ namespace IXRARIX.Project
         {
             GetDefaultWireType();
 
-            Information.Product p = schedule.Where(x => (x.Label == "A4")).FirstOrDefault();
+            Information.Product p = schedule.Where(x => (x.Label == "A4" && x.Type == Information.Product.ObjectType.Wire)).FirstOrDefault();
             if (p == null || p.Type != Information.Product.ObjectType.Wire)
             {
                 Information.Product d = AddItem(CreateWire("A4"));
@@ -1095,7 +1095,7 @@ namespace IXRARIX.Project
         /// <summary>
         /// Downloads the document into the project folder, then copies it to the library and
         /// records the choice. Any failure, or a missing download, clears the spec sheet. Paths are
-        /// concatenated, so DataPath must end with a separator.
+        /// joined with Path.Combine.
         /// </summary>
         public bool SetLinkedSpecSheet(Information.Product product, ProductWebDocument file)
         {
@@ -1103,12 +1103,12 @@ namespace IXRARIX.Project
             {
                 if (!string.IsNullOrEmpty(file.URL))
                 {
-                    string targetLocation = project.Properties.ProjectProductsPath + product.DataPath + file.Filename;
+                    string targetLocation = Path.Combine(project.Properties.ProjectProductsPath, Path.Combine(product.DataPath, file.Filename));
 
                     WebConnect.DownloadFileFromUrl(file.URL, targetLocation);
                     if (File.Exists(targetLocation))
                     {
-                        FileIO.CopyFile(targetLocation, (project.Properties.CommonProductsPath + product.DataPath + file.Filename));
+                        FileIO.CopyFile(targetLocation, Path.Combine(project.Properties.CommonProductsPath, Path.Combine(product.DataPath, file.Filename)));
                         product.SpecSheetFile = file.Filename;
                         product.SpecSheetURL = file.URL;
 
@@ -2592,6 +2592,7 @@ namespace IXRARIX.Project
                             }
                         }
 
+                        notInZones.Clear();
                         foreach (ProductInsert p in d.designManager.Entities.Products)
                         {
                             if (!inZones.ContainsKey(p.ID))
