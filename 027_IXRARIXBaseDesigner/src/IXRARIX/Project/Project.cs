@@ -541,7 +541,7 @@ namespace IXRARIX.Project
             {
                 foreach (BaseDesigner.Drawing.ProductInsert p in products)
                 {
-                    if (z.Value.ContainedProducts.ContainsKey(p.ID))
+                    if (z.Value.DrawingID == drawingID && z.Value.ContainedProducts.ContainsKey(p.ID))
                     {
                         z.Value.ContainedProducts.Remove(p.ID);
                     }
@@ -693,9 +693,9 @@ namespace IXRARIX.Project
                 }
                 catch (Exception)
                 {
+                    throw;
                 }
-                // If serialization throws, whatever bytes were written so far are still returned,
-                // which may be empty or partial.
+                // If serialization throws, the error reaches the caller and no bytes are returned.
                 return ms.ToArray(); //Return data
             }
         }
