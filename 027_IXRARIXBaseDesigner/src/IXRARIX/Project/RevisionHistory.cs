@@ -39,9 +39,8 @@ namespace IXRARIX.Project
         {
 
             RevisionItem RevisionItem = new RevisionItem();
-            // The ID is the count before adding, so IDs run 0, 1, 2 only while nothing has been
-            // removed; after a removal the next ID can repeat an existing one.
-            RevisionItem.ID = this.Revisions.Count;
+            // The ID is one more than the highest existing ID, so IDs stay unique after a removal.
+            RevisionItem.ID = this.Revisions.Count > 0 ? this.Revisions.Max(r => r.ID) + 1 : 0;
             RevisionItem.Rev = this.GetRevFromID(RevisionItem.ID);
             RevisionItem.Date = System.DateTime.Now;
             RevisionItem.By = this.project.Properties.CurrentUser;
@@ -61,7 +60,7 @@ namespace IXRARIX.Project
             }
             RevisionItem RevisionItem = new RevisionItem();
 
-            RevisionItem.ID = this.Revisions.Count;
+            RevisionItem.ID = this.Revisions.Count > 0 ? this.Revisions.Max(r => r.ID) + 1 : 0;
             RevisionItem.Rev = this.GetRevFromID(RevisionItem.ID);
             RevisionItem.Date = System.DateTime.Now;
             RevisionItem.By = this.project.Properties.CurrentUser;
