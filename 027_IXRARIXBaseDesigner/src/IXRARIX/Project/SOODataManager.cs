@@ -436,11 +436,11 @@ namespace IXRARIX.Project
             {
                 // Id and Name stay in the column list.
                 columns.RemoveAll(c => c.Name == name);
-            }
 
-            foreach (SOOSpaceConfiguration config in configurations)
-            {
-                config.RemoveColumnByName(name);
+                foreach (SOOSpaceConfiguration config in configurations)
+                {
+                    config.RemoveColumnByName(name);
+                }
             }
         }
 
@@ -611,7 +611,14 @@ namespace IXRARIX.Project
             }
 
             // Add it to the configuration specified
-            configurationIdRoomIds[configurationId].Add(roomId);
+            if (!assigned)
+            {
+                configurationIdRoomIds[configurationId].Remove(roomId);
+            }
+            else if (!configurationIdRoomIds[configurationId].Contains(roomId))
+            {
+                configurationIdRoomIds[configurationId].Add(roomId);
+            }
         }
 
         /// <summary>
@@ -695,12 +702,13 @@ namespace IXRARIX.Project
         /// </summary>
         public void Cancel()
         {
-            // Adopts the snapshot's own objects rather than copies. Until SetRestorePoint runs
-            // again, later edits also change the snapshot, so IsSaved will report no changes.
+            // Adopts the snapshot's own objects, then takes a fresh snapshot so later edits are
+            // compared against separate copies.
             // Designer enabled states are not rolled back.
             columns = restorePoint.columns;
             configurations = restorePoint.configurations;
             configurationIdRoomIds = restorePoint.configurationIdRoomIds;
+            SetRestorePoint();
         }
 
         /// <summary>
