@@ -69,13 +69,13 @@ namespace IXRARIX.Project
             try
             {
                 int id;
-                // Throws when "Id" or "Name" is absent; the catch turns that into a null result.
+                // Throws when "Id" is absent; the catch turns that into a null result.
                 if (!int.TryParse(columnValues["Id"], out id))
                     return null;
 
                 // The column map is copied, so changing the clone's columns leaves this instance
                 // unchanged.
-                SOOSpaceConfiguration clone = new SOOSpaceConfiguration(id, columnValues["Name"], new Dictionary<string, string>(columnValues));
+                SOOSpaceConfiguration clone = new SOOSpaceConfiguration(id, GetColumnValueByName("Name"), new Dictionary<string, string>(columnValues));
                 clone.Notes = this.Notes;
 
                 return clone;
@@ -103,7 +103,13 @@ namespace IXRARIX.Project
 
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            unchecked
+            {
+                int hash = GetColumnValueByName("Id").GetHashCode();
+                hash = hash * 31 + GetColumnValueByName("Name").GetHashCode();
+                hash = hash * 31 + (Notes == null ? 0 : Notes.GetHashCode());
+                return hash;
+            }
         }
     }
 }
