@@ -675,7 +675,7 @@ namespace IXRARIX.Project
                     model.Serialize(ms, thing);
                 } catch (Exception ex)
                 {
-
+                    throw;
                 }
             #endif
                 return ms.ToArray();
