@@ -129,6 +129,7 @@ namespace IXRARIX.BaseDesigner.Information
                                 AuditMessage m = new AuditMessage(IDs.GetNewID(), "nECY has too many Connections", node.DrawingID, new List<Drawing.Entity>() { node.Product });
                                 m.Type = AuditMessage.MessageType.Error;
                                 m.Description = "nECY can only have 3 connections if 1 is a nGWY2GFX";
+                                Messages.Add(m);
                                 AddToGroups(project.GetDrawing(node.DrawingID), new List<AuditMessage>() { m });
                             }
                         }
@@ -482,7 +483,7 @@ namespace IXRARIX.BaseDesigner.Information
                     // Any other root made by nLight is reported: network-level roots as bridges
                     // that have no controller above them, and all other roots as runs that have no
                     // bridge above them.
-                    if (!SystemControllers.Contains(node))
+                    if (!SystemControllers.Contains(node) && node.Product != null)
                     {
                         Product p = project.ProductSchedule.GetProduct(node.Product.ProductID);
                         if (p != null && !string.IsNullOrEmpty(p.Manufacturer) && p.Manufacturer.ToLowerInvariant() == "nlight")                            
