@@ -126,9 +126,8 @@ namespace IXRARIX.BaseDesigner.Information
         {
             get
             {
-                // Only this node's Product is checked for null; the parent's Product is read
-                // without a check.
-                if (this.Parent != null && this.Product != null)
+                // Both this node's Product and the parent's Product are checked for null.
+                if (this.Parent != null && this.Parent.Product != null && this.Product != null)
                 {
                     double pDist = Vector3.Distance(
                         new Vector3(this.Parent.Product.Basepoint.X, this.Parent.Product.Basepoint.Y, 0),
