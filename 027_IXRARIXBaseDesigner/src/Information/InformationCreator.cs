@@ -492,6 +492,11 @@ namespace IXRARIX.BaseDesigner.Information
 				ContainedProducts.Remove(id);
 		}
 
+		private static bool ZoneValueHas(string value, string part)
+		{
+			return value.Split(',').Any(p => p.Trim() == part.Trim());
+		}
+
 
 		/// <summary>
 		/// Writes this zone's label into each insert's "Zone" attribute, appending it after any
@@ -520,9 +525,10 @@ namespace IXRARIX.BaseDesigner.Information
 								// appending. For example, the value "Zone 1" with the label "Zone
 								// 2" becomes "Zone 1, 2".
 								string withoutzone = Label.Remove(Label.ToLowerInvariant().IndexOf("zone"), 4);
-								prod.Attributes["Zone"].Value += "," + withoutzone;
+								if(!ZoneValueHas(prod.Attributes["Zone"].Value, Label) && !ZoneValueHas(prod.Attributes["Zone"].Value, withoutzone))
+									prod.Attributes["Zone"].Value += "," + withoutzone;
 							}
-							else
+							else if(!ZoneValueHas(prod.Attributes["Zone"].Value, Label))
 							{
 								prod.Attributes["Zone"].Value += "," + Label;
 							}
