@@ -420,11 +420,14 @@ namespace IXRARIX.BaseDesigner.Information
             public int VAMax { get; set; }
 
             /// <summary>
-            /// Shallow copy: the copy shares the same PoleRows list as the source.
+            /// The copy gets its own PoleRows list holding copies of the source's pole rows.
             /// </summary>
             public RelayRow DeepCopy()
             {
-                return (RelayRow)this.MemberwiseClone();
+                var cpy = (RelayRow)this.MemberwiseClone();
+                if (this.PoleRows != null)
+                    cpy.PoleRows = this.PoleRows.Select(p => p.DeepCopy()).ToList();
+                return cpy;
             }
 
             /// <summary>
@@ -625,9 +628,9 @@ namespace IXRARIX.BaseDesigner.Information
 
             public bool Add(RelayRow r)
             {
-                // Uses strict greater-than, so a row cannot take up the last free pole. Example:
-                // with 2 free, a 2-pole row is refused.
-                if (AvailableSpace > r.Poles)
+                // A row is accepted when its poles fit in the free space. Example: with 2 free, a
+                // 2-pole row is accepted.
+                if (AvailableSpace >= r.Poles)
                 {
                     Rows.Add(r);
                     return true;
@@ -676,7 +679,7 @@ namespace IXRARIX.BaseDesigner.Information
             }
 
             /// <summary>
-            /// Goes over the first Size rows and gives each pole row the next number after its main
+            /// Goes over all rows and gives each pole row the next number after its main
             /// row, so the following rows move up. Example: Odd numbering with a 2-pole first row
             /// gives 1, pole 3, then the next row 5.
             /// </summary>
@@ -686,7 +689,7 @@ namespace IXRARIX.BaseDesigner.Information
                 if (Numbering == NumberType.Even)
                     num = num + 1;
                 int inc = (Numbering == NumberType.Continuous) ? 1 : 2;
-                for (int i = 0; i < Size; i++)
+                for (int i = 0; i < Rows.Count; i++)
                 {
                     Rows[i].RowNumber = num;
                     num = num + inc; 
