@@ -164,7 +164,8 @@ namespace IXRARIX.BaseDesigner.Information
             // Deep copy by protobuf round-trip; only the ID changes. If serialization or
             // deserialization fails, this returns null or a default-filled product.
             Product newProduct = byteToObject(prod.ToByteArray());
-            newProduct.ID = id;
+            if (newProduct != null)
+                newProduct.ID = id;
             return newProduct;
         }
 
@@ -505,10 +506,10 @@ namespace IXRARIX.BaseDesigner.Information
 
             ConnectivityProperties properties = new ConnectivityProperties(isNetwork,maxChildren,isnLight);
 
-            // Advanced rules are set before the new property is added, so
-            // SetAdvConnectionProperties cannot find this instance through GetProperty.
-            DetermineConnectivityProperties.SetAdvConnectionProperties(this);
+            // Advanced rules are set after the new property is added, so
+            // SetAdvConnectionProperties can find this instance through GetProperty.
             Properties.Add(properties);
+            DetermineConnectivityProperties.SetAdvConnectionProperties(this);
 
             return properties;
         }
