@@ -139,7 +139,10 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
                 {
                     thisCommand = (BaseCommand)val;
                 }
-                propInfo.Category = thisCommand.Name;
+                if (thisCommand != null)
+                {
+                    propInfo.Category = thisCommand.Name;
+                }
                 this.PropertyType = PropertyTypes.Command;
             }
             else
@@ -260,7 +263,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
                                 allTheSame = false;
                             }
                         }
-                        else if (p.defaultValue != lastVal)
+                        else if (!object.Equals(p.defaultValue, lastVal))
                         {
                             allTheSame = false;
                         }
