@@ -54,6 +54,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
                 // For a mixed selection the baseline is false and the box becomes three-state. The
                 // first change to checked is then written to every object.
                 initialValue = false;
+                chkBox.Checked = false;
                 chkBox.Text = "[...]";
                 chkBox.ThreeState = true;
             }
