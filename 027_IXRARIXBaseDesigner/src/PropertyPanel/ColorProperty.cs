@@ -127,8 +127,9 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
         public override bool HasPropertyChanges(bool fromPropertyTimer)
         {
             Color val = this.colorPickerButton1.SelectedColor;
-            // A save needs both a user change flag and a colour that differs from the baseline.
-            if (val != initialValue && ValueChanged)
+            // A save needs a user change flag and either a colour that differs from the baseline or
+            // a mixed selection.
+            if ((val != initialValue || !AllValuesTheSame) && ValueChanged)
             {
                 SaveToSelectedObjects(val);                   
                 initialValue = val;
