@@ -59,7 +59,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
         void SetFile(string f)
         {
             fileName = f;
-            justName = System.IO.Path.GetFileNameWithoutExtension(f);
+            justName = System.IO.Path.GetFileNameWithoutExtension(f) ?? "";
 
             int i = justName.LastIndexOf("_");
             if (i > 0)
