@@ -101,12 +101,12 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
         }
 
         /// <summary>
-        /// Saves only when family or size differ. A style-only difference is not compared. Copying
+        /// Saves only when family, size or style differ. Copying
         /// currentFont to initialFont stops a repeat call from saving again. Always returns false.
         /// </summary>
         public override bool HasPropertyChanges(bool fromPropertyTimer)
         {
-            if (!currentFont.FontFamily.Equals(initialFont.FontFamily) || !currentFont.Size.Equals(initialFont.Size))
+            if (!currentFont.FontFamily.Equals(initialFont.FontFamily) || !currentFont.Size.Equals(initialFont.Size) || currentFont.Style != initialFont.Style)
             {
                 SaveToSelectedObjects(currentFont);
                 ValueChanged = false;
