@@ -226,11 +226,15 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
 
             try
             {
-                 // "[...]", or any text that is not an enum name, fails to parse and keeps the
-                 // current style.
+                 // "[...]", or any text that is not an enum name, fails to parse. With differing
+                 // selections nothing is saved; otherwise the current style is kept.
                  index = (int) Enum.Parse(typeof(LineStyle.openGLStyles), cmbStyle.Text);
             } catch (Exception)
             {
+                if (this.isMultipleValues)
+                {
+                    return false;
+                }
                 index = (int) this.initialValue.Style;
             }
 
