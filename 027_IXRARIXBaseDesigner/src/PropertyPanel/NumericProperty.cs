@@ -140,7 +140,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
             }
             else
             {
-                initialValue = 0;
+                initialValue = double.NaN;
                 SetValueUI("[...]");
             }
 
