@@ -198,6 +198,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
         // favourite. AddFav_Click spots that case by the sender's text.
         if (groups.Length == 0)
         {
+          btnAddFavorite.Click -= AddFav_Click;
           btnAddFavorite.Click += AddFav_Click;
         }
         else
@@ -495,6 +496,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
               if (productGroup.Text != item.ZoneNames)
               {
                 productGroup = MakeGridGroup(item.ZoneNames);
+                productGroups.Clear();
                 globalPanel.Rows.Add(productGroup);
               }
               AddLuminaire(globalPanel, productGroup, productGroups, r1, item);
@@ -510,6 +512,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
               if (productGroup.Text != item.DesignNames)
               {
                 productGroup = MakeGridGroup(item.DesignNames);
+                productGroups.Clear();
                 globalPanel.Rows.Add(productGroup);
               }
               AddLuminaire(globalPanel, productGroup, productGroups, r1, item);
@@ -837,7 +840,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
                   // Setting a linked sheet runs on a worker task, and the continuation refreshes
                   // the cell text once it has finished.
                   Task.Run(() => schedule.SetLinkedSpecSheet(product, file))
-                    .ContinueWith(x => UpdateCell(product, e.GridCell));
+                    .ContinueWith(x => UpdateSpecSheetCellText(product, e.GridCell), TaskScheduler.FromCurrentSynchronizationContext());
                   break;
                 }
               }
@@ -1184,7 +1187,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
               if (!symSet)
               {
                 xlWorkSheet.Cells[iL, i].RowHeight = 48;
-                Image big = this.ProductSymbolImage(item.product, true, 48);
+                Image big = this.ProductSymbolImage(item.product, true, 48) ?? ResizeImage(null, 48, 48);
                 // Pictures go in through the clipboard, so an export with images replaces whatever
                 // the user had copied.
                 Clipboard.SetImage(big);
@@ -1214,7 +1217,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
           {
             xlWorkSheet.Cells[iL, i].RowHeight = 42;
             {
-              Image big = this.ProductSymbolImage(item.product, true, 48);
+              Image big = this.ProductSymbolImage(item.product, true, 48) ?? ResizeImage(null, 48, 48);
               Clipboard.SetImage(big);
               xlWorkSheet.Paste((Microsoft.Office.Interop.Excel.Range) xlWorkSheet.Cells[iL, i++], big);
             }
