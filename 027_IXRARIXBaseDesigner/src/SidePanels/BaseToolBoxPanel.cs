@@ -441,6 +441,12 @@ namespace IXRARIX.BaseDesigner.SidePanels
                 if (item is ButtonItem && !((ButtonItem)item).Checked)
                 {
                     checkboxes += 1;
+                    ToolItem tool = ((ButtonItem)item).Tag as ToolItem;
+                    foreach (ToolGroup p in this.Tools.ToolGroups)
+                    {
+                        p.Tools.Remove(tool);
+                    }
+                    RemoveToolItem(tool);
                 };
             }
             if (checkboxes > 0)
