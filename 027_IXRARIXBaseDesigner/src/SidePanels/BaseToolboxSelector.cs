@@ -131,6 +131,10 @@ namespace IXRARIX.BaseDesigner.SidePanels
         /// </summary>
         private void DetailsListView_SelectedIndexChanged(object sender, EventArgs e)
         {
+            if (detailsListView.SelectedItems.Count == 0)
+            {
+                return;
+            }
             ToolItem t = (ToolItem)detailsListView.FocusedItem.Tag;
             SelectTool(t);
             detailsListView.SelectedItems.Clear();
