@@ -29,6 +29,7 @@ namespace IXRARIX.BaseDesigner
             if (undoItem != null)
             {
                 m_Undo.Add(undoItem);
+                m_Redo.Clear();
                 ClearOldPoints();
                 RaiseUndoStateChanged();
             }
