@@ -172,7 +172,7 @@ namespace IXRARIX.BaseDesigner
 
         public virtual void SerializeToFile()
         {
-            FileIO.SerialObjectToFile(Filename, this);
+            FileIO.SerialObjectToFile(Filename, SerializedClass);
         }
 
         public virtual void DeSerializeFromFile()
