@@ -104,9 +104,9 @@ namespace IXRARIX.BaseDesigner
         {
             try
             {
-                // The write runs on a worker thread, so this catch never sees its exceptions.
-                // ToByteArray runs later and reads Before and After as they are at that time.
-                Task.Factory.StartNew(() => System.IO.File.WriteAllBytes(path, ToByteArray()));
+                // The write runs on the calling thread, so this catch sees its exceptions.
+                // ToByteArray reads Before and After as they are now.
+                System.IO.File.WriteAllBytes(path, ToByteArray());
             }
             catch (Exception e)
             {
