@@ -89,8 +89,8 @@ namespace CYRINO.Tests.LightLossFactorFormTests
                 ((ItemPanel)All(ldd).First(x => x.Name == "itemPanel3")).Items.OfType<CheckBoxItem>().First(i => i.Text == "Dirty").Checked = true;
                 Pick(ldd, "listCleaning", "6 Months");
             }
-            // category III, Dirty: a = 0.184, b = 0.7; the control takes t as the interval + 1
-            Assert.Equal((int)Math.Round(Math.Exp(-0.184 * Math.Pow(7, 0.7)) * 100), factor);
+            // category III, Dirty: a = 0.184, b = 0.7, t = 6 months = 0.5 years
+            Assert.Equal((int)Math.Round(Math.Exp(-0.184 * Math.Pow(0.5, 0.7)) * 100), factor);
         }
 
         [Fact]
