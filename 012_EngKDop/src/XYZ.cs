@@ -169,6 +169,7 @@ namespace Eng_KDop
             int ct;
 
             XYZ crossProduct = FindNormalFromVertices(vertexArray);
+            if (double.IsNaN(crossProduct.X) || double.IsNaN(crossProduct.Y) || double.IsNaN(crossProduct.Z)) return 0.0;
 
             Xx = (crossProduct.X > 0.0) ? crossProduct.X : -crossProduct.X;
             Yy = (crossProduct.Y > 0.0) ? crossProduct.Y : -crossProduct.Y;
@@ -375,13 +376,12 @@ namespace Eng_KDop
         }
 
         /// <summary>
-        /// Absolute values keep the hash equal for n and -n, matching Equals. Rounding to three
-        /// places can still give different hashes for normals that Equals treats as equal.
+        /// Equals allows 0.05 tolerance and treats n and -n as equal, so all normals share one hash
+        /// and grouping is decided by Equals alone.
         /// </summary>
         public int GetHashCode(XYZ obj)
         {
-            return Math.Abs(Math.Round(obj.X, 3)).GetHashCode() +
-            Math.Abs(Math.Round(obj.Y, 3)).GetHashCode() + Math.Abs(Math.Round(obj.Z, 3)).GetHashCode();
+            return 0;
         }
 
         #endregion IEqualityComparer<Normal> Members
