@@ -72,6 +72,8 @@ namespace CYRINO.Tests.LightLossFactorFormTests
                 Pick(ldd, "listEnvironment", "Moderate");
                 Pick(ldd, "listVentilation", "Open / Unventilated");
                 Pick(ldd, "listCleaning", "12 Months");
+                var grid = (TableLayoutPanel)All(ldd).First(x => x.Name == "tableLayoutPanel1");
+                Assert.Equal(3, grid.GetColumn(All(ldd).First(x => x.Name == "listCleaning"))); // the last of four columns
             }
             // letter "y": A = 0.059, B = 0.535, t = 12 months
             Assert.Equal((int)Math.Round(Math.Exp(-0.059 * Math.Pow(12, 0.535)) * 100), factor);
