@@ -25,5 +25,19 @@ namespace CYRINO.Tests.EngSection
             Assert.Empty(solids["über"].Groups[0]);
             Directory.Delete(folder, true);
         }
+
+        [Fact]
+        public void ATurnWhoseEntriesSumToZeroIsKept()
+        {
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "engsection_" + System.Guid.NewGuid().ToString("N"))).FullName;
+            var halfTurn = new float[] { -1, 0, 0, 0, 0, -1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1 }; // 180 degrees about z
+            string input = GeometryFile.WriteBoxAndGrid(folder, matrix: halfTurn);
+
+            GeometryFile.RunMain(typeof(Eng_Section.Polygon), input);
+
+            var solids = GeometryFile.Read(Path.Combine(folder, "SectionOutput.bin"));
+            Assert.Equal(halfTurn, solids["box"].Matrix);
+            Directory.Delete(folder, true);
+        }
     }
 }

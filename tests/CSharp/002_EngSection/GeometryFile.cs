@@ -16,6 +16,7 @@ namespace CYRINO.Tests.EngGeometry
             public int Id;
             public string Name;
             public short Status;
+            public float[] Matrix;
             public List<List<float[][]>> Groups = new List<List<float[][]>>();
         }
 
@@ -30,8 +31,9 @@ namespace CYRINO.Tests.EngGeometry
             };
         }
 
-        /// <summary>A box 2 on a side, a 3 x 3 grid of 0.4 cubes and a cube above z = 1; one plane keeps z &lt;= 1.</summary>
-        public static string WriteBoxAndGrid(string folder)
+        /// <summary>A box 2 on a side, a 3 x 3 grid of 0.4 cubes and a cube above z = 1; one plane keeps z &lt;= 1.
+        /// Every solid gets the status and the 16 matrix floats given (all zero: no transform).</summary>
+        public static string WriteBoxAndGrid(string folder, short status = 0, float[] matrix = null)
         {
             var solids = new[]
             {
@@ -47,10 +49,10 @@ namespace CYRINO.Tests.EngGeometry
                 w.Write(solids.Length);
                 for (int s = 0; s < solids.Length; s++)
                 {
-                    w.Write((short)0); w.Write((short)0); w.Write(s + 1);
+                    w.Write(status); w.Write((short)0); w.Write(s + 1);
                     w.Write(Encoding.UTF8.GetByteCount(solids[s].Item1)); w.Write(Encoding.UTF8.GetBytes(solids[s].Item1));
                     w.Write(0); w.Write(0);
-                    for (int i = 0; i < 16; i++) w.Write(0f);
+                    for (int i = 0; i < 16; i++) w.Write(matrix == null ? 0f : matrix[i]);
                     w.Write(1); w.Write(solids[s].Item2.Length);
                     for (int f = 0; f < solids[s].Item2.Length; f++)
                     {
@@ -77,7 +79,8 @@ namespace CYRINO.Tests.EngGeometry
                     r.ReadInt16();
                     solid.Id = r.ReadInt32();
                     solid.Name = Encoding.UTF8.GetString(r.ReadBytes(r.ReadInt32()));
-                    r.ReadBytes(8 + 64);
+                    r.ReadBytes(8);
+                    solid.Matrix = Enumerable.Range(0, 16).Select(_ => r.ReadSingle()).ToArray();
                     int groups = r.ReadInt32();
                     for (int g = 0; g < groups; g++)
                     {
