@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using CYRINO.Tests.EngGeometry;
@@ -27,6 +28,32 @@ namespace CYRINO.Tests.EngKDop
             Assert.Equal(0, solids["box"].Status); // 6 faces: under the 10 a group needs
             Assert.Equal(6, solids["box"].Groups[0].Count);
             Directory.Delete(folder, true);
+        }
+
+        [Fact]
+        public void ASolidAlreadyMarkedClippedKeepsOneClippedBit()
+        {
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "engkdop_" + System.Guid.NewGuid().ToString("N"))).FullName;
+            string input = GeometryFile.WriteBoxAndGrid(folder, status: 0x0100);
+
+            GeometryFile.RunMain(typeof(Eng_KDop.Polygon), input);
+
+            var solids = GeometryFile.Read(Path.Combine(folder, "KDopOutput.bin"));
+            Assert.Equal(6, solids["grid"].Groups.SelectMany(g => g).Count());
+            Assert.Equal(0x0100, solids["grid"].Status);
+            Directory.Delete(folder, true);
+        }
+
+        [Fact]
+        public void APlaneThroughBothArmsOfAUShapedFaceLeavesTwoPieces()
+        {
+            var u = new[] { (0, 0), (3, 0), (3, 3), (2, 3), (2, 1), (1, 1), (1, 3), (0, 3) }.Select(p => new Eng_KDop.XYZ(p.Item1, p.Item2, 0)).ToArray();
+            var face = new Eng_KDop.Polygon(u, new Eng_KDop.XYZ(0, 0, 1), 7, 0, 0.5f);
+
+            var pieces = Eng_KDop.Sectioning.ClipPolygonsByPlane(new List<Eng_KDop.Polygon> { face }, new Eng_KDop.Plane(new Eng_KDop.XYZ(0, 1, 0), -2)); // keeps y > 2
+
+            Assert.Equal(2, pieces.Count);
+            Assert.All(pieces, p => Assert.Equal(4, p.vertexArray.Length));
         }
     }
 }
