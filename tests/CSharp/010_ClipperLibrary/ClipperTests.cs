@@ -73,5 +73,18 @@ namespace CYRINO.Tests.ClipperLibraryTests
 
             Assert.Equal(2, solution.Count); // the outline and its hole
         }
+
+        [Fact]
+        public void ParallelSquaresAtDifferentHeightsAreNotClipped()
+        {
+            var lifted = Square(2, 6).Select(p => new Vector3(p.X, p.Y, p.Z + 1)).ToList(); // same normal, one higher
+            var clipper = new ClipperLibrary.Clipper();
+            clipper.AddPath(Square(0, 4), ClipperLibrary.PolyType.ptSubject, true);
+            clipper.AddPath(lifted, ClipperLibrary.PolyType.ptClip, true);
+            var solution = new List<List<Vector3>>();
+
+            Assert.False(clipper.Execute(ClipperLibrary.ClipType.ctIntersection, ref solution));
+            Assert.Equal(2, solution.Count); // the input comes back as it was
+        }
     }
 }
