@@ -733,6 +733,7 @@ namespace CYRINO.Imaging
                             // nested If's so we can track direction of drag
                             if (e.Y > oCropY)
                             {
+                                cropY = oCropY;
                                 cropHeight = Convert.ToInt32(e.Y - cropY);
                             }
                             else
@@ -743,6 +744,7 @@ namespace CYRINO.Imaging
 
                             if (e.X > oCropX)
                             {
+                                cropX = oCropX;
                                 cropWidth = Convert.ToInt32(e.X - cropX);
                             }
                             else
