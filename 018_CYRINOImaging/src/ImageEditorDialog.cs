@@ -1365,8 +1365,7 @@ namespace CYRINO.Imaging
         {
             try
             {
-                // Saves what the picture box shows, which may be the thumbnail and not the full
-                // image.
+                // Saves the full-size working image, not the thumbnail the picture box shows.
                 if (PictureBox1.Image == null)
                 {
                     return;
@@ -1381,19 +1380,19 @@ namespace CYRINO.Imaging
                 {
                     if (dlgSaveFile.FileName.EndsWith("bmp"))
                     {
-                        PictureBox1.Image.Save(dlgSaveFile.FileName, ImageFormat.Bmp);
+                        ip.m_inputImage.Save(dlgSaveFile.FileName, ImageFormat.Bmp);
                     }
                     else if (dlgSaveFile.FileName.EndsWith("gif"))
                     {
-                        PictureBox1.Image.Save(dlgSaveFile.FileName, ImageFormat.Gif);
+                        ip.m_inputImage.Save(dlgSaveFile.FileName, ImageFormat.Gif);
                     }
                     else if (dlgSaveFile.FileName.EndsWith("png"))
                     {
-                        PictureBox1.Image.Save(dlgSaveFile.FileName, ImageFormat.Png);
+                        ip.m_inputImage.Save(dlgSaveFile.FileName, ImageFormat.Png);
                     }
                     else
                     {
-                        PictureBox1.Image.Save(dlgSaveFile.FileName, ImageFormat.Jpeg);
+                        ip.m_inputImage.Save(dlgSaveFile.FileName, ImageFormat.Jpeg);
                     }
                     dlgSaveFile.Dispose();
                 }
