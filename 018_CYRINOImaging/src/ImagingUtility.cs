@@ -34,8 +34,7 @@ namespace CYRINO.Imaging
         public bool HasImage { get { return m_inputImage != null || m_inputMetaFile != null; } }
         public ImageTypes Format { get { return _ImageFormat; } }
         /// <summary>
-        /// Chooses the field by the stored format. For a metafile loaded by OpenFromFile only
-        /// m_inputMetaFile is set, so reading m_inputImage there would throw.
+        /// Chooses the field by the stored format.
         /// </summary>
         public int Height { get { if (_ImageFormat == ImageTypes.Bitmap) return m_inputImage.Height; else return m_inputMetaFile.Height; } }
         public string ImageFileName { get { return _inputImagePath; } }
@@ -43,9 +42,7 @@ namespace CYRINO.Imaging
         {
             get
             {
-                // Reads m_inputImage only. After OpenFromFile on a .wmf or .emf file that field is
-                // null, so this throws NullReferenceException; it works after the Metafile
-                // constructor, which sets both fields.
+                // Reads m_inputImage only; a metafile sets both fields.
                 return (m_inputImage.RawFormat.Equals(ImageFormat.Wmf) || m_inputImage.RawFormat.Equals(ImageFormat.Emf));
             }
         }
@@ -123,6 +120,7 @@ namespace CYRINO.Imaging
                 if (_inputImagePath.EndsWith(".wmf") || _inputImagePath.EndsWith(".emf"))
                 {
                     m_inputMetaFile = new Metafile(Filename);
+                    m_inputImage = m_inputMetaFile;
                     _ImageFormat = ImageTypes.Metafile;
                 }
                 else
@@ -382,8 +380,11 @@ namespace CYRINO.Imaging
             Image oPhoto = null;
             try
             {
-                FileStream FS = new FileStream(FileName, FileMode.Open, FileAccess.ReadWrite);
-                m_inputImage = new Bitmap(FS);
+                FileStream FS = new FileStream(FileName, FileMode.Open, FileAccess.Read);
+                using (Bitmap src = new Bitmap(FS))
+                {
+                    m_inputImage = new Bitmap(src);
+                }
                 FS.Close();
                 oPhoto = CreateThumbNail(ThumbWidth, ThumbHeight);
             }
@@ -460,8 +461,11 @@ namespace CYRINO.Imaging
             Image oPhoto = null;
             try
             {
-                FileStream FS = new FileStream(FileName, FileMode.Open, FileAccess.ReadWrite);
-                m_inputImage = new Bitmap(FS);
+                FileStream FS = new FileStream(FileName, FileMode.Open, FileAccess.Read);
+                using (Bitmap src = new Bitmap(FS))
+                {
+                    m_inputImage = new Bitmap(src);
+                }
                 FS.Close();
                 // Width derived from height as in the static overload; the box fit below then
                 // keeps the ratio.
