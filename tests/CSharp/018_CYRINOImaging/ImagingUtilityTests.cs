@@ -31,6 +31,14 @@ namespace CYRINO.Tests.Imaging
         }
 
         [Fact]
+        public void ThumbnailByFileNameReadsAFileOpenElsewhere()
+        {
+            string png = TestFiles.Png(dir, 40, 20, Color.Green);
+            using (new FileStream(png, FileMode.Open, FileAccess.Read, FileShare.Read))
+                Assert.Equal(new Size(20, 10), new ImagingUtility().CreateThumbNail(png, 20, 20).Size);
+        }
+
+        [Fact]
         public void ResizeStretchesAndReplacesTheImage()
         {
             var ip = new ImagingUtility(TestFiles.Solid(200, 100, Color.Red));
