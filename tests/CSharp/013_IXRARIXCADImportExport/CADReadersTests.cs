@@ -86,6 +86,31 @@ public class CADReadersTests
     }
 
     [Fact]
+    public void VisualBinReaderMapsEntitiesOnGrandchildLayers()
+    {
+        string file = TempFile();
+        using (var bw = new BinaryWriter(File.Create(file)))
+        {
+            bw.Write(1); bw.Write(1);                                           // version
+            bw.Write(1); bw.Write(5); Rle(bw, "Plan"); bw.Write(0); bw.Write(1); bw.Write(1); bw.Write(1); // layer 5, one child
+            bw.Write(6); Rle(bw, "Walls"); bw.Write(0); bw.Write(1); bw.Write(1); bw.Write(1);            // layer 6, one child
+            bw.Write(7); Rle(bw, "Doors"); bw.Write(0); bw.Write(1); bw.Write(1); bw.Write(0);            // layer 7
+            bw.Write(0); bw.Write(0);                                           // arcs, circles
+            bw.Write(1); bw.Write(7); bw.Write(0); bw.Write(1); bw.Write(0); bw.Write(2); Pt(bw, 0, 0); Pt(bw, 3, 0); // polyline on layer 7
+            for (int i = 0; i < 5; i++) bw.Write(0);                            // polygons, texts, rooms, luminaire types, luminaires
+        }
+        var project = new Project();
+        var em = new EntityManager(project.ProductSchedule);
+
+        List<Entity> ents = new VisualBinReader(Path.GetDirectoryName(file) + Path.DirectorySeparatorChar, Path.GetFileName(file), em, project).Read();
+        File.Delete(file);
+
+        Layer doors = em.Layers.FindLayer("Doors");
+        Assert.Equal("Walls", doors.Parent.Name);
+        Assert.Equal(doors.ID, Assert.Single(ents).Layer);
+    }
+
+    [Fact]
     public void VisualIntermidiateBinReaderReadsLayersAndGeometry()
     {
         string file = TempFile();
