@@ -34,5 +34,15 @@ namespace CYRINO.Tests.PDFRasterizer
                 Assert.Equal(Color.Green.ToArgb(), image.GetPixel(3, 2).ToArgb());
             }
         }
+
+        [Fact]
+        public void SaveAsBmpImageFileWritesABareOutputNameToTheCurrentFolder()
+        {
+            string dir = TestFiles.Dir(), bmp = "bare" + Guid.NewGuid().ToString("N") + ".bmp";
+            Run("saveasbmpimagefile", Path.Combine(dir, "log.txt"), TestFiles.Png(dir, 4, 3, Color.Green), "96", bmp, "0");
+            using (var image = new Bitmap(bmp))
+                Assert.Equal(Color.Green.ToArgb(), image.GetPixel(3, 2).ToArgb());
+            File.Delete(bmp);
+        }
     }
 }
