@@ -264,7 +264,7 @@ Public Class InterOpManager
                 imgBitmap.Save(ImageFileName, Drawing.Imaging.ImageFormat.Bmp)
                 imgBitmap = Nothing
             Catch ex As Exception
-
+                Throw New Exception(" Error at GetBMPFromImageDialog_Internal. Error writing BMP file.: " & ex.Message)
             End Try
 
             InitialBrowseDir = dlg.LastPathBrowsed
@@ -317,7 +317,7 @@ Public Class InterOpManager
                 imgBitmap.Dispose()
                 imgBitmap = Nothing
             Catch ex As Exception
-
+                Throw New Exception(" Error at GetBMPFromImageDialog. Error writing BMP file.: " & ex.Message)
             End Try
             Try
                 ' For a PDF source, a copy of the PDF and a .config file are saved beside the

@@ -248,7 +248,7 @@ Partial Public Class InterOpManager
                 NewBitMap.Save(ImageFileName, System.Drawing.Imaging.ImageFormat.Bmp)
                 NewBitMap = Nothing
             Catch ex As Exception
-
+                Throw New Exception("Error writing BMP file. " & ex.Message)
             End Try
 
             InitialBrowseDir = ImageEditor.LastPathBrowsed
