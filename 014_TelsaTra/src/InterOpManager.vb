@@ -326,7 +326,7 @@ Public Class InterOpManager
                 ' "C:\p\a.config".
                 Dim wasPDF As Boolean = dlg.MyFileName.ToLower.EndsWith(".pdf")
                 Dim newDir As String = IO.Path.GetDirectoryName(ImageFileName)
-                If (Not IO.Directory.Exists(newDir)) Then IO.Directory.CreateDirectory(newDir)
+                If Not String.IsNullOrEmpty(newDir) AndAlso (Not IO.Directory.Exists(newDir)) Then IO.Directory.CreateDirectory(newDir)
                 If wasPDF Then
                     Dim newPDFFile As String = IO.Path.ChangeExtension(ImageFileName, ".pdf")
                     IO.File.Copy(dlg.MyFileName, newPDFFile, True)
@@ -387,7 +387,7 @@ Public Class InterOpManager
         IEF.outputResolution = OutputResolution
         If IEF.SetFileByFileName(InputImageOrPDF, PDFPageNumber) AndAlso Not IsNothing(IEF.MyImage) Then
             Dim newDir As String = IO.Path.GetDirectoryName(OutPutBMP)
-            If Not IO.Directory.Exists(newDir) Then IO.Directory.CreateDirectory(newDir)
+            If Not String.IsNullOrEmpty(newDir) AndAlso Not IO.Directory.Exists(newDir) Then IO.Directory.CreateDirectory(newDir)
             Try
                 System.IO.File.Delete(OutPutBMP)
             Catch ex As Exception
@@ -432,7 +432,7 @@ Public Class InterOpManager
         If Not InputImageOrPDF.ToLower.EndsWith(".pdf") Then
             Dim Done As Boolean = False
             Dim newDir As String = IO.Path.GetDirectoryName(OutPutBMP)
-            If Not IO.Directory.Exists(newDir) Then IO.Directory.CreateDirectory(newDir)
+            If Not String.IsNullOrEmpty(newDir) AndAlso Not IO.Directory.Exists(newDir) Then IO.Directory.CreateDirectory(newDir)
             Try
                 System.IO.File.Delete(OutPutBMP)
             Catch ex As Exception

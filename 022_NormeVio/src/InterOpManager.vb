@@ -323,7 +323,7 @@ Partial Public Class InterOpManager
         If ImageEditor.SetFileByFileName(InputImageOrPDF, PDFPageNumber) Then
             If IsNothing(ImageEditor.MyImage) = False Then
                 Dim directoryName = IO.Path.GetDirectoryName(OutPutBMP)
-                If System.IO.Directory.Exists(directoryName) = False Then System.IO.Directory.CreateDirectory(directoryName)
+                If Not String.IsNullOrEmpty(directoryName) AndAlso System.IO.Directory.Exists(directoryName) = False Then System.IO.Directory.CreateDirectory(directoryName)
                 Try
                     System.IO.File.Delete(OutPutBMP)
                 Catch ex As Exception
@@ -366,7 +366,7 @@ Partial Public Class InterOpManager
         If InputImageOrPDF.ToLower.EndsWith(".pdf") = False Then
             Dim ReturnValue As Boolean = False
             Dim directoryName = IO.Path.GetDirectoryName(OutPutBMP)
-            If System.IO.Directory.Exists(directoryName) = False Then System.IO.Directory.CreateDirectory(directoryName)
+            If Not String.IsNullOrEmpty(directoryName) AndAlso System.IO.Directory.Exists(directoryName) = False Then System.IO.Directory.CreateDirectory(directoryName)
             Try
                 System.IO.File.Delete(OutPutBMP)
             Catch ex As Exception
