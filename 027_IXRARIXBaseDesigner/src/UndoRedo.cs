@@ -128,11 +128,11 @@ namespace IXRARIX.BaseDesigner
             {
                 try
                 {
-                    // A serialization fault is swallowed, so the bytes written so far, which may
-                    // be an empty array, are still returned.
+                    // A serialization fault is passed on to the caller, so an empty or partial
+                    // array is never written as an undo point.
                     model.Serialize(mem, this);
                 }
-                catch (Exception) { }
+                catch (Exception) { throw; }
 
                 return mem.ToArray();
             }
