@@ -73,5 +73,23 @@ namespace CYRINO.Tests.BaseDesigner
             Assert.Equal(0, ((Polyline)designer.Applied.Ents.Single()).Vertices[0].X);
             Assert.True(designer.CommandUndoRedo.CanRedo);
         }
+
+        [Fact]
+        public void NewUndoPointAfterUndoClearsRedo()
+        {
+            Project project = TestProject.Create(TestProject.NewFolder());
+            var designer = new Layout(new Design("D", "", 5, project), project);
+            designer.CommandUndoRedo = new UndoCommandController(designer, 10);
+            Polyline line = designer.EntManager.CreateLine(new[] { new Vector3(0, 0, 0), new Vector3(1, 0, 0) });
+            for (int i = 0; i < 2; i++)
+            {
+                designer.UndoRedoHelper.CreateUndo(new Entity[] { line });
+                line.Move(new Vector3(1, 0, 0));
+                designer.UndoRedoHelper.CreateRedo(new Entity[] { line });
+                designer.CommandUndoRedo.CommitUndoPoint("Move", designer.UndoRedoHelper);
+                if (i == 0) designer.CommandUndoRedo.ApplyUndo();
+            }
+            Assert.False(designer.CommandUndoRedo.CanRedo);
+        }
     }
 }

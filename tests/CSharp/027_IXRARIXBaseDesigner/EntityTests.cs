@@ -65,5 +65,35 @@ namespace CYRINO.Tests.BaseDesigner
             Assert.Contains(Enumerable.Range(0, 32).SelectMany(x => Enumerable.Range(0, 32).Select(y => thumb.GetPixel(x, y).ToArgb())),
                             argb => argb != Color.White.ToArgb());
         }
+
+        [Fact]
+        public void ClippedBlockInsertDrawsAtItsBasepoint()
+        {
+            var rect = new Rectangle(1, V(0, 0), 2, 2) { Color = Color.Black };
+            var insert = new BlockInsert(2, V(2, 2), new BlockDefinition(3, new Entity[] { rect }))
+            {
+                ClippingPath = new Polyline(-1, new[] { V(-1.5, -1.5), V(1.5, -1.5), V(1.5, 1.5), V(-1.5, 1.5), V(-1.5, -1.5) })
+            };
+            using (var bmp = new Bitmap(400, 400))
+            using (var g = Graphics.FromImage(bmp))
+            {
+                g.Clear(Color.White);
+                new ToGDI().EntityToGraphics(g, insert, 1, 400);
+                int dpi = (int)g.DpiX;
+                // The symbol's right edge lies 3 inches from the left, inside the clip moved to the insert.
+                Assert.Contains(Enumerable.Range(-2, 5).Select(d => bmp.GetPixel(3 * dpi + d, 400 - 2 * dpi).ToArgb()),
+                                argb => argb != Color.White.ToArgb());
+            }
+        }
+
+        [Fact]
+        public void OpenPolylineWhoseEndsCrossIsSelfCrossing()
+        {
+            Assert.True(new Polyline(-1, new[] { V(0, 0), V(2, 2), V(2, 0), V(0, 2) }).IsSelfCrossing());
+            Assert.False(new Polyline(-1, new[] { V(0, 0), V(2, 0), V(2, 2), V(0, 2), V(0, 0) }).IsSelfCrossing());
+            var repeated = new Polyline(-1, new[] { V(0, 0), V(2, 0), V(2, 0) });
+            repeated.CleanUpRepeatedVerticies();
+            Assert.Equal(2, repeated.Vertices.Length);
+        }
     }
 }
