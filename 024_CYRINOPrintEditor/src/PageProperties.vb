@@ -49,12 +49,11 @@ Public Class PageProperties
     Public m_UnitOfMesaure As UOMs = UOMs.English
 
     ''' <summary>
-    ''' The getter always returns English; the unit actually chosen lives in m_UnitOfMesaure, which
-    ''' GetDistanceFromPixels reads.
+    ''' The unit chosen is kept in m_UnitOfMesaure, which GetDistanceFromPixels reads.
     ''' </summary>
     Public Property UnitOfMesaure As UOMs
         Get
-            Return UOMs.English
+            Return m_UnitOfMesaure
         End Get
         Set(ByVal value As UOMs)
             m_UnitOfMesaure = value
