@@ -39,6 +39,18 @@ namespace CYRINO.Tests.BaseDesigner
         }
 
         [Fact]
+        public void PanelColumnTakesARowThatFillsItsFreeSpace()
+        {
+            var col = new PanelScheduleInfo.RelayColumn(3, "A", PanelScheduleInfo.RelayColumn.NumberType.Odd);
+            col.Remove(2);
+            col.Remove(1);
+            Assert.True(col.Add(new PanelScheduleInfo.RelayRow(0) { Poles = 2 }));
+            col.Remove(1);
+            col.ReNumber();
+            Assert.Equal(1, col.Relays.Single().RowNumber);
+        }
+
+        [Fact]
         public void ConnectivityRulesFollowTheCatalog()
         {
             Project project = TestProject.Create(TestProject.NewFolder());

@@ -47,6 +47,16 @@ namespace CYRINO.Tests.BaseDesigner
         }
 
         [Fact]
+        public void RegeneratingSymbolsPutsBackAMissingWire()
+        {
+            Project project = TestProject.Create(TestProject.NewFolder());
+            ProductManager pm = project.ProductSchedule;
+            pm.RemoveProductFromSchedule(pm.GetSchedule(Product.ObjectType.Wire).Single(w => w.Label == "USB"));
+            pm.RegenerateAllSymbols();
+            Assert.Single(pm.GetSchedule(Product.ObjectType.Wire), w => w.Label == "USB");
+        }
+
+        [Fact]
         public void LinkedSpecSheetIsDownloadedFromTheWeb()
         {
             Project project = TestProject.Create(TestProject.NewFolder());

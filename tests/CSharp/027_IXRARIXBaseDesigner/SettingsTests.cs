@@ -35,6 +35,8 @@ namespace CYRINO.Tests.BaseDesigner
                 Assert.Equal(42, back.User.VisualUserID);
                 Assert.Equal(System.Drawing.Color.Blue.ToArgb(), back.User.SelectionColor.ToArgb());
                 Assert.Equal(40, back.DefaultPrintSettings.MarginTop);
+                back.DefaultPrintSettings.UnitOfMesaure = IXRARIX.Print.PrintSettings.UOMs.Metric;
+                Assert.Equal(51, back.DefaultPrintSettings.GetDistanceFromPixels(2));
                 Assert.Equal(new[] { "plan.vlp" }, back.RecentFiles);
             }
         }
@@ -70,12 +72,20 @@ namespace CYRINO.Tests.BaseDesigner
             back.Open(file);
             Assert.Equal("first issue", back.Revisions.Single().Summary);
             Assert.Equal("bob", back.Revisions.Single().By);
+            project.History.AddHistory("second issue");
+            project.History.RemoveRevision(0);
+            project.History.AddHistory("third issue");
+            Assert.Equal(2, project.History.Revisions.Select(r => r.ID).Distinct().Count());
 
             var table = project.SOOManager.GetSpaceConfigurationsDataTable();
             Assert.Equal(24, table.Rows.Count);
             Assert.Equal("Private Offices", table.Rows[0]["Name"]);
             Assert.True(project.SOOManager.IsSaved());
             project.SOOManager.SetSpaceConfigurationNotesById(0, "dim to 50%");
+            Assert.False(project.SOOManager.IsSaved());
+            project.SOOManager.Cancel();
+            Assert.True(project.SOOManager.IsSaved());
+            project.SOOManager.SetSpaceConfigurationNotesById(0, "dim to 20%");
             Assert.False(project.SOOManager.IsSaved());
         }
     }
