@@ -264,7 +264,7 @@ Public Class InterOpManager
                 imgBitmap.Save(ImageFileName, Drawing.Imaging.ImageFormat.Bmp)
                 imgBitmap = Nothing
             Catch ex As Exception
-
+                Throw New Exception(" Error at GetBMPFromImageDialog_Internal. Error writing BMP file.: " & ex.Message)
             End Try
 
             InitialBrowseDir = dlg.LastPathBrowsed
@@ -317,7 +317,7 @@ Public Class InterOpManager
                 imgBitmap.Dispose()
                 imgBitmap = Nothing
             Catch ex As Exception
-
+                Throw New Exception(" Error at GetBMPFromImageDialog. Error writing BMP file.: " & ex.Message)
             End Try
             Try
                 ' For a PDF source, a copy of the PDF and a .config file are saved beside the
@@ -326,7 +326,7 @@ Public Class InterOpManager
                 ' "C:\p\a.config".
                 Dim wasPDF As Boolean = dlg.MyFileName.ToLower.EndsWith(".pdf")
                 Dim newDir As String = IO.Path.GetDirectoryName(ImageFileName)
-                If (Not IO.Directory.Exists(newDir)) Then IO.Directory.CreateDirectory(newDir)
+                If Not String.IsNullOrEmpty(newDir) AndAlso (Not IO.Directory.Exists(newDir)) Then IO.Directory.CreateDirectory(newDir)
                 If wasPDF Then
                     Dim newPDFFile As String = IO.Path.ChangeExtension(ImageFileName, ".pdf")
                     IO.File.Copy(dlg.MyFileName, newPDFFile, True)
@@ -387,7 +387,7 @@ Public Class InterOpManager
         IEF.outputResolution = OutputResolution
         If IEF.SetFileByFileName(InputImageOrPDF, PDFPageNumber) AndAlso Not IsNothing(IEF.MyImage) Then
             Dim newDir As String = IO.Path.GetDirectoryName(OutPutBMP)
-            If Not IO.Directory.Exists(newDir) Then IO.Directory.CreateDirectory(newDir)
+            If Not String.IsNullOrEmpty(newDir) AndAlso Not IO.Directory.Exists(newDir) Then IO.Directory.CreateDirectory(newDir)
             Try
                 System.IO.File.Delete(OutPutBMP)
             Catch ex As Exception
@@ -432,7 +432,7 @@ Public Class InterOpManager
         If Not InputImageOrPDF.ToLower.EndsWith(".pdf") Then
             Dim Done As Boolean = False
             Dim newDir As String = IO.Path.GetDirectoryName(OutPutBMP)
-            If Not IO.Directory.Exists(newDir) Then IO.Directory.CreateDirectory(newDir)
+            If Not String.IsNullOrEmpty(newDir) AndAlso Not IO.Directory.Exists(newDir) Then IO.Directory.CreateDirectory(newDir)
             Try
                 System.IO.File.Delete(OutPutBMP)
             Catch ex As Exception
