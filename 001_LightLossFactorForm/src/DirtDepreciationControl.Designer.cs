@@ -59,7 +59,7 @@ namespace LightLossFactorForm
             this.chkNon.Style = (DevComponents.DotNetBar.eDotNetBarStyle)9;
             this.chkNon.TabIndex = 1;
             this.chkNon.Text = "Non-Industrial";
-            this.chkNon.CheckedChanged += new System.EventHandler(this.checkBoxX1_CheckedChanged);
+            this.chkNon.CheckedChanged += new System.EventHandler(this.chkNon_CheckedChanged);
             // 
             // chkIndustrial
             // 

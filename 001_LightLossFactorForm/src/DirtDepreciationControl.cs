@@ -70,7 +70,7 @@ namespace LightLossFactorForm
             FactorSelected(Factor);
         }
 
-        private void checkBoxX1_CheckedChanged(object sender, EventArgs e)
+        private void chkNon_CheckedChanged(object sender, EventArgs e)
         {
             if (chkNon.Checked)
             {

@@ -115,10 +115,10 @@ namespace LightLossFactorForm
             this.listCIE.TabIndex = 3;
             this.listCIE.UseCompatibleStateImageBehavior = false;
             this.listCIE.View = System.Windows.Forms.View.Details;
-            this.listCIE.ItemChecked += new System.Windows.Forms.ItemCheckedEventHandler(this.listCIE_ItemChecked);
-            this.listCIE.ItemSelectionChanged += new System.Windows.Forms.ListViewItemSelectionChangedEventHandler(this.listLampDetail_ItemSelectionChanged);
-            this.listCIE.SelectedIndexChanged += new System.EventHandler(this.listLampDetail_SelectedIndexChanged);
-            this.listCIE.Resize += new System.EventHandler(this.listLampDetail_Resize);
+            this.listCIE.ItemChecked += new System.Windows.Forms.ItemCheckedEventHandler(this.list_ItemChecked);
+            this.listCIE.ItemSelectionChanged += new System.Windows.Forms.ListViewItemSelectionChangedEventHandler(this.list_ItemSelectionChanged);
+            this.listCIE.SelectedIndexChanged += new System.EventHandler(this.list_SelectedIndexChanged);
+            this.listCIE.Resize += new System.EventHandler(this.list_Resize);
             // 
             // columnHeader1
             // 
@@ -157,9 +157,9 @@ namespace LightLossFactorForm
             this.listEnvironment.TabIndex = 4;
             this.listEnvironment.UseCompatibleStateImageBehavior = false;
             this.listEnvironment.View = System.Windows.Forms.View.Details;
-            this.listEnvironment.ItemChecked += new System.Windows.Forms.ItemCheckedEventHandler(this.listCIE_ItemChecked);
-            this.listEnvironment.ItemSelectionChanged += new System.Windows.Forms.ListViewItemSelectionChangedEventHandler(this.listLampDetail_ItemSelectionChanged);
-            this.listEnvironment.Resize += new System.EventHandler(this.listLampDetail_Resize);
+            this.listEnvironment.ItemChecked += new System.Windows.Forms.ItemCheckedEventHandler(this.list_ItemChecked);
+            this.listEnvironment.ItemSelectionChanged += new System.Windows.Forms.ListViewItemSelectionChangedEventHandler(this.list_ItemSelectionChanged);
+            this.listEnvironment.Resize += new System.EventHandler(this.list_Resize);
             // 
             // columnHeader2
             // 
@@ -196,9 +196,9 @@ namespace LightLossFactorForm
             this.listVentilation.TabIndex = 5;
             this.listVentilation.UseCompatibleStateImageBehavior = false;
             this.listVentilation.View = System.Windows.Forms.View.Details;
-            this.listVentilation.ItemChecked += new System.Windows.Forms.ItemCheckedEventHandler(this.listCIE_ItemChecked);
-            this.listVentilation.ItemSelectionChanged += new System.Windows.Forms.ListViewItemSelectionChangedEventHandler(this.listLampDetail_ItemSelectionChanged);
-            this.listVentilation.Resize += new System.EventHandler(this.listLampDetail_Resize);
+            this.listVentilation.ItemChecked += new System.Windows.Forms.ItemCheckedEventHandler(this.list_ItemChecked);
+            this.listVentilation.ItemSelectionChanged += new System.Windows.Forms.ListViewItemSelectionChangedEventHandler(this.list_ItemSelectionChanged);
+            this.listVentilation.Resize += new System.EventHandler(this.list_Resize);
             // 
             // columnHeader3
             // 
@@ -246,8 +246,8 @@ namespace LightLossFactorForm
             this.listCleaning.TabIndex = 8;
             this.listCleaning.UseCompatibleStateImageBehavior = false;
             this.listCleaning.View = System.Windows.Forms.View.Details;
-            this.listCleaning.ItemChecked += new System.Windows.Forms.ItemCheckedEventHandler(this.listCIE_ItemChecked);
-            this.listCleaning.ItemSelectionChanged += new System.Windows.Forms.ListViewItemSelectionChangedEventHandler(this.listLampDetail_ItemSelectionChanged);
+            this.listCleaning.ItemChecked += new System.Windows.Forms.ItemCheckedEventHandler(this.list_ItemChecked);
+            this.listCleaning.ItemSelectionChanged += new System.Windows.Forms.ListViewItemSelectionChangedEventHandler(this.list_ItemSelectionChanged);
             // 
             // columnHeader4
             // 

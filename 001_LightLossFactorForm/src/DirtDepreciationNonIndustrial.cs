@@ -29,7 +29,7 @@ namespace LightLossFactorForm
             listCleaning.StateImageList = images;
         }
 
-        private void listLampDetail_Resize(object sender, EventArgs e)
+        private void list_Resize(object sender, EventArgs e)
         {
             // Keeps the single column as wide as its list.
             listCIE.Columns[0].Width = listCIE.Width;
@@ -90,12 +90,12 @@ namespace LightLossFactorForm
             }
         }
 
-        private void listLampDetail_SelectedIndexChanged(object sender, EventArgs e)
+        private void list_SelectedIndexChanged(object sender, EventArgs e)
         {
             
         }
 
-        private void listLampDetail_ItemSelectionChanged(object sender, ListViewItemSelectionChangedEventArgs e)
+        private void list_ItemSelectionChanged(object sender, ListViewItemSelectionChangedEventArgs e)
         {
             ManageCheckboxes((ListViewEx)sender);
         }
@@ -149,7 +149,7 @@ namespace LightLossFactorForm
             return letters[factorIndex][cie];
         }
 
-        private void listCIE_ItemChecked(object sender, ItemCheckedEventArgs e)
+        private void list_ItemChecked(object sender, ItemCheckedEventArgs e)
         {
             if (!suspendEvents)
             {

@@ -57,7 +57,7 @@ namespace LightLossFactorForm {
             this.listCleaning.TabIndex = 8;
             this.listCleaning.UseCompatibleStateImageBehavior = false;
             this.listCleaning.View = System.Windows.Forms.View.Details;
-            this.listCleaning.SelectedIndexChanged += new System.EventHandler(this.listCategory_SelectedIndexChanged);
+            this.listCleaning.SelectedIndexChanged += new System.EventHandler(this.list_SelectedIndexChanged);
             // 
             // columnHeader4
             // 
@@ -107,7 +107,7 @@ namespace LightLossFactorForm {
             this.listDirt.TabIndex = 10;
             this.listDirt.UseCompatibleStateImageBehavior = false;
             this.listDirt.View = System.Windows.Forms.View.Details;
-            this.listDirt.SelectedIndexChanged += new System.EventHandler(this.listCategory_SelectedIndexChanged);
+            this.listDirt.SelectedIndexChanged += new System.EventHandler(this.list_SelectedIndexChanged);
             // 
             // columnHeader2
             // 
@@ -138,7 +138,7 @@ namespace LightLossFactorForm {
             this.listCategory.TabIndex = 11;
             this.listCategory.UseCompatibleStateImageBehavior = false;
             this.listCategory.View = System.Windows.Forms.View.Details;
-            this.listCategory.SelectedIndexChanged += new System.EventHandler(this.listCategory_SelectedIndexChanged_1);
+            this.listCategory.SelectedIndexChanged += new System.EventHandler(this.listCategory_SelectedIndexChanged);
             // 
             // columnHeader1
             // 

@@ -89,7 +89,7 @@ namespace LightLossFactorForm {
             listCleaning.StateImageList = images;
         }
 
-        private void listCategory_SelectedIndexChanged( object sender, EventArgs e ) {
+        private void list_SelectedIndexChanged( object sender, EventArgs e ) {
             ManageCheckboxes((DevComponents.DotNetBar.Controls.ListViewEx) sender);
             CalcLDD();
         }
@@ -161,7 +161,7 @@ namespace LightLossFactorForm {
             return Math.Exp( -factors[0] * Math.Pow( cleanyears, factors[1] ) );
         }
 
-        private void listCategory_SelectedIndexChanged_1( object sender, EventArgs e ) {
+        private void listCategory_SelectedIndexChanged( object sender, EventArgs e ) {
             ManageCheckboxes( (DevComponents.DotNetBar.Controls.ListViewEx)sender );
             CalcLDD();
         }

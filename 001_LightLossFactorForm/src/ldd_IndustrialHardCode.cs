@@ -150,9 +150,9 @@ namespace LightLossFactorForm
 
     private void chkType_CheckedChanged(object sender, EventArgs e)
     {
-      DevComponents.DotNetBar.CheckBoxItem fluor = (DevComponents.DotNetBar.CheckBoxItem)sender;
+      DevComponents.DotNetBar.CheckBoxItem category = (DevComponents.DotNetBar.CheckBoxItem)sender;
 
-      if (fluor.Checked)
+      if (category.Checked)
       {
         foreach (object item in itemPanel2.Items)
         {
@@ -160,7 +160,7 @@ namespace LightLossFactorForm
           {
             DevComponents.DotNetBar.CheckBoxItem chkItem = (DevComponents.DotNetBar.CheckBoxItem)item;
             // Only one other item can be checked, so the loop stops at the first one found.
-            if (chkItem.Tag.ToString() != fluor.Tag.ToString() && chkItem.Checked)
+            if (chkItem.Tag.ToString() != category.Tag.ToString() && chkItem.Checked)
             {
               chkItem.Checked = false;
               break;
@@ -169,7 +169,7 @@ namespace LightLossFactorForm
         }
         // This is set after the loop because unchecking the other item runs this handler for it,
         // which sets slot 0 to -1 first.
-        selected[0] = int.Parse(fluor.Tag.ToString());
+        selected[0] = int.Parse(category.Tag.ToString());
             
       }
       else
@@ -183,23 +183,23 @@ namespace LightLossFactorForm
 
     private void chkEnvironment_CheckedChanged(object sender, EventArgs e)
     {
-      DevComponents.DotNetBar.CheckBoxItem gloss = (DevComponents.DotNetBar.CheckBoxItem)sender;
+      DevComponents.DotNetBar.CheckBoxItem environment = (DevComponents.DotNetBar.CheckBoxItem)sender;
 
-      if (gloss.Checked)
+      if (environment.Checked)
       {
         foreach (object item in itemPanel3.Items)
         {
           if (item.GetType() == typeof(DevComponents.DotNetBar.CheckBoxItem))
           {
             DevComponents.DotNetBar.CheckBoxItem chkItem = (DevComponents.DotNetBar.CheckBoxItem)item;
-            if (chkItem.Tag.ToString() != gloss.Tag.ToString() && chkItem.Checked)
+            if (chkItem.Tag.ToString() != environment.Tag.ToString() && chkItem.Checked)
             {
               chkItem.Checked = false;
               break;
             }
           }
         }
-        selected[1] = int.Parse(gloss.Tag.ToString());
+        selected[1] = int.Parse(environment.Tag.ToString());
       }
       else
       {
