@@ -648,7 +648,7 @@ namespace Eng_KDop
             polygonList.Add(p6);
             return polygonList;
         }
-        public Quaternion findRotationalTranformedDegree(List<XYZ[]> triList, Vector3D axis)
+        public Quaternion findRotationalTransformedDegree(List<XYZ[]> triList, Vector3D axis)
         {
             double currentVolume;
             Matrix3D tempTransform;

@@ -29,13 +29,13 @@ namespace Eng_KDop
                 ReadBinaryFile(inputFilePath, solidLists, sectionLists);
 
                 // Perform k-dop algorithm
-                IEnumerable<SolidStruct> kDopOutput = TransfromedCopy(PerformKDOPS(solidLists));
+                IEnumerable<SolidStruct> kDopOutput = TransformedCopy(PerformKDOPS(solidLists));
 
                 WriteBinaryFile(outputFilePath, kDopOutput);
             }
         }
 
-        private static IEnumerable<SolidStruct> TransfromedCopy(ConcurrentBag<SolidStruct> kDopOutput)
+        private static IEnumerable<SolidStruct> TransformedCopy(ConcurrentBag<SolidStruct> kDopOutput)
         {
             List<SolidStruct> solidStructs = new List<SolidStruct>();
             foreach(var solid in kDopOutput)
@@ -126,7 +126,7 @@ namespace Eng_KDop
                     if (glass.Count() > 0) solid.group_faces.Add(glass);
 
                 }
-                // Faces are moved in place into origin space. TransfromedCopy later applies the
+                // Faces are moved in place into origin space. TransformedCopy later applies the
                 // inverse of this matrix, so the output ends up back in world space.
                 TransformSolid(solid.transformToOrigin, solid);
 
@@ -209,17 +209,17 @@ namespace Eng_KDop
                             .GroupBy(s => s, s => s)
                             .OrderByDescending(s => s.Count()).Select(s => s.Key));
 
-                        var ogColorList2 = new List<float>(polygonList
+                        var ogReflectanceList = new List<float>(polygonList
                             .Select(s => s.reflectance)
                             .GroupBy(s => s, s => s)
                             .OrderByDescending(s => s.Count()).Select(s => s.Key));
 
-                        var ogColorList3 = new List<float>(polygonList
+                        var ogTransmittanceList = new List<float>(polygonList
                             .Select(s => s.transmittance)
                             .GroupBy(s => s, s => s)
                             .OrderByDescending(s => s.Count()).Select(s => s.Key));
 
-                        bool glassTrans = ogColorList3.Exists(p => p > 0) && solid.kDopType == KDopType.Type_BoundingVolume;
+                        bool glassTrans = ogTransmittanceList.Exists(p => p > 0) && solid.kDopType == KDopType.Type_BoundingVolume;
 
                         int ogPolyCount = polygonList.Count();
 
@@ -229,9 +229,9 @@ namespace Eng_KDop
                         var totalArea = polyAreaList.Sum();
 
                         Matrix3D rotationalTransform = new Matrix3D();
-                        MyTransformResult transformResultZ = findPossibleRotationalTranformedDegree(polygonList, new Vector3D(0, 0, 1));
-                        MyTransformResult transformResultY = findPossibleRotationalTranformedDegree(polygonList, new Vector3D(0, 1, 0));
-                        MyTransformResult transformResultX = findPossibleRotationalTranformedDegree(polygonList, new Vector3D(1, 0, 0));
+                        MyTransformResult transformResultZ = findPossibleRotationalTransformedDegree(polygonList, new Vector3D(0, 0, 1));
+                        MyTransformResult transformResultY = findPossibleRotationalTransformedDegree(polygonList, new Vector3D(0, 1, 0));
+                        MyTransformResult transformResultX = findPossibleRotationalTransformedDegree(polygonList, new Vector3D(1, 0, 0));
                         
                         // The Z-axis rotation is preferred. A Y or X rotation is used only when
                         // the group's total area is over 2, and at most one rotation is applied.
@@ -273,7 +273,7 @@ namespace Eng_KDop
                         // Holes and panes are split off only when the group has more than one
                         // distinct transmittance value, so a group made entirely of glass is
                         // hulled as a whole.
-                        if(ogColorList3.Count > 1)
+                        if(ogTransmittanceList.Count > 1)
                         {
                             IsolateHoles(ref polygonList, ref holes);
                             IsolateGlassPane(ref polygonList, ref glassPane);
@@ -416,8 +416,8 @@ namespace Eng_KDop
                                     // transmittance and reflectance of the original group, which
                                     // is why those lists are ordered by count.
                                     kDopResultPolys[i][j].color = ogColorList[0];
-                                    kDopResultPolys[i][j].transmittance = ogColorList3[0];
-                                    kDopResultPolys[i][j].reflectance = ogColorList2[0];
+                                    kDopResultPolys[i][j].transmittance = ogTransmittanceList[0];
+                                    kDopResultPolys[i][j].reflectance = ogReflectanceList[0];
 
                                     kDopResultPolys[i][j].normal = XYZ.FindNormalFromVertices(kDopResultPolys[i][j].vertexArray);
                                 }
@@ -557,7 +557,7 @@ namespace Eng_KDop
                 using (BinaryReader reader = new BinaryReader(fs))
                 {
                     // Read section
-                    int sectionCount = (int)reader.ReadInt32();
+                    int sectionCount = reader.ReadInt32();
                     // Section planes are read only to move past them in the stream; their values
                     // are not kept.
                     for (int i = 0; i < sectionCount; i++)
@@ -574,11 +574,9 @@ namespace Eng_KDop
                     {
                         SolidStruct s = new SolidStruct();
                         
-                        var tempStatusFlag = reader.ReadInt16();
-                        s.statusFlag = (StatusField)tempStatusFlag;
+                        s.statusFlag = (StatusField)reader.ReadInt16();
 
-                        var tempKdopType = reader.ReadInt16();
-                        s.kDopType = (KDopType)tempKdopType;
+                        s.kDopType = (KDopType)reader.ReadInt16();
 
                         s.id = reader.ReadInt32();
                         s.name = reader.ReadRLEString();
@@ -726,7 +724,7 @@ namespace Eng_KDop
         }
 
         // Perform possible rotational transformation with case "Wall at angle"
-        private static MyTransformResult findPossibleRotationalTranformedDegree(List<Polygon> polygonList, Vector3D axis)
+        private static MyTransformResult findPossibleRotationalTransformedDegree(List<Polygon> polygonList, Vector3D axis)
         {
             //find the axis need to to rotate
             MyTransformResult result = new MyTransformResult { transform = Matrix3D.Identity, transformPolygon = polygonList, volume = 0 };
