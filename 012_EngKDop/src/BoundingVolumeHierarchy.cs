@@ -199,7 +199,7 @@ namespace Eng_KDop
                 {
                     foreach (KDop left in leftPolygonList)
                     {
-                        bool combineSuccess = KDOPIsCombindable(right, left);
+                        bool combineSuccess = KDOPIsCombinable(right, left);
                         if (combineSuccess)
                         {
                             indiceRight.Add(rightPolygonList.IndexOf(right));
@@ -253,7 +253,7 @@ namespace Eng_KDop
         /// <summary>
         /// Two bounds count as combinable when any face of one coincides with a face of the other.
         /// </summary>
-        private bool KDOPIsCombindable(KDop k1, KDop k2)
+        private bool KDOPIsCombinable(KDop k1, KDop k2)
         {
             List<Polygon> leftPolyL = k1.GetKDopAsPolygons();
             List<Polygon> rightPolyL = k2.GetKDopAsPolygons();
@@ -261,7 +261,7 @@ namespace Eng_KDop
             {
                 foreach (Polygon p2 in rightPolyL)
                 {
-                    if (PolygonIsCombindable(p1, p2))
+                    if (PolygonIsCombinable(p1, p2))
                     {
                         return true;
                     }
@@ -272,7 +272,7 @@ namespace Eng_KDop
         /// <summary>
         /// This overwrites the stored normals on both polygons as a side effect.
         /// </summary>
-        private bool PolygonIsCombindable(Polygon p1, Polygon p2)
+        private bool PolygonIsCombinable(Polygon p1, Polygon p2)
         {
             p1.normal = XYZ.FindNormalFromVertices(p1.vertexArray);
             p2.normal = XYZ.FindNormalFromVertices(p2.vertexArray);

@@ -158,7 +158,7 @@ namespace ClipperLibrary
             var firstPath = paths.First(path => path.Closed).polyline;
             var normal = FindNormal(firstPath);
             {
-                transformTo2D = FindTranform(normal);
+                transformTo2D = FindTransform(normal);
                 TransformPaths(ref paths, transformTo2D);
 
                 // Z is read from the first path in the list, which may not be the closed one used
@@ -277,7 +277,7 @@ namespace ClipperLibrary
         /// Builds a rotation taking the given normal onto +Z; a normal already on the Z axis needs
         /// none.
         /// </summary>
-        public static Matrix4 FindTranform(Vector3 normal)
+        public static Matrix4 FindTransform(Vector3 normal)
         {
             // don't need to transform if already in 2D, just transform if transformTo2D is identity :)
             if (V3EqualTol(normal, Vector3.UnitZ) || V3EqualTol(normal, -Vector3.UnitZ))
@@ -344,7 +344,7 @@ namespace ClipperLibrary
             var normal = FindNormal(contours.First());
 
             {
-                var transform = FindTranform(normal);
+                var transform = FindTransform(normal);
                 transformTo2D = transform;
 
                 foreach (var contour in contours)
