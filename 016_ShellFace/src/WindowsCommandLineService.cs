@@ -12,7 +12,7 @@ namespace ShellFace
         /// </summary>
         public string ResolveArguments()
         {
-            string caller = (from string arg in Environment.GetCommandLineArgs() select arg).FirstOrDefault() ?? String.Empty;
+            string caller = Environment.GetCommandLineArgs().FirstOrDefault() ?? String.Empty;
             string command = Environment.CommandLine;
 
             // The first occurrence of the executable name is removed, then any leading quote
