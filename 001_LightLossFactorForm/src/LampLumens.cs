@@ -10,7 +10,7 @@ namespace LightLossFactorForm
     public partial class LampLumens : UserControl
     {
         ListViewItem lastHover;
-        Color hightlight;
+        Color highlight;
 
         bool suspendEvents = false;
 
@@ -21,7 +21,7 @@ namespace LightLossFactorForm
 
             // Needs InitializeComponent first, because it fills listLamps.
             bindLampTypes();
-            hightlight = Color.FromArgb(254, 214, 94);
+            highlight = Color.FromArgb(254, 214, 94);
 
             // With CheckBoxes on, state image 0 draws unchecked and 1 draws checked, so the add
             // order matters.
