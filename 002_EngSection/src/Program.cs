@@ -215,11 +215,11 @@ namespace Eng_Section
                 ClipXYZ origin = potentialTraversalLink.First();
                 // All crossing points lie on the single line where the plane meets the polygon's
                 // plane. Projecting them onto this axis orders them along that line.
-                XYZ originVector = (XYZ)potentialTraversalLink.Last() - (XYZ)potentialTraversalLink.First();
+                XYZ originVector = potentialTraversalLink.Last() - potentialTraversalLink.First();
 
                 foreach (ClipXYZ v in potentialTraversalLink)
                 {
-                    XYZ currentVector = (XYZ)origin - (XYZ)v;
+                    XYZ currentVector = origin - v;
                     double direction = currentVector.DotProduct(originVector);
                     int sign = direction > 0 ? 1 : -1;
                     double distance = sign * v.DistanceTo(origin);

@@ -32,12 +32,12 @@ namespace DisplayMath.TorteDex
 		/// </summary>
 		public static double DegreesToRadians(double degrees)
 		{
-			return (double)degrees * (Math.PI / 180.0);
+			return degrees * (Math.PI / 180.0);
 		}
 
 		public static double RadiansToDegrees(double radians)
 		{
-			return (double)radians * (180.0 / Math.PI);
+			return radians * (180.0 / Math.PI);
 		}
 	}
 }
