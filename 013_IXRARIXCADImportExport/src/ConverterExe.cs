@@ -10,7 +10,7 @@ namespace IXRARIX.CADImportExport
     public static class FileHelper
     {
         //https://stackoverflow.com/a/6383028
-        //Added for issue 23552 for Foreign character support.
+        //For foreign character support.
         //This helper isn't strict enough for our needs, but will prevent
         //corrupt files being saved.
         public static string RemoveAccents(this string text)
@@ -38,18 +38,18 @@ namespace IXRARIX.CADImportExport
         {
             if (Environment.GetEnvironmentVariable("REALDWG_CONVERTER") != null)
                 return Environment.GetEnvironmentVariable("REALDWG_CONVERTER");
-            string locationFonund = "";
+            string locationFound = "";
             int dotPos = VisualVersion.LastIndexOf(".");
             if (dotPos > 0)
                 VisualVersion = VisualVersion.Substring(0, dotPos);
-            if (string.IsNullOrEmpty(locationFonund))
+            if (string.IsNullOrEmpty(locationFound))
             {
-                // locationFonund is always empty at this point, so the versioned key used is
+                // locationFound is always empty at this point, so the versioned key used is
                 // always 2.11 and the VisualVersion argument has no effect.
-                locationFonund = "2.11";
+                locationFound = "2.11";
             }
 
-            string[] modifiers = { "Software\\Acuity Brands\\Visual Lighting\\" + locationFonund + "\\RealDWG",
+            string[] modifiers = { "Software\\Acuity Brands\\Visual Lighting\\" + locationFound + "\\RealDWG",
                                                      "Software\\Acuity Brands\\Visual Lighting 2020\\RealDWG" };
             foreach (var visualDefaultReg in modifiers)
             {
