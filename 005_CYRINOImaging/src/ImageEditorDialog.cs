@@ -55,7 +55,7 @@ namespace CYRINO.Imaging
         public int m_MyPageNumber;
         public int PageCount;
         private bool m_BrowseFirst;
-        private bool m_ispfd;
+        private bool m_isPDF;
         private bool m_HasChanged;
         private bool m_Selecting;
         private bool isCropping;
@@ -121,8 +121,8 @@ namespace CYRINO.Imaging
         /// </summary>
         public bool IsPDF
         {
-            get { return this.m_ispfd; }
-            set { this.m_ispfd = value; }
+            get { return this.m_isPDF; }
+            set { this.m_isPDF = value; }
         }
 
 

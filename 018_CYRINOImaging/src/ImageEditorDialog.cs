@@ -39,7 +39,7 @@ namespace CYRINO.Imaging
         private Dictionary<int, string> scratchFilename;
         private Dictionary<int, Image> scratchImages;
 
-        private string m_pfdImageFileResult = "";
+        private string m_pdfImageFileResult = "";
 
         /// <summary>
         /// DPI for previews when the edit UI is hidden. outputResolution is used for the final
@@ -54,7 +54,7 @@ namespace CYRINO.Imaging
 
         private Image m_MyImage;
         private bool m_BrowseFirst;
-        private bool m_ispfd;
+        private bool m_isPDF;
         private int cropPenSize = 1;
 
         private bool m_HasChanged = false;
@@ -128,9 +128,9 @@ namespace CYRINO.Imaging
         }
 
         public ImagingUtility ImageDetails { get { return ip; } set { ip = value; } }
-        public bool IsPDF { get { return m_ispfd; } set { m_ispfd = value; } }
+        public bool IsPDF { get { return m_isPDF; } set { m_isPDF = value; } }
 
-        public string PDFImageFileResult { get { return m_pfdImageFileResult; } set { m_pfdImageFileResult = value; } }
+        public string PDFImageFileResult { get { return m_pdfImageFileResult; } set { m_pdfImageFileResult = value; } }
         public int PDFImageRotation { get { return rotateAngle; } set { rotateAngle = value; } }
         public bool BrowseFirst { get { return m_BrowseFirst; } set { m_BrowseFirst = value; } }
 
