@@ -672,11 +672,11 @@ namespace CYRINO.Imaging
             {
                 if (e.Button == MouseButtons.Left)
                 {
-                    cropX = Convert.ToInt32(e.X);
-                    cropY = Convert.ToInt32(e.Y);
+                    cropX = e.X;
+                    cropY = e.Y;
 
-                    oCropX = Convert.ToInt32(e.X);
-                    oCropY = Convert.ToInt32(e.Y);
+                    oCropX = e.X;
+                    oCropY = e.Y;
 
                     float[] spacing = new float[] { 4, 4 };
 
@@ -734,23 +734,23 @@ namespace CYRINO.Imaging
                             if (e.Y > oCropY)
                             {
                                 cropY = oCropY;
-                                cropHeight = Convert.ToInt32(e.Y - cropY);
+                                cropHeight = e.Y - cropY;
                             }
                             else
                             {
                                 cropHeight = oCropY - e.Y;
-                                cropY = Convert.ToInt32(e.Y);
+                                cropY = e.Y;
                             }
 
                             if (e.X > oCropX)
                             {
                                 cropX = oCropX;
-                                cropWidth = Convert.ToInt32(e.X - cropX);
+                                cropWidth = e.X - cropX;
                             }
                             else
                             {
                                 cropWidth = oCropX - e.X;
-                                cropX = Convert.ToInt32(e.X);
+                                cropX = e.X;
                             }
 
 
@@ -1015,7 +1015,7 @@ namespace CYRINO.Imaging
         private void ImageEditorForm_Resize(object sender, EventArgs e)
         {
             //adjust size of the tool bar
-            Bar1.Top = Convert.ToInt32(PictureBox1.Top + PictureBox1.Height) + 5;
+            Bar1.Top = PictureBox1.Top + PictureBox1.Height + 5;
             Bar1.Width = PictureBox1.Width;
         }
 

@@ -1264,10 +1264,10 @@ namespace CYRINO.Imaging
         {
             if (e.Button == MouseButtons.Left)
             {
-                cropX = Convert.ToInt32(e.X);
-                cropY = Convert.ToInt32(e.Y);
-                oCropX = Convert.ToInt32(e.X);
-                oCropY = Convert.ToInt32(e.Y);
+                cropX = e.X;
+                cropY = e.Y;
+                oCropX = e.X;
+                oCropY = e.Y;
 
                 // Pens are rebuilt on each left press, so the colour and size fields are read
                 // fresh for every selection.
@@ -1316,23 +1316,23 @@ namespace CYRINO.Imaging
                         if (e.Y > oCropY)
                         {
                             cropY = oCropY;
-                            cropHeight = Convert.ToInt32(e.Y - cropY);
+                            cropHeight = e.Y - cropY;
                         }
                         else
                         {
                             cropHeight = oCropY - e.Y;
-                            cropY = Convert.ToInt32(e.Y);
+                            cropY = e.Y;
                         }
 
                         if (e.X > oCropX)
                         {
                             cropX = oCropX;
-                            cropWidth = Convert.ToInt32(e.X - cropX);
+                            cropWidth = e.X - cropX;
                         }
                         else
                         {
                             cropWidth = oCropX - e.X;
-                            cropX = Convert.ToInt32(e.X);
+                            cropX = e.X;
                         }
 
                         // The second pen uses the same 4/4 dash with an offset of 4, so its dashes
@@ -1651,7 +1651,7 @@ namespace CYRINO.Imaging
         /// </summary>
         private void ImageEditorForm_Resize(object sender, EventArgs e)
         {
-            Bar1.Top = Convert.ToInt32(PictureBox1.Top + PictureBox1.Height) + 5;
+            Bar1.Top = PictureBox1.Top + PictureBox1.Height + 5;
             Bar1.Width = PictureBox1.Width;
         }
 
