@@ -39,7 +39,7 @@ namespace IXRARIX.CADImportExport
         private bool UseMTextExport = true; // MText has black background and breaks our auto generated icons
 
         //Export the static file
-        public bool RealDWGExportFile(string cadFilename, string scratchDirectory, EntityManager entityManager, BaseDesigner.BaseDesigner hostDesigner, string VisualVersion, int fileFromatEnum)
+        public bool RealDWGExportFile(string cadFilename, string scratchDirectory, EntityManager entityManager, BaseDesigner.BaseDesigner hostDesigner, string VisualVersion, int fileFormatEnum)
         {
             entMgr = entityManager;
             designer = hostDesigner;
@@ -61,7 +61,7 @@ namespace IXRARIX.CADImportExport
             {
                 //Write filename into the binary intermidate file, IF we want a local location, we write this path to the file.
                 BinaryFileWriter.WriteRLEString(bw, cadFilename);
-                WriteFile(bw, cadFilename, fileFromatEnum);
+                WriteFile(bw, cadFilename, fileFormatEnum);
             }
 
             UpdateStatus("Writing to dwg file");
@@ -254,8 +254,8 @@ namespace IXRARIX.CADImportExport
         //For long splines, break them up into smaller segments that can be imported and drawn correctly in ACAD.
         private void BreakUpLongSplines(ref List<Spline> splines)
         {
-            List<Spline> puntsAdd = new List<Spline>();
-            List<Spline> puntsDel = new List<Spline>();
+            List<Spline> splinesToAdd = new List<Spline>();
+            List<Spline> splinesToRemove = new List<Spline>();
 
             foreach (Spline s in splines)
             {
@@ -263,7 +263,7 @@ namespace IXRARIX.CADImportExport
                 // into consecutive groups of four, for example 12 entries give 3 splines.
                 if (s.CombinedKnotsCps.Length > 4)
                 {
-                    puntsDel.Add(s);
+                    splinesToRemove.Add(s);
                     for (int i = 0; i < s.CombinedKnotsCps.Length; i += 4)
                     {
                         //Deep copy a new spline, we need to take the full group of 4 cps, 4 knots, and the order to get it to draw correctly in ACAD.
@@ -272,18 +272,18 @@ namespace IXRARIX.CADImportExport
                         // index past the end on the second group.
                         s2.CombinedKnotsCps = new Vector3[] { s.CombinedKnotsCps[i], s.CombinedKnotsCps[i + 1], s.CombinedKnotsCps[i + 2], s.CombinedKnotsCps[i + 3] };
 
-                        puntsAdd.Add(s2);
+                        splinesToAdd.Add(s2);
                     }
                 }
             }
 
             // Removal is done after the loop, because changing the list while iterating it with
             // foreach would throw.
-            foreach (Spline r in puntsDel)
+            foreach (Spline r in splinesToRemove)
             {
                 splines.Remove(r);
             }
-            splines.AddRange(puntsAdd);
+            splines.AddRange(splinesToAdd);
         }
 
         //expects the layer to exist in the list before calling this function, this is robust to that unless a layer name is injected into the entity. 
@@ -404,7 +404,7 @@ namespace IXRARIX.CADImportExport
             }
         }
 
-        private void WriteFile(BinaryWriter bw, string fileName, int fileFromatEnum)
+        private void WriteFile(BinaryWriter bw, string fileName, int fileFormatEnum)
         {
             //Write header, and then write out file. 
             //HEader information.
@@ -423,7 +423,7 @@ namespace IXRARIX.CADImportExport
                 bw.Write((Int32)1); //For dxf
             }
 
-            bw.Write(fileFromatEnum); //for DWG -->1
+            bw.Write(fileFormatEnum); //for DWG -->1
 
             //I believe these are the x1, y1 and x2,y2 bounds of the drawing on the screen.
             bw.Write(Convert.ToDouble(0));
@@ -618,14 +618,14 @@ namespace IXRARIX.CADImportExport
                 {
                     //Lines can only be drawn with black in ACAD, so if it will be black in visual (has image) 
                     //Then we need to write it out as white so it can be recolored correctly.
-                    bool blackOveride = false;
+                    bool blackOverride = false;
                     if (line.Vertices.Count() > 0)
                     {
                         // An empty polyline is never forced to black.
-                        blackOveride = ForceACADBlack(line.Vertices[0].X, line.Vertices[0].Y, line.Color);
+                        blackOverride = ForceACADBlack(line.Vertices[0].X, line.Vertices[0].Y, line.Color);
                     }
 
-                    BinaryFileWriter.WriteProperties(bw, line, WriteColor(bw, line, blackOveride), line.Style);
+                    BinaryFileWriter.WriteProperties(bw, line, WriteColor(bw, line, blackOverride), line.Style);
                 }
                 
                 //Closed
