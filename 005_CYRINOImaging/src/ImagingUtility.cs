@@ -936,7 +936,7 @@ namespace CYRINO.Imaging
             sf.Alignment = StringAlignment.Center;
             sf.LineAlignment = StringAlignment.Center;
             Font fnt = new Font("Tahoma", 8, FontStyle.Bold);
-            SizeF flotWidth = g.MeasureString(text, fnt);
+            SizeF textSize = g.MeasureString(text, fnt);
             g.SmoothingMode = SmoothingMode.AntiAlias;
             // The Bitmap built from inputImage already holds a scaled copy. Drawing the original
             // again at its native DPI can overdraw it when the resolutions differ.
@@ -946,10 +946,10 @@ namespace CYRINO.Imaging
             // sized from the measured text with 5 pixels of horizontal padding and 1 pixel of
             // vertical padding. Text wider than the image produces a negative X.
             Rectangle rect = new Rectangle(
-                                (int)(inputImage.Width - (flotWidth.Width + 6)),
-                                (int)(inputImage.Height - (flotWidth.Height + 3)), 
-                                (int)(flotWidth.Width + 5), 
-                                (int)(flotWidth.Height + 1));
+                                (int)(inputImage.Width - (textSize.Width + 6)),
+                                (int)(inputImage.Height - (textSize.Height + 3)), 
+                                (int)(textSize.Width + 5), 
+                                (int)(textSize.Height + 1));
 
             // draw the badge
             g.FillEllipse(new SolidBrush(BadgeColor),rect);

@@ -588,11 +588,11 @@ namespace CYRINO.Imaging
                int _Reflectivity)
         {
             int _ReflectionOffset = 0;
-            int _MirrorhHeight;
+            int _MirrorHeight;
             // Uses 255.0 so the division is not truncated; the int division in the next
             // computations gives the same pixel count here.
-            _MirrorhHeight = (Convert.ToInt32(inputImage.Height + (inputImage.Height * Convert.ToSingle(_Reflectivity / 255.0))));
-            Bitmap bitmap = new Bitmap(inputImage.Width, _MirrorhHeight, PixelFormat.Format24bppRgb);
+            _MirrorHeight = (Convert.ToInt32(inputImage.Height + (inputImage.Height * Convert.ToSingle(_Reflectivity / 255.0))));
+            Bitmap bitmap = new Bitmap(inputImage.Width, _MirrorHeight, PixelFormat.Format24bppRgb);
             bitmap.SetResolution(inputImage.HorizontalResolution, inputImage.VerticalResolution);
             Graphics g = Graphics.FromImage(bitmap);
 
@@ -624,20 +624,20 @@ namespace CYRINO.Imaging
         /// </summary>
         public System.Drawing.Image DrawBadge(System.Drawing.Image inputImage, string text, System.Drawing.Color BadgeColor)
         {
-            Bitmap BadgedImage = new Bitmap((Image)inputImage, inputImage.Width, inputImage.Height);
-            Graphics GraphicImg3 = Graphics.FromImage(BadgedImage);
+            Bitmap BadgedImage = new Bitmap(inputImage, inputImage.Width, inputImage.Height);
+            Graphics BadgeGraphics = Graphics.FromImage(BadgedImage);
             StringFormat BadgeStringFormat = new StringFormat();
             BadgeStringFormat.Alignment = StringAlignment.Center;
             BadgeStringFormat.LineAlignment = StringAlignment.Center;
             Font BadgeFont = new Font("Tahoma", 8, FontStyle.Bold);
-            SizeF RequiredSize = GraphicImg3.MeasureString(text, BadgeFont);
-            GraphicImg3.SmoothingMode = SmoothingMode.AntiAlias;
-            GraphicImg3.DrawImage((Image)inputImage, new Point(0, 0));
+            SizeF RequiredSize = BadgeGraphics.MeasureString(text, BadgeFont);
+            BadgeGraphics.SmoothingMode = SmoothingMode.AntiAlias;
+            BadgeGraphics.DrawImage(inputImage, new Point(0, 0));
             Rectangle Badgeball = new Rectangle((int)(inputImage.Width - (RequiredSize.Width + 6)), (int)(inputImage.Height - (RequiredSize.Height + 3)), (int)RequiredSize.Width + 5, (int)RequiredSize.Height + 1);
-            GraphicImg3.FillEllipse(new SolidBrush(BadgeColor), Badgeball);
+            BadgeGraphics.FillEllipse(new SolidBrush(BadgeColor), Badgeball);
             // One pixel down to center the text by eye inside the ellipse.
             Badgeball.Y += 1;
-            GraphicImg3.DrawString(text, BadgeFont, Brushes.White, Badgeball, BadgeStringFormat);
+            BadgeGraphics.DrawString(text, BadgeFont, Brushes.White, Badgeball, BadgeStringFormat);
             BadgeFont = null;
             BadgeStringFormat = null;
             return BadgedImage;
