@@ -173,7 +173,7 @@ namespace CYRINO.Imaging
             Dictionary<int, string> rtn = new Dictionary<int, string>();
             using (PdfDocument pdfDocument = PdfDocument.FromFile(sourceFile))
             {
-                var rtn2 = pdfDocument.ToPngImages(outputFile + "*.png", Pages, horizontalResolution, null, 300);
+                pdfDocument.ToPngImages(outputFile + "*.png", Pages, horizontalResolution, null, 300);
                 foreach (int pageNo in Pages)
                 {
                     rtn[pageNo] = outputFile + string.Format("{0}.png", pageNo);
