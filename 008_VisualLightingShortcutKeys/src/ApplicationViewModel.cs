@@ -68,10 +68,6 @@ namespace VisualLightingShortcutKeys
                 // cleared.
                 if (overrideKeyBindings.Count == 0)
                 {
-                    KeyBindingModel emptyModel = null;
-
-                    KeyInfo overrideKeyInfo = null;
-
                     _keyBindingViewModels.Add(new KeyBindingViewModel {
                         ID = commandModel.ID,
                         Name = commandModel.Name,
@@ -79,9 +75,9 @@ namespace VisualLightingShortcutKeys
                         Tag = commandModel.Tag,
                         Description = commandModel.Description,
 
-                        BindingIsCleared = (emptyModel != null && String.IsNullOrEmpty(emptyModel.Value)),
-                        Key = overrideKeyInfo != null ? overrideKeyInfo.Key : defaultKeyInfo != null ? defaultKeyInfo.Key : Key.None,
-                        Modifiers = overrideKeyInfo != null ? overrideKeyInfo.Modifiers : defaultKeyInfo != null ? defaultKeyInfo.Modifiers : ModifierKeys.None,
+                        BindingIsCleared = false,
+                        Key = defaultKeyInfo != null ? defaultKeyInfo.Key : Key.None,
+                        Modifiers = defaultKeyInfo != null ? defaultKeyInfo.Modifiers : ModifierKeys.None,
 
                         DefaultKey = defaultKeyInfo != null ? defaultKeyInfo.Key : Key.None,
                         DefaultModifiers = defaultKeyInfo != null ? defaultKeyInfo.Modifiers : ModifierKeys.None,
