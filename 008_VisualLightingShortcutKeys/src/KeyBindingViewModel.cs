@@ -148,9 +148,6 @@ namespace VisualLightingShortcutKeys
             Key.RWin
         };
 
-        [DllImport("user32.dll")]
-        static extern int MapVirtualKey(int uCode, uint uMapType);
-
         /// <summary>
         /// Builds text such as "Ctrl+Shift+A" in ModifierToStringMap order, which ParseDisplayValue
         /// reads back. A cleared binding shows as empty.
@@ -167,8 +164,6 @@ namespace VisualLightingShortcutKeys
             string keyString = string.Join("+",
                 new[] { modifiersString, KeyBindingParser.ConvertKeyToString(key) }.Where(x => !string.IsNullOrEmpty(x))
             );
-
-            var mapKey = MapVirtualKey((int)key, 2);
 
             return (bindingIsCleared) ? string.Empty : keyString;
         }
