@@ -8,10 +8,9 @@ namespace VisualLightingShortcutKeys.Core {
             // Relies on ToString giving the view model's full type name, since Type.GetType needs
             // it.
             var viewModelTypeName = viewModel.ToString();
-            var viewTypeName = "";
             // Type.GetType only searches this assembly and mscorlib without an assembly-qualified
             // name. An unknown name gives null and no view.
-            viewTypeName = viewModelTypeName.TrimEnd("Model".ToCharArray());
+            var viewTypeName = viewModelTypeName.TrimEnd("Model".ToCharArray());
 
             try {
                 var viewType = Type.GetType(viewTypeName);
