@@ -244,7 +244,7 @@ namespace IXRARIX.CloudServices
             {
                 try
                 {
-                    int result = webService.SendApplicationLog(log, "");
+                    webService.SendApplicationLog(log, "");
                     lock (logCache) logCache.Remove(log);
                 }
                 catch (Exception ex)
