@@ -45,7 +45,7 @@ namespace IXRARIX.CloudServices.Dialogs
             this.btnCopy.TabIndex = 3;
             this.btnCopy.Text = "Copy to clipboard";
             this.btnCopy.UseVisualStyleBackColor = true;
-            this.btnCopy.Click += new System.EventHandler(this.btnOK_Click);
+            this.btnCopy.Click += new System.EventHandler(this.btnCopy_Click);
             // 
             // btnCancel
             // 

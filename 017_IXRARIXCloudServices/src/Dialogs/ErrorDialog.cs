@@ -102,7 +102,7 @@ namespace IXRARIX.CloudServices.Dialogs
         /// <summary>
         /// Copies the full report even when only the friendly message is visible.
         /// </summary>
-        private void btnOK_Click(object sender, EventArgs e)
+        private void btnCopy_Click(object sender, EventArgs e)
         {
             Clipboard.SetText(txtDetails.Text);
            
