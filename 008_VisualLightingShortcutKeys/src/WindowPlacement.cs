@@ -53,8 +53,6 @@ namespace VisualLightingShortcutKeys
 
             try
             {
-                //get window handle
-                IntPtr hwnd = new WindowInteropHelper(window).Handle;
                 //set paremeters if they exist
                 if (!string.IsNullOrEmpty(placementXml))
                 {
