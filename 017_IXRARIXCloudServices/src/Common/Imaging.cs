@@ -91,13 +91,13 @@ namespace IXRARIX.CloudServices.Common
 
                 if (inputImage.Height > inputImage.Width)
                 {
-                    ar = ((float)inputImage.Width / (float)inputImage.Height) * maxSize;
+                    ar = ((float)inputImage.Width / inputImage.Height) * maxSize;
                     rcDest.Width = (int)ar;
                     rcDest.X = (maxSize - rcDest.Width) / 2;
                 }
                 else
                 {
-                    ar = ((float)inputImage.Height / (float)inputImage.Width) * maxSize;
+                    ar = ((float)inputImage.Height / inputImage.Width) * maxSize;
                     rcDest.Height = (int)ar;
                     rcDest.Y = (maxSize - rcDest.Height) / 2;
                 }
