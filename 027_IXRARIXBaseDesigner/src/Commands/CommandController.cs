@@ -42,14 +42,14 @@ namespace IXRARIX.BaseDesigner.Commands
         }
 
 
-        private object[] GetCMDConstructors1()
+        private object[] GetDesignerConstructorArgs()
         {
 
             // The argument list for a constructor that takes only the designer.
             return new object[] { designer};
         }
 
-        private object[] GetCMDConstructors2()
+        private object[] GetEntitiesAndDesignerConstructorArgs()
         {
             Entity[] entities = new Entity[0];
             // The argument list for a constructor that takes an entity array and the designer, in
@@ -67,13 +67,13 @@ namespace IXRARIX.BaseDesigner.Commands
                     //Look for the designer constructor, if not, use the one that takes the array of entities.
                     try
                     {
-                        success = (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetCMDConstructors1()); 
+                        success = (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetDesignerConstructorArgs()); 
                     }
                     catch (Exception e)
                     {
                         // Used when no designer-only constructor exists; if neither fits, this
                         // second call throws to the caller.
-                        success = (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetCMDConstructors2());
+                        success = (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetEntitiesAndDesignerConstructorArgs());
                     }
 
                     return success;
@@ -102,15 +102,15 @@ namespace IXRARIX.BaseDesigner.Commands
                             // designer) one, whatever its parameter types.
                             if (i.GetParameters().Count() == 2)
                             {
-                                return (BaseCommand)Activator.CreateInstance(t, GetCMDConstructors2()); 
+                                return (BaseCommand)Activator.CreateInstance(t, GetEntitiesAndDesignerConstructorArgs()); 
                             
                             }
                         }
-                        return (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetCMDConstructors1()); 
+                        return (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetDesignerConstructorArgs()); 
                     }
                     catch (Exception e)
                     {
-                        success = (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetCMDConstructors1());
+                        success = (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetDesignerConstructorArgs());
                     }
 
                     return success;
@@ -173,11 +173,11 @@ namespace IXRARIX.BaseDesigner.Commands
                 {
                     try
                     {
-                        return (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetCMDConstructors1());
+                        return (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetDesignerConstructorArgs());
                     }
                     catch (Exception ex)
                     {
-                        return (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetCMDConstructors2());
+                        return (BaseCommand)Activator.CreateInstance(cmd.GetType(), GetEntitiesAndDesignerConstructorArgs());
                     }
                 }
             }
