@@ -50,7 +50,7 @@ namespace IXRARIX.BaseDesigner.Drawing
 
         private Dictionary<Type, int> FailedEnts = new Dictionary<Type, int>();
 
-        private static double dtr = 0.017453292519943295; // Degrees to radians
+        private static double dtr = Entity.degreeToRadian; // Degrees to radians
 
         #region Base Conversion
         protected Graphics g; // The Graphics context that is being drawn to
