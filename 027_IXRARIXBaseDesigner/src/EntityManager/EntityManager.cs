@@ -2830,7 +2830,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
             {
                 try
                 {
-                    model.Serialize(ms,(object)ent);
+                    model.Serialize(ms,ent);
                     File.WriteAllBytes(path, ms.ToArray());
                     return;
                 }
