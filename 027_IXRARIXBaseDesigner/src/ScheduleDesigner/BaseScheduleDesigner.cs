@@ -240,14 +240,13 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
         ProductCount item = (ProductCount) superGridControl1.GetSelectedRows()[0].Tag;
         if (item != null)
         {
-          btnWebsite.Tag = (object) item.product.ProductPageURL;
-          string specPath = project.Properties.ProjectProductsPath + item.product.DataPath + item.product.SpecSheetFile;
+          btnWebsite.Tag = item.product.ProductPageURL;
           btnWebsite.Enabled = !string.IsNullOrEmpty(item.product.ProductPageURL);
 
           // Update from PDM is offered only for controls with a positive product ID.
           btnRefreshFromPDM.Enabled = item.ProductID > 0 && item.product.Type == Product.ObjectType.Control;
 
-          btnDelete.Tag = (object) item.ProductID;
+          btnDelete.Tag = item.ProductID;
 
           btnConnectionSettings.Tag = item;
           // Wires have no connection rules, and btnConnectionSettings_Click checks this again.
@@ -304,9 +303,9 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
     {
       drpDesignSelect.Items.Clear();
       ComboBoxItem item2 = new ComboBoxItem("All Designs");
-      item2.Tag = (object) -1;
+      item2.Tag = -1;
       item2.Text = "All Designs";
-      drpDesignSelect.Items.Add((object) item2);
+      drpDesignSelect.Items.Add(item2);
 
       var sel = 1;
       foreach (Design design in project.Designs)
@@ -315,11 +314,11 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
         if (!design.isPrintPacket)
         {
           ComboBoxItem item = new ComboBoxItem(design.Title);
-          item.Tag = (object) design.DesignID;
+          item.Tag = design.DesignID;
           item.Text = design.Title;
 
           sel++;
-          drpDesignSelect.Items.Add((object) item);
+          drpDesignSelect.Items.Add(item);
         }
       }
       // Restores the earlier choice only while that index still exists. When the index changes,
@@ -689,7 +688,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
         // The result is stretched to exactly width by height, and the aspect ratio is not kept.
         Bitmap destImage = new Bitmap(width, height);
         destImage.SetResolution(image.HorizontalResolution, image.VerticalResolution);
-        using (Graphics graphics = Graphics.FromImage((Image) destImage))
+        using (Graphics graphics = Graphics.FromImage(destImage))
         {
           graphics.CompositingMode = CompositingMode.SourceCopy;
           graphics.CompositingQuality = CompositingQuality.HighQuality;
