@@ -9,7 +9,7 @@ Partial Class frmBrowseDialog
     Friend WithEvents Status1 As System.Windows.Forms.Label
     Friend WithEvents lnkClearAll As System.Windows.Forms.LinkLabel
     Friend WithEvents Button3 As System.Windows.Forms.Button
-    Friend WithEvents ergerg As System.Windows.Forms.Button
+    Friend WithEvents btnSearchFiles As System.Windows.Forms.Button
     Friend WithEvents FolderTree2 As System.Windows.Forms.TreeView
     Friend WithEvents txtFiles As System.Windows.Forms.TextBox
     Friend WithEvents ButtonItem2 As DevComponents.DotNetBar.ButtonItem

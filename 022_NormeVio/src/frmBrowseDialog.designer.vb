@@ -10,7 +10,7 @@ Partial Class frmBrowseDialog
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmBrowseDialog))
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.Button3 = New System.Windows.Forms.Button()
-        Me.ergerg = New System.Windows.Forms.Button()
+        Me.btnSearchFiles = New System.Windows.Forms.Button()
         Me.btnOK = New System.Windows.Forms.Button()
         Me.btnCancel = New System.Windows.Forms.Button()
         Me.FolderPanel = New System.Windows.Forms.SplitContainer()
@@ -102,17 +102,17 @@ Partial Class frmBrowseDialog
         Me.ToolTip1.SetToolTip(Me.Button3, "Search file sytem starting from the selected browse path.")
         Me.Button3.UseVisualStyleBackColor = True
         '
-        'ergerg
+        'btnSearchFiles
         '
-        Me.ergerg.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.ergerg.DialogResult = System.Windows.Forms.DialogResult.OK
-        Me.ergerg.Location = New System.Drawing.Point(142, 0)
-        Me.ergerg.Name = "ergerg"
-        Me.ergerg.Size = New System.Drawing.Size(65, 22)
-        Me.ergerg.TabIndex = 17
-        Me.ergerg.Text = "&Search"
-        Me.ToolTip1.SetToolTip(Me.ergerg, "Search file sytem starting from the selected browse path.")
-        Me.ergerg.UseVisualStyleBackColor = True
+        Me.btnSearchFiles.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnSearchFiles.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.btnSearchFiles.Location = New System.Drawing.Point(142, 0)
+        Me.btnSearchFiles.Name = "btnSearchFiles"
+        Me.btnSearchFiles.Size = New System.Drawing.Size(65, 22)
+        Me.btnSearchFiles.TabIndex = 17
+        Me.btnSearchFiles.Text = "&Search"
+        Me.ToolTip1.SetToolTip(Me.btnSearchFiles, "Search file sytem starting from the selected browse path.")
+        Me.btnSearchFiles.UseVisualStyleBackColor = True
         '
         'btnOK
         '
