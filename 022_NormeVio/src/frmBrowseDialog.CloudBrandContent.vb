@@ -9,8 +9,7 @@ Partial Public Class frmBrowseDialog
     Private Async Function GetBrandProdsAsync(brandKey As String) As Task(Of VisualPublicProdData.ArrayOfBrandItem)
 
         Dim wsBrandProdResponse = Await cloudClient.wsClient.GetBrandsAsync(brandKey)
-        Dim wsBrandProd = wsBrandProdResponse.Body.GetBrandsResult
-        Return wsBrandProd
+        Return wsBrandProdResponse.Body.GetBrandsResult
 
     End Function
 
@@ -190,32 +189,28 @@ Partial Public Class frmBrowseDialog
     Private Async Function GetBrandWithWebpagesAsync(brandAcronym As String) As Task(Of VisualPublicProdData.brandWithWebpages)
 
         Dim brandWpgResponse = Await cloudClient.wsClient.GetBrandWithWebpagesAsync(brandAcronym, "", "", cloudClient.APPKEY)
-        Dim wsBrandWpg = brandWpgResponse.Body
-        Return wsBrandWpg.GetBrandWithWebpagesResult
+        Return brandWpgResponse.Body.GetBrandWithWebpagesResult
 
     End Function
 
     Private Async Function GetBrandImagesAsync(brandAcronym As String) As Task(Of VisualPublicProdData.ArrayOfImageItem)
 
         Dim prodImageReq = Await cloudClient.wsClient.GetProductImagesAsync(brandAcronym, Nothing, galleryThumbNailSize, cloudClient.APPKEY)
-        Dim prodImages As ArrayOfImageItem = prodImageReq.Body.GetProductImagesResult
-        Return prodImages
+        Return prodImageReq.Body.GetProductImagesResult
 
     End Function
 
     Private Async Function GetSearchWebpagesAsync(search As String) As Task(Of VisualPublicProdData.ArrayOfWebPageItem)
 
         Dim searchReq = Await cloudClient.wsClient.SearchWebpagesAsync("", Nothing, search, 3000, cloudClient.APPKEY)
-        Dim results As ArrayOfWebPageItem = searchReq.Body.SearchWebpagesResult
-        Return results
+        Return searchReq.Body.SearchWebpagesResult
 
     End Function
 
     Private Async Function GetWebpageImageAsync(wpID As Integer) As Task(Of Byte())
 
         Dim resp = Await cloudClient.wsClient.GetProductImageAsync(0, wpID, galleryThumbNailSize, cloudClient.APPKEY)
-        Dim body() As Byte = resp.Body.GetProductImageResult
-        Return body
+        Return resp.Body.GetProductImageResult
     End Function
 
 
