@@ -354,8 +354,7 @@ Public Class ProductDataBase
     Public Function GetOneRemovedDirectoryLevel(ByVal dir As String) As String
         Dim tmpDir As String = Me.RemoveBackSlash(dir)
         Dim startInd As Integer = tmpDir.LastIndexOf("\")
-        Dim retDir As String = tmpDir.Substring(0, startInd + 1)
-        Return retDir
+        Return tmpDir.Substring(0, startInd + 1)
     End Function
     ''' <summary>
     ''' For example, "C:\A\B\" gives "B". A path with no backslash comes back whole, trimmed.
@@ -364,8 +363,7 @@ Public Class ProductDataBase
         Dim tmpDir As String = Me.RemoveBackSlash(dir)
 
         Dim startInd As Integer = tmpDir.LastIndexOf("\")
-        Dim retDir As String = tmpDir.Remove(0, startInd + 1)
-        Return retDir
+        Return tmpDir.Remove(0, startInd + 1)
     End Function
     ''' <summary>
     ''' Removes every trailing backslash, so "C:\A\\" gives "C:\A". Leading spaces are kept in that

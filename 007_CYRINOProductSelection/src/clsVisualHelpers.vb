@@ -10,8 +10,7 @@ Public Class clsVisualHelpers
             Dim lastIndexCnt As Integer = myFileLookingPath.LastIndexOf("\")
             Dim workingDir As String = myFileLookingPath.Substring(0, lastIndexCnt)
             Dim strFullPath As String = workingDir & "\visualmain.exe"
-            Dim strVersion As String = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFullPath).ProductVersion
-            Return strVersion
+            Return System.Diagnostics.FileVersionInfo.GetVersionInfo(strFullPath).ProductVersion
         Catch ex As Exception
 
         End Try
@@ -33,8 +32,7 @@ Public Class clsVisualHelpers
             Dim lastIndexCnt As Integer = myFileLookingPath.LastIndexOf("\")
             Dim workingDir As String = myFileLookingPath.Substring(0, lastIndexCnt)
             Dim strFullPath As String = workingDir & "\visualmain.exe"
-            Dim strVersion As String = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFullPath).ProductVersion
-            Return strVersion
+            Return System.Diagnostics.FileVersionInfo.GetVersionInfo(strFullPath).ProductVersion
         Catch ex As Exception
 
         End Try
