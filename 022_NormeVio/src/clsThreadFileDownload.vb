@@ -140,8 +140,7 @@ Public Class clsThreadFileDownload
             Dim wc As New System.Net.WebClient
             Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
             Dim bytes As New MemoryStream(wc.DownloadData(url))
-            Dim img As Image = Image.FromStream(bytes)
-            Return img
+            Return Image.FromStream(bytes)
         Catch ex As Exception
             Return Nothing
         End Try
