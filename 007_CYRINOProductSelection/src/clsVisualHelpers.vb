@@ -6,7 +6,7 @@ Public Class clsVisualHelpers
     Public Shared Function GetVisualVersion_FromEXE() As String
         ' read the product version of visualmain.exe, which is one dir up from the startup path
         Try
-            Dim myFileLookingPath As String = System.Windows.Forms.Application.StartupPath.ToString
+            Dim myFileLookingPath As String = System.Windows.Forms.Application.StartupPath
             Dim lastIndexCnt As Integer = myFileLookingPath.LastIndexOf("\")
             Dim workingDir As String = myFileLookingPath.Substring(0, lastIndexCnt)
             Dim strFullPath As String = workingDir & "\visualmain.exe"
@@ -28,7 +28,7 @@ Public Class clsVisualHelpers
     Public Shared Function GetVisualVersion_FromDLL() As String
         ' read the product version of visualmain.exe, which is one dir up from the startup path
         Try
-            Dim myFileLookingPath As String = System.Windows.Forms.Application.StartupPath.ToString
+            Dim myFileLookingPath As String = System.Windows.Forms.Application.StartupPath
             Dim lastIndexCnt As Integer = myFileLookingPath.LastIndexOf("\")
             Dim workingDir As String = myFileLookingPath.Substring(0, lastIndexCnt)
             Dim strFullPath As String = workingDir & "\visualmain.exe"
