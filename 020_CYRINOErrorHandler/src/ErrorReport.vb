@@ -105,13 +105,13 @@ Public Class ErrorReport
 
             Try
                 sReturn &= "Computer Name: " &
-                     System.Windows.Forms.SystemInformation.ComputerName.ToString & vbCrLf & vbCrLf
+                     System.Windows.Forms.SystemInformation.ComputerName & vbCrLf & vbCrLf
             Catch ex As Exception
             End Try
 
             Try
                 sReturn &= "OS Name: " &
-                        My.Computer.Info.OSFullName.ToString & vbCrLf
+                        My.Computer.Info.OSFullName & vbCrLf
             Catch ex As Exception
             End Try
 
