@@ -116,7 +116,7 @@ Friend Class clsChromacityPlot
         SetDrawQuality(g)
 
         Dim sf As New StringFormat()
-        i = New Rectangle(CInt(0), 0, gImgWidth - 1, gImgHeight - 1)
+        i = New Rectangle(0, 0, gImgWidth - 1, gImgHeight - 1)
         ' The 15 px title strip at the top. The plot starts at its bottom edge.
         j = New RectangleF(0, 1, gImgWidth - 1, 15)
         k = New StringFormat()
