@@ -444,7 +444,7 @@ Partial Public Class frmBrowseDialog
 
         Dim ls As New ListViewItem
         Dim pItem As PhotometricItem
-        ls.ImageIndex = 5
+        ls.ImageIndex = clsRecentFiles.ImageIndex
 
         Dim PkgFile As Boolean = strFile.ToLower.EndsWith("prodpkg")
 
