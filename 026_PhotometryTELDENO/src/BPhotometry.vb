@@ -745,7 +745,7 @@ Public Class BPhotometry : Inherits BasePhotometry
         'steradian portions will change according  to VertInterval
         'This interval portion only would need to be calculated once for each VertAngle bin in
         'the second worksheet or betwen top ca and bottom ca
-        Return CSng(Vert_Interval * Math.PI * (Math.Sin(HorRight / 57.29578F) - Math.Sin(HorLeft / 57.29578F))) / 180
+        Return CSng(Vert_Interval * Math.PI * (Math.Sin(HorRight / Radian) - Math.Sin(HorLeft / Radian))) / 180
 
     End Function
 

@@ -221,7 +221,7 @@ Friend Class COU
             ' Vertical angle in degrees to the middle of the step: 90 - atan(10 / (limit -
             ' 0.5)) equals atan((limit - 0.5) / 10), so limit 1 gives about 2.86 degrees.
             ' 57.29578 converts radians to degrees.
-            HalfAngle = 90 - Math.Atan(10 / (limit - 0.5)) * 57.29578!
+            HalfAngle = 90 - Math.Atan(10 / (limit - 0.5)) * Radian
             ' Angular width in radians of the step from (limit - 1) / 10 to limit / 10
             ' mounting heights. VB "/" keeps the fractions, and limit 1 gives about 0.0997.
             Cand = Math.Atan(limit / 10) - Math.Atan((limit - 1) / 10)
@@ -230,7 +230,7 @@ Friend Class COU
                 maxA = k * 5
                 ' Over k = 1 to 18 the sine differences add up to sin 90 - sin 0 = 1, so the
                 ' 18 zone factors of one step sum to Cand.
-                zoneFactor = Cand * (Math.Sin(maxA / 57.29578!) - Math.Sin((maxA - 5) / 57.29578!))
+                zoneFactor = Cand * (Math.Sin(maxA / Radian) - Math.Sin((maxA - 5) / Radian))
                 ' Each slice is sampled at its middle angle, 2.5 degrees in.
                 GetCCoordsFromB(k * 5 - 2.5, HalfAngle, XAngle, YAngle)
                 ' A dataset with a single horizontal angle only has values in that plane, so
@@ -269,12 +269,12 @@ Friend Class COU
         EndLimit = MHinFront * 10
 
         For limit = 1 To EndLimit
-            HalfAngle = 90 - Math.Atan(10 / (limit - 0.5)) * 57.29578!
+            HalfAngle = 90 - Math.Atan(10 / (limit - 0.5)) * Radian
             Cand = Math.Atan(limit / 10) - Math.Atan((limit - 1) / 10)
 
             For k = 1 To 18
                 maxA = k * 5
-                zoneFactor = Cand * (Math.Sin(maxA / 57.29578!) - Math.Sin((maxA - 5) / 57.29578!))
+                zoneFactor = Cand * (Math.Sin(maxA / Radian) - Math.Sin((maxA - 5) / Radian))
 
                 GetCCoordsFromB(k * 5 - 2.5, HalfAngle, XAngle, YAngle)
                 If DC.C.HorizontalCount = 1 Then YAngle = DC.C.Horizontals(0)
@@ -284,12 +284,12 @@ Friend Class COU
 
         EndLimit = (MHBehind + 1) * 10
         For limit = 1 To EndLimit
-            HalfAngle = 90 - Math.Atan(10 / (limit - 0.5)) * 57.29578!
+            HalfAngle = 90 - Math.Atan(10 / (limit - 0.5)) * Radian
             Cand = Math.Atan(limit / 10) - Math.Atan((limit - 1) / 10)
 
             For k = 1 To 18
                 maxA = k * 5
-                zoneFactor = Cand * (Math.Sin(maxA / 57.29578!) - Math.Sin((maxA - 5) / 57.29578!))
+                zoneFactor = Cand * (Math.Sin(maxA / Radian) - Math.Sin((maxA - 5) / Radian))
 
                 GetCCoordsFromB(k * 5 - 2.5, HalfAngle, XAngle, YAngle)
                 If DC.C.HorizontalCount = 1 Then YAngle = DC.C.Horizontals(0)
@@ -643,7 +643,7 @@ Friend Class COU
         ' from small to large angle K = 2*pi*(cos(theta2)-cos(theta1))
         ' pass in as degrees
 
-        CalcZoneK_C = Math.PI * 2 * (Math.Cos(VertSmall / 57.29578!) - Math.Cos(VertLarge / 57.29578!))
+        CalcZoneK_C = Math.PI * 2 * (Math.Cos(VertSmall / Radian) - Math.Cos(VertLarge / Radian))
 
     End Function
     ''' <summary>

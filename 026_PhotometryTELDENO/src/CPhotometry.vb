@@ -553,7 +553,7 @@ Public Class CPhotometry
             End If
             ' The solid angle of the band from g to h is 2π(cos g − cos h), times the averaged
             ' intensity. The band 0–5° gives about 0.0239 sr.
-            CK = CSng(6.283185307179586 * (Math.Cos(g * 0.017453292F) - Math.Cos(h * 0.017453292F))) * ad_Average(i)
+            CK = CSng(6.283185307179586 * (Math.Cos(g * DTR) - Math.Cos(h * DTR))) * ad_Average(i)
             'calculate totals for G and B beam to determine direct beting percentage
             a = a + CK
             If h <= 90 Then
@@ -575,7 +575,7 @@ Public Class CPhotometry
             For j = 1 To 100
                 ThetaLo = g + (j - 1) * PhiK
                 ThetaHi = ThetaLo + PhiK
-                CK = CSng(6.283185307179586 * (Math.Cos(ThetaLo * 0.017453292F) - Math.Cos(ThetaHi * 0.017453292F))) * ad_Average(i)
+                CK = CSng(6.283185307179586 * (Math.Cos(ThetaLo * DTR) - Math.Cos(ThetaHi * DTR))) * ad_Average(i)
                 ZoneK_C = (ThetaLo + ThetaHi) / 2
                 ' Int floors: a midpoint of 47.3 goes to 10° zone 4 and 5° zone 9.
                 Index = Int(ZoneK_C / 10)
@@ -650,7 +650,7 @@ Public Class CPhotometry
 
     Private Function CalcZoneK_C(ByRef VertLarge As Single, ByRef VertSmall As Single) As Single
         'Calculates a K_c when given a VertLarge and a VertSmall
-        Return 6.283185307179586 * (System.Math.Cos(VertSmall / 57.29578F) - System.Math.Cos(VertLarge / 57.29578F))
+        Return 6.283185307179586 * (System.Math.Cos(VertSmall / Radian) - System.Math.Cos(VertLarge / Radian))
     End Function
 
     ''' <summary>
@@ -673,26 +673,26 @@ Public Class CPhotometry
         'calc width value for each angle as well
         Select Case DC.LuminousOpeningType
             Case Enums.LuminousOpeningTypes.Rectangular
-                w = a * Math.Abs(Math.Cos(HAngle * 0.017453292F)) + b * Math.Abs(Math.Sin(HAngle * 0.017453292F))
+                w = a * Math.Abs(Math.Cos(HAngle * DTR)) + b * Math.Abs(Math.Sin(HAngle * DTR))
                 LuminousArea = a * b
-                ProjectedArea = LuminousArea * Math.Cos(VAngle * 0.017453292F) + c * w * Math.Sin(VAngle * 0.017453292F)
+                ProjectedArea = LuminousArea * Math.Cos(VAngle * DTR) + c * w * Math.Sin(VAngle * DTR)
             Case Enums.LuminousOpeningTypes.Circular
                 LuminousArea = 3.141592653589793 * (a / 2) ^ 2
-                ProjectedArea = LuminousArea * Math.Cos(VAngle * 0.017453292F) + Math.Abs(c * a * Math.Sin(VAngle * 0.017453292F))
+                ProjectedArea = LuminousArea * Math.Cos(VAngle * DTR) + Math.Abs(c * a * Math.Sin(VAngle * DTR))
             Case Enums.LuminousOpeningTypes.Ellipse, Enums.LuminousOpeningTypes.Ellipse0_180
-                w = a + ((b - a) * Math.Abs(Math.Sin(HAngle * 0.017453292F)))
+                w = a + ((b - a) * Math.Abs(Math.Sin(HAngle * DTR)))
                 ' a and b are full axes, hence the /4: axes of 2 and 1 give π/2 ≈ 1.571.
                 LuminousArea = 3.141592653589793 * a * b / 4
-                ProjectedArea = LuminousArea * Math.Cos(VAngle * 0.017453292F) + c * w * Math.Sin(VAngle * 0.017453292F)
+                ProjectedArea = LuminousArea * Math.Cos(VAngle * DTR) + c * w * Math.Sin(VAngle * DTR)
             Case Enums.LuminousOpeningTypes.Ellipse90_270
-                w = b + ((a - b) * Math.Abs(Math.Cos(HAngle * 0.017453292F)))
+                w = b + ((a - b) * Math.Abs(Math.Cos(HAngle * DTR)))
                 LuminousArea = 3.141592653589793 * a * b / 4
-                ProjectedArea = LuminousArea * Math.Cos(VAngle * 0.017453292F) + c * w * Math.Sin(VAngle * 0.017453292F)
+                ProjectedArea = LuminousArea * Math.Cos(VAngle * DTR) + c * w * Math.Sin(VAngle * DTR)
             Case Enums.LuminousOpeningTypes.Sphere
                 ProjectedArea = 3.141592653589793 * (a / 2) ^ 2
             Case Enums.LuminousOpeningTypes.VerticalCylinder
                 LuminousArea = 3.141592653589793 * (a / 2) ^ 2
-                ProjectedArea = LuminousArea * Math.Cos(VAngle * 0.017453292F) + Math.Abs(c * a * Math.Sin(VAngle * 0.017453292F))
+                ProjectedArea = LuminousArea * Math.Cos(VAngle * DTR) + Math.Abs(c * a * Math.Sin(VAngle * DTR))
             Case Enums.LuminousOpeningTypes.PointSource
                 Exit Function
             Case Else
@@ -762,22 +762,22 @@ Public Class CPhotometry
                         m_RP1String = "N/A"
                         Exit Function
                     Case Enums.LuminousOpeningTypes.Rectangular
-                        w = m_Width * Math.Abs(Math.Cos(Horizontals(i) * 0.017453292F)) + b_Length * Math.Abs(Math.Sin(Horizontals(i) * 0.017453292F))
+                        w = m_Width * Math.Abs(Math.Cos(Horizontals(i) * DTR)) + b_Length * Math.Abs(Math.Sin(Horizontals(i) * DTR))
                         ' Projected area = flat area × cos V + height × width × sin V. A 0.6 × 0.6
                         ' opening 0.1 high at H 0°, V 60° gives 0.18 + 0.052 ≈ 0.232.
-                        DblARRAry = m_Width * b_Length * Math.Cos(Verticals(j) * 0.017453292F) + c_Height * w * Math.Sin(Verticals(j) * 0.017453292F)
+                        DblARRAry = m_Width * b_Length * Math.Cos(Verticals(j) * DTR) + c_Height * w * Math.Sin(Verticals(j) * DTR)
                     Case Enums.LuminousOpeningTypes.Circular
-                        DblARRAry = (CSng(3.141592653589793 * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * 0.017453292F)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * 0.017453292F))
+                        DblARRAry = (CSng(3.141592653589793 * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * DTR)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * DTR))
                     Case Enums.LuminousOpeningTypes.Ellipse, Enums.LuminousOpeningTypes.Ellipse0_180
-                        w = m_Width + (b_Length - m_Width) * Math.Abs(Math.Sin(Horizontals(i) * 0.017453292F))
-                        DblARRAry = (CSng(3.141592653589793 * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * 0.017453292F)) + c_Height * w * Math.Sin(Verticals(j) * 0.017453292F)
+                        w = m_Width + (b_Length - m_Width) * Math.Abs(Math.Sin(Horizontals(i) * DTR))
+                        DblARRAry = (CSng(3.141592653589793 * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * DTR)) + c_Height * w * Math.Sin(Verticals(j) * DTR)
                     Case Enums.LuminousOpeningTypes.Ellipse90_270
-                        l = b_Length + (m_Width - b_Length) * Math.Abs(Math.Cos(Horizontals(i) * 0.017453292F))
-                        DblARRAry = (CSng(3.141592653589793 * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * 0.017453292F)) + c_Height * l * Math.Sin(Verticals(j) * 0.017453292F)
+                        l = b_Length + (m_Width - b_Length) * Math.Abs(Math.Cos(Horizontals(i) * DTR))
+                        DblARRAry = (CSng(3.141592653589793 * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * DTR)) + c_Height * l * Math.Sin(Verticals(j) * DTR)
                     Case Enums.LuminousOpeningTypes.Sphere
                         DblARRAry = 3.141592653589793 * (m_Width / 2) ^ 2
                     Case Enums.LuminousOpeningTypes.VerticalCylinder
-                        DblARRAry = (CSng(3.141592653589793 * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * 0.017453292F)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * 0.017453292F))
+                        DblARRAry = (CSng(3.141592653589793 * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * DTR)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * DTR))
                     Case Else
                         m_RP1String = "N/A"
                         Exit Function

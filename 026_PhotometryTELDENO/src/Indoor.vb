@@ -179,7 +179,7 @@ Public Class Indoor
         'Test t2 first
         'find the first vertical angle whose cd * cos^3 is less than 1/2 cd(0)
         For i = 1 To DC.C.VerticalCount - 1
-            cd2 = a(i) * Math.Cos(DC.C.Verticals(i) * 0.017453292F) ^ 3
+            cd2 = a(i) * Math.Cos(DC.C.Verticals(i) * DTR) ^ 3
 
             If 2 * cd2 < cd1 Then Exit For
             mTest = cd2
@@ -195,7 +195,7 @@ Public Class Indoor
         ' with cd1 = 1000, mTest = 600 and cd2 = 400, X = 0.5, halfway between the two verticals.
         X = (((cd1 / 2) - mTest) / (cd2 - mTest))
         SC_t2 = DC.C.Verticals(i - 1) + (X * (DC.C.Verticals(i) - DC.C.Verticals(i - 1)))
-        SC_t2 = 2 * Math.Tan(SC_t2 * 0.017453292F)
+        SC_t2 = 2 * Math.Tan(SC_t2 * DTR)
         SC = SC_t2
 
         If t2or4 = 2 Then Return SC
@@ -204,7 +204,7 @@ Public Class Indoor
         cd1 = a(0)
         mTest = cd1
         For i = 1 To DC.C.VerticalCount - 1
-            cd2 = a(i) * Math.Cos(DC.C.Verticals(i) * 0.017453292F) ^ 3
+            cd2 = a(i) * Math.Cos(DC.C.Verticals(i) * DTR) ^ 3
 
             If 4 * cd2 < cd1 Then Exit For
             mTest = cd2
@@ -216,7 +216,7 @@ Public Class Indoor
         X = (((cd1 / 4) - mTest) / (cd2 - mTest))
         SC_t4 = DC.C.Verticals(i - 1) + (X * (DC.C.Verticals(i) - DC.C.Verticals(i - 1)))
         ' Example: a quarter point at 45 degrees gives 2 * 1 * 0.7071 = 1.414.
-        SC_t4 = 2 * Math.Tan(SC_t4 * 0.017453292F) * 0.7071067 '2 * tangent(td) / Sqr(2)
+        SC_t4 = 2 * Math.Tan(SC_t4 * DTR) * 0.7071067 '2 * tangent(td) / Sqr(2)
         If SC_t4 < SC_t2 Then SC = SC_t4 'Select worst case, vert SC for 1/4 max < vert SC for 1/2 max
         Return SC
     End Function

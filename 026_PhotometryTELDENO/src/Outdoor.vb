@@ -325,7 +325,7 @@ Public Class Outdoor
             Dim Dm As Single
             ' Dm is the along-road offset of the peak in mounting heights. Example: a vertical
             ' of 60° and hm of 90° give tan 60° x sin 90° ≈ 1.73, which is SHORT.
-            Dm = Tan(DC.C.Verticals(DC.C.MaxCdVertIndex) * 0.017453292F) * Sin(hm * 0.017453292F)
+            Dm = Tan(DC.C.Verticals(DC.C.MaxCdVertIndex) * DTR) * Sin(hm * DTR)
 
 
             Dim alow As Single
@@ -427,11 +427,11 @@ Public Class Outdoor
 
                         Dim dsguide As Double
                         dsguide = Tan(VAngle * 0.01745329238474369) ' convert to (rad)
-                        Xvalue = dsguide * Cos(DC.C.Horizontals(h) * 0.017453292F)
+                        Xvalue = dsguide * Cos(DC.C.Horizontals(h) * DTR)
                         If XMin > Xvalue Then XMin = Xvalue
                         If XMax < Xvalue Then XMax = Xvalue
 
-                        HSide = dsguide * Sin(DC.C.Horizontals(h) * 0.017453292F)
+                        HSide = dsguide * Sin(DC.C.Horizontals(h) * DTR)
                         If HSideMin > HSide Then HSideMin = HSide
                         If HSideMax < HSide Then HSideMax = HSide
                         ' Only crossings whose along-road offset lies strictly between alow
@@ -465,7 +465,7 @@ Notin1:
                             HAngle = DC.C.Horizontals(c1) + t2 * (DC.C.Horizontals(c2) - DC.C.Horizontals(c1))
 
                             Dim dsguide As Double
-                            dsguide = Tan(DC.C.Verticals(Cvert1) * 0.017453292F)
+                            dsguide = Tan(DC.C.Verticals(Cvert1) * DTR)
                             Xvalue = dsguide * Cos(HAngle * 0.01745329238474369)
                             If XMin > Xvalue Then XMin = Xvalue
                             If XMax < Xvalue Then XMax = Xvalue
@@ -767,7 +767,7 @@ dtimeexit:
             For i = 1 To Count
                 ' h is the vertical angle to the centre of strip i. Example: for i = 1,
                 ' atan(10/0.5) ≈ 87.1°, so h ≈ 2.9°.
-                h = 90 - Atan(10 / (i - 1 / 2)) * 57.29578F
+                h = 90 - Atan(10 / (i - 1 / 2)) * Radian
                 ' This is the angular width of strip i in radians. Example: for i = 1 it is
                 ' atan(0.1) ≈ 0.0997.
                 Zone2 = Atan(i / 10) - Atan((i - 1) / 10)
@@ -776,7 +776,7 @@ dtimeexit:
                 For p = 1 To 18
                     alphax = p * 5
                     'avg height method:
-                    a = Zone2 * (Sin(alphax / 57.29578F) - Sin((alphax - 5) / 57.29578F))
+                    a = Zone2 * (Sin(alphax / Radian) - Sin((alphax - 5) / Radian))
                     GetCCoordsFromB(alphax - 2.5, h, CA1, CB1)
                     ' Single-plane data has only one horizontal, so every lookup uses it.
                     If DC.C.HorizontalCount = 1 Then CB1 = DC.C.Horizontals(0)
@@ -791,12 +791,12 @@ dtimeexit:
             Zone1 = 0
             Count = (StreetWidthByMH * 10) '(20/1)
             For i = 1 To Count
-                h = 90 - Atan(10 / (i - 1 / 2)) * 57.29578F
+                h = 90 - Atan(10 / (i - 1 / 2)) * Radian
                 Zone2 = Atan(i / 10) - Atan((i - 1) / 10)
                 For p = 1 To 18
                     alphax = p * 5
                     'avg height method:
-                    a = Zone2 * (Sin(alphax / 57.29578F) - Sin((alphax - 5) / 57.29578F))
+                    a = Zone2 * (Sin(alphax / Radian) - Sin((alphax - 5) / Radian))
                     GetCCoordsFromB(alphax - 2.5, h, CA1, CB1)
                     If DC.C.HorizontalCount = 1 Then CB1 = DC.C.Horizontals(0)
                     Zone1 = Zone1 + (DC.C.GetCAFromC(CA1, CB1) * a)
@@ -948,7 +948,7 @@ dtimeexit:
     Private Function CalcZoneK_C(ByRef VertLarge As Single, ByRef VertSmall As Single) As Single
         ' This is the solid angle of the band between two verticals. Example: 0–10° gives 2π(1
         ' − cos 10°) ≈ 0.0955 sr. The ByRef arguments are not modified.
-        Return 2 * PI * (Cos(VertSmall / 57.29578F) - Cos(VertLarge / 57.29578F))
+        Return 2 * PI * (Cos(VertSmall / Radian) - Cos(VertLarge / Radian))
     End Function
 
 #Region "GFC - Outdoor Specific Function"
@@ -1206,7 +1206,7 @@ dtimeexit:
             ' This is the solid angle of the 1° band, shared over the 144 horizontal cells.
             ' Example: the 0–1° band is 2π(1 − cos 1°) ≈ 0.000957 sr, so each cell gets about
             ' 6.6e-6 sr.
-            VSurface = 2 * PI * (Cos(VerticalAngleStart * 0.017453292F) - Cos(VerticalAngleStop * 0.017453292F)) / HSteps
+            VSurface = 2 * PI * (Cos(VerticalAngleStart * DTR) - Cos(VerticalAngleStop * DTR)) / HSteps
 
             For h = 1 To HSteps
                 HorizontalAngleStart = (h - 1) * HStepSize

@@ -125,8 +125,8 @@ Public Class PhotoDataOps
         '   ***********************************************************************************************
         '   ** Convert input angles from degrees to rad.
         '   ***********************************************************************************************
-        f_VertAng = xf_VertAngle * 0.017453292F
-        f_HorizAng = xf_HorizAngle * 0.017453292F
+        f_VertAng = xf_VertAngle * DTR
+        f_HorizAng = xf_HorizAngle * DTR
 
         '   ***********************************************************************************************
         '   ** Create line of sight vector.
@@ -795,7 +795,7 @@ Public Class PhotoDataOps
                 '   *************************************************************************************************
                 '   ** Convert angle between endpoints to rad.
                 '   *************************************************************************************************
-                f_Vertex = (l_PointIndex - 1) * xf_Angle * 0.017453292F
+                f_Vertex = (l_PointIndex - 1) * xf_Angle * DTR
 
                 '   *************************************************************************************************
                 '   ** Calculate angle between endpoints in both directions.
@@ -880,8 +880,8 @@ Public Class PhotoDataOps
             '   *****************************************************************************************************
             '   ** Assign f_HorizPhiLower and f_HorizPhiUpper using rad.
             '   *****************************************************************************************************
-            f_HorizPhiLower = l_HorizPhiIndex * xf_Angle * 0.017453292F
-            f_HorizPhiUpper = (l_HorizPhiIndex + 1) * xf_Angle * 0.017453292F
+            f_HorizPhiLower = l_HorizPhiIndex * xf_Angle * DTR
+            f_HorizPhiUpper = (l_HorizPhiIndex + 1) * xf_Angle * DTR
 
             '   *****************************************************************************************************
             '   ** Define a series of arcs moving from the bottom point to top point of the current ellipsoid face.
@@ -896,8 +896,8 @@ Public Class PhotoDataOps
                 '   *************************************************************************************************
                 '   ** Assign f_VertThetaLower and f_VertThetaUpper using rad.
                 '   *************************************************************************************************
-                f_VertThetaLower = l_VertThetaIndex * xf_Angle * 0.017453292F
-                f_VertThetaUpper = (l_VertThetaIndex + 1) * xf_Angle * 0.017453292F
+                f_VertThetaLower = l_VertThetaIndex * xf_Angle * DTR
+                f_VertThetaUpper = (l_VertThetaIndex + 1) * xf_Angle * DTR
 
                 Select Case l_VertThetaIndex
 

@@ -212,10 +212,10 @@ Public Class WebConversions
 		Dim Y As Single
 		' 57.29578 is degrees per radian (180 / pi), so every angle in and out of this routine is
 		' in degrees.
-		X = Math.Cos((Vc / 57.29578F))
-		Y = Math.Sin((Vc / 57.29578F)) * Math.Cos((L / 57.29578F))
+		X = Math.Cos((Vc / Radian))
+		Y = Math.Sin((Vc / Radian)) * Math.Cos((L / Radian))
 
-		Dim Z As Single = Math.Sin((Vc / 57.29578F)) * Math.Sin((L / 57.29578F))
+		Dim Z As Single = Math.Sin((Vc / Radian)) * Math.Sin((L / Radian))
 
 		' The zero guards keep the divisions below from dividing by zero. Vc = 0 gives Y = Z = 0,
 		' and so Vb = Hb = 0.
@@ -223,7 +223,7 @@ Public Class WebConversions
 			Vb = 0
 		Else
 			Vb = Math.Abs(X) / Y
-			Vb = Math.Atan(Vb) * 57.29578F
+			Vb = Math.Atan(Vb) * Radian
 			Vb = 90 - Vb
 		End If
 
@@ -232,7 +232,7 @@ Public Class WebConversions
 		Else
 			Hb = Math.Pow(X ^ 2 + Y ^ 2, 0.5)
 			Hb = Math.Abs(Hb / Z)
-			Hb = Math.Atan(Hb) * 57.29578F
+			Hb = Math.Atan(Hb) * Radian
 			Hb = 90 - Hb
 		End If
 

@@ -171,9 +171,9 @@ Friend Class clsILLConePlot
                 ' Full cone width is 2·d·tan(angle/2), and 57.29578 converts degrees to
                 ' radians. Example: a 60° spread at distance 10 gives 2·10·tan(30°) ≈ 11.55.
                 pWidthHor(i) = CSng(2 * _
-                        (pMH(i) * (System.Math.Tan((_AngleH / 2) / 57.29578F))))
+                        (pMH(i) * (System.Math.Tan((_AngleH / 2) / Radian))))
                 pWidthVert(i) = CSng(2 * _
-                        (pMH(i) * (System.Math.Tan((_AngleV / 2) / 57.29578F))))
+                        (pMH(i) * (System.Math.Tan((_AngleV / 2) / Radian))))
             Next
         Catch
         End Try

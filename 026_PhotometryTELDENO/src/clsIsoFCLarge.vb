@@ -744,7 +744,7 @@ Friend Class clsIsoFCLarge
         Dim LuminWidth As Single
         ' Offset of the aim line at the bottom of the 45-pixel box. Example: 30 degrees gives
         ' 45 * 0.577 = 26 pixels, which stays inside the 45-pixel half width.
-        LuminWidth = R2.Height * System.Math.Tan(System.Math.Abs(ang) / 57.29578F)
+        LuminWidth = R2.Height * System.Math.Tan(System.Math.Abs(ang) / Radian)
         aPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Custom
         aPen.DashPattern = dashValues
         aPen.Color = Color.Red
@@ -754,7 +754,7 @@ Friend Class clsIsoFCLarge
             If LuminWidth <= (R2.Width / 2) Then
                 g.DrawLine(aPen, HalfX, R2.Top, HalfX + LuminWidth, R2.Bottom)
             Else
-                LuminWidth = (R2.Height / 2) * System.Math.Tan((90 - ang) / 57.29578F)
+                LuminWidth = (R2.Height / 2) * System.Math.Tan((90 - ang) / Radian)
                 g.DrawLine(aPen, HalfX, R2.Top, R2.Right, R2.Top + LuminWidth)
             End If
             m.RotateAt(-ang, mp, Drawing2D.MatrixOrder.Append)
@@ -762,7 +762,7 @@ Friend Class clsIsoFCLarge
             If LuminWidth <= (R2.Width / 2) Then
                 g.DrawLine(aPen, HalfX, R2.Top, HalfX - LuminWidth, R2.Bottom)
             Else
-                LuminWidth = (R2.Height / 2) * System.Math.Tan((90 - Math.Abs(ang)) / 57.29578F)
+                LuminWidth = (R2.Height / 2) * System.Math.Tan((90 - Math.Abs(ang)) / Radian)
                 g.DrawLine(aPen, HalfX, R2.Top, R2.Left, R2.Top + LuminWidth)
             End If
             ' 360 - ang equals -ang modulo 360, so both branches rotate the fixture square the

@@ -288,8 +288,8 @@ Friend Class clsSimpleLCSPlot
         '   x = a + r cos x°
         '   y = b + r sin x°
         realAngle = 90 + realAngle
-        PointFromCenter.X = gCenterX + ((DistFromCenter * Math.Cos(realAngle * 0.017453292F)))
-        PointFromCenter.Y = gCenterY + ((DistFromCenter * Math.Sin(realAngle * 0.017453292F)))
+        PointFromCenter.X = gCenterX + ((DistFromCenter * Math.Cos(realAngle * DTR)))
+        PointFromCenter.Y = gCenterY + ((DistFromCenter * Math.Sin(realAngle * DTR)))
 
     End Function
 
