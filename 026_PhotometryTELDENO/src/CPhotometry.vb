@@ -677,21 +677,21 @@ Public Class CPhotometry
                 LuminousArea = a * b
                 ProjectedArea = LuminousArea * Math.Cos(VAngle * DTR) + c * w * Math.Sin(VAngle * DTR)
             Case Enums.LuminousOpeningTypes.Circular
-                LuminousArea = 3.141592653589793 * (a / 2) ^ 2
+                LuminousArea = Math.PI * (a / 2) ^ 2
                 ProjectedArea = LuminousArea * Math.Cos(VAngle * DTR) + Math.Abs(c * a * Math.Sin(VAngle * DTR))
             Case Enums.LuminousOpeningTypes.Ellipse, Enums.LuminousOpeningTypes.Ellipse0_180
                 w = a + ((b - a) * Math.Abs(Math.Sin(HAngle * DTR)))
                 ' a and b are full axes, hence the /4: axes of 2 and 1 give π/2 ≈ 1.571.
-                LuminousArea = 3.141592653589793 * a * b / 4
+                LuminousArea = Math.PI * a * b / 4
                 ProjectedArea = LuminousArea * Math.Cos(VAngle * DTR) + c * w * Math.Sin(VAngle * DTR)
             Case Enums.LuminousOpeningTypes.Ellipse90_270
                 w = b + ((a - b) * Math.Abs(Math.Cos(HAngle * DTR)))
-                LuminousArea = 3.141592653589793 * a * b / 4
+                LuminousArea = Math.PI * a * b / 4
                 ProjectedArea = LuminousArea * Math.Cos(VAngle * DTR) + c * w * Math.Sin(VAngle * DTR)
             Case Enums.LuminousOpeningTypes.Sphere
-                ProjectedArea = 3.141592653589793 * (a / 2) ^ 2
+                ProjectedArea = Math.PI * (a / 2) ^ 2
             Case Enums.LuminousOpeningTypes.VerticalCylinder
-                LuminousArea = 3.141592653589793 * (a / 2) ^ 2
+                LuminousArea = Math.PI * (a / 2) ^ 2
                 ProjectedArea = LuminousArea * Math.Cos(VAngle * DTR) + Math.Abs(c * a * Math.Sin(VAngle * DTR))
             Case Enums.LuminousOpeningTypes.PointSource
                 Exit Function
@@ -767,17 +767,17 @@ Public Class CPhotometry
                         ' opening 0.1 high at H 0°, V 60° gives 0.18 + 0.052 ≈ 0.232.
                         DblARRAry = m_Width * b_Length * Math.Cos(Verticals(j) * DTR) + c_Height * w * Math.Sin(Verticals(j) * DTR)
                     Case Enums.LuminousOpeningTypes.Circular
-                        DblARRAry = (CSng(3.141592653589793 * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * DTR)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * DTR))
+                        DblARRAry = (CSng(Math.PI * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * DTR)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * DTR))
                     Case Enums.LuminousOpeningTypes.Ellipse, Enums.LuminousOpeningTypes.Ellipse0_180
                         w = m_Width + (b_Length - m_Width) * Math.Abs(Math.Sin(Horizontals(i) * DTR))
-                        DblARRAry = (CSng(3.141592653589793 * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * DTR)) + c_Height * w * Math.Sin(Verticals(j) * DTR)
+                        DblARRAry = (CSng(Math.PI * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * DTR)) + c_Height * w * Math.Sin(Verticals(j) * DTR)
                     Case Enums.LuminousOpeningTypes.Ellipse90_270
                         l = b_Length + (m_Width - b_Length) * Math.Abs(Math.Cos(Horizontals(i) * DTR))
-                        DblARRAry = (CSng(3.141592653589793 * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * DTR)) + c_Height * l * Math.Sin(Verticals(j) * DTR)
+                        DblARRAry = (CSng(Math.PI * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * DTR)) + c_Height * l * Math.Sin(Verticals(j) * DTR)
                     Case Enums.LuminousOpeningTypes.Sphere
-                        DblARRAry = 3.141592653589793 * (m_Width / 2) ^ 2
+                        DblARRAry = Math.PI * (m_Width / 2) ^ 2
                     Case Enums.LuminousOpeningTypes.VerticalCylinder
-                        DblARRAry = (CSng(3.141592653589793 * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * DTR)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * DTR))
+                        DblARRAry = (CSng(Math.PI * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * DTR)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * DTR))
                     Case Else
                         m_RP1String = "N/A"
                         Exit Function
