@@ -87,7 +87,7 @@ Public Class ProductDataBase
     ''' This overload uses a fixed combined file name without the "_sqlite" tag.
     ''' </summary>
     Public Function GetDBFileName() As String
-        Dim filename As String = sPath & "Jalrotra Brands Lighting" & ".db"
+        Dim filename As String = sPath & "Jalrotra Brands Lighting" & m_ext
         If Not System.IO.File.Exists(filename) Then Return ""
         Return filename
     End Function
