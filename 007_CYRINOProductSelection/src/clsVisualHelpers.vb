@@ -6,12 +6,11 @@ Public Class clsVisualHelpers
     Public Shared Function GetVisualVersion_FromEXE() As String
         ' read the product version of visualmain.exe, which is one dir up from the startup path
         Try
-            Dim myFileLookingPath As String = System.Windows.Forms.Application.StartupPath.ToString
+            Dim myFileLookingPath As String = System.Windows.Forms.Application.StartupPath
             Dim lastIndexCnt As Integer = myFileLookingPath.LastIndexOf("\")
             Dim workingDir As String = myFileLookingPath.Substring(0, lastIndexCnt)
             Dim strFullPath As String = workingDir & "\visualmain.exe"
-            Dim strVersion As String = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFullPath).ProductVersion
-            Return strVersion
+            Return System.Diagnostics.FileVersionInfo.GetVersionInfo(strFullPath).ProductVersion
         Catch ex As Exception
 
         End Try
@@ -29,12 +28,11 @@ Public Class clsVisualHelpers
     Public Shared Function GetVisualVersion_FromDLL() As String
         ' read the product version of visualmain.exe, which is one dir up from the startup path
         Try
-            Dim myFileLookingPath As String = System.Windows.Forms.Application.StartupPath.ToString
+            Dim myFileLookingPath As String = System.Windows.Forms.Application.StartupPath
             Dim lastIndexCnt As Integer = myFileLookingPath.LastIndexOf("\")
             Dim workingDir As String = myFileLookingPath.Substring(0, lastIndexCnt)
             Dim strFullPath As String = workingDir & "\visualmain.exe"
-            Dim strVersion As String = System.Diagnostics.FileVersionInfo.GetVersionInfo(strFullPath).ProductVersion
-            Return strVersion
+            Return System.Diagnostics.FileVersionInfo.GetVersionInfo(strFullPath).ProductVersion
         Catch ex As Exception
 
         End Try
