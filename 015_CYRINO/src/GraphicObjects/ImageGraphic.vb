@@ -386,7 +386,6 @@ Partial Public Class ImageGraphic
     <System.ComponentModel.Description("")> _
     Public Shadows Property Scale() As String
         Get
-            ' issue 436
             ' 1 (one) is always 100% scale
             Return CInt(Me.Width / Me.m_Image.Width * 100) & "%"
 
