@@ -6,7 +6,7 @@ Imports CYRINO.VisualObjects.GraphicObjects
 Imports DevComponents.DotNetBar
 
 ''' <summary>
-''' Issue 13, job 2 (the Insert ribbon) and job 4 (save, reopen, close, templates) on the shipped data,
+''' The Insert ribbon and save, reopen, close and templates on the shipped data,
 ''' through the program's own routing: AppInsertCommand / frmMain.ExecuteCommand / frmLayout.ExecuteCommand.
 ''' </summary>
 Public Class InsertAndFilesTests

@@ -5,8 +5,8 @@ Imports System.Windows.Forms
 Imports CYRINO.PrintEditor
 
 ''' <summary>
-''' The Print Editor's output jobs on the shipped data: print (issue 13 job 5), export (6), the file exchange with
-''' the host program (7) and the product data (8). Printing needs a CUPS printer (Mono prints through CUPS only).
+''' The Print Editor's output jobs on the shipped data: print, export, the file exchange with
+''' the host program and the product data. Printing needs a CUPS printer (Mono prints through CUPS only).
 ''' </summary>
 Public Class OutputTests
 

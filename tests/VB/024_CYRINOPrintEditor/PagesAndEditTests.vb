@@ -6,7 +6,7 @@ Imports CYRINO.PrintEditor
 Imports CYRINO.VisualObjects.GraphicObjects
 
 ''' <summary>
-''' Issue 13, jobs 1, 3 and 9: the page commands and the property ribbon, run through frmMain.ExecuteCommand
+''' The main window, the page commands and the property ribbon, run through frmMain.ExecuteCommand
 ''' (what AppCommand runs for a ribbon item) on the shipped project.
 ''' </summary>
 Public Class PagesAndEditTests
@@ -46,7 +46,7 @@ Public Class PagesAndEditTests
         Dim main As frmMain = StartOnShippedData(work)
         Dim lay As frmLayout = main.PageForm
         Try
-            ' Issue 22: Home's groups that don't fit are narrowed to their overflow, so the last (Zoom) lies within the ribbon.
+            ' Home's groups that don't fit are narrowed to their overflow, so the last (Zoom) lies within the ribbon.
             Dim zoomGroup As Control = Member(main, "groupZoom")
             Assert.InRange(zoomGroup.Right, 1, zoomGroup.Parent.ClientSize.Width)
             main.ExecuteCommand("pageadd", False)
@@ -168,7 +168,7 @@ Public Class PagesAndEditTests
             Assert.NotEqual(masks, ill.ShowMasks)
             main.ToolBars.ExecuteCommand("view", True, IllustrationGraphic.IllustrationViews.NE)
             Assert.Equal(IllustrationGraphic.IllustrationViews.NE, ill.View)
-            ' Issue 22: a crop to a new view; the view follows the mouse and drops on the next click.
+            ' A crop to a new view; the view follows the mouse and drops on the next click.
             Dim x As Integer = ill.X + ill.Width \ 4, y As Integer = ill.Y + ill.Height \ 4
             Mouse(ds, "OnMouseDown", x, y) : Mouse(ds, "OnMouseUp", x, y)
             main.ExecuteCommand("crop2", False)
@@ -199,7 +199,7 @@ Public Class PagesAndEditTests
             image.CropData = New CYRINO.DesignSurface.Drawing.Common.cropData With {.isCropped = True, .rect = New Rectangle(0, 0, 4, 4)}
             main.ExecuteCommand("removecrop", False)
             Assert.False(image.CropData.isCropped)
-            ' Job 9: the hidden "Product Images..." item's command reaches the image's editor, which has no case for it.
+            ' The hidden "Product Images..." item's command reaches the image's editor, which has no case for it.
             Assert.False(lay.ExecuteCommand("updateproductimages", False, ""))
         Finally
             main.Dispose()
