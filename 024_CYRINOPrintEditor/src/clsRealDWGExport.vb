@@ -76,9 +76,9 @@ Partial Public Class clsRealDWGExport
         fMain.SelectedPage.DS.Cursor = Cursors.Default
 
         ' Extents are the page size divided by 100, with width and height swapped when the
-        ' orientation is not 0. The conversion to Integer rounds: 1100 by 850 gives Size(11, 8),
+        ' orientation is not Portrait. The conversion to Integer rounds: 1100 by 850 gives Size(11, 8),
         ' since 8.5 rounds to the even 8.
-        If fMain.SelectedPage.PageProps.PageOrientation = 0 Then
+        If fMain.SelectedPage.PageProps.PageOrientation = PageProperties.PageOrients.Portrait Then
             rdwg.MaxExtents = New System.Drawing.Size(fMain.SelectedPage.PageProps.PageWidth / 100, fMain.SelectedPage.PageProps.PageHeight / 100)
         Else
             rdwg.MaxExtents = New System.Drawing.Size(fMain.SelectedPage.PageProps.PageHeight / 100, fMain.SelectedPage.PageProps.PageWidth / 100)

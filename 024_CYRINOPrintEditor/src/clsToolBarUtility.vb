@@ -121,7 +121,7 @@ Public Class clsToolBarUtility
         If Not bHasInitControls Then InitControls()
         LastEditorKey = EditorKey
         m_LastSelectedbject = obj
-        TextAlign = 0
+        TextAlign = TextAlignments.Left
         statusMessage = "Modify " & obj.Name
         ' ExecuteCommand exits while IsUpdating is set or IsActive is clear. Control events raised
         ' by the changes below are therefore not sent to the editor as commands.

@@ -1264,7 +1264,7 @@ skipSet:
                     ill.ShowStatOutlines = fMain.ProjectProps.DefShowStatOutlines
                     ill.ShowLumLabelsAtAimPoint = fMain.ProjectProps.DefShowLumLabelsAtAimPoint
 
-                    .DS.DragType = -1
+                    .DS.DragType = CYRINO.GraphicObjects.Enums.GripTypes.PlaceNew
 
                     ' A drawing views gallery item passes its IllustrationViews value as sData.
                     If IsNumeric(sData) Then ill.View = CType(CInt(sData), IllustrationGraphic.IllustrationViews)

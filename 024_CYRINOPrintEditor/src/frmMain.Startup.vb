@@ -66,7 +66,7 @@ Partial Public Class frmMain
             End
         End If
         projectDir = modMain.AddBackSlash(projectDir) & "PrintEditor\"
-        modMain.fMain.ApplicationMode = 0
+        modMain.fMain.ApplicationMode = AppModes.VisualPrintEditor
         modMain.fMain.ProjectDirectory = projectDir
         If String.IsNullOrEmpty(commonDir) Then
             commonDir = "C:\ProgramData\Jalrotra Brands\Visual Lighting\2_11\Print Editor\"
@@ -126,9 +126,9 @@ Partial Public Class frmMain
         If InitialBrowseDir = "" Then
             InitialBrowseDir = My.Computer.FileSystem.SpecialDirectories.MyDocuments
         End If
-        ' AppStartUp sets ApplicationMode to 0. After it, both buttons are hidden unless the mode
+        ' AppStartUp sets ApplicationMode to VisualPrintEditor. After it, both buttons are hidden unless the mode
         ' is changed in between.
-        If ApplicationMode = 1 Then
+        If ApplicationMode = AppModes.StandAlone Then
             buttonChangeStyle.Visible = True
         Else
             buttonChangeStyle.Visible = False
@@ -376,7 +376,7 @@ Partial Public Class frmMain
             Settings.Items.WindowState = CInt(Me.WindowState)
             ' Minimized (1) is stored as Maximized (2), so the next start never opens minimized.
             If Me.WindowState = FormWindowState.Minimized Then
-                Settings.Items.WindowState = 2
+                Settings.Items.WindowState = FormWindowState.Maximized
             End If
             Settings.Items.FormLeft = Me.Location.X
             Settings.Items.FormTop = Me.Location.Y
