@@ -2245,8 +2245,8 @@ Namespace GraphicObjects
             Dim LumTextID As Integer
             ' The extremes are seeded with Integer.MinValue and Integer.MaxValue, so the first
             ' vertex sets both ends of the box.
-            Dim SecondaryFloor As Integer = Integer.MinValue
-            Dim TrueFloor As Integer = Integer.MaxValue
+            Dim LowestValue As Integer = Integer.MinValue
+            Dim HighestValue As Integer = Integer.MaxValue
 
             Dim aLine As Integer
             Dim k_Align As Enums.TextAlignments
@@ -2264,19 +2264,19 @@ Namespace GraphicObjects
 
                         If .EntityType = DrawData.EntityTypes.LumLabel Then
                             LumTextID = .EntityID
-                            Points3D.X = SecondaryFloor
-                            Points3D.Y = TrueFloor
-                            Points3D.Z = TrueFloor
+                            Points3D.X = LowestValue
+                            Points3D.Y = HighestValue
+                            Points3D.Z = HighestValue
                             k_Align = .TextAlign
                             v_Align = .TextvAlign
                             Color = .TextColor
                             blnReset = False
                             Str = .s_Text(0)
                             If Str Is Nothing Then Str = ""
-                            Dim minY As Single = TrueFloor
-                            Dim minX As Single = TrueFloor
-                            Dim maxY As Single = SecondaryFloor
-                            Dim maxX As Single = SecondaryFloor
+                            Dim minY As Single = HighestValue
+                            Dim minX As Single = HighestValue
+                            Dim maxY As Single = LowestValue
+                            Dim maxX As Single = LowestValue
                             Dim mn_x As Single = 0
                             Dim mn_y As Single = 0
                             Dim doneSearching As Boolean = False
@@ -2861,7 +2861,7 @@ Namespace GraphicObjects
         ''' repeated only when the layer ID differs from the previous entry.
         ''' </summary>
         Public Sub UpdateLuminairePhotomWeb(dd As DrawData)
-            Dim lastLayer As Integer = 0, raitt As Boolean
+            Dim lastLayer As Integer = 0, layerVisible As Boolean
             With dd.CollectionPolyline
                 For ix As Integer = 0 To .NumberPolylineCollections - 1
                     With .PolylineCollection(ix)
@@ -2869,11 +2869,11 @@ Namespace GraphicObjects
                             If .LayerID <> lastLayer Then
                                 For I As Integer = 0 To Me.m_Layers.Length - 1
                                     If Me.m_Layers(I).ID = .LayerID Then
-                                        lastLayer = Me.m_Layers(I).ID : raitt = Me.m_Layers(I).Visible
+                                        lastLayer = Me.m_Layers(I).ID : layerVisible = Me.m_Layers(I).Visible
                                     End If
                                 Next
                             End If
-                            .Visible = raitt And m_ShowPhotometricWeb
+                            .Visible = layerVisible And m_ShowPhotometricWeb
 
                         End If
                     End With
@@ -2885,7 +2885,7 @@ Namespace GraphicObjects
         ''' Applies to all 3D text entries, with the same layer caching as the photometric webs.
         ''' </summary>
         Public Sub UpdateLuminaireLabels(dd As DrawData)
-            Dim lastLayer As Integer = 0, raitt As Boolean
+            Dim lastLayer As Integer = 0, layerVisible As Boolean
             With dd.CollectionText
 
                 For ix As Integer = 0 To .NumberTextCollections - 1
@@ -2894,13 +2894,13 @@ Namespace GraphicObjects
                             If .LayerID <> lastLayer Then
                                 For I As Integer = 0 To Me.m_Layers.Length - 1
                                     If Me.m_Layers(I).ID = .LayerID Then
-                                        lastLayer = Me.m_Layers(I).ID : raitt = Me.m_Layers(I).Visible
+                                        lastLayer = Me.m_Layers(I).ID : layerVisible = Me.m_Layers(I).Visible
                                     End If
                                 Next
 
                             End If
 
-                            .Visible = raitt And m_ShowLuminaireLabels
+                            .Visible = layerVisible And m_ShowLuminaireLabels
 
                         End If
                     End With
