@@ -211,7 +211,7 @@ Partial Public Class frmMain
     ''' Opens the printer properties dialog with the selected page's printer, orientation and paper.
     ''' It then reads the chosen paper and margins back into the page setup controls and saves them.
     ''' </summary>
-    Private Sub Print_ShowPrintDialog3()
+    Private Sub Print_ShowPrintDialog()
 
 
         btnPrintSetup.Expanded = False

@@ -510,7 +510,7 @@ Partial Public Class frmMain
 
         Panel1("Starting Load1...")
 
-        CreateGrayTheme3()
+        CreateGrayTheme()
 
         Panel1("Starting Load2...")
 

@@ -269,7 +269,7 @@ Partial Public Class frmMain
     Private Sub frmMain_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Leave
     End Sub
 
-    Private Sub tmrMonitorCheck_Tick_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrMonitorCheck.Tick
+    Private Sub tmrMonitorCheck_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrMonitorCheck.Tick
         TestAndMoveToNextMonitor()
     End Sub
 

@@ -539,7 +539,7 @@ Partial Public Class frmMain
 #Region "Page and print setup"
 
     Private Sub btnPaperSelect_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnPaperSelect.Click
-        Print_ShowPrintDialog3()
+        Print_ShowPrintDialog()
         Return
 
     End Sub

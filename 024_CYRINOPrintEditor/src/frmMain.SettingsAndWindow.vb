@@ -137,7 +137,7 @@ Partial Public Class frmMain
     Private Const WM_DISPLAYCHANGE As Integer = &H7E
 
 
-    Private Sub CreateGrayTheme3()
+    Private Sub CreateGrayTheme()
 
         Dim myBackColor As System.Drawing.Color = Color.FromArgb(226, 226, 229)
         Dim myTickBorderColor As System.Drawing.Color = Color.FromArgb(202, 202, 202)
