@@ -851,7 +851,7 @@ Public Class clsToolBox
     Private Sub AddViewCommand(sender As Object, e As EventArgs)
         Dim filename As String = ""
         Try
-            Dim button As ButtonItem = CType(CType(sender, BaseItem), ButtonItem)
+            Dim button As ButtonItem = CType(sender, ButtonItem)
             filename = CType(button.Tag, String)
             ' The button's Checked state is passed as the flag, and its text as the extra
             ' parameter.

@@ -3050,7 +3050,7 @@ Namespace GraphicObjects
                         Dim I2 As Integer = I
                         Dim maxTextWidth As Single = CDbl(vals(J)) - x
                         Dim maxWidth2 As Integer = CInt(x - CDbl(vals(I)))
-                        Dim startPercent As Single = CSng(1)
+                        Dim startPercent As Single = 1
                         Dim percentOfCurrSpaces As Single = CSng(vals(J) / CDbl(vals(I)))
                         Dim percentDiff As Single = startPercent + ((percentOfCurrSpaces) - startPercent) / 2
                         Dim currNum As Single = CSng(x / CDbl(vals(I)))
