@@ -588,8 +588,7 @@ NewTry:
         ''' </summary>
         Public Function MoveNext() As Boolean
             Try
-                Dim ret As Boolean = baseEnumerator.MoveNext
-                Return ret
+                Return baseEnumerator.MoveNext
             Catch ex As Exception
                 Return False
             End Try

@@ -1061,8 +1061,7 @@ Partial Public Class ImageGraphic
         End If
 
         ' open editor
-        Dim dlgResult As System.Windows.Forms.DialogResult = Me.Editor.Show()
-        Return dlgResult
+        Return Me.Editor.Show()
 
     End Function
 

@@ -52,14 +52,12 @@ Public Class DrawGDIHelper
 
     Public Overridable Function SelectionPen(Color As Color) As Pen
         Dim hBrush As HatchBrush = New HatchBrush(Drawing2D.HatchStyle.BackwardDiagonal, System.Drawing.Color.White, Color)
-        Dim myPen As Pen = New Pen(hBrush, 2)
-        Return myPen
+        Return New Pen(hBrush, 2)
     End Function
 
     Public Overridable Function SelectionPen(Color As Color, PenWidth As Integer) As Pen
         Dim hBrush As HatchBrush = New HatchBrush(Drawing2D.HatchStyle.BackwardDiagonal, System.Drawing.Color.White, Color)
-        Dim myPen As Pen = New Pen(hBrush, PenWidth)
-        Return myPen
+        Return New Pen(hBrush, PenWidth)
     End Function
 
     ''' <summary>
@@ -74,14 +72,12 @@ Public Class DrawGDIHelper
             PenWidth = 2
         End If
         Dim hBrush As HatchBrush = New HatchBrush(Drawing2D.HatchStyle.BackwardDiagonal, System.Drawing.Color.White, Color)
-        Dim myPen As Pen = New Pen(hBrush, PenWidth)
-        Return myPen
+        Return New Pen(hBrush, PenWidth)
     End Function
 
     Public Overridable Function SelectionPen(Color As Color, Scale As Single, BrushWidth As Integer) As Pen
         Dim hBrush As HatchBrush = New HatchBrush(Drawing2D.HatchStyle.BackwardDiagonal, System.Drawing.Color.White, Color)
-        Dim myPen As Pen = New Pen(hBrush, BrushWidth)
-        Return myPen
+        Return New Pen(hBrush, BrushWidth)
     End Function
 
     ''' <summary>
