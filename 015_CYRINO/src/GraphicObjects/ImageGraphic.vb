@@ -386,7 +386,6 @@ Partial Public Class ImageGraphic
     <System.ComponentModel.Description("")> _
     Public Shadows Property Scale() As String
         Get
-            ' issue 436
             ' 1 (one) is always 100% scale
             Return CInt(Me.Width / Me.m_Image.Width * 100) & "%"
 
@@ -1062,8 +1061,7 @@ Partial Public Class ImageGraphic
         End If
 
         ' open editor
-        Dim dlgResult As System.Windows.Forms.DialogResult = Me.Editor.Show()
-        Return dlgResult
+        Return Me.Editor.Show()
 
     End Function
 
