@@ -630,15 +630,7 @@ namespace CYRINO.Imaging
             Image o = null;
             try
             {
-                // The file is opened for reading only.
-                System.IO.FileStream fs = new System.IO.FileStream(FileName, System.IO.FileMode.Open, System.IO.FileAccess.Read);
-                using (Bitmap src = new Bitmap(fs))
-                {
-                    this.m_inputImage = new Bitmap(src);
-                }
-                // The stream is closed after the pixels are copied into a Bitmap that does not
-                // depend on it.
-                fs.Close();
+                this.m_inputImage = GetImageFromFile(FileName);
                 // This computes the same aspect-preserving width as the static height-only
                 // overload, from the freshly loaded m_inputImage.
                 int ThumbWidth = Convert.ToInt32(((float)(ThumbHeight) / (float)(m_inputImage.Height)) * (float)(m_inputImage.Width));

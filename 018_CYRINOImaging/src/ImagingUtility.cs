@@ -380,12 +380,7 @@ namespace CYRINO.Imaging
             Image oPhoto = null;
             try
             {
-                FileStream FS = new FileStream(FileName, FileMode.Open, FileAccess.Read);
-                using (Bitmap src = new Bitmap(FS))
-                {
-                    m_inputImage = new Bitmap(src);
-                }
-                FS.Close();
+                m_inputImage = GetImageFromFile(FileName);
                 oPhoto = CreateThumbNail(ThumbWidth, ThumbHeight);
             }
             catch (Exception ex)
@@ -461,12 +456,7 @@ namespace CYRINO.Imaging
             Image oPhoto = null;
             try
             {
-                FileStream FS = new FileStream(FileName, FileMode.Open, FileAccess.Read);
-                using (Bitmap src = new Bitmap(FS))
-                {
-                    m_inputImage = new Bitmap(src);
-                }
-                FS.Close();
+                m_inputImage = GetImageFromFile(FileName);
                 // Width derived from height as in the static overload; the box fit below then
                 // keeps the ratio.
                 int ThumbWidth = Convert.ToInt32((((float)ThumbHeight) / ((float)m_inputImage.Height)) * m_inputImage.Width);
