@@ -349,8 +349,7 @@ namespace IXRARIX.BaseDesigner.Drawing
             {
                 for (int i = 0; i < CombinedKnotsCps.Length; i++)
                 {
-                    var v1 = CombinedKnotsCps[i] - Basepoint;
-                    CombinedKnotsCps[i] = v1 * ShapeScale + Basepoint;
+                    CombinedKnotsCps[i] = ScaledPoint(CombinedKnotsCps[i]);
                 }
             }
         }

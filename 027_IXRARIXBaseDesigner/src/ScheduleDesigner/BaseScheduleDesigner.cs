@@ -853,11 +853,6 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
       }
     }
 
-    private async Task UpdateCell(Product product, GridCell cell)
-    {
-      await Task.Run(() => UpdateSpecSheetCellText(product, cell));
-    }
-
     private void UpdateSpecSheetCellText(Product product, GridCell cell)
     {
       // The handler is detached while the cell is written. Otherwise this programmatic value
