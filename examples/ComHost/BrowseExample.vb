@@ -9,6 +9,13 @@ Module BrowseExample
         Dim iom As Object = CreateObject("TelsaTra.Interop.InterOpManager")
         iom.SetDirectoryLocations(data)
         iom.InitializeDialogs()
+        ' A host opens the dialog later, on a user's request: wait for the preload's hidden pass to end (modMain.fMain set
+        ' by it, then disposed), as a dialog opened while that one is being shown can miss its timer under Mono.
+        Dim preload = GetType(TelsaTra.frmBrowseDialog).Assembly.GetType("TelsaTra.modMain").GetField("fMain")
+        For i = 1 To 200
+            If preload.GetValue(Nothing) IsNot Nothing AndAlso preload.GetValue(Nothing).IsDisposed Then Exit For
+            Threading.Thread.Sleep(50)
+        Next
         iom.CheckForProductUpdatesWithProdDir(True, data)
 
         ' The dialog's settings (Settings.NET.ini in the user data folder): local brand databases, no cloud prompt for now.
