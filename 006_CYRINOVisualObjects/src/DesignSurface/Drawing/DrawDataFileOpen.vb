@@ -37,6 +37,7 @@ Namespace DesignSurface.Drawing
             Dim br As IO.BinaryReader = Nothing
             ' FileShare.Read lets other readers open the file while it is being loaded.
             br = New IO.BinaryReader(New IO.FileStream(GeoFile, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read))
+            Try
             Dim i As Integer
             Dim j As Integer
             Dim l_ModuleType As Integer
@@ -547,7 +548,7 @@ Namespace DesignSurface.Drawing
                                 If Not IO.File.Exists(s_String) Then
                                     Dim files As String() = System.IO.Directory.GetFiles(newDir, "*.bmp")
                                     For Each f In files
-                                        If System.IO.Path.GetFileName(s_String) = s_FileLabel Then
+                                        If String.Equals(System.IO.Path.GetFileName(f), System.IO.Path.GetFileName(s_FileLabel), StringComparison.OrdinalIgnoreCase) Then
                                             s_String = f
                                             Exit For
                                         End If
@@ -659,7 +660,9 @@ Namespace DesignSurface.Drawing
                     dd.CollectionPolyline.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Sketch)
 
             End Select
-            br.Close()
+            Finally
+                br.Close()
+            End Try
 
             Return True
         End Function
