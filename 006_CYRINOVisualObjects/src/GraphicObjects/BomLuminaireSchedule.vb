@@ -201,12 +201,15 @@ Namespace GraphicObjects
 
                 ' Layout is measured against a scratch 100x100 bitmap, so it can run outside a
                 ' paint event.
-                Dim gg As Graphics = Graphics.FromImage(New Bitmap(100, 100))
+                Using bmp As New Bitmap(100, 100)
+                    Using gg As Graphics = Graphics.FromImage(bmp)
 
-                For i = 0 To 4
-                    UpdateDrawData(gg)
-                    InvalidateObject()
-                Next
+                        For i = 0 To 4
+                            UpdateDrawData(gg)
+                            InvalidateObject()
+                        Next
+                    End Using
+                End Using
 
 
                 DesignSurface.Invalidate()
