@@ -223,7 +223,8 @@ Namespace GraphicObjects
 
 
 				'if we're not saving just update our height to the total of the rows
-				Dim gfx As Drawing.Graphics = Drawing.Graphics.FromImage(New Bitmap(100, 100))
+				Dim gfxBitmap As New Bitmap(100, 100)
+				Dim gfx As Drawing.Graphics = Drawing.Graphics.FromImage(gfxBitmap)
 
 				For i As Integer = 0 To 4
 
@@ -259,6 +260,8 @@ Namespace GraphicObjects
 				InvalidateObject()
 				DesignSurface.ThrowPaintEvent()
 
+				gfx.Dispose()
+				gfxBitmap.Dispose()
 				fromXMLUtil = Nothing
 
 				Return True
@@ -444,11 +447,12 @@ Namespace GraphicObjects
 										End If
 
 										PhotometryTool.ImageToFile(polarPlotImage, plotImageFile)
+										polarPlotImage.Dispose()
 									End If
 
 									If System.IO.File.Exists(plotImageFile) Then
 										polarPlotImage = CType(Imaging.ImagingUtility.GetImageFromFile(plotImageFile), Bitmap)
-										row.Cells(iPlotColumnIndex).ImageRef = "products\" & System.IO.Path.GetFileName(plotImageFile)
+										row.Cells(iPlotColumnIndex).ImageRef = plotImageFile.Substring(DesignSurface.WorkingDirectory.Length)
 										row.Cells(iPlotColumnIndex).Image = polarPlotImage
 										row.Cells(iPlotColumnIndex).TextVerticalAlign = VerticalAlignments.Top
 									End If
@@ -494,22 +498,26 @@ Namespace GraphicObjects
 								'first modify it if it's not a thumbnail
 								If img.Width > 150 Then
 
-									img = CType(Imaging.ImagingUtility.CreateThumbNail(img, 150, 150).Clone, Image) 'resizes to max size 150 width or height
-									Try
-										'useful for bill of materials
-										Using stream As New IO.MemoryStream()
-
-											img.Save(stream, img.RawFormat)
-											Imaging.ImagingUtility.SaveImageAsJPG(imageFileFullPath, stream.ToArray)
-
-										End Using
-									Catch
-										'save it off as a jpg
-										img.Save(imageFileFullPath, Drawing.Imaging.ImageFormat.Jpeg) 'have to save the file and then can load it back in
-									End Try
-									img.Dispose()
+									Dim original As Image = img
+									Dim thumb As Image = Imaging.ImagingUtility.CreateThumbNail(img, 150, 150)
+									img = CType(thumb.Clone, Image) 'resizes to max size 150 width or height
+									thumb.Dispose()
+									original.Dispose()
 
 								End If
+								Try
+									'useful for bill of materials
+									Using stream As New IO.MemoryStream()
+
+										img.Save(stream, img.RawFormat)
+										Imaging.ImagingUtility.SaveImageAsJPG(imageFileFullPath, stream.ToArray)
+
+									End Using
+								Catch
+									'save it off as a jpg
+									img.Save(imageFileFullPath, Drawing.Imaging.ImageFormat.Jpeg) 'have to save the file and then can load it back in
+								End Try
+								img.Dispose()
 
 
 							Catch ex As Exception
@@ -534,15 +542,24 @@ Namespace GraphicObjects
 
 								If img.Width > 150 Then
 
-									img = CType(Imaging.ImagingUtility.CreateThumbNail(img, 150, 150).Clone, Image) 'resizes to max size 150 width or height
+									Dim original As Image = img
+									Dim thumb As Image = Imaging.ImagingUtility.CreateThumbNail(img, 150, 150)
+									img = CType(thumb.Clone, Image) 'resizes to max size 150 width or height
+									thumb.Dispose()
+									original.Dispose()
+									row.Cells(iImageColumnIndex).Image = img
 									'fix so no matter what it is still 150 150
 									If IO.File.Exists(imageFileFullPath) Then IO.File.Delete(imageFileFullPath)
+									Try
 									Using stream As New IO.MemoryStream()
 
 										img.Save(stream, img.RawFormat)
 										Imaging.ImagingUtility.SaveImageAsJPG(imageFileFullPath, stream.ToArray)
 
 									End Using
+									Catch
+										img.Save(imageFileFullPath, Drawing.Imaging.ImageFormat.Jpeg)
+									End Try
 
 
 								End If
@@ -584,6 +601,7 @@ Namespace GraphicObjects
 							Try
 								columnwidths.Add(CInt(FromXMLUtil.GetElementValue("width", columnNode)) + 6)
 							Catch ex As Exception
+								columnwidths.Add(0)
 
 							End Try
 
@@ -598,6 +616,7 @@ Namespace GraphicObjects
 
 								For Each cln As Object In columnnames
 									If cln.ToString = col.ColumnKey And columnwidths(i) > 0 Then
+										col.ColumnWidth = CInt(columnwidths(i))
 										Exit For
 									End If
 									i += 1
