@@ -213,9 +213,11 @@ Namespace GraphicObjects.Editors
       ' Both pens use the same 4-on, 4-off dash. The second is offset by 4, so its dashes fill the
       ' first pen's gaps and the outline alternates between two colours.
       Dim dash() As Single = {4.0F, 4.0F}
+      If cropPen IsNot Nothing Then cropPen.Dispose()
       cropPen = New Pen(cropPenColor, cropPenSize)
       cropPen.DashStyle = DashStyle.Dash
       cropPen.DashPattern = dash
+      If croppen2 IsNot Nothing Then croppen2.Dispose()
       croppen2 = New Pen(cropPenColor2, cropPenSize)
       croppen2.DashStyle = DashStyle.Dash
       croppen2.DashPattern = dash
@@ -224,7 +226,9 @@ Namespace GraphicObjects.Editors
       If tempCrop.Width > 1 And tempCrop.Height > 1 Then
         ' Alpha 100 of 255 gives a translucent white wash over the selected area.
         Dim c As Color = Color.FromArgb(100, Color.White)
-        g.FillRectangle(New SolidBrush(c), tempCrop)
+        Using fillBrush As New SolidBrush(c)
+          g.FillRectangle(fillBrush, tempCrop)
+        End Using
         g.DrawRectangle(cropPen, tempCrop)
         g.DrawRectangle(croppen2, tempCrop)
       End If
