@@ -143,7 +143,7 @@ Namespace GraphicObjects.Editors
       End Select
 
       If bHandled Then
-        TitleBlock.Invalidate()
+        If Not IsNothing(TitleBlock) Then TitleBlock.Invalidate()
         RefreshEditor()
         DesignSurface.RaiseObjectEditorChanged(New ObjectEditorChanged(ObjectEditorChanged.StatusTypes.EndChanges, GraphicObject, "", False))
         DesignSurface.Invalidate()
