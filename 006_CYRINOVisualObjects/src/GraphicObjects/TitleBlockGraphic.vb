@@ -416,7 +416,7 @@ Namespace GraphicObjects
           Case TitleBlockGraphic.PageSplits.TopAndBottom
             DrawData.CollectionPolyline.AddLine(0, h, -twidth, h, m_BorderColor, m_PageBorderWidth, -1)
           Case TitleBlockGraphic.PageSplits.FourSections
-            DrawData.CollectionPolyline.AddLine(w, 0, w, pr.Height, m_BorderColor, m_PageBorderWidth, -1)
+            DrawData.CollectionPolyline.AddLine(-w, 0, -w, pr.Height, m_BorderColor, m_PageBorderWidth, -1)
             DrawData.CollectionPolyline.AddLine(0, h, -twidth, h, m_BorderColor, m_PageBorderWidth, -1)
         End Select
       End If
@@ -659,14 +659,17 @@ Namespace GraphicObjects
         myPath.AddRectangle(New Rectangle(innerRect.X + Me.X, innerRect.Y + Me.Y, innerRect.Width, innerRect.Height))
         Dim sOffset As Integer = 10
         Dim Rect As Rectangle = Bounds
-        Dim ra1 As New Rectangle(Rect.X - sOffset, Me.Y + Rect.Y - sOffset, Rect.Width + sOffset * 2, sOffset * 2)
+        Dim ra1 As New Rectangle(Me.X + Rect.X - sOffset, Me.Y + Rect.Y - sOffset, Rect.Width + sOffset * 2, sOffset * 2)
         myPath.AddRectangle(ra1)
         ra1 = New Rectangle(Me.X + Rect.X - sOffset, Me.Y + Rect.Y - sOffset + Rect.Height, Rect.Width + sOffset * 2, sOffset * 2)
         myPath.AddRectangle(ra1)
         ra1 = New Rectangle(Me.X + Rect.X - sOffset - Rect.Width + Me.Width, Me.Y + Rect.Y - sOffset, sOffset * 2, Rect.Height + sOffset * 2)
         myPath.AddRectangle(ra1)
         myPath.Transform(myMatrix)
-        If myPath.IsVisible(pt) Then Return Me Else Return Nothing
+        Dim isHit As Boolean = myPath.IsVisible(pt)
+        myPath.Dispose()
+        myMatrix.Dispose()
+        If isHit Then Return Me Else Return Nothing
       End If
       Return Nothing
     End Function
@@ -695,6 +698,7 @@ Namespace GraphicObjects
       Me.Print(g)
       g.EndContainer(contState)
       g.Transform = prevTransform
+      g.Dispose()
       Return rtnBitmap
     End Function
     Public Overrides Function ShowEditor() As System.Windows.Forms.DialogResult Implements IGraphicObject.ShowEditor
