@@ -141,6 +141,7 @@ Public Class IllustratationGraphicLabel : Inherits LabelGraphic
         ' the caption measures 80 and the scale text 95, the width is 107.
         m_Width = g.MeasureString(m_Caption, m_TextFont, New PointF(0, 0), SF).Width + 12
         Dim width2 As Single = g.MeasureString(m_ScaleText, subtextFont, New PointF(0, 0), SF).Width + 12
+        SF.Dispose()
         If width2 > m_Width Then
             m_Width = width2
         End If
