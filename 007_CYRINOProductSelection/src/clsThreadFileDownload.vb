@@ -42,8 +42,8 @@ Public Class clsThreadFileDownload
         threadWorker = New System.ComponentModel.BackgroundWorker
         threadWorker.WorkerReportsProgress = True
         threadWorker.WorkerSupportsCancellation = True
-        ' The timer is reset after the worker starts. ProgressChanged must raise tmrTimeOutCount
-        ' within each 40-second window, or the download times out.
+        ' The timer is reset after the worker starts. A chunk read or ProgressChanged must raise
+        ' tmrTimeOutCount within each 40-second window, or the download times out.
         threadWorker.RunWorkerAsync(file)
         tmrTimeOutCount = 0
         tmrTimeOut.Interval = 40000
@@ -111,11 +111,12 @@ Public Class clsThreadFileDownload
             Exit Sub
         End Try
 
+        Dim fWstream As FileStream = Nothing
         Try
             Dim length As Long = response.ContentLength
 
             ' FileMode.Create truncates any existing file of the same name.
-            Dim fWstream As FileStream = New FileStream(file.dlFileName, FileMode.Create)
+            fWstream = New FileStream(file.dlFileName, FileMode.Create)
 
             'read
             Dim read As Long
@@ -137,13 +138,14 @@ Public Class clsThreadFileDownload
 
                 'position
                 posit += read
+                System.Threading.Interlocked.Increment(tmrTimeOutCount)
 
                 ' report progress
                 If progressInterval >= progressIntervalSetting Then
                     Try
-                        ' A zero length gives a non-finite quotient and CInt throws. The empty
+                        ' An unknown or zero length keeps the previous percent. The empty
                         ' Catch keeps the previous percent.
-                        percent = CInt(((posit * 100) / length))
+                        If length > 0 Then percent = CInt(((posit * 100) / length))
                     Catch ex As Exception
 
                     End Try
@@ -180,11 +182,12 @@ Public Class clsThreadFileDownload
             response.GetResponseStream().Close()
             fWstream.Close()
         Catch ex As Exception
+            If fWstream IsNot Nothing Then fWstream.Close()
+            response.Close()
             Dim errorText As String
             errorText = ex.Message
             e.Result = errorText
-            ' Setting e.Cancel makes reading e.Result in RunWorkerCompleted throw.
-            e.Cancel = True
+            ' e.Cancel stays False so RunWorkerCompleted can read e.Result.
             Return
         End Try
 
@@ -197,7 +200,7 @@ Public Class clsThreadFileDownload
             e.Result = "Download cancelled download by user."
             e.Cancel = True
 
-        ElseIf breakLoop < 2 Then
+        ElseIf breakLoop < 1 Then
             'during connection errors
             System.IO.File.Delete(file.dlFileName)
             isDownloading = False
@@ -305,7 +308,7 @@ Public Class clsThreadFileDownload
 
 
     Private Sub tmrTimeOut_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrTimeOut.Tick
-        ' This times out only if no progress was reported during the last interval while a
+        ' This times out only if no data arrived during the last interval while a
         ' download was running.
         If tmrTimeOutCount = 0 And isDownloading = True Then
             Dim strError As String = "Connection timed out. Please check you internet connection and fire wall settings and try again."
