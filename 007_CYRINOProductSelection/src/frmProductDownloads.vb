@@ -228,9 +228,11 @@ Public Class frmProductDownloads
             If s.Contains("(authentication_redirect_to_virtual_host)") Then
                 sErr = "Firewall or proxy did not allow connection see: '(authentication_redirect_to_virtual_host)'"
                 SetError(sErr, True)
+                Exit Sub
             ElseIf s.ToLower.Contains("</brands>") = False Then
                 sErr = "File content is corrupt, XML not valid."
                 SetError(sErr, True)
+                Exit Sub
             End If
 
             File.Copy(sTempXMLFile, sXMLFile, True)
@@ -291,7 +293,7 @@ Public Class frmProductDownloads
                         p = cDataBase.GetDBProperties(sName)
                     Catch ex As Exception
                         MsgBox(sName & " product database not available. Cannot connect to local data. Error: " & ex.Message)
-                        Exit Sub
+                        Continue For
                     End Try
 
 
@@ -449,6 +451,12 @@ Public Class frmProductDownloads
                 If String.IsNullOrEmpty(dlItem.LatestDate) = False Then dlItems.Add(dlItem)
             End If
         Next
+        If dlItems.Count = 0 Then
+            isWorking = False
+            DialogResult = Windows.Forms.DialogResult.OK
+            Me.Close()
+            Exit Sub
+        End If
         threadDL.StartWorker(dlItems.Item(intDownload), (intDownload + 1).ToString & " of " & CStr(dlItems.Count) & " files, " & dlItems.Item(intDownload).Name, False)
     End Sub
 
