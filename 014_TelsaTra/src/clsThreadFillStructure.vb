@@ -47,9 +47,9 @@ Public Class clsThreadFillStructure
         Dim StructureLevel As Integer = BrandStructLevel(brand.Acronym, Conn)
 
         ' A folder is started whenever a value differs from the previous row's, so only adjacent
-        ' rows share a folder; the only ordering is by ProductType. The inner join leaves out
-        ' families whose ThumbnailID has no matching file.
-        Dim SQL As String = "SELECT Files.FileBlob, Structure.ProductType, Structure.Category, Structure.SubCategory, Structure.FamilyID, Structure.Family FROM Files INNER JOIN Structure ON Structure.ThumbnailID = Files.FileID Order By ProductType"
+        ' rows share a folder; rows are ordered by ProductType, Category and SubCategory. The inner
+        ' join leaves out families whose ThumbnailID has no matching file.
+        Dim SQL As String = "SELECT Files.FileBlob, Structure.ProductType, Structure.Category, Structure.SubCategory, Structure.FamilyID, Structure.Family FROM Files INNER JOIN Structure ON Structure.ThumbnailID = Files.FileID Order By ProductType, Category, SubCategory"
         Dim Command As New SQLiteCommand(SQL, Conn)
         Dim oReader As SQLiteDataReader = Command.ExecuteReader()
 
@@ -162,7 +162,7 @@ Public Class clsThreadFillStructure
             lastFam = LCase(fam)
             If family.Name = lastFamName Then
                 Try
-                    prodTypeNode.Expand()
+                    If Not prodTypeNode Is Nothing Then prodTypeNode.Expand()
                     If Not prodNode Is Nothing Then prodNode.Expand()
                     If Not catNode Is Nothing Then catNode.Expand()
                     subcatNode.Expand()
