@@ -6,7 +6,7 @@ Public Class CustomCursor
 
     Public Function CursorFromResource(ByVal cursorResource As Byte()) As Cursor
         Try
-            Dim tempPath = Path.GetRandomFileName()
+            Dim tempPath = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
             Dim tempFile = New FileInfo(tempPath)
 
             Dim tempStream = tempFile.Create()
