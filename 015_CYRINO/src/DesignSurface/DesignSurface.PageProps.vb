@@ -2,11 +2,11 @@ Imports System.ComponentModel
 
 Namespace DesignSurface
 ''' <summary>
-''' Serializable, so every field, including the DesignSurface reference, is serialized with the
+''' Serializable, so every field except the DesignSurface reference is serialized with the
 ''' page.
 ''' </summary>
 <Serializable()> Public Class PageProps
-    Private DS As DesignSurface
+    <NonSerialized()> Private DS As DesignSurface
 
     Sub New(cDS As DesignSurface)
         DS = cDS
