@@ -81,13 +81,13 @@ Public Class DrawGDIHelper
     End Function
 
     ''' <summary>
-    ''' Hovered gives orange, Locked light gray, Focused FocusColor, and Selected or any other value
-    ''' blue.
+    ''' Hovered gives HoverColor (orange by default), Locked light gray, Focused FocusColor, and
+    ''' Selected or any other value blue.
     ''' </summary>
     Public Function GetSelectionColor(colorState As colorTypes) As Color
         Dim selectionColor As Color
         If colorState = colorTypes.Hovered Then
-            selectionColor = Color.Orange
+            selectionColor = m_HoverColor
         Else
             If colorState = colorTypes.Locked Then
                 selectionColor = Color.LightGray
@@ -128,13 +128,15 @@ Public Class DrawGDIHelper
          rect.Height + (rectOffset * 2))
 
         g.DrawRectangle(myPen, rect2)
+        myPen.Dispose()
+        hBrush.Dispose()
 
 
     End Sub
 
     Public Sub DrawSelectionRectangle(g As Graphics, rect As Rectangle, obj As GraphicObject, scale As Single, rectOffset As Integer, IsHovered As Boolean)
 
-        Dim penColor As Color = GetSelectionColor(IsHovered)
+        Dim penColor As Color = GetSelectionColor(If(IsHovered, colorTypes.Hovered, colorTypes.Selected))
 
         Dim penWidth As Single
         If scale < 1 Then
@@ -154,6 +156,8 @@ Public Class DrawGDIHelper
          rect.Height + (rectOffset * 2))
 
         g.DrawRectangle(myPen, rect2)
+        myPen.Dispose()
+        hBrush.Dispose()
 
     End Sub
 
@@ -172,11 +176,14 @@ Public Class DrawGDIHelper
             ' non-empty rect. The gradient always runs top to bottom.
             Dim lgBrush As New System.Drawing.Drawing2D.LinearGradientBrush(rect, BackColor1, BackColor2, Drawing2D.LinearGradientMode.Vertical)
             g.FillPath(lgBrush, drawPath)
+            lgBrush.Dispose()
 
         Else
             Dim fillBrush As New SolidBrush(BackColor1)
             g.FillPath(fillBrush, drawPath)
+            fillBrush.Dispose()
         End If
+        drawPath.Dispose()
     End Sub
 
     Public Sub DrawChechBoxRectangle(g As Graphics, rect As Rectangle, state As Enums.controlStates)
@@ -195,10 +202,13 @@ Public Class DrawGDIHelper
         ' White goes down first so the gradient's translucent end (alpha 100) blends against white
         ' rather than whatever lies beneath.
         g.FillRectangle(System.Drawing.Brushes.White, rect)
-        g.FillRectangle(New System.Drawing.Drawing2D.LinearGradientBrush(rect, fillColor, Color.FromArgb(100, fillColor), Drawing2D.LinearGradientMode.ForwardDiagonal), rect)
+        Using lgBrush As New System.Drawing.Drawing2D.LinearGradientBrush(rect, fillColor, Color.FromArgb(100, fillColor), Drawing2D.LinearGradientMode.ForwardDiagonal)
+            g.FillRectangle(lgBrush, rect)
+        End Using
 
         ' Drawn last so the border stays above the fill.
         g.DrawRectangle(myPen, rect)
+        myPen.Dispose()
 
     End Sub
 
@@ -224,7 +234,10 @@ Public Class DrawGDIHelper
         g.FillPath(System.Drawing.Brushes.White, drawPath)
 
         Dim fillPath As Drawing2D.GraphicsPath = GetPath(rect2, False, True)
-        g.FillPath(New Drawing2D.LinearGradientBrush(rect2, Color.FromArgb(110, fillColor), Color.FromArgb(50, fillColor), Drawing2D.LinearGradientMode.Vertical), fillPath)
+        Using lowerBrush As New Drawing2D.LinearGradientBrush(rect2, Color.FromArgb(110, fillColor), Color.FromArgb(50, fillColor), Drawing2D.LinearGradientMode.Vertical)
+            g.FillPath(lowerBrush, fillPath)
+        End Using
+        fillPath.Dispose()
 
         rect2.Y = rect.Y
         ' The upper half reaches two pixels below the midpoint, so the two fills overlap and its
@@ -232,9 +245,14 @@ Public Class DrawGDIHelper
         ' 11 rows from row 10.
         rect2.Height = CInt((rect.Height / 2) + 2)
         fillPath = GetPath(rect2, True, False)
-        g.FillPath(New Drawing2D.LinearGradientBrush(rect2, Color.FromArgb(15, fillColor), Color.FromArgb(85, fillColor), Drawing2D.LinearGradientMode.Vertical), fillPath)
+        Using upperBrush As New Drawing2D.LinearGradientBrush(rect2, Color.FromArgb(15, fillColor), Color.FromArgb(85, fillColor), Drawing2D.LinearGradientMode.Vertical)
+            g.FillPath(upperBrush, fillPath)
+        End Using
+        fillPath.Dispose()
         ' The outline is drawn last, over both fills.
         g.DrawPath(myPen, drawPath)
+        myPen.Dispose()
+        drawPath.Dispose()
     End Sub
 
     Public Sub DrawRoundedRectangle(g As Graphics, rect As Rectangle, borderPen As Pen)
