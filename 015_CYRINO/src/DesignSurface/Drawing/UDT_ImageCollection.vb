@@ -76,6 +76,7 @@ Namespace DesignSurface.Drawing
                 .Image = img
                 .VerticesCount = 0
                 .Visible = True
+                If xl_Layer <> -1 Then .LayerID = xl_Layer
             End With
 
             ' Keep the counter in step with the list and point the current index at the new item.
@@ -107,8 +108,8 @@ Namespace DesignSurface.Drawing
                 If .VerticesCount < 0 OrElse (br.BaseStream.CanSeek AndAlso .VerticesCount > (br.BaseStream.Length - br.BaseStream.Position) \ 12) Then
                     Throw New IO.InvalidDataException("Invalid image vertex count.")
                 End If
-                ' A count of 0 gives empty arrays. The item still needs at least four vertices,
-                ' because index 3 is read below.
+                ' A count of 0 gives empty arrays. Index 3 is read below only when at least four
+                ' vertices are present.
                 ReDim .Points3D(.VerticesCount - 1)
                 ReDim .Points2D(.VerticesCount - 1)
                 ReDim .DrawingPoints(.VerticesCount - 1)
@@ -128,7 +129,7 @@ Namespace DesignSurface.Drawing
                 Dim a = .Points3D
                 ' The third corner, which becomes the lower-left point passed to DrawImage, takes
                 ' the value of stored vertex 3.
-                .Points3D(2) = .Points3D(3)
+                If .VerticesCount > 3 Then .Points3D(2) = .Points3D(3)
                 ' Bounds3D is not assigned in this routine, so Bounds stays an empty Rectangle.
                 ' These items are drawn from DrawingPoints instead.
                 .Bounds = .Bounds3D
@@ -202,8 +203,8 @@ Namespace DesignSurface.Drawing
             End With
         End Sub
         ''' <summary>
-        ''' A zero-width ClippingRegion means no crop. CropRect then keeps whatever an earlier
-        ''' clipped call stored, and Draw still treats the item as cropped.
+        ''' A zero-width ClippingRegion means no crop. CropRect and CropImage are then cleared,
+        ''' so Draw treats the item as uncropped.
         ''' </summary>
         Public Overrides Sub UpdateViewSystem3D(ClippingRegion As Rectangle)
             Dim udt_2D As POINTAPI
@@ -211,7 +212,10 @@ Namespace DesignSurface.Drawing
                 With Me
                     For i As Integer = 0 To .ml_NumberCollections - 1
                         With .mudt_Collection(i)
-                            ReDim .DrawingPoints(.VerticesCount - 2)
+                            .CropRect = Rectangle.Empty
+                            If .CropImage IsNot Nothing Then .CropImage.Dispose()
+                            .CropImage = Nothing
+                            ReDim .DrawingPoints(Math.Max(.VerticesCount - 2, -1))
                             For j As Integer = 0 To .VerticesCount - 1
 
                                 'SCALE AND PAN THE LOGICAL/VIEW COORDINATE TO FIT INTO THE VIEWPORT
@@ -290,16 +294,17 @@ Namespace DesignSurface.Drawing
                             ' of size 0 throws ArgumentException.
                             Dim finalMask As New Bitmap(cropRect.Width, cropRect.Height)
 
-                            Dim g As Graphics = Graphics.FromImage(finalMask)
+                            Using g As Graphics = Graphics.FromImage(finalMask)
                             ' Red shows wherever the source image does not cover the mask.
                             g.Clear(Color.Red)
 
                             g.DrawImage(.Image, New Rectangle(0, 0, .CropRect.Width, .CropRect.Height), CInt(cropped.X * productRatio), CInt(cropped.Y * productRatio), CInt(cropped.Width * productRatio), CInt(cropped.Height * productRatio), GraphicsUnit.Pixel)
 
-                            ' CropImage now owns this bitmap. Only the Graphics is disposed.
+                            ' CropImage now owns this bitmap. The previous one is disposed.
+                            If .CropImage IsNot Nothing Then .CropImage.Dispose()
                             .CropImage = finalMask
 
-                            g.Dispose()
+                            End Using
 
                         End With
                     Next
@@ -332,10 +337,12 @@ Namespace DesignSurface.Drawing
                                 End If
                             Else
                                 If .VerticesCount > 0 Then
-                                    ' SetClip replaces the clip on g, and the clip stays set for
-                                    ' the items drawn after this one.
+                                    ' SetClip replaces the clip on g; the earlier state is
+                                    ' restored after this item is drawn.
+                                    Dim state As GraphicsState = g.Save()
                                     g.SetClip(.CropRect)
                                     g.DrawImage(.Image, .DrawingPoints)
+                                    g.Restore(state)
                                 Else
                                     ' CropImage is drawn only for cropped items that have no
                                     ' vertices.
@@ -353,18 +360,39 @@ Namespace DesignSurface.Drawing
         End Function
         Public Function Clone() As Object Implements ICloneable.Clone
             Dim k As New UDT_ImageCollection
-            ' MemberwiseClone copies fields only, so k shares mudt_Collection and its items with
-            ' this instance.
+            ' MemberwiseClone copies fields only, so k gets its own list and copies of the items.
             k = CType(Me.MemberwiseClone, UDT_ImageCollection)
+            k.mudt_Collection = New List(Of type_ImageCollection)(mudt_Collection)
             Dim i As Integer
             If ml_NumberCollections > 0 Then
                 i = 0
                 For Each img As type_ImageCollection In mudt_Collection
-                    k.ImageCollection(i).Image = CType(img.Image.Clone, Image)
+                    k.mudt_Collection(i) = CopyItem(img)
                     i += 1
                 Next
             End If
             Return k
+        End Function
+
+        Private Shared Function CopyItem(ByVal src As type_ImageCollection) As type_ImageCollection
+            Dim dst As New type_ImageCollection
+            With dst
+                .LayerID = src.LayerID
+                .Image = CType(src.Image.Clone, Image)
+                .CropImage = If(src.CropImage Is Nothing, Nothing, CType(src.CropImage.Clone, Image))
+                .CropRect = src.CropRect
+                .Bounds3D = src.Bounds3D
+                .Bounds = src.Bounds
+                .Rotation = src.Rotation
+                .VerticesCount = src.VerticesCount
+                .Points3D = If(src.Points3D Is Nothing, Nothing, CType(src.Points3D.Clone, type_3D()))
+                .Points2D = If(src.Points2D Is Nothing, Nothing, CType(src.Points2D.Clone, POINTAPI()))
+                .Bounding3D = If(src.Bounding3D Is Nothing, Nothing, CType(src.Bounding3D.Clone, type_3D()))
+                .Bounding2D = If(src.Bounding2D Is Nothing, Nothing, CType(src.Bounding2D.Clone, POINTAPI()))
+                .DrawingPoints = If(src.DrawingPoints Is Nothing, Nothing, CType(src.DrawingPoints.Clone, Point()))
+                .Visible = src.Visible
+            End With
+            Return dst
         End Function
 
         ''' <summary>
