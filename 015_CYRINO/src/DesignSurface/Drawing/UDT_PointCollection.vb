@@ -81,12 +81,15 @@ Namespace DesignSurface.Drawing
             ' AddSingle(pointIndex, pt) calls write into it.
             ml_CurrentCollection = ml_NumberCollections - 1
 
+            mudt_Collection(ml_CurrentCollection) = New type_PointCollection
             With mudt_Collection(ml_CurrentCollection)
                 .LineColor = xl_Color
                 .NumberPixels = xl_NumberPixels
                 .PointStyle = xl_PointStyle
                 .LayerID = xl_Layer
                 .Visible = True
+                ReDim .Points3D(-1)
+                ReDim .POINTS2D(-1)
             End With
 
 
@@ -201,11 +204,11 @@ Namespace DesignSurface.Drawing
         End Sub
         ''' <summary>
         ''' center is the projected point. The marker is sized from NumberPixels around it, and path
-        ''' is replaced on every call.
+        ''' is reset on every call.
         ''' </summary>
         Private Sub DrawPoint(ByVal g As Graphics, ByRef xudt_PointCollection As type_PointCollection,
                               ByVal center As Common.POINTAPI)
-            path = New Drawing2D.GraphicsPath
+            If path Is Nothing Then path = New Drawing2D.GraphicsPath Else path.Reset()
             With xudt_PointCollection
                 Dim h As Integer = .NumberPixels
                 Select Case .PointStyle
