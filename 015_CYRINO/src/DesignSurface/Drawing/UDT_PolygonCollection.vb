@@ -29,6 +29,8 @@ Namespace DesignSurface.Drawing
                 .LayerType = LayerType
                 .Visible = True
                 .Linecolor = cl
+                .LineWidth = CInt(LineWidth)
+                .LineStyle = CType(LineStyle, LineStyles)
 
                 If IsFilled Then
                     .FillStyle = CYRINO.GraphicObjects.Enums.FillStyles.Fill
@@ -118,8 +120,10 @@ Namespace DesignSurface.Drawing
         Dim poly As type_PolygonCollection
         ' A zero-width region means no clipping: every vertex is mapped and all points are kept.
         If ClippingRegion.Width = 0 Then
+            mudt_Collection.RemoveAll(Function(p) p.isTemporary)
             For j = 0 To ml_NumberCollections - 1
                 poly = mudt_Collection(j)
+                poly.isBrokenLine = False
                 ReDim poly.DrawingPoints(poly.VerticesCount - 1)
                 For l_Index = 0 To poly.VerticesCount - 1
                     pt = MapToViewport(poly.Points2D(l_Index), mudt_ViewSystem)
@@ -149,6 +153,7 @@ Namespace DesignSurface.Drawing
             If Not newCollection.isTemporary Then
                 With mudt_Collection(j)
                     collectionCount = 0
+                    .isBrokenLine = False
                     ' One slot is kept so the array is never Nothing. If every vertex lies
                     ' outside, it stays at length 1 and Draw skips the shape.
                     ReDim Preserve .DrawingPoints(0)
@@ -392,7 +397,7 @@ Namespace DesignSurface.Drawing
         Dim j As Integer ' Collection counter
         Dim udt_PolyColl As type_PolygonCollection
         Dim drawLayer As Boolean = True
-        For j = 0 To ml_NumberCollections - 1
+        For j = 0 To mudt_Collection.Count - 1
             udt_PolyColl = mudt_Collection(j)
             If EnableDrawingLayers Then drawLayer = Layers.IsLayerVisible(udt_PolyColl.LayerType)
 
