@@ -32,7 +32,7 @@ Namespace GraphicObjects
                 Return DesignSurface.Surface.GetScaleFromPixel_H(m_XinContainer)
             End Get
             Set(ByVal Value As Single)
-                m_XinContainer = Value
+                m_XinContainer = DesignSurface.Surface.GetScaleToPixel_H(Value)
                 ' The value is converted from units to pixels and offset by TranslateOutContainer.
                 ' X is set before the children are moved so that they follow the new position.
                 Value = DesignSurface.Surface.GetScaleToPixel_H(Value)
@@ -181,6 +181,8 @@ Namespace GraphicObjects
             Catch ex As Exception
 
             End Try
+            Path.Dispose()
+            MyMatrix.Dispose()
             Return Nothing
 
         End Function
