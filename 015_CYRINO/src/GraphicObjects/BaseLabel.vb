@@ -144,7 +144,7 @@ Namespace GraphicObjects
             End Get
             Set(ByVal value As Boolean)
                 MyBase.IsSelected = value
-                IsEditing = True
+                IsEditing = value
                 If Editor Is Nothing Then Editor = New Editors.LabelGraphicEditor(Me, DesignSurface)
             End Set
         End Property
