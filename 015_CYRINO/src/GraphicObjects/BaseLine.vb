@@ -157,15 +157,15 @@ Namespace GraphicObjects
         ''' The 20-pixel pen gives about 10 pixels of tolerance on each side of the segment.
         ''' </summary>
         Public Overrides Function HitTest(pt As Point) As GraphicObject
-            Dim _path As New System.Drawing.Drawing2D.GraphicsPath
-            Dim _matrix As New System.Drawing.Drawing2D.Matrix
+            Using _path As New System.Drawing.Drawing2D.GraphicsPath, _matrix As New System.Drawing.Drawing2D.Matrix, _pen As New Pen(Color.Black, 20)
 
-            _path.AddLine(StartPoint, EndPoint)
+                _path.AddLine(StartPoint, EndPoint)
 
-            _path.Transform(_matrix)
-            If _path.IsOutlineVisible(pt, New Pen(Color.Black, 20)) Then
-                Return Me
-            End If
+                _path.Transform(_matrix)
+                If _path.IsOutlineVisible(pt, _pen) Then
+                    Return Me
+                End If
+            End Using
 
             Return Nothing
         End Function
