@@ -135,7 +135,7 @@ Public Class BaseEditor : Implements IObjectEditor
     Public Function OpenImageEditor(InitialImage As Image, OpenBrowseDialogFirst As Boolean, ByRef InitialBrowseDir As String, ByRef FileName As String) As Image
         Dim img As Image = Nothing
         Try
-            Dim dlgImageEditor As New ImageEditorDialog
+            Using dlgImageEditor As New ImageEditorDialog
             dlgImageEditor.ShowRenderTimes = False
             dlgImageEditor.HideScaleUI = True
             If dlgImageEditor.OpenFromDialog(m_DS, InitialImage, FileName, InitialBrowseDir, OpenBrowseDialogFirst, "") Then
@@ -146,7 +146,7 @@ Public Class BaseEditor : Implements IObjectEditor
                 FileName = ""
             End If
             ' Disposed only after the image, path and file name have been read from the dialog.
-            dlgImageEditor.Dispose()
+            End Using
         Catch ex As Exception
             MessageBox.Show("Cannot open file: " & FileName & ". " & ex.Message, "Image File")
         End Try
