@@ -256,7 +256,7 @@ Namespace GraphicObjects.Editors
         End Function
 
         Public Overrides Sub DoubleClick()
-            Command("addimage", True)
+            Command("modifyimage", True)
         End Sub
 
 
@@ -467,9 +467,11 @@ Namespace GraphicObjects.Editors
                 ' Two 4-on/4-off dash pens, the second offset by 4, fill each other's gaps. This
                 ' gives alternating colours that stay visible on light or dark images. The pens
                 ' are rebuilt on every draw while a mode is active.
+                If cropPen IsNot Nothing Then cropPen.Dispose()
                 cropPen = New Pen(cropPenColor, cropPenSize)
                 cropPen.DashStyle = Drawing2D.DashStyle.Dash
                 cropPen.DashPattern = dp
+                If croppen2 IsNot Nothing Then croppen2.Dispose()
                 croppen2 = New Pen(cropPenColor2, cropPenSize)
                 croppen2.DashStyle = Drawing2D.DashStyle.Dash
                 croppen2.DashPattern = dp
@@ -478,7 +480,9 @@ Namespace GraphicObjects.Editors
                     ' Only drags larger than 1 unit toward the lower right are drawn.
                     If tempCrop.Width > 1 AndAlso tempCrop.Height > 1 Then
                         Dim bg = Color.FromArgb(100, Color.White)
-                        g.FillRectangle(New SolidBrush(bg), tempCrop)
+                        Using bgBrush As New SolidBrush(bg)
+                            g.FillRectangle(bgBrush, tempCrop)
+                        End Using
                         g.DrawRectangle(cropPen, tempCrop)
                         g.DrawRectangle(croppen2, tempCrop)
                     End If
@@ -490,7 +494,9 @@ Namespace GraphicObjects.Editors
                         ' Points at offset 0 or less are skipped. This hides the line while the
                         ' second point is still (0,0) before the first move.
                         If tp1.X > ImageOBJ.X And tp1.Y > ImageOBJ.Y And tp2.X > ImageOBJ.X And tp2.Y > ImageOBJ.Y Then
-                            g.DrawLine(New Pen(Color.DarkRed, 1), tp1, tp2)
+                            Using linePen As New Pen(Color.DarkRed, 1)
+                                g.DrawLine(linePen, tp1, tp2)
+                            End Using
                         End If
                         drawCount += 1
                     End If
