@@ -57,6 +57,7 @@ Public Class LabelGraphicEditor : Inherits BaseEditor
 					DesignSurface.RaiseObjectEditorChanged(New CYRINO.DesignSurface.ObjectEditorChanged(CYRINO.DesignSurface.ObjectEditorChanged.StatusTypes.Changed, GraphicObject, "", False))
 					Me.DesignSurface.FieldValueChanged(Label.FieldName, Label.FieldValue)
 				End If
+				isEditing = False
 				Return True
 			Case "aligncenter" : Label.TextAlign = Enums.TextAlignments.Center
 			Case "alignright" : Label.TextAlign = Enums.TextAlignments.Right
