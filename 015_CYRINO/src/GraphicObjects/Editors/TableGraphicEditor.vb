@@ -629,6 +629,7 @@ Optional ByVal IData As Object = Nothing) As Boolean
 
                 Return RetVal
             End If
+            Return RetVal
         End Function
 
 #Region "Image Support"
@@ -671,9 +672,10 @@ ByRef InitialBrowseDir As String)
                     End If
 
                 End If
-                dlg.Dispose()
             Catch ex As Exception
                 MessageBox.Show("Cannot insert image: " & dlg.MyFileName & ". " & ex.Message, "Insert Image")
+            Finally
+                dlg.Dispose()
             End Try
         End Sub
 #End Region
@@ -695,6 +697,7 @@ ByRef InitialBrowseDir As String)
             Next
         End Sub
         Private Sub ApplyTextVAlign(cell As TableCell, vAlign As Enums.VerticalAlignments)
+            If cell Is Nothing Then Exit Sub
             Dim p As Point = Table.GetCellIndex(cell)
             Dim iColIndex As Integer = p.Y
 
@@ -1266,7 +1269,7 @@ ByRef InitialBrowseDir As String)
             m_ColumnMoveIsValid = False
             Dim saveContainer As Drawing2D.GraphicsContainer = g.BeginContainer()
 
-            saveContainer = g.BeginContainer()
+            Dim innerContainer As Drawing2D.GraphicsContainer = g.BeginContainer()
             Dim _controlXform As System.Drawing.Drawing2D.Matrix = g.Transform
             ' Translate and then a prepended Scale let drawing use table-local, unscaled units, so
             ' column bounds are drawn as stored.
@@ -1335,6 +1338,7 @@ ByRef InitialBrowseDir As String)
             ' The selected and focused cells are drawn on every pass, after the drag markers.
             Table.DrawSelectedCell(g)
             Table.DrawFocusedCell(g)
+            g.EndContainer(innerContainer)
             g.EndContainer(saveContainer)
 
         End Sub
