@@ -616,14 +616,15 @@ ComponentModel.Description("")> Public Overridable Property IsSelected() As Bool
 #End Region
 #Region "Export"
         ''' <summary>
-        ''' Any exception from ToImage is swallowed, so img may be Nothing when handed to the
-        ''' clipboard. Clipboard access requires an STA thread.
+        ''' Any exception from ToImage is passed on to the caller, so the clipboard is only
+        ''' given a rendered image. Clipboard access requires an STA thread.
         ''' </summary>
         Public Overridable Function ToClipBoard() As Object
             Dim img As Object = Nothing
             Try
                 img = ToImage()
             Catch ex As Exception
+                Throw
             End Try
             Clipboard.SetDataObject(img)
             Return img
@@ -635,7 +636,7 @@ ComponentModel.Description("")> Public Overridable Property IsSelected() As Bool
             ' The bitmap is one pixel larger than the item so the right and bottom edges of a
             ' stroked outline are not cut off. Width 100.4 gives CInt(101.4) = 101 pixels.
             Dim bmp As New Bitmap(CInt(w + 1), CInt(h + 1))
-            Dim g As Graphics = Graphics.FromImage(bmp)
+            Using g As Graphics = Graphics.FromImage(bmp)
             Dim gc As GraphicsContainer
             Dim oldTransform As Matrix = g.Transform
             gc = g.BeginContainer()
@@ -650,14 +651,17 @@ ComponentModel.Description("")> Public Overridable Property IsSelected() As Bool
             ' against changes that Print made outside the container.
             g.EndContainer(gc)
             g.Transform = oldTransform
+            End Using
             Return bmp
         End Function
 
+        Private Shared ReadOnly s_IdRandom As New Random()
+
         Public Function CreateNewId() As Integer
             Try
-                ' A new Random is created on every call. The result only needs to fall in range;
-                ' no sequence is kept between ids.
-                CreateNewId = New Random().Next(10000, 99999)
+                ' One shared Random is used for every call, so items created in quick succession
+                ' draw different values. The result only needs to fall in range.
+                CreateNewId = s_IdRandom.Next(10000, 99999)
             Catch ex As Exception
                 MsgBox("id error", MsgBoxStyle.OkOnly)
             End Try
@@ -667,15 +671,15 @@ ComponentModel.Description("")> Public Overridable Property IsSelected() As Bool
             Dim offX, offY As Single
             If Not IsNothing(ContainerObject) Then
                 Dim go As GraphicObject = ContainerObject
-                ' Every ancestor's X/Y is summed. An item at X=10 inside a container at 100, which
-                ' is inside one at 50, reports X=160.
+                ' Every ancestor's X/Y is summed into offX/offY. X and Y already hold absolute
+                ' surface coordinates, so the bounds use them directly.
                 Do While Not IsNothing(go)
                     offX += go.X
                     offY += go.Y
                     go = go.ContainerObject
                 Loop
             End If
-            Return New Rectangle(CInt(X + offX), CInt(Y + offY), CInt(Width), CInt(Height))
+            Return New Rectangle(CInt(X), CInt(Y), CInt(Width), CInt(Height))
         End Function
 
         Public Overridable Function Clone() As Object Implements ICloneable.Clone
@@ -734,6 +738,8 @@ ComponentModel.Description("")> Public Overridable Property IsSelected() As Bool
             Else
                 HitTest = Nothing
             End If
+            _GraphicsPath.Dispose()
+            _PathMatrix.Dispose()
 
         End Function
         ''' <summary>
@@ -753,6 +759,8 @@ ComponentModel.Description("")> Public Overridable Property IsSelected() As Bool
             Else
                 HitTest = Nothing
             End If
+            _GraphicsPath.Dispose()
+            _PathMatrix.Dispose()
 
         End Function
 
@@ -769,6 +777,8 @@ ComponentModel.Description("")> Public Overridable Property IsSelected() As Bool
             Else
                 HitTest_Intersects = Nothing
             End If
+            _GraphicsPath.Dispose()
+            _PathMatrix.Dispose()
         End Function
 
         Public Overridable Function GetPositionInContainer() As Point
