@@ -124,9 +124,9 @@ Namespace GraphicObjects
             End If
 
 
-            ' Every Move gripper, container or not, also needs AllowContainerMove. A non-container
-            ' therefore needs both flags on.
-            If value.GripType = Enums.GripTypes.Move Then
+            ' A container's Move gripper also needs AllowContainerMove. A non-container needs
+            ' only AllowObjectMove.
+            If value.GripType = Enums.GripTypes.Move AndAlso TypeOf value.GraphObj Is BaseContainer Then
                 If Not value.GraphObj.DesignSurface.AllowContainerMove Then
 
                     Return Nothing
