@@ -252,8 +252,7 @@ Namespace GraphicObjects
     ''' </summary>
     Public Overridable Function HitTest(ByVal pt As Point) As Boolean
         If Not m_Visible Then Return False
-        Dim gPath As New Drawing2D.GraphicsPath
-        Dim matrix As New Drawing2D.Matrix
+        Using gPath As New Drawing2D.GraphicsPath, matrix As New Drawing2D.Matrix
 
         'First try to see if they clicked on the bounds of the item
         gPath.AddRectangle(Bounds)
@@ -268,10 +267,13 @@ Namespace GraphicObjects
                 gPath.Transform(matrix)
                 ' The 4-unit pen makes the test accept points within about 2 units either side of
                 ' the owner's outline, inflated by 2 on every side.
-                If gPath.IsOutlineVisible(pt, New Pen(Color.Black, 4)) Then Return True
+                Using outlinePen As New Pen(Color.Black, 4)
+                    If gPath.IsOutlineVisible(pt, outlinePen) Then Return True
+                End Using
             End If
 
         End If
+        End Using
 
     End Function
     ''' <summary>
@@ -342,13 +344,17 @@ Namespace GraphicObjects
     Public Sub DrawgGripper(g As Graphics, Scale As Single)
         If Not m_Visible Then Exit Sub
         Dim pen As New Pen(Obj.DesignSurface.DrawingHelper.FocusColor, 1)
+        Try
 
         If GripType = Enums.GripTypes.VerticalScroll Then
             If Obj.DesignSurface.DragType = Enums.GripTypes.Move Then Exit Sub
             ' Fades from the back colour to a semi-transparent border colour across the width.
             Dim brush As LinearGradientBrush = New Drawing2D.LinearGradientBrush(Bounds, Backcolor, Color.FromArgb(150, BorderColor), Drawing2D.LinearGradientMode.Horizontal)
             g.FillRectangle(brush, Bounds)
-            g.DrawRectangle(New Pen(BorderColor, 1), Bounds)
+            Using borderPen As New Pen(BorderColor, 1)
+                g.DrawRectangle(borderPen, Bounds)
+            End Using
+            brush.Dispose()
             brush = Nothing
 
         ElseIf Renderer = renderTypes.CheckBox Then
@@ -377,17 +383,19 @@ Namespace GraphicObjects
                     ' 2 + 16 + 1 = 19, so the text gets Bounds.Width - 20.
                     xoffset += m_Image.Width + 1
                     Dim rect As Rectangle = New Rectangle(Bounds.X + xoffset, Bounds.Y + yoffset - 1, Bounds.Width - (xoffset + 1), Bounds.Height - 2)
-                    Dim sf As StringFormat = New StringFormat()
+                    Using sf As StringFormat = New StringFormat(), textBrush As New SolidBrush(Obj.DesignSurface.DrawingHelper.FocusColor)
                     sf.Alignment = StringAlignment.Center
                     sf.LineAlignment = StringAlignment.Center
-                    g.DrawString(Me.m_CustomText, Obj.DesignSurface.Font, New SolidBrush(Obj.DesignSurface.DrawingHelper.FocusColor), rect, sf)
+                    g.DrawString(Me.m_CustomText, Obj.DesignSurface.Font, textBrush, rect, sf)
+                    End Using
                 End If
             ElseIf Me.m_CustomText <> "" Then
                 yoffset += 1
-                Dim sf As StringFormat = New StringFormat()
+                Using sf As StringFormat = New StringFormat(), textBrush As New SolidBrush(Obj.DesignSurface.DrawingHelper.FocusColor)
                 sf.LineAlignment = StringAlignment.Center
                 sf.Alignment = StringAlignment.Center
-                g.DrawString(Me.m_CustomText, Obj.DesignSurface.Font, New SolidBrush(Obj.DesignSurface.DrawingHelper.FocusColor), Bounds, sf)
+                g.DrawString(Me.m_CustomText, Obj.DesignSurface.Font, textBrush, Bounds, sf)
+                End Using
             End If
         Else
             CalcGripperRect(Scale)
@@ -397,19 +405,25 @@ Namespace GraphicObjects
             ElseIf m_Shape = Enums.GripperShapes.Square Then
                 ' The background bitmap is one pixel larger than Bounds because DrawRectangle's
                 ' outline covers Width+1 by Height+1 pixels.
-                g.DrawImage(My.Resources.bg_Hot10, Bounds.X, Bounds.Y, Bounds.Width + 1, Bounds.Height + 1)
+                Using bgImage As Image = My.Resources.bg_Hot10
+                    g.DrawImage(bgImage, Bounds.X, Bounds.Y, Bounds.Width + 1, Bounds.Height + 1)
+                End Using
                 g.DrawRectangle(pen, Bounds)
             Else
                 g.SmoothingMode = SmoothingMode.AntiAlias
                 g.FillEllipse(brush, Bounds)
                 g.DrawEllipse(pen, Bounds)
             End If
+            brush.Dispose()
             brush = Nothing
         End If
         ' Disabled items of every renderer get a translucent white wash over their bounds.
         If Not m_Enabled Then
             g.FillRectangle(New SolidBrush(Color.FromArgb(150, Color.White)), Bounds)
         End If
+        Finally
+            pen.Dispose()
+        End Try
         pen = Nothing
     End Sub
 
