@@ -155,6 +155,8 @@ ComponentModel.Description("Text to be displayed over the object.")>
                     xU.SaveImageFromRefName(m_Image, ImageRef, DesignSurface.WorkingDirectory)
                 End If
                 xU.AddChildNode(xGroup, "image", ImageRef)
+            Else
+                xU.AddChildNode(xGroup, "image", DataSource)
             End If
         End If
 
