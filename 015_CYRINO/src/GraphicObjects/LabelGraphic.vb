@@ -62,6 +62,7 @@ Namespace GraphicObjects
                 SetSize(New Size(Width, rw), True)
             End If
         End If
+        sf.Dispose()
 
         ' Runs after autosizing, so a tiny measured height, such as from empty text, still leaves
         ' room. For example, 8 becomes 14, while 10 is kept.
