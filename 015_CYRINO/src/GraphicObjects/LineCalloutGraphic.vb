@@ -139,16 +139,16 @@ Namespace GraphicObjects
     ''' whatever m_CaptionRectangle last held, so a Draw must have run first.
     ''' </summary>
     Public Overrides Function HitTest(ByVal pt As System.Drawing.Point) As GraphicObject
-        Dim myPath As New GraphicsPath()
-        Dim myMatrix As New Drawing2D.Matrix()
+        Using myPath As New GraphicsPath(), myMatrix As New Drawing2D.Matrix(), hitPen As New Pen(Color.Black, 20)
         myPath.AddLine(Me.StartPoint, Me.EndPoint)
         myPath.AddRectangle(Me.m_CaptionRectangle)
         myPath.Transform(myMatrix)
-        If myPath.IsOutlineVisible(pt, New Pen(Color.Black, 20)) Then
+        If myPath.IsOutlineVisible(pt, hitPen) Then
             Return Me
         Else
             Return Nothing
         End If
+        End Using
     End Function
 
     ''' <summary>
@@ -156,8 +156,7 @@ Namespace GraphicObjects
     ''' box together. Partial overlap does not select.
     ''' </summary>
     Public Overrides Function HitTest(ByVal rect As System.Drawing.Rectangle) As GraphicObject
-        Dim myPath As New GraphicsPath()
-        Dim myMatrix As New Drawing2D.Matrix()
+        Using myPath As New GraphicsPath(), myMatrix As New Drawing2D.Matrix()
         myPath.AddLine(Me.StartPoint, Me.EndPoint)
         myPath.AddRectangle(Me.m_CaptionRectangle)
         myPath.Transform(myMatrix)
@@ -168,6 +167,7 @@ Namespace GraphicObjects
         Else
             Return Nothing
         End If
+        End Using
     End Function
 
     ''' <summary>
@@ -242,6 +242,7 @@ Namespace GraphicObjects
 
         m_CaptionRectangle.X += Me.X
         m_CaptionRectangle.Y += Me.Y
+        sf.Dispose()
     End Sub
 
     Public Overrides Sub DrawHover(g As Graphics, Scale As Single)
@@ -275,10 +276,7 @@ Namespace GraphicObjects
         g.DrawLine(newPen, Me.m_point1, Me.m_Point2)
 
         g.DrawRectangle(newPen, m_CaptionRectangle)
-
-        ' Re-centres the caption rectangle on EndPoint. The next Draw recomputes it.
-        Me.m_CaptionRectangle.X = CInt(EndPoint.X - (Me.m_CaptionRectangle.Width / 2))
-        Me.m_CaptionRectangle.Y = CInt(EndPoint.Y - (Me.m_CaptionRectangle.Height / 2))
+        newPen.Dispose()
 
     End Sub
 
