@@ -16,6 +16,7 @@ Namespace GraphicObjects
         Protected m_IndentFirstCell As Boolean
         Protected m_Updated As Boolean
         Protected m_Template As String
+        Private Shared ReadOnly s_IdRandom As New Random()
 
         ''' <summary>
         ''' Every cell starts with empty text rather than Nothing. A ColumnCount of zero leaves an
@@ -78,7 +79,7 @@ Namespace GraphicObjects
         ''' checks new ids against existing ones.
         ''' </summary>
         Public Function CreateNewId() As Integer
-            Return New Random().Next(10000, 99999)
+            Return s_IdRandom.Next(10000, 99999)
         End Function
 
         Public Function AddCell(Text As String) As TableCell
