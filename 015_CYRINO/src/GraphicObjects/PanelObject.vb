@@ -183,7 +183,7 @@ Partial Public Class PanelObject
                     If (Me.ObjectCollection.Count = 1) Then
                         x_go.SetSize(New Point(x_go.Width, Me.Height - (MyClass.ItemPadding * 2)), True)
                     Else
-                        x_go.SetSize(New Point(x_go.Width, Me.Height - containerHeight), True)
+                        x_go.SetSize(New Point(x_go.Width, x_go.Height + ih), True)
                     End If
 
                 End If
