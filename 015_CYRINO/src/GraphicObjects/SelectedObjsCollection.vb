@@ -63,6 +63,7 @@ Public Class SelectedObjsCollection
 
         g.EndContainer(state)
         g.Transform = savedTransform
+        savedTransform.Dispose()
 
     End Sub
     Public Property FocusedObject As GraphicObject
@@ -70,11 +71,11 @@ Public Class SelectedObjsCollection
             Return Me.m_FocusedObject
         End Get
         Set(ByVal value As GraphicObject)
-            ' IsFocused is cleared on every item even when the same object is assigned again, and
-            ' is then set only on the new value.
+            ' IsFocused is cleared on every item other than the value being assigned, and is then
+            ' set only on the new value.
             Dim objLine As GraphicObject
             For Each objLine In Me
-                objLine.IsFocused = False
+                If objLine IsNot value Then objLine.IsFocused = False
             Next
 
 
@@ -97,6 +98,7 @@ Public Class SelectedObjsCollection
                             objLine.IsSelected = False
                         Next
                         List.Clear()
+                        m_FocusedObject = value
                     End If
                     If Not Contains(m_FocusedObject) Then Add(m_FocusedObject)
                     m_FocusedObject.IsFocused = True
