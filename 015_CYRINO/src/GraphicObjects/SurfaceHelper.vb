@@ -1,6 +1,7 @@
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports System.Math
+Imports System.Globalization
 Imports CYRINO.DesignSurface
 
 Namespace GraphicObjects
@@ -384,10 +385,11 @@ Namespace GraphicObjects
             If Value = 0 Then Return Value
             If Value Mod m_SnapValue = 0 Then Return Value
 
-            If m_SnapValue = 0 Then m_SnapValue = 0
+            If m_SnapValue = 0 Then Return Value
             Try
                 'Find closest snap
                 Dim i As Single = CInt(Value)
+                If i Mod m_SnapValue = 0 Then Return i
                 Dim count As Integer = 0
                 ' IEEERemainder returns the signed distance from the nearest multiple. With a snap
                 ' of 12, 23 gives -1 and rounds up to 24, while 13 gives 1 and rounds down to 12.
@@ -431,13 +433,13 @@ Namespace GraphicObjects
             ' falls into the Catch and comes back as plain text.
             Dim iDecimalPlaces As Integer
             Try
-                Dim temp As String() = d.ToString().Split(New [Char]() {"."c})
+                Dim temp As String() = d.ToString(CultureInfo.InvariantCulture).Split(New [Char]() {"."c})
                 iDecimalPlaces = 1 * Math.Pow(10, temp(1).Length)
             Catch ex As Exception
                 Return d.ToString()
             End Try
 
-            Dim iWholeNumber As Integer = CInt(d.ToString().Split(New [Char]() {"."c})(1))
+            Dim iWholeNumber As Integer = CInt(d.ToString(CultureInfo.InvariantCulture).Split(New [Char]() {"."c})(1))
             Dim iGCD As Integer = iWholeNumber
             Dim iDivisor As Integer = iDecimalPlaces
 
