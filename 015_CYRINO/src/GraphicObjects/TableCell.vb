@@ -339,13 +339,15 @@ Namespace GraphicObjects
 
     Overridable Function HitTest(pt As Point, table As TableGraphic, Zoom As Single) As Boolean
         'convert bounds into a screen space and test
-        Dim MX As New Matrix
-        MX.Translate(table.X, table.Y)
-        MX.Scale(CSng(table.Scale), CSng(table.Scale), MatrixOrder.Prepend)
-        Dim GP As New GraphicsPath
-        GP.AddRectangle(Me.Bounds)
-        GP.Transform(MX)
-        If GP.IsVisible(pt) Then Return True
+        Using MX As New Matrix
+            MX.Translate(table.X, table.Y)
+            MX.Scale(CSng(table.Scale), CSng(table.Scale), MatrixOrder.Prepend)
+            Using GP As New GraphicsPath
+                GP.AddRectangle(Me.Bounds)
+                GP.Transform(MX)
+                If GP.IsVisible(pt) Then Return True
+            End Using
+        End Using
         Return False
     End Function
 
@@ -396,8 +398,8 @@ Namespace GraphicObjects
                     If tbl.Columns(sc).Visible Then
                         sc_TextBounds += row.Cells(sc).Bounds.Width
                         row.Cells(sc).Hidden = True
-                        If columnCount + 1 = ColumnSpan Then Exit For
                         columnCount += 1
+                        If columnCount + 1 = ColumnSpan Then Exit For
                     End If
                 Next
             End If
@@ -476,7 +478,7 @@ Namespace GraphicObjects
             If m_Orientation = Enums.CellTextOrientations.Horizontal Then
                 tbl.DrawData.CollectionText.AddPlainText(m_Text, r, m_TextFont, m_TextColor, TextAlign, TextVerticalAlign, 0, 0, g)
             ElseIf m_Orientation = Enums.CellTextOrientations.Vertical Then
-                Dim rt As New Rectangle(Bounds.X, Bounds.X + Bounds.Y, cellBounds.Width - m_hPadding, cellBounds.Height - m_vPadding)
+                Dim rt As New Rectangle(Bounds.X, Bounds.Y, cellBounds.Width - m_hPadding, cellBounds.Height - m_vPadding)
                 tbl.DrawData.CollectionText.AddPlainText(m_Text, rt, m_TextFont, m_TextColor, TextAlign, TextVerticalAlign, 270, 0, g)
             End If
         ElseIf Not IsNothing(m_Image) Then
