@@ -209,12 +209,14 @@ Namespace GraphicObjects
             Dim MyGraphicsPath As New GraphicsPath
             MyGraphicsPath.AddRectangle(Me.Bounds)
             MyGraphicsPath.Transform(MyMatrix)
+            MyMatrix.Dispose()
             Dim result As Boolean
             If MyGraphicsPath.IsVisible(pt) Then
                 result = True
             Else
                 result = False
             End If
+            MyGraphicsPath.Dispose()
             Return result
         End Function
         ''' <summary>
@@ -228,12 +230,14 @@ Namespace GraphicObjects
             Dim MyGraphicsPath As New GraphicsPath
             MyGraphicsPath.AddRectangle(Me.GroupBounds)
             MyGraphicsPath.Transform(MyMatrix)
+            MyMatrix.Dispose()
             Dim result As Boolean
             If MyGraphicsPath.IsVisible(pt) Then
                 result = True
             Else
                 result = False
             End If
+            MyGraphicsPath.Dispose()
             Return result
         End Function
 
