@@ -113,9 +113,9 @@ Namespace GraphicObjects
         Default Public Property Item(ByVal keyString As String) As TableColumn
             Get
                 ' Finds the first column whose ColumnKey matches. If none matches, FoundIndex
-                ' stays 0, so column 0 is returned; an empty collection gives Nothing.
+                ' stays -1, so Nothing is returned, as it is for an empty collection.
                 Dim ReturnColumn As TableColumn
-                Dim FoundIndex As Integer
+                Dim FoundIndex As Integer = -1
                 Try
                     For i As Integer = 0 To Me.Count - 1
                         If Me.Item(i).ColumnKey = keyString Then
@@ -131,8 +131,8 @@ Namespace GraphicObjects
                 Return ReturnColumn
             End Get
             Set(ByVal Value As TableColumn)
-                ' If no key matches, FoundIndex stays 0 and column 0 is replaced.
-                Dim FoundIndex As Integer
+                ' If no key matches, FoundIndex stays -1 and List throws, as the integer setter does.
+                Dim FoundIndex As Integer = -1
                 For i As Integer = 0 To Me.Count - 1
                     If Me.Item(i).ColumnKey = keyString Then
                         FoundIndex = i
@@ -194,10 +194,9 @@ Namespace GraphicObjects
                 For i = 0 To Me.Count - 1
                     Column = Me.Item(i)
                     If Column.Visible Then
-                        ' A group run is closed when the group name changes or the last column is
-                        ' reached, but only if it has gathered width.
-                        If (Column.GroupName <> GroupTextCurrentColumn Or i = Me.Count - 1) And GroupPreviousWidth > 0 Then
-                            If i = Me.Count - 1 And Not Column.GroupName = "" Then GroupPreviousWidth += Column.ColumnWidth
+                        ' A group run is closed when the group name changes, but only if it has
+                        ' gathered width. The run still open after the loop is closed there.
+                        If Column.GroupName <> GroupTextCurrentColumn And GroupPreviousWidth > 0 Then
                             Dim GroupRectangle = New Rectangle(GroupStartLeft, RowTop, _
                                                 GroupPreviousWidth, CellHeight)
 
@@ -232,9 +231,15 @@ Namespace GraphicObjects
                     Else
                     End If
                 Next
-                If CurrentGroupNameBlank And Not PreviousGroupNameExist And GroupTextPreviousColumn <> Column.GroupName Then
+                If Column IsNot Nothing AndAlso CurrentGroupNameBlank AndAlso Not PreviousGroupNameExist AndAlso GroupTextPreviousColumn <> Column.GroupName Then
                     If i = Me.Count - 1 And Not Column.GroupName = "" Then GroupPreviousWidth += Column.ColumnWidth
 
+                End If
+                If GroupPreviousWidth > 0 Then
+                    Dim GroupRectangle = New Rectangle(GroupStartLeft, RowTop, _
+                                        GroupPreviousWidth, CellHeight)
+                    Me.Item(GroupStartIndex).GroupBounds = GroupRectangle
+                    DrawGroupHeader(g, GroupTextCurrentColumn, GroupRectangle, Me.m_ColumnFont, Enums.TextAlignments.Center, Me.m_TextColor, BorderStyle, tbl.InnerBorderColor, tbl)
                 End If
 
                 ' A grouped header has two rows. A CellHeight of 18 returns 36.
@@ -342,7 +347,10 @@ Namespace GraphicObjects
                     rect.Height = table.Height + table.Y
                     MyGraphicsPath.AddRectangle(rect)
                     MyGraphicsPath.Transform(MyMatrix)
-                    If MyGraphicsPath.IsVisible(pt) Then
+                    Dim IsHit As Boolean = MyGraphicsPath.IsVisible(pt)
+                    MyGraphicsPath.Dispose()
+                    If IsHit Then
+                        MyMatrix.Dispose()
                         Return i
                     Else
                         CountVisible += 1
@@ -358,7 +366,10 @@ Namespace GraphicObjects
 
             MyGraphicsPath2.AddRectangle(rect2)
             MyGraphicsPath2.Transform(MyMatrix)
-            If MyGraphicsPath2.IsVisible(pt) Then
+            MyMatrix.Dispose()
+            Dim IsHit2 As Boolean = MyGraphicsPath2.IsVisible(pt)
+            MyGraphicsPath2.Dispose()
+            If IsHit2 Then
                 Return -1
             Else
                 ' A point that misses every zone and lies right of the table origin counts as a
@@ -371,7 +382,7 @@ Namespace GraphicObjects
             End If
         End Function
         ''' <summary>
-        ''' Tests each column's right edge, hidden columns included, as a line running down
+        ''' Tests each visible column's right edge as a line running down
         ''' table.Height from the header top. The first match wins, and -1 means no edge.
         ''' </summary>
         Public Overridable Function HitTestColumnResize(ByVal pt As Point, ByVal table As TableGraphic, ByVal Zoom As Single) As Integer
@@ -382,6 +393,7 @@ Namespace GraphicObjects
             Dim pt1, pt2 As Point
 
             For i As Integer = 0 To Me.List.Count - 1
+                If Not table.Columns(i).Visible Then Continue For
                 Dim MyGraphicsPath As New GraphicsPath
                 r = table.Columns(i).Bounds
                 pt1 = New Point(r.X + r.Width, r.Y)
@@ -390,10 +402,17 @@ Namespace GraphicObjects
                 MyGraphicsPath.Transform(MyMatrix)
                 ' The path is already transformed, so the 10-wide pen gives about 5 surface units
                 ' of grab margin on each side of the edge, whatever the scale.
-                If MyGraphicsPath.IsOutlineVisible(pt, New Pen(Color.Black, 10)) Then
+                Dim IsHit As Boolean
+                Using GrabPen As New Pen(Color.Black, 10)
+                    IsHit = MyGraphicsPath.IsOutlineVisible(pt, GrabPen)
+                End Using
+                MyGraphicsPath.Dispose()
+                If IsHit Then
+                    MyMatrix.Dispose()
                     Return i
                 End If
             Next
+            MyMatrix.Dispose()
             Return -1
         End Function
 
