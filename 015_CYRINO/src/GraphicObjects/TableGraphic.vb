@@ -876,7 +876,9 @@ Namespace GraphicObjects
                 ' ColumnFont is already scaled, so the measured width is divided by Scale before
                 ' the DPI factor is applied. Example: a header 50 px wide at Scale 1 gives 50 ×
                 ' 0.918 + 6 + 2 ≈ 53.9.
-                colWidth = CSng((g.MeasureString(Columns(i).HeaderText, ColumnFont).Width / Scale * scaleFactor) + minColWidth + 2)
+                Using colFont As Font = ColumnFont
+                    colWidth = CSng((g.MeasureString(Columns(i).HeaderText, colFont).Width / Scale * scaleFactor) + minColWidth + 2)
+                End Using
                 For j As Integer = 0 To Rows.Count - 1
                     cellWidth = Rows(j).Cells(i).GetCellWidthUnWrapped(g, CSng(Scale)) * scaleFactor + minColWidth
                     ' A cell wider than the current width sets the width to that cell plus 5, so
@@ -1109,6 +1111,7 @@ Namespace GraphicObjects
                 m_NavScale.Bounds.Y = CInt(Y + Height - 2)
                 m_NavScale.Bounds.X = CInt(X + Width + m_NavScale.Bounds.Width / 2 - 5)
                 m_NavScale.Visible = Not (Me.DesignSurface.DragType = GripTypes.Move)
+                hiddenBrush.Dispose()
                 Exit Sub
             End If
             If Not Me.DesignSurface.DragType = GripTypes.None Then
@@ -1128,12 +1131,15 @@ Namespace GraphicObjects
                 m_GripHideRow.Visible = False
                 m_GripUnHideRow.Visible = False
                 Me.DesignSurface.VScrollBar1.Visible = False
+                hiddenBrush.Dispose()
                 Exit Sub
             End If
             Dim bottomRect As New Rectangle(leftRect.X, objBounds.Bottom + 1, rectSelection.Width, 21)
-            g.FillRectangle(New SolidBrush(sideColor), rightRect)
-            g.FillRectangle(New SolidBrush(sideColor), leftRect)
-            g.FillRectangle(New SolidBrush(sideColor), bottomRect)
+            Using sideBrush As New SolidBrush(sideColor)
+                g.FillRectangle(sideBrush, rightRect)
+                g.FillRectangle(sideBrush, leftRect)
+                g.FillRectangle(sideBrush, bottomRect)
+            End Using
             Me.DesignSurface.DrawingHelper.DrawSelectionRectangle(g, rectSelection, Me, Scale, 0, False)
             DrawScrollBar(g, New Rectangle(rightRect.X + 1, CInt(Y + rowsStartY * m_Scale), rightRect.Width - 2, CInt(Height - rowsStartY * m_Scale)))
             Dim gripItem As GripperItem
@@ -1147,6 +1153,9 @@ Namespace GraphicObjects
             Dim checkSize As Integer = 9
             Dim labelIndent As Integer
             Dim sf As New StringFormat()
+            Dim linePen As New Pen(Color.FromArgb(100, focusColor), 1)
+            Dim focusBrush As New SolidBrush(focusColor)
+            Dim selBrush As New SolidBrush(Color.FromArgb(30, focusColor))
             Dim row As TableRow
             Dim firstCell As TableCell = Nothing
             Dim hiddenCount As Integer = 0
@@ -1180,11 +1189,12 @@ Namespace GraphicObjects
                         hasHiddenBelow = False
                         hasHiddenAtEnd = False
                         If rowIndex = lastRowIndex Then
-                            For Each nextRow As TableRow In Rows
+                            For nextRowIndex As Integer = lastRowIndex + 1 To Rows.Count - 1
+                                Dim nextRow As TableRow = Rows(nextRowIndex)
                                 If Not nextRow.Visible AndAlso nextRow.ParentID = 0 Then
                                     hasHiddenAtEnd = True
                                     Dim lineY As Single = Y + nextRow.Cells(0).Bounds.Y * m_Scale
-                                    g.DrawLine(New Pen(Color.FromArgb(100, focusColor), 1), CSng(rowRect.X), lineY, CSng(rowRect.X + rowRect.Width), lineY)
+                                    g.DrawLine(linePen, CSng(rowRect.X), lineY, CSng(rowRect.X + rowRect.Width), lineY)
                                     Exit For
                                 End If
                                 If nextRow.Visible Then
@@ -1197,8 +1207,8 @@ Namespace GraphicObjects
                         ' 1.
                         If row.ParentID = 0 Then
                             rowNumber += 1
-                            g.DrawString(CStr(rowNumber), Me.DesignSurface.Font, New SolidBrush(focusColor), labelRect, sf)
-                            g.DrawLine(New Pen(Color.FromArgb(100, focusColor), 1), rowRect.X, rowRect.Y, rowRect.X + rowRect.Width, rowRect.Y)
+                            g.DrawString(CStr(rowNumber), Me.DesignSurface.Font, focusBrush, labelRect, sf)
+                            g.DrawLine(linePen, rowRect.X, rowRect.Y, rowRect.X + rowRect.Width, rowRect.Y)
                             If row.BeginGroup Then
                                 gripItem = GripperItems.AddCustom(Me, "expandthisrow", CStr(rowIndex), "", "Expand / collapse row contents", CType(IIf(row.Expanded, My.Resources.check_blue_0, My.Resources.check_blue_1), Image), GripTypes.CheckBox, GripperItem.renderTypes.CheckBox)
                                 gripItem.Bounds.Width = checkSize
@@ -1212,7 +1222,7 @@ Namespace GraphicObjects
                         unhideIndex = -rowIndex
                         If rowIndex = selRowIndex Then
                             Dim selRect As New Rectangle(CInt(X), CInt(Y + firstCell.Bounds.Y * m_Scale), CInt(Width), CInt(firstCell.Bounds.Height * m_Scale))
-                            g.FillRectangle(New SolidBrush(Color.FromArgb(30, focusColor)), selRect)
+                            g.FillRectangle(selBrush, selRect)
                             If row.ParentID = 0 Then
                                 m_GripHideRow.Bounds.Y = rowRect.Y + 2
                                 m_GripHideRow.Bounds.Height = rowRect.Height - 1
@@ -1276,8 +1286,13 @@ Namespace GraphicObjects
                 sf.LineAlignment = StringAlignment.Near
                 Dim statusWidth As String = CStr(g.MeasureString(strRecordString, Me.DesignSurface.Font, New Point(0, 0), sf).Width)
                 Dim statusRect As New Rectangle(bottomRect.X, bottomRect.Y + bottomRect.Height + 2, bottomRect.Width, 100)
-                g.DrawString(strRecordString, Me.DesignSurface.Font, New SolidBrush(Me.DesignSurface.DrawingHelper.FocusColor), statusRect, sf)
+                g.DrawString(strRecordString, Me.DesignSurface.Font, focusBrush, statusRect, sf)
             End If
+            hiddenBrush.Dispose()
+            linePen.Dispose()
+            focusBrush.Dispose()
+            selBrush.Dispose()
+            sf.Dispose()
             hiddenBrush = Nothing
         End Sub
         Private Sub DrawScrollBar(g As Graphics, rectScroll As Rectangle)
@@ -1361,7 +1376,7 @@ Namespace GraphicObjects
                 UpdateDrawData(g)
             End If
 
-            g.FillRectangle(New SolidBrush(System.Drawing.Color.White), Me.Bounds)
+            g.FillRectangle(Brushes.White, Me.Bounds)
             Me.DrawData.Draw(g, Me.X, Me.Y, False, False, 1, False, False, Nothing, False, Nothing)
 
             X = 0
