@@ -214,7 +214,7 @@ Namespace GraphicObjects
         End If
         For x = 0 To Cells.Length - 1
             ' Each cell is measured against its own column's width, passed as MinHeight.
-            If tbl.Columns.Count >= x Then MinHeight = tbl.Columns(x).ColumnWidth
+            If tbl.Columns.Count > x Then MinHeight = tbl.Columns(x).ColumnWidth
             If Cells(x).RowSpan > 1 Then
                 ' When IgnoreRowIndex matches this cell, the spanning cell is measured but its
                 ' Bounds keep their old height.
@@ -230,11 +230,11 @@ Namespace GraphicObjects
                 If IgnoreRowIndex > -1 AndAlso IgnoreRowIndex = x Then
                     'nothing
                 Else
-                    If tbl.Columns(x).Visible Then
+                    If tbl.Columns.Count > x AndAlso tbl.Columns(x).Visible Then
                         CellHeight = Cells(x).GetCellHeight(g, MinHeight, x, Me, tbl, True, scale)
-                    End If
-                    If CellHeight >= h Then
-                        h = CellHeight
+                        If CellHeight >= h Then
+                            h = CellHeight
+                        End If
                     End If
                 End If
 
