@@ -81,7 +81,7 @@ Namespace GraphicObjects.Utility
             ' replaced here. For example, "Arial,8,25,1,3" gives size 8.25, style 1 and unit 3.
             If (a.Length = 5) Then
                 'extended font info for decimal number point data fix. pre .NET
-                fsize = CInt(a(1)) & "." & CInt(a(2))
+                fsize = Single.Parse(CInt(a(1)) & "." & a(2).Trim(), USEnglish)
                 fstyle = CInt(a(3))
                 gunit = CInt(a(4))
             End If
