@@ -67,6 +67,10 @@ Namespace GraphicObjects.Utility
             End Try
 
             Dim f As Xml.XmlNode = d.SelectSingleNode("/objects")
+            If f Is Nothing Then
+                MessageBox.Show("Cannot paste objects. Clipboard data is not of the correct format.", "Paste", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Return Nothing
+            End If
             Dim o As GraphicObject() = ObjectsFromXMLNode(DS, True, f)
             f = Nothing
             d = Nothing
