@@ -22,6 +22,9 @@ Public Class SaveAsUtility
         grp.Clear(System.Drawing.Color.White)
         ds.PrintObjects(grp, 1.04)
         grp.Dispose()
+        met.Dispose()
+        bmp.Dispose()
+        Return True
     End Function
 
     Public Function SaveAsMetafile(obj As GraphicObject, Filename As String, emfType As System.Drawing.Imaging.EmfType) As Boolean
@@ -36,6 +39,9 @@ Public Class SaveAsUtility
         grp.Clear(System.Drawing.Color.White)
         obj.Print(grp)
         grp.Dispose()
+        met.Dispose()
+        bmp.Dispose()
+        Return True
     End Function
 
 
@@ -69,6 +75,7 @@ Public Class SaveAsUtility
         Dim grp As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(tmpBitmap)
         grp.Clear(System.Drawing.Color.White)
         ds.PrintObjects(grp, 1.04)
+        grp.Dispose()
         Return tmpBitmap
     End Function
 
@@ -82,6 +89,7 @@ Public Class SaveAsUtility
         Dim grp As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(tmpBitmap)
         grp.Clear(System.Drawing.Color.White)
         ds.PrintObjects(grp, 1.04)
+        grp.Dispose()
         Return tmpBitmap
     End Function
 
@@ -116,10 +124,14 @@ Public Class SaveAsUtility
         ' Shrunk by 2 so the right and bottom border lines fall inside the bitmap.
         Dim r As New System.Drawing.Rectangle(0, 0, tmpThumb.Width - 2, tmpThumb.Height - 2)
 
-        tmpGraphic.DrawRectangle(New System.Drawing.Pen(System.Drawing.Color.Black, 1), r)
+        Using borderPen As New System.Drawing.Pen(System.Drawing.Color.Black, 1)
+            tmpGraphic.DrawRectangle(borderPen, r)
+        End Using
         ds.DrawDropShadow(tmpGraphic, r)
+        tmpThumb.Dispose()
         tmpThumb = Nothing
         grp.Dispose()
+        tmpBitmap.Dispose()
         tmpGraphic.Dispose()
 
         Return retBitmap
@@ -168,10 +180,10 @@ Public Class SaveAsUtility
         Dim Ext As String = LCase(System.IO.Path.GetExtension(FileName))
         Cursor.Current = Cursors.WaitCursor
         Select Case Ext
-            Case ".bmp" : CType(ToImage(ds), Bitmap).Save(FileName, System.Drawing.Imaging.ImageFormat.Bmp)
-            Case ".png" : CType(ToImage(ds), Bitmap).Save(FileName, System.Drawing.Imaging.ImageFormat.Png)
-            Case ".gif" : CType(ToImage(ds), Bitmap).Save(FileName, System.Drawing.Imaging.ImageFormat.Gif)
-            Case ".jpg", ".jpeg" : CType(ToImage(ds), Bitmap).Save(FileName, System.Drawing.Imaging.ImageFormat.Jpeg)
+            Case ".bmp" : SaveImage(ToImage(ds), FileName, System.Drawing.Imaging.ImageFormat.Bmp)
+            Case ".png" : SaveImage(ToImage(ds), FileName, System.Drawing.Imaging.ImageFormat.Png)
+            Case ".gif" : SaveImage(ToImage(ds), FileName, System.Drawing.Imaging.ImageFormat.Gif)
+            Case ".jpg", ".jpeg" : SaveImage(ToImage(ds), FileName, System.Drawing.Imaging.ImageFormat.Jpeg)
             Case ".emf" : SaveAsMetafile(ds, FileName, Drawing.Imaging.EmfType.EmfPlusDual)
             Case ".wmf" : SaveAsMetafile(ds, FileName, Drawing.Imaging.EmfType.EmfPlusDual)
             Case Else
@@ -181,6 +193,12 @@ Public Class SaveAsUtility
         Cursor.Current = Cursors.Default
         Return True
     End Function
+
+    Private Shared Sub SaveImage(img As Image, FileName As String, format As System.Drawing.Imaging.ImageFormat)
+        Using img
+            img.Save(FileName, format)
+        End Using
+    End Sub
 
     Public Function SaveToFile(obj As GraphicObject, FileName As String) As Boolean
         Dim Ext As String = LCase(System.IO.Path.GetExtension(FileName))
