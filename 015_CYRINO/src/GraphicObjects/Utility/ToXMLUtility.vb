@@ -31,6 +31,7 @@ Namespace GraphicObjects.Utility
                     ' Template mode adds a 120 preview thumbnail to each object node.
                     Dim img As System.Drawing.Image = DS.SaveAsUtility.ToThumbNailImage(obj, 120)
                     Me.AddImageChildNode(Child, "previewimage", img, False)
+                    If img IsNot Nothing Then img.Dispose()
 
                 End If
                 rootChild.AppendChild(Child)
@@ -49,6 +50,7 @@ Namespace GraphicObjects.Utility
                 Dim toIMG As New SaveAsUtility
                 Dim img As System.Drawing.Image = toIMG.ToThumbNailImage(obj, 120)
                 Me.AddImageChildNode(Child, "previewimage", img, False)
+                If img IsNot Nothing Then img.Dispose()
             End If
             rootChild.AppendChild(Child)
             Return xmlDocument.OuterXml
@@ -208,7 +210,7 @@ Namespace GraphicObjects.Utility
 
                 Next
             Catch ex As Exception
-                MsgBox("Cannot load data type at string: " & PropertyName & ", from node: " & Node.Value & ".", ex.Message, "GetElementValue")
+                MsgBox("Cannot load data type at string: " & PropertyName & ", from node: " & If(Node IsNot Nothing, Node.Value, "") & ". " & ex.Message, MsgBoxStyle.OkOnly, "GetElementValue")
                 Return Nothing
             End Try
 
@@ -226,7 +228,7 @@ Namespace GraphicObjects.Utility
 
                 Next
             Catch ex As Exception
-                MsgBox("Cannot load data type at string: " & PropertyName & ", from node: " & Node.Value & ".", ex.Message, "GetElementValue")
+                MsgBox("Cannot load data type at string: " & PropertyName & ", from node: " & If(Node IsNot Nothing, Node.Value, "") & ". " & ex.Message, MsgBoxStyle.OkOnly, "GetElementValue")
                 Return Nothing
             End Try
 
