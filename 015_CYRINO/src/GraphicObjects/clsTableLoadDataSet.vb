@@ -205,7 +205,7 @@ Partial Friend Class clsTableLoadDataSet
                                     destCell.ColumnSpan = cellTemplate.ColumnSpan
                                     destCell.RowSpan = cellTemplate.RowSpan
                                     If Src_Cell.Attributes.Count > 0 Then SetCellFormatFromXML(destCell, Src_Cell, xu)
-                                    LoadDataSetAttributes_Cell(Src_Cell, destCell, cellIndex, isNewDataset, xu)
+                                    LoadDataSetAttributes_Cell(Src_Cell, destCell, destCellIndex, isNewDataset, xu)
                                 End If
                                 cellIndex += 1
                             Catch ex As Exception
