@@ -24,9 +24,9 @@ Public Class frmTemplateSave
     End Sub
     Private Sub bOK_Click(sender As Object, e As EventArgs) Handles bOK.Click
         If IsNumeric(Me.TextBox1.Text) Then
-            ' The typed value is always read as feet and multiplied by 12, whatever InputUnit
-            ' shows: 2 becomes 24.
-            Dim value = CDbl(Me.TextBox1.Text) * 12 ' convert ft -> inches
+            ' The typed value is read in the unit InputUnit shows: feet are multiplied by 12
+            ' (2 becomes 24), metres by 1 / 0.0254.
+            Dim value = CDbl(Me.TextBox1.Text) * If(InputUnit = "M", 1 / 0.0254, 12) ' convert ft or m -> inches
             ' Ratio of displayed width to image pixel width, e.g. 800 / 1600 = 0.5.
             Dim dpi As Single = (img.Width * 1 / img.Image.Width)
             Dim pixelValueCm As Single = img.Width * 1 * dpi
