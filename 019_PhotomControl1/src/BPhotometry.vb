@@ -195,16 +195,18 @@ Public Class BPhotometry
 
         Dim VI, HI As Integer
         Dim TempVAngle As Single
+        Dim NewCd(VerticalCount - 1, HorizontalCount - 1) As Single
         For VI = 0 To VerticalCount - 1
             For HI = 0 To HorizontalCount - 1
                 TempVAngle = Verticals(VI) - VertAngle
                 If TempVAngle > 90 Then
-                    Candelas(VI, HI) = 0
+                    NewCd(VI, HI) = 0
                 Else
-                    Candelas(VI, HI) = GetCAFromB(TempVAngle, Horizontals(HI))
+                    NewCd(VI, HI) = GetCAFromB(TempVAngle, Horizontals(HI))
                 End If
             Next
         Next
+        Candelas = NewCd
     End Sub
 
     ''' <summary>
@@ -412,7 +414,7 @@ Public Class BPhotometry
             ' kept. Equality is exact, so any float difference counts as asymmetry.
             Try
                 For VI = 0 To CdValsVert
-                    CheckS(0) = CheckS(0) + DC.B.Candelas(VI, DC.B.HorizontalCenterIndex - 1) + DC.B.Candelas(VI, 1)
+                    CheckS(0) = CheckS(0) + DC.B.Candelas(VI, DC.B.HorizontalCenterIndex - 1) + DC.B.Candelas(VI, 0)
                     CheckS(1) = CheckS(1) + DC.B.Candelas(VI, DC.B.HorizontalCenterIndex + 1) + DC.B.Candelas(VI, DC.B.HorizontalCount - 1)
                 Next
             Catch ex As Exception
@@ -420,7 +422,7 @@ Public Class BPhotometry
             End Try
             DC.B.Quadrants(1) = Not (CheckS(0) = CheckS(1))
             For HI = 0 To CdValsHor
-                CheckS(2) = CheckS(2) + DC.B.Candelas(DC.B.VerticalCenterIndex - 1, HI) + DC.B.Candelas(1, HI)
+                CheckS(2) = CheckS(2) + DC.B.Candelas(DC.B.VerticalCenterIndex - 1, HI) + DC.B.Candelas(0, HI)
                 CheckS(3) = CheckS(3) + DC.B.Candelas(DC.B.VerticalCenterIndex + 1, HI) + DC.B.Candelas(DC.B.VerticalCount - 1, HI)
             Next
             Quadrants(2) = Not (CheckS(2) = CheckS(3))
@@ -527,7 +529,7 @@ Public Class BPhotometry
                 Else
                     'do nothing
                 End If
-                da = GetPercMult(TestCa, DC.B.Candelas(v + 1, h), DC.B.Candelas(v, h))
+                da = GetPercMult(TestCa, DC.B.Candelas(v, h), DC.B.Candelas(v + 1, h))
                 cb = Math.Abs(DC.B.Verticals(v) - DC.B.Verticals(v + 1))
                 FirstChunkAngle += cb - cb * da
                 Exit For
@@ -730,6 +732,10 @@ Public Class BPhotometry
                 Exit For
             End If
         Next
+        If Not (Verticals(v1) = v Or (Verticals(v1) > v And Verticals(v2) < v)) Then
+            If Verticals(VerticalCount - 1) <> v Then Return 0
+            v1 = VerticalCount - 1
+        End If
         If True Then
             Dim h1 As Int16
             Dim h2 As Int16
