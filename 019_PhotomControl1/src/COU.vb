@@ -33,8 +33,8 @@ Friend Class COU
 
         'We will write table in 6 parts
         '1 - 80,70,50,30,10,0
-        '2 - 70,50,30,0
-        '3 - 50,30,20
+        '2 - 70,50,30,10
+        '3 - 50,30,10
         '4 - 30
         '5 - 10
         '6 - 0
@@ -54,7 +54,7 @@ Friend Class COU
         values(0) = 0.7
         values(1) = 0.5
         values(2) = 0.3
-        values(3) = 0
+        values(3) = 0.1
 
         sb.AppendLine("<td class='bCUData'><table class='bCUTable' cellSpacing='0' cellPadding='0' border='0' width='100%'><tr>")
         For k = 0 To 3
@@ -78,7 +78,7 @@ Friend Class COU
         values(0) = 0.7
         values(1) = 0.5
         values(2) = 0.3
-        values(3) = 0
+        values(3) = 0.1
 
         sb.AppendLine("<td class='bCUData'><table class='bCUTable' cellSpacing='0' cellPadding='0' border='0' width='100%'><tr>")
         For k = 0 To 3
@@ -100,7 +100,7 @@ Friend Class COU
         'RCC=50
         values(0) = 0.5
         values(1) = 0.3
-        values(2) = 0.2
+        values(2) = 0.1
         sb.AppendLine("<td class='bCUData'><table class='bCUTable' cellSpacing='0' cellPadding='0' border='0' width='100%'><tr>")
         For k = 0 To 2
             sb.Append("<td class='bCUHeader2'><u>" & values(k) * 100 & "</u></td>")
@@ -121,7 +121,7 @@ Friend Class COU
         'RCC=30
         values(0) = 0.5
         values(1) = 0.3
-        values(2) = 0.2
+        values(2) = 0.1
         sb.AppendLine("<td class='bCUData'><table class='bCUTable' cellSpacing='0' cellPadding='0' border='0' width='100%'><tr>")
         For k = 0 To 2
             sb.Append("<td class='bCUHeader2'><u>" & values(k) * 100 & "</u></td>")
@@ -142,7 +142,7 @@ Friend Class COU
         'RCC=10
         values(0) = 0.5
         values(1) = 0.3
-        values(2) = 0.2
+        values(2) = 0.1
         sb.AppendLine("<td class='bCUData'><table class='bCUTable' cellSpacing='0' cellPadding='0' border='0' width='100%'><tr>")
         For k = 0 To 2
             sb.Append("<td class='bCUHeader2'><u>" & values(k) * 100 & "</u></td>")
