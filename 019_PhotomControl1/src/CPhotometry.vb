@@ -303,7 +303,7 @@ Public Class CPhotometry : Inherits BasePhotometry
                 ' Past the last measured horizontal above 270, this interpolates toward 360 using
                 ' column 0 as the wrap-around. With last angle 315 and h = 337.5, the fraction is
                 ' 0.5.
-                If i + 1 = HorizontalCount - 1 And Horizontals(i) > 270 Then
+                If i = HorizontalCount - 1 And Horizontals(i) > 270 Then
                     hIndexPercent = (h - Horizontals(i)) / (360 - Horizontals(i))
                     hIndexFirst = i
                     hIndexSecond = 0
@@ -780,7 +780,7 @@ Public Class CPhotometry : Inherits BasePhotometry
                     End If
                 End If
 
-                If Verticals(1) = 65 Then    '65 only uses one index, 2 nd curve
+                If Verticals(j) = 65 Then    '65 only uses one index, 2 nd curve
                     If m_AveLumValues(j, i) > 350 And RP1String <> "NON-CONFORMING" Then
                         m_RP1String = "YES-NORMAL USE"
                     End If
@@ -862,9 +862,9 @@ Public Class CPhotometry : Inherits BasePhotometry
                     TotalInterval = 360
                 End If
 
-                For i = 0 To Me.HorizontalCount - 2
-                    Interval = (Me.Horizontals(i + 1) - Me.Horizontals(i)) / 2
-                    SumVert = SumVert + Me.Candelas(j, i + 1) * Interval
+                For i = 1 To Me.HorizontalCount - 2
+                    Interval = (Me.Horizontals(i + 1) - Me.Horizontals(i - 1)) / 2
+                    SumVert = SumVert + Me.Candelas(j, i) * Interval
                 Next i
 
                 SumVert = SumVert / TotalInterval
