@@ -24,7 +24,7 @@ Public Class ChartScales
     Function GetEvenScale(ByVal val As Single) As ScaleType
 
         '= Search for increment value
-        Dim myOne As Integer = -1 '.11
+        Dim myOne As Single = -1 '.11
         Dim myInc As Integer = 6 '.02
 
         If val > 1000 Then
@@ -40,7 +40,7 @@ Public Class ChartScales
         ElseIf val < 1 Then
 
             val = Math.Round(val, 1)
-            myOne = CInt(Math.Round(val / myInc, 1)) '.02
+            myOne = Math.Round(val / myInc, 1) '.02
 
         End If
 
@@ -59,8 +59,8 @@ Public Class ChartScales
             End If
         Next
 
-        ' If no candidate divided evenly, 6 steps are kept. The step is rounded to a whole number,
-        ' so Max need not equal steps times step.
+        ' If no candidate divided evenly, 6 steps are kept. The step is the value divided by 6,
+        ' so it may be fractional.
         If myOne = -1 Then myOne = val / myInc
         Dim mySc As New ScaleType
         With mySc
