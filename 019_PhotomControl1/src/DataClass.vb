@@ -550,6 +550,8 @@ Public Class DataClass
         ' would keep the copied references that point at the source object's calculations.
         lT.mhasCInitialized = False
         lT.mhasBInitialized = False
+        lT.mIndoor = New Indoor(lT)
+        lT.mOutDoor = New Outdoor(lT)
 
         lT.lHorNum = lHorNum
         ' A count of zero gives ReDim with -1, which makes an empty array.
