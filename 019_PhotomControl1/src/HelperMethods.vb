@@ -4,9 +4,10 @@ Public Class HelperMethods
         ' CreateDirectory does nothing when the folder already exists.
         If Not IO.Directory.Exists(localFile) Then IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(localFile))
 
-        Dim wc = New System.Net.WebClient()
-        wc.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
-        wc.DownloadFile(url, localFile)
+        Using wc = New System.Net.WebClient()
+            wc.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
+            wc.DownloadFile(url, localFile)
+        End Using
 
         ' Always True; a failed download throws from DownloadFile instead of returning False.
         Return True
@@ -81,6 +82,7 @@ Public Class HelperMethods
             request.Timeout = 2000
             'Making the request
             response = request.GetResponse()
+            response.Close()
             isAvailable = True
         Catch
             'If the site is not available / present
