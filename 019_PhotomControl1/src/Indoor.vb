@@ -101,9 +101,9 @@ Public Class Indoor
                 For I = 0 To DC.C.VerticalCount - 1
                     SideL(I) = DC.C.Candelas(I, CInt(Lat180))
                 Next
-                SpButton += CalcSingleSC(SideL)
+                Dim Sp180 As Single = CalcSingleSC(SideL)
 
-                SC_0 = SpButton / 2
+                If SpButton = -1 Or Sp180 = -1 Then SC_0 = -1 Else SC_0 = (SpButton + Sp180) / 2
 
             Case Enums.HorTypes.ASYM_360
                 Lat0 = DC.C.GetHorizontalIndex(0)
@@ -123,13 +123,19 @@ Public Class Indoor
 
                 SpButton = 0.0
                 Dim NC As Integer = 0
+                Dim NF As Boolean = False
                 Try
                     Lat90 = DC.C.GetHorizontalIndex(90)
                     For I = 0 To DC.C.VerticalCount - 1
                         SideL(I) = DC.C.Candelas(I, CInt(Lat90))
                     Next
-                    SpButton = CalcSingleSC(SideL)
-                    NC += 1
+                    Dim R As Single = CalcSingleSC(SideL)
+                    If R = -1 Then
+                        NF = True
+                    Else
+                        SpButton = R
+                        NC += 1
+                    End If
                 Catch ex As Exception
                 End Try
                 Try
@@ -137,14 +143,25 @@ Public Class Indoor
                     For I = 0 To DC.C.VerticalCount - 1
                         SideL(I) = DC.C.Candelas(I, CInt(Lat270))
                     Next
-                    SpButton += CalcSingleSC(SideL)
-                    NC += 1
+                    Dim R As Single = CalcSingleSC(SideL)
+                    If R = -1 Then
+                        NF = True
+                    Else
+                        SpButton += R
+                        NC += 1
+                    End If
                 Catch ex As Exception
                 End Try
 
-                ' Average when both 90 and 270 succeed, the single value when one does, and 0 when
-                ' neither does.
-                If NC = 2 Then SC_90 = SpButton / 2 Else SC_90 = SpButton
+                ' Average when both 90 and 270 succeed, the single value when one does, -1 when
+                ' neither does and a search found no crossing, and 0 otherwise.
+                If NC = 2 Then
+                    SC_90 = SpButton / 2
+                ElseIf NC = 0 And NF Then
+                    SC_90 = -1
+                Else
+                    SC_90 = SpButton
+                End If
 
         End Select
 
@@ -205,8 +222,8 @@ Public Class Indoor
             If 4 * sp_curr_p < sp_min Then Exit For
             sp_curr = sp_curr_p
         Next
-        ' Returns -1 here even when the half-value pass found a result.
-        If I >= DC.C.VerticalCount Then Return -1
+        ' Returns the half-value result here when no quarter-value crossing is found.
+        If I >= DC.C.VerticalCount Then Return v
         minPercent = (sp_min / 4 - sp_curr) / (sp_curr_p - sp_curr)
         vl = CSng(DC.C.Verticals(I - 1) + minPercent * (DC.C.Verticals(I) - DC.C.Verticals(I - 1)))
         SC4 = CSng(2 * Math.Tan(vl * 0.017453292F) * 0.7071067)
