@@ -160,8 +160,8 @@ Partial Public Class OWLPhotometry
         Next
 
         ' These saved values are what RestoreMyDataClass puts back.
-        mOriginalPhotometryType = DC.PhotometryType
-        mOriginalPhotometryString = DC.PhotometryTypeStr
+        owl.mOriginalPhotometryType = DC.PhotometryType
+        owl.mOriginalPhotometryString = DC.PhotometryTypeStr
     End Sub
 
     Public Sub New(ByVal myDataClass As DataClass)
