@@ -202,7 +202,7 @@ Public Class Outdoor
                 If i > UHighDegree Then UHighDegree = i
                 Exit For
             ElseIf LCS.UL = 0 Then
-                UHighDegree = 0
+                If i > UHighDegree Then UHighDegree = i
                 Exit For
             ElseIf i = Temp Then
                 If i > UHighDegree Then UHighDegree = i
@@ -306,6 +306,7 @@ Public Class Outdoor
             mBugRating.U = UHighDegree
         Else
             mBugRating.U = "x"
+            mBugRating.G = VHighDegree
             Return String.Format("B{0} - U{1} - G{2}", B, "x", VHighDegree)
         End If
         mBugRating.G = VHighDegree
@@ -631,7 +632,7 @@ Part2:
         Dim VertLoop, HorLoop, RangeLoop, ZoneIndex As Short
         Dim VR, HR, VA, sngLumens, sngSums, sngTotalLum, sngCalcLum As Single
         Dim VertRange(DC.C.VerticalCount) As Single
-        Dim SumByZone(DC.C.VerticalCount) As Single
+        Dim SumByZone(18) As Single
 
         ' The last horizontal angle normalises each cell's horizontal width. With planes from 0 to
         ' 90 in steps of 22.5, each cell weighs 22.5/90 = 0.25.
@@ -1052,12 +1053,14 @@ Part2:
 
 
         Dim CDMax As Single
-        Dim VertVar, HorizVar, VertIndex As Integer
+        Dim VertVar, HorizVar As Integer
+        Dim VertIndex As Integer = -1
 
 
         For VertVar = 0 To DC.C.VerticalCount - 1
             If DC.C.Verticals(VertVar) = 90 Then VertIndex = VertVar : Exit For
         Next
+        If VertIndex = -1 Then Return CDMax
 
         For HorizVar = 0 To DC.C.HorizontalCount - 1
             If DC.C.Candelas(VertIndex, HorizVar) > CDMax Then CDMax = DC.C.Candelas(VertIndex, HorizVar)
@@ -1128,7 +1131,7 @@ Part2:
                 Dim Sum As Single = 0
 
                 For VertZone = 0 To 7
-                    Sum += ZoneValues(VertZone)
+                    If ZoneValues(VertZone) <> -1 Then Sum += ZoneValues(VertZone)
                     strOut &= ZoneValues(VertZone) & vbTab
                     If ZoneValues(VertZone) <> -1 Then TimesTested += 1
                 Next
