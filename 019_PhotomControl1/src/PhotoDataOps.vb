@@ -87,7 +87,9 @@ Public Class PhotoDataOps
         Dim f_PolyArea As Single
         'Loop through each lamp luminous source polygon and
         'sum into the area for this lamp
-        For l_PolyCnt = 0 To mudt_LumPolygons.l_NumberPolygons - 1
+        For l_PolyCnt = 0 To mudt_LumPolygons.l_NumberPolygons
+            'Shapes stored from element 1 leave element 0 without vertices
+            If mudt_LumPolygons.udt_Polygon(l_PolyCnt).udt_Vertex Is Nothing Then Continue For
             'Get the unit area vector of the polygon and its area
             u_PolyArea = PolygonNormalArea(mudt_LumPolygons.udt_Polygon(l_PolyCnt), _
                                                     f_PolyArea)
@@ -109,12 +111,13 @@ Public Class PhotoDataOps
     End Function
 
     ''' <summary>
-    ''' The area vector is summed as a fan of triangles from vertex 0. For each k from 1 to
-    ''' l_NumberVertices - 2 it adds half of (V(k) - V(0)) x (V(k+1) - V(0)). Example: (0,0,0),
+    ''' The vertices are the last l_NumberVertices elements of the array, starting at element F.
+    ''' The area vector is summed as a fan of triangles from vertex F. For each k from F + 1 to
+    ''' F + l_NumberVertices - 2 it adds half of (V(k) - V(F)) x (V(k+1) - V(F)). Example: (0,0,0),
     ''' (1,0,0), (1,1,0), (0,1,0) with l_NumberVertices = 4 give (0,0,0.5) + (0,0,0.5) = (0,0,1),
     ''' which is area 1 with normal +Z. Vertices running counterclockwise seen from the normal's tip
-    ''' give that normal, and reversing their order flips it. Only elements 0 to l_NumberVertices -
-    ''' 1 are read.
+    ''' give that normal, and reversing their order flips it. Only elements F to the upper bound
+    ''' are read.
     ''' </summary>
     Public Function PolygonNormalArea(ByVal xu_Polygon As type_Polygon, _
                                         Optional ByRef xf_Area As Single = 0) As type_3D
@@ -129,6 +132,7 @@ Public Class PhotoDataOps
         'right-hand rule where UX, UY are vectors from some origin P
         '-------------------------------------------------------
         Dim l_VertexCnt As Long
+        Dim l_First As Long
         Dim Flag As Boolean
         Dim u_PrevNormalizedRadius, u_NextNormalizedRadius As type_3D
         Dim u_PolyArea As type_3D
@@ -137,18 +141,19 @@ Public Class PhotoDataOps
         u_PolyArea = Assign3D(0, 0, 0)
         'Find the first two adjacent normalized radius
         'The number of vertices is always at least three
-        'One choice of adjacent vertices is 0, 1
-        u_NextNormalizedRadius = VectorsSubtract(xu_Polygon.udt_Vertex(1), _
-                                                xu_Polygon.udt_Vertex(0))
-        ' Each edge is measured from vertex 0, the corner shared by every triangle of the fan. The
-        ' edge to vertex 1 is set up first so each pass can reuse the previous edge. The loop does
-        ' not run when l_NumberVertices is below 3, which leaves a zero area vector. Elements 0
-        ' and 1 are still read, so the vertex array needs at least two elements.
-        For l_VertexCnt = 1 To xu_Polygon.l_NumberVertices - 2
+        'One choice of adjacent vertices is the first two
+        l_First = xu_Polygon.udt_Vertex.GetUpperBound(0) - xu_Polygon.l_NumberVertices + 1
+        u_NextNormalizedRadius = VectorsSubtract(xu_Polygon.udt_Vertex(l_First + 1), _
+                                                xu_Polygon.udt_Vertex(l_First))
+        ' Each edge is measured from the first vertex, the corner shared by every triangle of the
+        ' fan. The edge to the second vertex is set up first so each pass can reuse the previous
+        ' edge. The loop does not run when l_NumberVertices is below 3, which leaves a zero area
+        ' vector. Two elements are still read, so the vertex array needs at least two elements.
+        For l_VertexCnt = l_First + 1 To l_First + xu_Polygon.l_NumberVertices - 2
             'Save the normalized radius of the last pair
             u_PrevNormalizedRadius = u_NextNormalizedRadius
             u_NextNormalizedRadius = VectorsSubtract(xu_Polygon.udt_Vertex(l_VertexCnt + 1), _
-                                                      xu_Polygon.udt_Vertex(0))
+                                                      xu_Polygon.udt_Vertex(l_First))
             'Add the vector triangle formed by the pair and the base to the area vector
             u_PolyArea = VectorsAdd(u_PolyArea, VectorRealDivide(VectorsCross(u_PrevNormalizedRadius, _
                                                                             u_NextNormalizedRadius), 2))
@@ -750,7 +755,7 @@ Public Class PhotoDataOps
                         'Reset the polygon counter to 1
                         .l_NumberPolygons = 1
                         ReDim .udt_Polygon(1)
-                        .udt_Polygon(0).l_NumberVertices = 3
+                        .udt_Polygon(0).l_NumberVertices = 4
                         ReDim .udt_Polygon(0).udt_Vertex(3)
                         'The plane is the x-y plane so the z value is 0 and the
                         'pattern of x and y would be
@@ -768,7 +773,7 @@ Public Class PhotoDataOps
                         .udt_Polygon(0).udt_Vertex(3) = Assign3D(DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, 0)
 
                         'The other side would run in the opposite direction
-                        .udt_Polygon(1).l_NumberVertices = 3
+                        .udt_Polygon(1).l_NumberVertices = 4
                         ReDim .udt_Polygon(1).udt_Vertex(3)
                         'Vertex
                         '  0:   -W/2   -L/2     0
@@ -792,7 +797,7 @@ Public Class PhotoDataOps
                         .l_NumberPolygons = 5
                         ReDim .udt_Polygon(5)
                         'Bottom face
-                        .udt_Polygon(0).l_NumberVertices = 3
+                        .udt_Polygon(0).l_NumberVertices = 4
                         ReDim .udt_Polygon(0).udt_Vertex(3)
                         ' Every face of the box is wound so its normal points out of the box. In
                         ' the order of the faces below, the normals are bottom -Z, top +Z, then
@@ -803,35 +808,35 @@ Public Class PhotoDataOps
                         .udt_Polygon(0).udt_Vertex(2) = Assign3D(DC.LuminousWidth / 2.0!, DC.LuminousLength / 2.0!, -DC.LuminousHeight / 2.0!)
                         .udt_Polygon(0).udt_Vertex(3) = Assign3D(DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, -DC.LuminousHeight / 2.0!)
                         'Top face
-                        .udt_Polygon(1).l_NumberVertices = 3
+                        .udt_Polygon(1).l_NumberVertices = 4
                         ReDim .udt_Polygon(1).udt_Vertex(3)
                         .udt_Polygon(1).udt_Vertex(0) = Assign3D(-DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         .udt_Polygon(1).udt_Vertex(1) = Assign3D(DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         .udt_Polygon(1).udt_Vertex(2) = Assign3D(DC.LuminousWidth / 2.0!, DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         .udt_Polygon(1).udt_Vertex(3) = Assign3D(-DC.LuminousWidth / 2.0!, DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         'Face at x = -W/2
-                        .udt_Polygon(2).l_NumberVertices = 3
+                        .udt_Polygon(2).l_NumberVertices = 4
                         ReDim .udt_Polygon(2).udt_Vertex(3)
                         .udt_Polygon(2).udt_Vertex(0) = Assign3D(-DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         .udt_Polygon(2).udt_Vertex(1) = Assign3D(-DC.LuminousWidth / 2.0!, DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         .udt_Polygon(2).udt_Vertex(2) = Assign3D(-DC.LuminousWidth / 2.0!, DC.LuminousLength / 2.0!, -DC.LuminousHeight / 2.0!)
                         .udt_Polygon(2).udt_Vertex(3) = Assign3D(-DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, -DC.LuminousHeight / 2.0!)
                         'Face at x = W/2
-                        .udt_Polygon(3).l_NumberVertices = 3
+                        .udt_Polygon(3).l_NumberVertices = 4
                         ReDim .udt_Polygon(3).udt_Vertex(3)
                         .udt_Polygon(3).udt_Vertex(0) = Assign3D(DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, -DC.LuminousHeight / 2.0!)
                         .udt_Polygon(3).udt_Vertex(1) = Assign3D(DC.LuminousWidth / 2.0!, DC.LuminousLength / 2.0!, -DC.LuminousHeight / 2.0!)
                         .udt_Polygon(3).udt_Vertex(2) = Assign3D(DC.LuminousWidth / 2.0!, DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         .udt_Polygon(3).udt_Vertex(3) = Assign3D(DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         'Face at y = -L/2
-                        .udt_Polygon(4).l_NumberVertices = 3
+                        .udt_Polygon(4).l_NumberVertices = 4
                         ReDim .udt_Polygon(4).udt_Vertex(3)
                         .udt_Polygon(4).udt_Vertex(0) = Assign3D(-DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         .udt_Polygon(4).udt_Vertex(1) = Assign3D(-DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, -DC.LuminousHeight / 2.0!)
                         .udt_Polygon(4).udt_Vertex(2) = Assign3D(DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, -DC.LuminousHeight / 2.0!)
                         .udt_Polygon(4).udt_Vertex(3) = Assign3D(DC.LuminousWidth / 2.0!, -DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         'Face at y = L/2
-                        .udt_Polygon(5).l_NumberVertices = 3
+                        .udt_Polygon(5).l_NumberVertices = 4
                         ReDim .udt_Polygon(5).udt_Vertex(3)
                         .udt_Polygon(5).udt_Vertex(0) = Assign3D(DC.LuminousWidth / 2.0!, DC.LuminousLength / 2.0!, DC.LuminousHeight / 2.0!)
                         .udt_Polygon(5).udt_Vertex(1) = Assign3D(DC.LuminousWidth / 2.0!, DC.LuminousLength / 2.0!, -DC.LuminousHeight / 2.0!)
