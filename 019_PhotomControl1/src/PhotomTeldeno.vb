@@ -37,6 +37,7 @@ Public Class PhotomTeldeno
     ''' <param name="myDataClass">The photometric data to be used.</param>
     ''' <remarks></remarks>
     Public Sub New(ByVal myDataClass As DataClass)
+        Me.New()
         ' Goes through the property setter, so InitOK already follows whether myDataClass is
         ' Nothing.
         DataClass = myDataClass
@@ -762,11 +763,11 @@ Public Class PhotomTeldeno
         Dim myPlot As New clsSimplePolarPlot(DataClass, ss)
         Dim retImage As Image
         Try
-            retImage = myPlot.DrawPlot(LegendStyle, BackColor, CdMaxHor, Cd0_180, Cd90_270, PlotWidth)
             myPlot.Width = Width
             myPlot.ShowLegend = ShowLegend
             myPlot.Transparent = MakeXParent
             myPlot.ShowTicks = ShowTicks
+            retImage = myPlot.DrawPlot(LegendStyle, BackColor, CdMaxHor, Cd0_180, Cd90_270, PlotWidth)
             Return retImage
         Catch
             Err.Raise(808, "PhotomTELDENO.MakeSimplePolarPlot", "Error saving output(" & Err.Description & ")")
@@ -945,8 +946,12 @@ Public Class PhotomTeldeno
         Dim DC As DataClass
         ' Only a non-zero tilt goes through the tilt and conversion path; zero draws straight from
         ' the loaded data.
+        Dim origB As BPhotometry = Nothing
+        Dim origC As CPhotometry = Nothing
         If TiltTB <> 0 Then
             DC = DataClass
+            origB = DataClass.B
+            origC = DataClass.C
             DC.B = CType(DataClass.B.Clone, BPhotometry)
             DC.C = CType(DataClass.C.Clone, CPhotometry)
             ' The B table is tilted before CovertBtoC runs on the same DC, so the conversion works
@@ -964,7 +969,14 @@ Public Class PhotomTeldeno
         MyIso.Transparent = MakeXParent
         MyIso.ShowTicks = ShowTicks
         ' TiltTB is also passed to DrawPlot, after the tables have already been tilted.
-        Return MyIso.DrawPlot(GraphTitle, MountHeight, GridWidthINT, PlotLines, TiltTB, LocationINT, fcPinX, fcPinY, UseStreetLabels, UseMaxFCLine, LLF)
+        Try
+            Return MyIso.DrawPlot(GraphTitle, MountHeight, GridWidthINT, PlotLines, TiltTB, LocationINT, fcPinX, fcPinY, UseStreetLabels, UseMaxFCLine, LLF)
+        Finally
+            If TiltTB <> 0 Then
+                DataClass.B = origB
+                DataClass.C = origC
+            End If
+        End Try
     End Function
     ''' <summary>
     ''' Graphs the DataClass.AngleTypes.Field and .Beam cones to an image object cand returns it.
