@@ -107,8 +107,8 @@ Public Class RoomEstimator
             If FixtureCount < 1.0 Or FixtureCount > 10000.0 Then Err.Raise(102, "Room Estimator", "Desired fixture count must be between 1 and 10,000.") : Exit Function
             ' Here the count is fixed and the illuminance is solved from it with the same
             ' lumen-method terms.
-            Result.Illuminance = CType(FixtureCount / (RoomX * DistMult * (RoomY * DistMult) / (CDbl(TotalLampLumens) * Result.CU * LLF)), Single)
-            Result.NumOfFixtures = CType((RoomX * DistMult * (RoomY * DistMult) * Result.Illuminance) / (CDbl(TotalLampLumens) * Result.CU * LLF), Single)
+            Result.Illuminance = CType(FixtureCount / (RoomX * DistMult * (RoomY * DistMult) / (CDbl(TotalLampLumens) * Result.CU * LLF)) / IllumMult, Single)
+            Result.NumOfFixtures = CType((RoomX * DistMult * (RoomY * DistMult) * (Result.Illuminance * IllumMult)) / (CDbl(TotalLampLumens) * Result.CU * LLF), Single)
         End If
         ' Power density = whole fixtures × input watts / floor area. For example, 12 × 100 / 600 =
         ' 2.0. Any conversion failure leaves LPD at 0.
