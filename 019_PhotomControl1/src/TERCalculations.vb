@@ -198,7 +198,7 @@ Public Class TERCalculations
             ' below are not applied.
             If LampName.Contains("CLEAR INC") Or LampName.Contains("QUARTZ") Or LampName.Contains("IF INC") Or _
                LampName.Contains("INCAND") Or LampName.Contains("MR16") Or LampName.Contains("CFL") Or _
-               LampName.Contains("KYRPTON") Or LampName.Contains("HALOGEN") Or LampName.Contains("FLUORESCENT") Then
+               LampName.Contains("KRYPTON") Or LampName.Contains("HALOGEN") Or LampName.Contains("FLUORESCENT") Then
                 'lamp type may have input watts equal to lamp watts
             Else
                 TER = -1
@@ -360,7 +360,7 @@ Public Class TERCalculations
                 Exit Sub
             End If
         Next
-        If aa < a(1) Or aa > a(na - 1) Then
+        If aa < a(0) Or aa > a(na - 1) Then
             response = "AA is out-of-range "
             'The above test may exclude the low segment's data,
             'so a recent change was the replace the original "<= ... >=" signs with "< ... >"
