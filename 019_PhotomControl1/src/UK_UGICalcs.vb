@@ -29,18 +29,20 @@ Partial Public Class UK_UGICalcs
         Dim ll_x1 As Long
         Dim ll_y2 As Long
         Dim ll_y1 As Long
+        Dim ll_y2Row As Long
 
         Call LocateValueBoundary(xf_Target1, xf_1DArray1, xl_NumArray1, ll_x1, ll_x2)
         Call LocateValueBoundary(xf_Target2, xf_1DArray2, xl_NumArray2, ll_y1, ll_y2)
+        ll_y2Row = Math.Min(ll_y2, xl_NumArray2 - 1)
 
-        If Not xf_1DArray1(ll_x2 - 1) = xf_1DArray1(ll_x1) Then
-            lf_dx12 = xd_2DArray(ll_y2 - 1, ll_x2 - 1) - xd_2DArray(ll_y1, ll_x2 - 1)
-            lf_dx21 = (xf_Target1 - xf_1DArray1(ll_x1)) / (xf_1DArray1(ll_x2 - 1) - xf_1DArray1(ll_x1))
-            lf_Term3 = xd_2DArray(ll_y1, ll_x2 - 1) + (lf_dx12 * lf_dx21)
-            lf_Term2 = xd_2DArray(ll_y2 - 1, ll_x1) - xd_2DArray(ll_y1, ll_x1)
+        If ll_x2 < xl_NumArray1 AndAlso Not xf_1DArray1(ll_x2) = xf_1DArray1(ll_x1) Then
+            lf_dx12 = xd_2DArray(ll_y2Row, ll_x2) - xd_2DArray(ll_y2Row, ll_x1)
+            lf_dx21 = (xf_Target1 - xf_1DArray1(ll_x1)) / (xf_1DArray1(ll_x2) - xf_1DArray1(ll_x1))
+            lf_Term3 = xd_2DArray(ll_y2Row, ll_x1) + (lf_dx12 * lf_dx21)
+            lf_Term2 = xd_2DArray(ll_y1, ll_x2) - xd_2DArray(ll_y1, ll_x1)
             lf_Term4 = xd_2DArray(ll_y1, ll_x1) + (lf_Term2 * lf_dx21)
         Else
-            lf_Term3 = xd_2DArray(ll_y1, ll_x2 - 1)
+            lf_Term3 = xd_2DArray(ll_y2Row, ll_x1)
             lf_Term4 = xd_2DArray(ll_y1, ll_x1)
         End If
         lf_Term1 = lf_Term3 - lf_Term4
@@ -371,7 +373,7 @@ Partial Public Class UK_UGICalcs
             Next
             ' Picks whether the next correction comes from the row above or below the current
             ' position; lf_Sign moves down only in the second case.
-            If 2 * lf_Sign < xl_NumElements - ll_ColCount Then
+            If 2 * (lf_Sign + 1) < xl_NumElements - ll_ColCount - 1 Then
                 xf_Error = llf_YArray(lf_Sign + 1)
             Else
                 xf_Error = llf_NewArray(lf_Sign)
