@@ -474,7 +474,7 @@ Partial Public Class UK_UGITable
         ElseIf ldt_Luminaire.Z = 0 Then
             xf_VAngle = 90
         Else
-            xf_VAngle = 180 - (Math.Atan(((ldt_Luminaire.X ^ 2) + (ldt_Luminaire.Y ^ 2)) ^ 0.5 / ldt_Luminaire.Z) / CSng(Math.PI / 180))
+            xf_VAngle = 180 + (Math.Atan(((ldt_Luminaire.X ^ 2) + (ldt_Luminaire.Y ^ 2)) ^ 0.5 / ldt_Luminaire.Z) / CSng(Math.PI / 180))
         End If
 
     End Function
