@@ -181,9 +181,9 @@ Public Class WebConversions
                 Dim incrmt As Single = 0.5
                 Dim icounter As Int32
                 ' 90 / 0.5 = 180, so indices 0 to 180 hold 0 to 90 in half-degree steps.
-                DC.C.VerticalCount = CShort(90 / incrmt)
+                DC.C.VerticalCount = CShort(90 / incrmt + 1)
                 ReDim DC.C.Verticals(DC.C.VerticalCount)
-                For icounter = 0 To DC.C.VerticalCount
+                For icounter = 0 To DC.C.VerticalCount - 1
                     DC.C.Verticals(icounter) = icounter * incrmt
                 Next
                 incrmt = incrmt
@@ -191,9 +191,9 @@ Public Class WebConversions
                 Dim incrmt As Single = 0.5
                 Dim icounter As Int32
                 ' 180 / 0.5 = 360, so indices 0 to 360 hold 0 to 180.
-                DC.C.VerticalCount = CShort(180 / incrmt)
+                DC.C.VerticalCount = CShort(180 / incrmt + 1)
                 ReDim DC.C.Verticals(DC.C.VerticalCount)
-                For icounter = 0 To DC.C.VerticalCount
+                For icounter = 0 To DC.C.VerticalCount - 1
                     DC.C.Verticals(icounter) = icounter * incrmt
                 Next
                 incrmt = incrmt
@@ -264,10 +264,10 @@ Public Class WebConversions
             Hb = 90 - Hb
         End If
 
-        ' Atan only yields 0 to 90, so points past the horizontal (Vc > 90) are shifted into 90 to
+        ' Atan only yields 0 to 90, so points past the horizontal (Vc > 90) are mirrored into 90 to
         ' 180.
         If Vc > 90 Then
-            Vb = Vb + 90
+            Vb = 180 - Vb
         End If
     End Sub
 
@@ -402,8 +402,8 @@ Public Class WebConversions
                 If Not DC.C.Quadrants(2) Then
                     If DC.C.Quadrants(1) Then
                         CxH = 90 - CxH + 90
-                    ElseIf DC.C.Quadrants(1) Then
-                        CxH = (CxH + 180) + 90
+                    ElseIf DC.C.Quadrants(3) Then
+                        CxH = (90 - CxH) + 270
                     End If
                 Else
                     CxH = CxH + 180
