@@ -811,7 +811,7 @@ Public Class WebTransorms
     Dim l_Lo As Long, l_Hi As Long, l_Middle As Long
     Dim f_Spacer As Single, f_HighBoundRatio As Single, f_LowBoundRatio As Single
 
-    l_Lo = 0 : l_Hi = xl_NumElements
+    l_Lo = 0 : l_Hi = xl_NumElements - 1
     While (l_Hi - l_Lo) > 1
       l_Middle = CLng((l_Hi + l_Lo) / 2)
 
@@ -878,10 +878,10 @@ Public Class WebTransorms
        (xf_KnownArray(CInt(xl_NumElements)) - xf_KnownArray(CInt(xl_NumElements - 1))))
     End If
 
-    xf_Y2(CInt(xl_NumElements)) = CSng((d_VygParam - d_HoldVar2 * d_2ndDeriv(CInt(xl_NumElements - 1))) / _
-     (d_HoldVar2 * xf_Y2(CInt(xl_NumElements - 1)) + 1))
+    xf_Y2(CInt(xl_NumElements - 1)) = CSng((d_VygParam - d_HoldVar2 * d_2ndDeriv(CInt(xl_NumElements - 2))) / _
+     (d_HoldVar2 * xf_Y2(CInt(xl_NumElements - 2)) + 1))
 
-    For l_Lo = xl_NumElements - 3 To 0 Step -1
+    For l_Lo = xl_NumElements - 2 To 0 Step -1
       xf_Y2(CInt(l_Lo)) = CSng(xf_Y2(CInt(l_Lo)) * xf_Y2(CInt(l_Lo + 1)) + d_2ndDeriv(CInt(l_Lo)))
     Next l_Lo
     Dim x As String = ""
@@ -1104,7 +1104,6 @@ Public Class WebTransorms
     End If
 
     Dim t_lVertAngle As Integer = Me.DC.C.GetVerticalIndex(90) + 1
-    If t_lVertAngle = -1 Then Throw New System.Exception("Vertical angle 90 not found.")
 
     Dim l_CurrVert As Integer
     Dim l_TempHorNum As Integer
@@ -1114,6 +1113,7 @@ Public Class WebTransorms
 
     ' Nothing to remove when the table ends at or below 90, and calculations are not invalidated.
     If c_lVertA(c_lVertNum - 1) <= 90 Then Exit Sub 'done thanks
+    If t_lVertAngle = 0 Then Throw New System.Exception("Vertical angle 90 not found.")
     ' Keeps rows up to and including 90. Example: 90 at index 18 keeps 19 rows.
     c_lVertNum = t_lVertAngle
     ReDim Preserve c_lVertA(t_lVertAngle)
@@ -1401,7 +1401,7 @@ Public Class WebTransorms
     ReDim Me.DC.lData(Me.DC.lVertNum - 1, Me.DC.lHorNum - 1)
 
     For lCurrHor = 0 To Me.DC.lHorNum - 1
-      For l_CurrVert = 0 To Me.DC.lVertNum - 2
+      For l_CurrVert = 0 To Me.DC.lVertNum - 1
         Dim lCurrCd As Single = Me.DC.C.Candelas(CInt(l_CurrVert), CInt(lCurrHor))
         Me.DC.lData(l_CurrVert, lCurrHor) = lCurrCd
       Next
