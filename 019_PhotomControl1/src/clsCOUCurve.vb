@@ -70,14 +70,12 @@ Friend Class clsCOUCurve
             GoTo BailOut
         End If
 
-        DrawGridLines()
-        g.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
         DrawPlotLines()
 
         If mShowLegend Then DrawLegend(g)
 
 ' Even on error, the bitmap is returned with its border, title and message drawn.
-BailOut: : g = Nothing
+BailOut: : g.Dispose() : g = Nothing
         Return b
     End Function
     Private Sub DrawGridLines()
@@ -137,6 +135,7 @@ BailOut: : g = Nothing
         Dim doHouse As Boolean
         Dim doStreet As Boolean
 
+        plotScale = 0.5F
         doHouse = DC.C.Quadrants(1)
         doStreet = DC.C.Quadrants(0)
         If doHouse Then
@@ -170,7 +169,11 @@ BailOut: : g = Nothing
                 ' The sum covers Theta 0 to 90 only. It is doubled, then divided by the lamp lumen
                 ' total to give the plotted fraction.
                 F(kk) = LastX * 2 / DC.LampLUTotal
-                If F(kk) > 0.6 Then plotScale = 0.7
+                If F(kk) > 0.5 Then plotScale = Math.Max(plotScale, 0.6F)
+                If F(kk) > 0.6 Then plotScale = Math.Max(plotScale, 0.7F)
+                If F(kk) > 0.7 Then plotScale = Math.Max(plotScale, 0.8F)
+                If F(kk) > 0.8 Then plotScale = Math.Max(plotScale, 0.9F)
+                If F(kk) > 0.9 Then plotScale = Math.Max(plotScale, 1.0F)
                 LastX = 0
             Next
         End If
@@ -192,14 +195,17 @@ BailOut: : g = Nothing
                     Next
                 Next
                 B(kk) = LastX * 2 / DC.LampLUTotal
-                If B(kk) > 0.5 Then plotScale = 0.6
-                If B(kk) > 0.6 Then plotScale = 0.7
-                If B(kk) > 0.7 Then plotScale = 0.8
-                If B(kk) > 0.8 Then plotScale = 0.9
-                If B(kk) > 0.9 Then plotScale = 1
+                If B(kk) > 0.5 Then plotScale = Math.Max(plotScale, 0.6F)
+                If B(kk) > 0.6 Then plotScale = Math.Max(plotScale, 0.7F)
+                If B(kk) > 0.7 Then plotScale = Math.Max(plotScale, 0.8F)
+                If B(kk) > 0.8 Then plotScale = Math.Max(plotScale, 0.9F)
+                If B(kk) > 0.9 Then plotScale = Math.Max(plotScale, 1.0F)
                 LastX = 0
             Next
         End If
+
+        DrawGridLines()
+        g.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
 
         ' The first cCoord call only stores its point, so separate curves are never joined by a
         ' line.
@@ -258,7 +264,9 @@ BailOut: : g = Nothing
         If gIsFirstPlot Then
             gIsFirstPlot = False
         Else
-            g.DrawLine(New Pen(LineColor, 1), gLastX, gLastY, NewX, NewY)
+            Using pn As New Pen(LineColor, 1)
+                g.DrawLine(pn, gLastX, gLastY, NewX, NewY)
+            End Using
         End If
         gLastX = NewX : gLastY = NewY
     End Sub
