@@ -131,6 +131,8 @@ Friend Class clsCartesion : Inherits clsPlot
     m_ChartRect = New Rectangle(0, 0, mWidth - 1, m_Height - 1)
 
     'Create the final plot area
+    TempGraphics.Dispose()
+    TempBitmap.Dispose()
     TempBitmap = New Bitmap(mWidth, m_Height)
 
 
@@ -155,14 +157,20 @@ Friend Class clsCartesion : Inherits clsPlot
 
       g.FillRectangle(linGrBrush, m_ChartRect)
       g.FillRectangle(l_linGrBrush, gPlotrect)
+      linGrBrush.Dispose()
+      l_linGrBrush.Dispose()
     End If
 
-    g.DrawRectangle(New Pen(ss.Color_Border), m_ChartRect)
-    g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+    Using borderPen As New Pen(ss.Color_Border), gridPen As New Pen(ss.gc_GridLine)
+      g.DrawRectangle(borderPen, m_ChartRect)
+      g.DrawRectangle(gridPen, gPlotrect)
+    End Using
 
     ' Add overall title
     sf.Alignment = StringAlignment.Center
-    g.DrawString(MyTitle, modGlobal.gdTitleFont, New SolidBrush(ss.Color_TextTitle), strRf, sf)
+    Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+      g.DrawString(MyTitle, modGlobal.gdTitleFont, titleBrush, strRf, sf)
+    End Using
 
     ' Plot tick Marks in the grid
     PlotCnt = 9
@@ -182,6 +190,7 @@ Friend Class clsCartesion : Inherits clsPlot
       Y = CSng((DivRgn * i)) + gPlotrect.Left
       g.DrawLine(lPen, Y, gPlotrect.Top, Y, gPlotrect.Bottom)
     Next i
+    lPen.Dispose()
     ' Plot numbers at each PlotCnt point
 
     j = 0
@@ -361,7 +370,7 @@ Friend Class clsCartesion : Inherits clsPlot
 
                 For i = 0 To DC.B.VerticalCount - 1
                     Call cCoord(90 + DC.B.Verticals(i), 90 + DC.B.Horizontals(CInt(DC.B.MaxCdHorIndex)), _
-                                DC.B.Candelas(DC.B.VerticalCount - i - 1, CInt(DC.B.MaxCdHorIndex)))
+                                DC.B.Candelas(i, CInt(DC.B.MaxCdHorIndex)))
                 Next i
                 IsPlotLine(2) = True
             End If
@@ -495,7 +504,7 @@ Friend Class clsCartesion : Inherits clsPlot
                 g.FillRectangle(br, lx, ly, 9, 9)
                 g.DrawString(s, modGlobal.gdLegFont, ss.Brush_Legend, lx + 13, ly - 2)
             End If
-            If IsPlotLine(2) Then
+            If gShowMaxCA And IsPlotLine(2) Then
                 ly = startY
                 lx = gCenterX - 9
                 s = "- Max Cd: " & DC.B.Horizontals(CInt(DC.B.MaxCdHorIndex)) & DegSymb & " V"
