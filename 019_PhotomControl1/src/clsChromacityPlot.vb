@@ -133,14 +133,20 @@ Friend Class clsChromacityPlot
         Dim linGrBrush As New System.Drawing.Drawing2D.LinearGradientBrush(plotRect, ss.gc_TopGrad, ss.gc_BottomGrad, System.Drawing.Drawing2D.LinearGradientMode.BackwardDiagonal)
         Dim linGrBrushWin As New System.Drawing.Drawing2D.LinearGradientBrush(gPlotrect, ss.gc_TopGradWin, ss.gc_BottomGradWin, System.Drawing.Drawing2D.LinearGradientMode.BackwardDiagonal)
         g.FillRectangle(linGrBrush, plotRect)
-        g.DrawRectangle(New Pen(ss.Color_Border), plotRect)
+        Using borderPen As New Pen(ss.Color_Border)
+            g.DrawRectangle(borderPen, plotRect)
+        End Using
         g.FillRectangle(linGrBrushWin, gPlotrect)
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using gridBorderPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(gridBorderPen, gPlotrect)
+        End Using
 
         'PLOT THE TITLE
         sformat.Alignment = StringAlignment.Center
-        g.DrawString(MyTitle, gdTitleFont, _
-                 New SolidBrush(ss.Color_TextTitle), titleRect, sformat)
+        Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, gdTitleFont, _
+                     titleBrush, titleRect, sformat)
+        End Using
 
         'PLOT THE GRID..........................................
         Dim I As Integer
@@ -244,6 +250,10 @@ Friend Class clsChromacityPlot
         ' MakeLegend switches PlotPen to red, so it has to run after the target cross has been
         ' drawn in blue.
         MakeLegend()
+        linGrBrush.Dispose()
+        linGrBrushWin.Dispose()
+        GridLinePen.Dispose()
+        g.Dispose()
         Return plotimage
     End Function
 
@@ -282,6 +292,7 @@ Friend Class clsChromacityPlot
         Else
             Dim LinePen As New Pen(Color.FromArgb(100, Color.Black), 1)
             g.DrawLine(LinePen, LastX, LastY, tmpx, tmpy)
+            LinePen.Dispose()
         End If
         LastX = tmpx
         LastY = tmpy
@@ -302,7 +313,9 @@ Friend Class clsChromacityPlot
         Dim strOut As String = ToPrettyNumber(Temp, 0) & "°K"
         Dim lenText As Single = g.MeasureString(strOut, Ft10).Width
 
-        g.FillEllipse(New SolidBrush(Color.FromArgb(100, Color.Black)), r)
+        Using dotBrush As New SolidBrush(Color.FromArgb(100, Color.Black))
+            g.FillEllipse(dotBrush, r)
+        End Using
 
         'draw the text at an angle
         g.ResetTransform()
@@ -311,8 +324,12 @@ Friend Class clsChromacityPlot
         ' The text runs upward from this origin, which is lenText + 14 px below the dot, so the
         ' label sits under the dot.
         g.TranslateTransform(tmpx - 5, tmpy + lenText + 14, Drawing2D.MatrixOrder.Append)
-        g.DrawString(strOut, Ft10, New SolidBrush(Color.Black), 0, 0)
+        Using textBrush As New SolidBrush(Color.Black)
+            g.DrawString(strOut, Ft10, textBrush, 0, 0)
+        End Using
         g.ResetTransform()
+        Ft10.Dispose()
+        LinePen.Dispose()
 
     End Sub
 
@@ -346,8 +363,12 @@ Friend Class clsChromacityPlot
         g.ScaleTransform(1.05, 1.05)
         g.RotateTransform(270, Drawing2D.MatrixOrder.Append)
         g.TranslateTransform(tmpx - 8, tmpy - lenText, Drawing2D.MatrixOrder.Append)
-        g.DrawString(strOut, Ft10, New SolidBrush(Color.Blue), 0, 0)
+        Using textBrush As New SolidBrush(Color.Blue)
+            g.DrawString(strOut, Ft10, textBrush, 0, 0)
+        End Using
         g.ResetTransform()
+        Ft10.Dispose()
+        LinePen.Dispose()
 
     End Sub
 
@@ -374,6 +395,7 @@ Friend Class clsChromacityPlot
         leftx = gCenterY - 2
         s = "X"
         g.DrawString(s, gdLegFont, ss.Brush_Legend, leftx + 13, legTop2 - 2)
+        LineBrush.Dispose()
 
     End Function
 
@@ -786,7 +808,7 @@ Friend Class clsChromacityPlot
 
             text = s.Substring(ptr1, tmp - ptr1)
 
-            number = text
+            number = Single.Parse(text, System.Globalization.CultureInfo.InvariantCulture)
             cie_colour_match(irow, icolumn) = number
 
             Try
