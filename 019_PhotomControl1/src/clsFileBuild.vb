@@ -195,6 +195,7 @@ Friend Class clsFileBuild
                     If NewData.Length >= MaxLineLength Then
                     End If
                 Next
+                NewData = NewData.Replace(",", ".")
                 sb.AppendLine(NewData)
             Else
                 'Reverse vertical list to output y = +90 to -90 
@@ -205,6 +206,7 @@ Friend Class clsFileBuild
                     If NewData.Length >= MaxLineLength Then
                     End If
                 Next
+                NewData = NewData.Replace(",", ".")
                 sb.AppendLine(NewData)
             End If
 
@@ -223,7 +225,11 @@ Friend Class clsFileBuild
             NewData = ""
             For i = 0 To dc.B.HorizontalCount - 1
                 For J = 0 To dc.B.VerticalCount - 1
-                    Cds = dc.B.Candelas(J, i) / dc.CandelaMult
+                    If dc.B.Verticals(0) < 0 Then
+                        Cds = dc.B.Candelas(J, i) / dc.CandelaMult
+                    Else
+                        Cds = dc.B.Candelas(dc.B.VerticalCount - 1 - J, i) / dc.CandelaMult
+                    End If
                     Cds = CSng(Math.Round(Cds, 2))
                     NewData = NewData & CStr(Cds) & NewLineChar
                     If NewData.Length >= MaxLineLength Then
@@ -421,6 +427,7 @@ Friend Class clsFileBuild
             Iso = 1
             NumCs = 24
             HorizAng = 15
+            HorizStep = 15
             NumOfCandelaSets = 24
         Else
             If dc.C.Quadrants(0) And dc.C.Quadrants(1) And dc.C.Quadrants(2) And dc.C.Quadrants(3) Then
@@ -465,9 +472,9 @@ Friend Class clsFileBuild
         sb.AppendLine(CStr(Iso))
         sb.AppendLine(CStr(LDTtype))
         sb.AppendLine(CStr(NumCs))
-        sb.AppendLine(CStr(HorizStep))
+        sb.AppendLine(cString(HorizStep))
         sb.AppendLine(CStr(CInt(dc.C.VerticalCount)))
-        sb.AppendLine(CStr(VertStep))
+        sb.AppendLine(cString(VertStep))
         sb.AppendLine(dc.KeyWords.TEST)
         ' Text over 78 characters is cut to 75 plus "...". Line breaks become " - " after the cut,
         ' so the result can exceed 78.
@@ -475,26 +482,26 @@ Friend Class clsFileBuild
         sb.AppendLine(TrimChars(dc.KeyWords.LUMCAT))
         sb.AppendLine(outFile)
         sb.AppendLine(dc.KeyWords.TESTDATE)
-        sb.AppendLine(CStr(Math.Abs(LDTphyslength)))
-        sb.AppendLine(CStr(Math.Abs(LDTphyswidth)))
-        sb.AppendLine(CStr(Math.Abs(LDTphysheight)))
-        sb.AppendLine(CStr(lulength2))
-        sb.AppendLine(CStr(luwidth2))
-        sb.AppendLine(CStr(luheight2))
-        sb.AppendLine(CStr(luheightC90))
-        sb.AppendLine(CStr(luheightC180))
-        sb.AppendLine(CStr(luheightC270))
+        sb.AppendLine(cString(Math.Abs(LDTphyslength)))
+        sb.AppendLine(cString(Math.Abs(LDTphyswidth)))
+        sb.AppendLine(cString(Math.Abs(LDTphysheight)))
+        sb.AppendLine(cString(lulength2))
+        sb.AppendLine(cString(luwidth2))
+        sb.AppendLine(cString(luheight2))
+        sb.AppendLine(cString(luheightC90))
+        sb.AppendLine(cString(luheightC180))
+        sb.AppendLine(cString(luheightC270))
         sb.AppendLine(CStr(CInt(LumDown)))
         sb.AppendLine(CStr(CInt(dc.C.EfficiencyTotal)))
         sb.AppendLine("1")
         sb.AppendLine("0")
         sb.AppendLine("1")
-        sb.AppendLine(CStr(dc.NumOfLamps))
+        sb.AppendLine(CStr(LampsNum))
         sb.AppendLine(TrimChars(dc.KeyWords.LAMPCAT))
-        sb.AppendLine(CStr(LumensPerLamp))
+        sb.AppendLine(cString(LumensPerLamp))
         sb.AppendLine(CCT)
         sb.AppendLine(CRI)
-        sb.AppendLine(CStr(dc.InputWattage))
+        sb.AppendLine(cString(dc.InputWattage))
 
         For i = 0 To 9
             sb.AppendLine("1.00")
@@ -505,7 +512,7 @@ Friend Class clsFileBuild
         ' skips them.
         If HorizAng = 0.0 Then
             For i = 0 To dc.C.HorizontalCount - 1
-                sb.AppendLine(CStr(dc.C.Horizontals(i)))
+                sb.AppendLine(cString(dc.C.Horizontals(i)))
             Next
             Dim cycles As Integer = NumCs - dc.C.HorizontalCount
             Dim LastAngle As Single = dc.C.Horizontals(dc.C.HorizontalCount - 1)
@@ -514,7 +521,7 @@ Friend Class clsFileBuild
                 Try
                     Dim newAngle As Single = dc.C.Horizontals(i + 1) + LastAngle
                     If newAngle <= 360 Then
-                        sb.AppendLine(CStr(newAngle))
+                        sb.AppendLine(cString(newAngle))
                     End If
                 Catch ex As Exception
                 End Try
@@ -527,17 +534,17 @@ Friend Class clsFileBuild
             For i = 0 To cycles
                 If ha = 360 Then
                     If LDTtype = 0 Or LDTtype = 2 Then
-                        sb.AppendLine(CStr(ha))
+                        sb.AppendLine(cString(ha))
                     End If
                 Else
-                    sb.AppendLine(CStr(ha))
+                    sb.AppendLine(cString(ha))
                 End If
                 ha = ha + HorizAng
             Next
         End If
 
         For i = 0 To dc.C.VerticalCount - 1
-            sb.AppendLine(CStr(dc.C.Verticals(i)))
+            sb.AppendLine(cString(dc.C.Verticals(i)))
         Next
 
         Dim Cd As Single = 0.0
@@ -550,7 +557,7 @@ Friend Class clsFileBuild
             For y = 0 To dc.C.VerticalCount - 1
                 Cd = dc.C.Candelas(y, x) / cd2
                 Cd = Math.Round(Cd, 2)
-                sb.AppendLine(CStr(Cd))
+                sb.AppendLine(cString(Cd))
             Next
         Next
 
