@@ -20,7 +20,7 @@ Friend Class clsFileEulumdat
         ' Openfile builds.
         FileText = vbNewLine & FileText
         List = Split(FileText, vbNewLine)
-        If List.Length = 1 Then List = Split(FileText, vbLf)
+        If List.Length = 2 Then List = Split(FileText, vbLf)
         rows = List.Length - 1
         DC.Filename = FileName
         DC.FileFormatType = Enums.FileFormatTypes.Eulumdat
@@ -97,14 +97,14 @@ Friend Class clsFileEulumdat
 
                 Try
 
-                    DC.PhysicalLength = CSng(List(13))
-                    DC.PhysicalWidth = CSng(List(14))
-                    DC.PhysicalHeight = CSng(List(15))
                     ' Millimetres to feet. For example, 600 mm gives 0.6 m, times 3.28084, which
                     ' is 1.9685 ft. If a value fails to convert, the earlier fields keep their new
                     ' values and the later ones are left unchanged.
+                    DC.PhysicalLength = CSng(List(13))
                     If DC.PhysicalLength <> 0 Then DC.PhysicalLength = DC.PhysicalLength / 1000 * 3.28084
+                    DC.PhysicalWidth = CSng(List(14))
                     If DC.PhysicalWidth <> 0 Then DC.PhysicalWidth = DC.PhysicalWidth / 1000 * 3.28084
+                    DC.PhysicalHeight = CSng(List(15))
                     If DC.PhysicalHeight <> 0 Then DC.PhysicalHeight = DC.PhysicalHeight / 1000 * 3.28084
 
                     'Mar.11.2019
@@ -134,14 +134,14 @@ Friend Class clsFileEulumdat
             Select Case iSymmetry
                 Case 0
                     ' Planes kept per symmetry. Assigning a Double to an Integer rounds half to
-                    ' even. For example, with 36 planes: case 2 gives 35/2 = 17.5, which becomes
-                    ' 18. Case 3 gives 21.6, then (21.6 + 36) / 2 + 1 = 29.8, which becomes 30.
+                    ' even. For example, with 36 planes: case 2 gives 36/2 + 1 = 19.
+                    ' Case 3 gives 21.6, then (21.6 + 36) / 2 + 1 = 29.8, which becomes 30.
                     ' Case 4 gives 36/4 + 1 = 10.
                     horCount = symmetryHorInt
                 Case 1
                     horCount = 1
                 Case 2
-                    horCount = (symmetryHorInt - 1) / 2
+                    horCount = symmetryHorInt / 2 + 1
                     ' how to handle odd numbered sections?
                     If (horCount Mod 2) = 0 Then
                     Else
@@ -198,9 +198,9 @@ Friend Class clsFileEulumdat
             ' The file lists every horizontal angle, but only horCount were read. Skip the rest by
             ' scanning for the first value lower than the one before it, where the ascending
             ' horizontal list gives way to the vertical list. If no drop is found within the scan,
-            ' cRow stays on the last horizontal row.
+            ' the vertical list starts right after all listed horizontal angles.
             curVal = CSng(List(cRow))
-            For cc = cRow + 1 To 1000
+            For cc = cRow + 1 To r + symmetryHorInt
                 If CDbl(List(cc)) < curVal Then
                     cRow = cc
                     Exit For
@@ -208,6 +208,7 @@ Friend Class clsFileEulumdat
                     curVal = CSng(List(cc))
                 End If
             Next cc
+            If cc > r + symmetryHorInt Then cRow = r + symmetryHorInt
             r = cRow
 
             For cc = 0 To DC.lVertNum - 1
@@ -229,11 +230,11 @@ Friend Class clsFileEulumdat
                     Try
                         ' Invariant culture, so a decimal point parses the same way under any
                         ' regional setting.
-                        zz = CSng(Double.Parse(List(cRow).ToString(System.Globalization.CultureInfo.InvariantCulture)))
+                        zz = CSng(Double.Parse(List(cRow), System.Globalization.CultureInfo.InvariantCulture))
                         DC.lData(V, h) = zz * DC.CandelaMult
-                        cRow += 1
                     Catch ex As Exception
                     End Try
+                    cRow += 1
                 Next V
             Next h
         Select Case iSymmetry
@@ -324,6 +325,7 @@ Friend Class clsFileEulumdat
         For h = 0 To DC.lHorNum - 1
             ' Mirror about the 180 plane. Plane 30 takes the intensity found at 150.
             tHor = midPoint - DC.lhorA(h)
+            If tHor < 0 Then tHor = tHor + 360
             For v = 0 To DC.lVertNum - 1
                 tVert = DC.lVertA(v)
                 newCandelas(v, h) = GetCAFromC(tVert, tHor)
@@ -365,6 +367,10 @@ Friend Class clsFileEulumdat
                 End If
             End If
         Next
+        If DC.lVertA(DC.lVertNum - 1) = v Then
+            R1 = DC.lVertNum - 1
+            rat = 1.0#
+        End If
         hRat = -1.0#
         For c = 1 To DC.lHorNum - 1
             pr = c - 1
