@@ -26,6 +26,7 @@ Friend Class clsFileOWL
         ReDim List(myCharCount + 1)
 
         sr.Close()
+        rows = 0
         Dim inFile As System.IO.StreamReader = System.IO.File.OpenText(MyFileName)
         Do While (inFile.Peek >= 0)
             ' Lines are stored from index 1 and index 0 stays empty. Text split from a string
@@ -209,9 +210,9 @@ Friend Class clsFileOWL
         Dim VertOriginalValueIndex As Integer = 0
 
         Try
-            ' The final element is skipped. For files read from disk, it is the unused extra slot
-            ' in List.
-            For i = rowIndex To List.Length - 2
+            ' The loop stops at the last stored line. For files read from disk, the unused extra
+            ' slot in List is not read.
+            For i = rowIndex To CInt(rows)
                 If List(i).Trim = "" Then
                     Continue For
                 End If
@@ -304,7 +305,7 @@ Friend Class clsFileOWL
     Private Function GetValue(ByVal section As String, ByVal key As String) As String
         Dim v As String = ""
         Dim IsInSection As Boolean = False
-        For i As Integer = 1 To List.Length - 1
+        For i As Integer = 1 To CInt(rows)
             If List(i).StartsWith("[LIST-OF") Then
                 Return ""
 
@@ -331,7 +332,7 @@ Friend Class clsFileOWL
         Dim v As String = ""
         Dim elements As Integer = 0
         Dim IsInSection As Boolean = False
-        For i As Integer = 1 To List.Length - 1
+        For i As Integer = 1 To CInt(rows)
             If List(i).StartsWith(section) Then
                 IsInSection = True
 
@@ -350,7 +351,7 @@ Friend Class clsFileOWL
     Private Function GetSectionIndex(ByVal section As String) As Integer
         Dim v As String = ""
 
-        For i As Integer = 1 To List.Length - 1
+        For i As Integer = 1 To CInt(rows)
             If List(i).StartsWith(section) Then
                 Return i
             End If
