@@ -91,6 +91,7 @@ Friend Class clsFileParse
         streamNumOfLines.Close()
 
         Dim streamLines As System.IO.StreamReader = System.IO.File.OpenText(MyFileName)
+        rows = 0
         While streamLines.Peek >= 0
             rows += 1
             ' This character is removed from every line before parsing. The same removal is
@@ -139,6 +140,7 @@ Friend Class clsFileParse
         ' The per-file counters are reset here, so a DataClass can be reloaded through the same
         ' parser.
         CdIndex = 0
+        _ScaleMax = 0
         bUseMultFactor = UseMultFactor
         m_ParseComplete = ParseComplete
         Dim blnSearchValue As Boolean = SearchText <> ""
@@ -455,7 +457,7 @@ Friend Class clsFileParse
                 For t = cRow + 1 To rows
                     ' False means SelectVar has read enough values. This happens after input watts
                     ' when ParseComplete is False, or after the last candela value.
-                    If Not ParseLine(Trim(List(t)), False) Then Return ""
+                    If Not ParseLine(Trim(List(t)), False) Then Exit For
                 Next
                 blnRef = True
                 Exit For
@@ -473,7 +475,7 @@ Friend Class clsFileParse
         If Not blnRef Then
             ' IndexOf > 0 means the marker must not begin the line. A line starting with TILT=NONE
             ' has already been handled in the loop.
-            If List(0).IndexOf("TILT=NONE") > 0 Then
+            If List(0) IsNot Nothing AndAlso List(0).IndexOf("TILT=NONE") > 0 Then
                 Dim d As Integer = List(0).LastIndexOf("TILT=NONE") + 9
                 Dim adhoc As String = List(0).Substring(d)
                 If Not ParseLine(Trim(adhoc), False) Then Return ""
@@ -538,8 +540,8 @@ Friend Class clsFileParse
                         holdData = GetSingleFromString(BD)
                         If SelectVar(holdData) = False Then Return False
                     Catch ex As Exception
-                        ' A bad token inside the line raises an error. A bad final token is
-                        ' dropped silently by the Catch below.
+                        ' A bad token inside the line raises an error. A bad final token raises
+                        ' the same error in the Catch below.
                         Err.Raise(vbObjectError, "FileParse.ParseLine", "A non-numeric value '" & BD & "' was detected following the TILT line.") 'WARNING
                     End Try
 
@@ -548,15 +550,16 @@ Friend Class clsFileParse
                 BD = ""
             End If
         Next
-        ' Handles the final token. A False from SelectVar here is not returned, so the caller
-        ' keeps reading lines.
+        ' Handles the final token. A False from SelectVar here is returned, so the caller
+        ' stops reading lines.
         If Not String.IsNullOrEmpty(BD.Trim) AndAlso BD <> " " Then
             If BD.StartsWith(".") Then
                 BD = "0" & BD
             End If
             Try
-                Call SelectVar(GetSingleFromString(BD))
+                If SelectVar(GetSingleFromString(BD)) = False Then Return False
             Catch ex As Exception
+                Err.Raise(vbObjectError, "FileParse.ParseLine", "A non-numeric value '" & BD & "' was detected following the TILT line.") 'WARNING
             End Try
             datacount = CShort(datacount + 1)
             BD = ""
