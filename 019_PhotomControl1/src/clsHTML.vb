@@ -53,11 +53,11 @@ Friend Class clsHTML
             VertNum = DC.B.VerticalCount - 1
             HorNum = DC.B.HorizontalCount - 1
 
-            ' HorNum here counts the angles that are exact multiples of the increment; it is only
-            ' used for the header colspan.
+            ' HorNum here ends as the last index among the angles that are exact multiples of the
+            ' increment; it is only used for the header colspan.
             If HorAngleIncrement > 0 Then
                 'count number of horizontal angles with the specified increment from the file:
-                HorNum = 0
+                HorNum = -1
                 For j = 0 To DC.B.HorizontalCount - 1
                     If System.Math.IEEERemainder(DC.B.Horizontals(j), HorAngleIncrement) = 0 Then HorNum += 1
                 Next
@@ -75,7 +75,7 @@ Friend Class clsHTML
 
             ' Without flood data, a single message cell is returned in place of the Type B table.
             If DC.HasFloodData = False Then
-                R.AppendLine("<td NOWRAP class='bCAHeaderTop'>No Type B Data Available, check amount of down light.</td>")
+                R.AppendLine("<td NOWRAP class='bCAHeaderTop'>No Type B Data Available, check amount of down light.</td></tr></table>")
                 Return R.ToString()
             End If
 
@@ -188,9 +188,9 @@ Friend Class clsHTML
                 ' With a single horizontal angle the last index equals the first, so this guard
                 ' keeps it from being listed twice.
                 If DC.C.HorizontalCount > 1 Then HorA.Add(HC2)
-                ' Here HorNum is the number of kept columns, not a last index, so the colspan
-                ' below is one wider than in the unfiltered case.
-                HorNum = HorA.Count
+                ' Here HorNum is the last index of the kept columns, so the colspan below covers
+                ' the label column and the kept columns, as in the unfiltered case.
+                HorNum = HorA.Count - 1
             Else
                 HorNum = DC.C.HorizontalCount - 1
                 For j = 0 To DC.C.HorizontalCount - 1
