@@ -225,6 +225,7 @@ Friend Class clsILLConePlot
         Next i
         'IsoCA.Init flags the error to occur
         If DC.B.UplightWasReversed Then WriteERRORMsg("Plotting Uplight" & vbCrLf & "Test angles rotated 180 degrees.", gPlotrect.Top + 8)
+        g.Dispose()
         Return b
     End Function
     Private Sub MakeData(ByVal roundTo As Integer)
@@ -295,6 +296,7 @@ Friend Class clsILLConePlot
                      Gfont, New SolidBrush(gc_Red), legendBox, format)
             End If
         Next i
+        Gfont.Dispose()
     End Sub
 
 
@@ -303,7 +305,7 @@ Friend Class clsILLConePlot
         Dim MyWidth As Single 'width of triangle
 
         ' Pixels per base distance unit, used to turn the computed widths into cone half-widths.
-        MyScale = CSng((gPlotrect.Height - gPlotrect.Top) / (scale.Max / DistMult))
+        MyScale = CSng(gPlotrect.Height / (scale.Max / DistMult))
 
         MyWidth = pWidthHor(4) / 2
         MyWidth = MyWidth * MyScale 'for now just paint a big cone
