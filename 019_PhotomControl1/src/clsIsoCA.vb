@@ -89,6 +89,7 @@ Friend Class clsIsoCA
         ' A throwaway 1x1 bitmap gives a Graphics object for measuring text before the final image
         ' size is known.
         Dim tBitmap As Bitmap = New Bitmap(1, 1)
+        If g IsNot Nothing Then g.Dispose()
         g = Graphics.FromImage(tBitmap)
 
         'declare
@@ -136,6 +137,8 @@ Friend Class clsIsoCA
         Dim oBitmap As System.Drawing.Bitmap
         oBitmap = New Bitmap(mWidth, m_Height)
 
+        g.Dispose()
+        tBitmap.Dispose()
         g = Graphics.FromImage(oBitmap)
         modGlobal.SetDrawQuality(g)
 
@@ -147,16 +150,24 @@ Friend Class clsIsoCA
                         Drawing2D.LinearGradientMode.BackwardDiagonal)
             g.FillRectangle(LinearBrush, orgRect)
             g.FillRectangle(LinearBrushWin, gPlotrect)
+            LinearBrush.Dispose()
+            LinearBrushWin.Dispose()
         End If
         'draw borders 
-        g.DrawRectangle(New Pen(ss.Color_Border), orgRect)
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using BorderPen As New Pen(ss.Color_Border)
+            g.DrawRectangle(BorderPen, orgRect)
+        End Using
+        Using PlotBorderPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(PlotBorderPen, gPlotrect)
+        End Using
 
         'TITLE
         PlotTitleF.Alignment = StringAlignment.Center
 
         'Draw title at top-center
-        g.DrawString(MyTitle, gdTitleFont, New SolidBrush(ss.Color_TextTitle), Caption, PlotTitleF)
+        Using TitleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, gdTitleFont, TitleBrush, Caption, PlotTitleF)
+        End Using
 
         'declare
 
@@ -237,6 +248,7 @@ Friend Class clsIsoCA
             NewPosition = gPlotrect.Left + (PlotAngle * ActualSpacing)
             g.DrawLine(GridLinePen, NewPosition, gCenterY - (TickLen / 2), NewPosition, gCenterY + (TickLen / 2))
         Next PlotAngle
+        GridLinePen.Dispose()
 
         Dim LblTop As Single = -32
 
@@ -290,7 +302,9 @@ Friend Class clsIsoCA
 
             Dim SmallCircleRect As Rectangle = New Rectangle(CType(gPlotrect.Left + NewPosition - 2, Integer),
                 CType(gPlotrect.Top + ActualPosition - 2, Integer), 4, 4)
-            g.FillEllipse(New SolidBrush(Color.Blue), SmallCircleRect)
+            Using CircleBrush As New SolidBrush(Color.Blue)
+                g.FillEllipse(CircleBrush, SmallCircleRect)
+            End Using
 
         End If
 
@@ -380,7 +394,7 @@ Friend Class clsIsoCA
 
             ' determine ratio
 
-            VPerc = 1
+            VPerc = -1
 
             ' Expects Verticals in descending order. A bracket is found only where Verticals(prev)
             ' > VAngle > Verticals(next).
@@ -389,6 +403,11 @@ Friend Class clsIsoCA
                 RowNext = i
 
                 If (DC.B.Verticals(RowPrevious) = VAngle) Then
+                    VPerc = 1
+                    Exit For
+                ElseIf (DC.B.Verticals(RowNext) = VAngle) Then
+                    RowPrevious = RowNext
+                    VPerc = 1
                     Exit For
                 ElseIf DC.B.Verticals(RowPrevious) > VAngle And DC.B.Verticals(RowNext) < VAngle Then
                     ' This is the fraction of the way from the previous measured angle toward the
@@ -426,7 +445,7 @@ Friend Class clsIsoCA
                     End If
                 Next
 
-                If Not (HPerc = -1) Or Not (VPerc = -1) Then
+                If Not (HPerc = -1) And Not (VPerc = -1) Then
 
                     If VPerc = 1 And HPerc = 1 Then
                         CurVal = DC.B.Candelas(RowPrevious, ColPrevious)
@@ -598,7 +617,9 @@ Friend Class clsIsoCA
         'determine where in the X/Y/Scale plan is the location
         yCo = CType((gPlotrect.Height / gdScale) * yVal, Single)
         xCo = CType((gPlotrect.Width / gdScale) * xVal, Single)
-        g.FillRectangle(New SolidBrush(MyColor), gPlotrect.Left + xCo, gPlotrect.Top + yCo, 1, 1)
+        Using DotBrush As New SolidBrush(MyColor)
+            g.FillRectangle(DotBrush, gPlotrect.Left + xCo, gPlotrect.Top + yCo, 1, 1)
+        End Using
 
     End Sub
 
@@ -645,7 +666,9 @@ Friend Class clsIsoCA
 
 
         gTextFormat.Alignment = StringAlignment.Center
-        g.DrawString(s, gdLegFont, New SolidBrush(Color.Red), Location, gTextFormat)
+        Using MsgBrush As New SolidBrush(Color.Red)
+            g.DrawString(s, gdLegFont, MsgBrush, Location, gTextFormat)
+        End Using
 
 
     End Sub
@@ -676,7 +699,9 @@ Friend Class clsIsoCA
             If i = 4 Then LegY = orgLeg
 
             'draw rect and details
-            g.FillRectangle(New SolidBrush(PlotColor(i)), LegX, LegY, 9, 9)
+            Using LegBrush As New SolidBrush(PlotColor(i))
+                g.FillRectangle(LegBrush, LegX, LegY, 9, 9)
+            End Using
             g.DrawString(PlotDetails(i), gdLegFont, ss.Brush_Legend, LegX + 11, LegY - 2)
 
             'increment to next
