@@ -261,6 +261,11 @@ Friend Class clsIsoFCLarge
       MakeSideBox(gPlotrect.Top + 12, gPlotrect.Right + 4, _Tilt, "Tilt Angle: " & _Tilt & "°")
     End If
 
+    ImgGradientbrush.Dispose()
+    PlotBrush.Dispose()
+    GridLinePen.Dispose()
+    g.Dispose()
+
     Return ImagePTR
 
   End Function
@@ -294,21 +299,21 @@ Friend Class clsIsoFCLarge
     For jj = CInt(gdMH) To 1 Step -1
       ' Illuminance straight below the peak candela at the current height, using the cosine law
       ' with 57.32 as degrees per radian. Example: 10000 cd at 0° and a height of 20 gives 10000 /
-      ' 400 = 25. Each pass that does not exceed PlotVal(PlotCount) truncates the height to a
+      ' 400 = 25. Each pass that does not exceed PlotVal(PlotCount - 1) truncates the height to a
       ' whole number and lowers it by one.
       Fc = DC.C.MaxCdValue / gdMH ^ 2 * Math.Cos(DC.C.Verticals(DC.C.MaxCdVertIndex) / 57.32)
-      If Fc > PlotVal(PlotCount) Then
+      If Fc > PlotVal(PlotCount - 1) Then
         Exit For
       End If
       gdMH = CInt(gdMH) - 1
-      gdMHScale = gdMH / DistMult
+      gdMHScale = gdMH * DistMult
     Next
 
     ' If the loop took the height below 1, the original height is restored so the grid is not
     ' computed from a height under one unit.
     If gdMH < 1 Then
       gdMH = OrigMH
-      gdMHScale = gdMH / DistMult
+      gdMHScale = gdMH * DistMult
     End If
 
     MidX = gdScale / 2
@@ -441,9 +446,9 @@ Friend Class clsIsoFCLarge
             End If
             ' Bridges the gap between a last horizontal above 270 and 360. It pairs that
             ' horizontal with index 0. Example: last 350, angle 355 gives HPerc 0.5.
-            If jj + 1 = DC.C.HorizontalCount - 1 And DC.C.Horizontals(jj) > 270 Then
-              HPerc = (HAngle - DC.C.Horizontals(jj)) / (360 - DC.C.Horizontals(jj))
-              H1 = jj
+            If jj + 1 = DC.C.HorizontalCount - 1 And DC.C.Horizontals(jj + 1) > 270 Then
+              HPerc = (HAngle - DC.C.Horizontals(jj + 1)) / (360 - DC.C.Horizontals(jj + 1))
+              H1 = jj + 1
               H2 = 0
               Exit For
             End If
@@ -497,7 +502,7 @@ Friend Class clsIsoFCLarge
       _fcPinValue = -1
     End Try
 
-    If gMaxFc < PlotVal(PlotCount) Then WriteERRORMsg("No sufficient fc found, check mount height.")
+    If gMaxFc < PlotVal(PlotCount - 1) Then WriteERRORMsg("No sufficient fc found, check mount height.")
 
   End Sub
 
@@ -597,7 +602,9 @@ Friend Class clsIsoFCLarge
 
     DY = (gPlotrect.Height / gdScale) * yVal
     DX = (gPlotrect.Width / gdScale) * xVal
-    g.FillRectangle(New SolidBrush(MyColor), gPlotrect.Left + DX, gPlotrect.Top + DY, 1, 1)
+    Using PixelBrush As New SolidBrush(MyColor)
+      g.FillRectangle(PixelBrush, gPlotrect.Left + DX, gPlotrect.Top + DY, 1, 1)
+    End Using
 
   End Sub
 
@@ -834,7 +841,7 @@ Friend Class clsIsoFCLarge
         g.DrawLine(GridLinePen, MidX, rr.Top, MidX + HypFeet, rr.Bottom)
       Else
 
-        HypFeet = (rr.Height / 2) * Math.Tan((90 - ang) / 57.29578F)
+        HypFeet = (rr.Width / 2) * Math.Tan((90 - ang) / 57.29578F)
 
         g.DrawLine(GridLinePen, MidX, rr.Top, rr.Right, rr.Top + HypFeet)
       End If
@@ -846,7 +853,7 @@ Friend Class clsIsoFCLarge
       If HypFeet <= rr.Width / 2 Then
         g.DrawLine(GridLinePen, MidX, rr.Top, MidX - HypFeet, rr.Bottom)
       Else
-        HypFeet = (rr.Height / 2) * Math.Tan((90 - Math.Abs(ang)) / 57.29578F)
+        HypFeet = (rr.Width / 2) * Math.Tan((90 - Math.Abs(ang)) / 57.29578F)
         g.DrawLine(GridLinePen, MidX, rr.Top, rr.Left, rr.Top + HypFeet)
       End If
       myMatrix.RotateAt(360 - ang, RotPoint, MatrixOrder.Append)
