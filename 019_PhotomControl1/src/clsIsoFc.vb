@@ -75,14 +75,17 @@ Friend Class clsIsoFC 'Isofootcandle Plot
         For i As Integer = CInt(gdTitleFont.Size - 3) To 1 Step -1
             Dim fstyle As FontStyle = FontStyle.Bold
             If Not gdTitleFont.Bold Then fstyle = FontStyle.Regular
-            Dim fnt As New Font(gdTitleFont.FontFamily, i, fstyle)
-            Dim sz As SizeF
-            sz = g.MeasureString(title, fnt)
-            If sz.Width < Width Then
-                Dim InfoBox As New RectangleF(1, 1, Width, sz.Height)
-                g.DrawString(title, fnt, New SolidBrush(ss.Color_TextTitle), InfoBox, fmt)
-                Return InfoBox
-            End If
+            Using fnt As New Font(gdTitleFont.FontFamily, i, fstyle)
+                Dim sz As SizeF
+                sz = g.MeasureString(title, fnt)
+                If sz.Width < Width Then
+                    Dim InfoBox As New RectangleF(1, 1, Width, sz.Height)
+                    Using br As New SolidBrush(ss.Color_TextTitle)
+                        g.DrawString(title, fnt, br, InfoBox, fmt)
+                    End Using
+                    Return InfoBox
+                End If
+            End Using
         Next
 
     End Function
@@ -201,6 +204,14 @@ Friend Class clsIsoFC 'Isofootcandle Plot
 
         m_Height = CInt(plottops + bottom + gPlotrect.Height + 1)
         rect = New Rectangle(0, 0, mWidth - 1, m_Height - 1)
+        If m_Height > img.Height Then
+            g.Dispose()
+            img.Dispose()
+            img = New Bitmap(mWidth, m_Height)
+            g = Graphics.FromImage(img)
+            g.Clear(Color.Transparent)
+            SetDrawQuality(g)
+        End If
 
         If Not mTransParent Then
             Dim back As New LinearGradientBrush(rect, ss.gc_TopGrad, ss.gc_BottomGrad, LinearGradientMode.BackwardDiagonal)
@@ -411,8 +422,8 @@ Friend Class clsIsoFC 'Isofootcandle Plot
                 ' the other side.
                 Dim gdMirrorSide As Single = gMaxCDH
                 If DC.Symmetry = Enums.Symmetry.Symmetrical Then
-                    Dim gdMid As Integer = CInt(gPlotrect.Width / 2)
-                    gdMirrorSide = (gdMid - gMaxCDH) + (gdMid - gPlotrect.Left)
+                    Dim gdMid As Integer = CInt(gdScale / 2)
+                    gdMirrorSide = (gdMid - gMaxCDH) + gdMid
                 End If
 
                 ' A zero row or column is taken as no maximum found, and clearing _MaxCdLine also
@@ -476,22 +487,22 @@ Friend Class clsIsoFC 'Isofootcandle Plot
         Dim OrgMH As Single = gdMH
 
         ' Lowers gdMH one whole unit at a time until the illuminance from the maximum candela at
-        ' that height exceeds PlotVal(PlotCount). 57.32 is close to degrees per radian, so
+        ' that height exceeds PlotVal(PlotCount - 1). 57.32 is close to degrees per radian, so
         ' dividing by it converts the vertical angle to radians.
         For M = CInt(gdMH) To 1 Step -1
             REAL_lC = CSng(DC.C.MaxCdValue / (gdMH ^ 2) * Cos(DC.C.Verticals(DC.C.MaxCdVertIndex) / 57.32))
 
-            If REAL_lC > PlotVal(PlotCount) Then
+            If REAL_lC > PlotVal(PlotCount - 1) Then
                 Exit For
             End If
             gdMH = CInt(gdMH) - 1
-            gdMHScale = gdMH / DistMult
+            gdMHScale = gdMH * DistMult
         Next
 
         ' The loop can drive gdMH to 0; in that case the original height is restored.
         If gdMH < 1 Then
             gdMH = OrgMH
-            gdMHScale = gdMH / DistMult
+            gdMHScale = gdMH * DistMult
         End If
 
 
@@ -669,7 +680,7 @@ Friend Class clsIsoFC 'Isofootcandle Plot
                     If cRatio >= gdCD50Percent Then
                         cDataTableCD(C, LC) = 1
 
-                        If DC.Symmetry >= Enums.Symmetry.None Then
+                        If DC.Symmetry > Enums.Symmetry.None Then
                             cDataTableCD(C, (gdScale - LC)) = 1
                             If DC.Symmetry = Enums.Symmetry.QuadSymmetrical Then
                                 cDataTableCD(CInt(Scalesng + (Scalesng - C)), LC) = 1
@@ -700,7 +711,7 @@ Friend Class clsIsoFC 'Isofootcandle Plot
             Next 'LC
         Next 'C
 
-        If gMaxFc < PlotVal(PlotCount) Then
+        If gMaxFc < PlotVal(PlotCount - 1) Then
             WriteERRORMsg("No sufficient fc found, check mount height.")
         End If
 
@@ -862,8 +873,10 @@ Friend Class clsIsoFC 'Isofootcandle Plot
         y = CSng(gPlotrect.Height / gdScale * yVal)
         x = CSng(gPlotrect.Width / gdScale * xVal)
 
-        g.FillRectangle(New SolidBrush(MyColor), gPlotrect.Left + x, _
-            gPlotrect.Top + y, 2.0F, 2.0F)
+        Using br As New SolidBrush(MyColor)
+            g.FillRectangle(br, gPlotrect.Left + x, _
+                gPlotrect.Top + y, 2.0F, 2.0F)
+        End Using
     End Sub
 
     ''' <summary>
