@@ -108,6 +108,7 @@ Friend Class clsLCSGraph
         ' here.
         DrawTrappedlight()
         If mShowLegend Then DrawLegend()
+        g.Dispose()
         Return img
     End Function
 #End Region
@@ -116,7 +117,7 @@ Friend Class clsLCSGraph
     Dim gScaleMax As Single, gImgWidth As Integer = 430 + 60, gImgHeight As Integer, gIsFirstPlot As Boolean, gShowMaxCA As Boolean
     Dim gCoordType As Enums.FormatTypes, gMyScaleMax As Single, gUseMirror As Boolean, IsPlotLine(4) As Boolean, gPlotrect As Rectangle
     Dim g As Graphics, dashValues() As Single = {3.0F, 3.0F}, PlotPen As Pen = New Pen(Color.Red, 1.0F), MyLinePen As New Pen(Color.DarkGray, 1.0F)
-    Dim MyTrappedPen As New Pen(Color.DarkGray, 1.0F), ShowTrappedLight As Boolean, scale As Single = 1, scaleMult As Single, a As Single
+    Dim MyTrappedPen As New Pen(Color.DarkGray, 1.0F), MyTrappedBrush As Drawing2D.LinearGradientBrush, ShowTrappedLight As Boolean, scale As Single = 1, scaleMult As Single, a As Single
     Private Sub DrawPie(ByVal ang As Single, ByVal ang2 As Single, ByVal percent As Single, ByVal bColor As Color)
         ' GDI+ pie angles run clockwise from the positive x axis. Adding 90 puts 0 at the bottom.
         ' Forward wedges pass their far edge with a positive sweep back toward nadir, so (-30, 30)
@@ -138,6 +139,7 @@ Friend Class clsLCSGraph
                 g.FillPie(b, EllipseRect, ang, ang2)
                 g.DrawPie(MyLinePen, EllipseRect, ang, ang2)
             End If
+            b.Dispose()
         End If
     End Sub
     Private Sub DrawTextLabel(ByVal ang As Single, ByVal txt As String, ByVal lu As Single, ByVal perc As Single)
@@ -190,8 +192,11 @@ Friend Class clsLCSGraph
         Dim mult As Single = (DC.OutDoor.LCS.TLPercent / 4) * scaleMult / 100
         ShowTrappedLight = mult <= 1
         If ShowTrappedLight Then
+            MyTrappedPen.Dispose()
+            If MyTrappedBrush IsNot Nothing Then MyTrappedBrush.Dispose()
             MyTrappedPen = New Pen(Color.Black, 2.0)
-            MyTrappedPen.Brush = New Drawing2D.LinearGradientBrush(gPlotrect, Color.Gray, Color.Black, Drawing2D.LinearGradientMode.Vertical)
+            MyTrappedBrush = New Drawing2D.LinearGradientBrush(gPlotrect, Color.Gray, Color.Black, Drawing2D.LinearGradientMode.Vertical)
+            MyTrappedPen.Brush = MyTrappedBrush
             MyTrappedPen.DashStyle = Drawing2D.DashStyle.Dash
             g.DrawEllipse(MyTrappedPen, CSng(gPlotrect.X + ((gPlotrect.Width / 2) - ((gPlotrect.Width * mult) / 2))), CSng(gPlotrect.Y + ((gPlotrect.Height / 2) - ((gPlotrect.Height * mult) / 2))), gPlotrect.Width * mult, gPlotrect.Height * mult)
         End If
