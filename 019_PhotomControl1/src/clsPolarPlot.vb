@@ -166,6 +166,8 @@ Friend Class clsPolarPlot
         dRect = New Rectangle(0, 0, mWidth - 1, m_Height - 1)
 
         'create final bitmap to draw on
+        g.Dispose()
+        tBit.Dispose()
         tBit = New Bitmap(mWidth, m_Height)
         g = Graphics.FromImage(tBit)
 
@@ -182,20 +184,28 @@ Friend Class clsPolarPlot
             g.FillRectangle(lbrush, dRect)
             g.FillRectangle(lbrushPlot, gPlotrect)
 
-            lbrush = Nothing
-            lbrushPlot = Nothing
+            lbrush.Dispose()
+            lbrushPlot.Dispose()
         End If
 
         'draw rect around grid
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using rectPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(rectPen, gPlotrect)
+        End Using
 
         'draw rects and ticks
-        If mShowTicks Then g.DrawRectangle(New Pen(ss.Color_Border), dRect)
+        If mShowTicks Then
+            Using borderPen As New Pen(ss.Color_Border)
+                g.DrawRectangle(borderPen, dRect)
+            End Using
+        End If
 
         'draw plot title
         If Title <> "" Then
             sFormat.Alignment = StringAlignment.Center
-            g.DrawString(Title, gdTitleFont, New SolidBrush(ss.Color_TextTitle), rText, sFormat)
+            Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+                g.DrawString(Title, gdTitleFont, titleBrush, rText, sFormat)
+            End Using
         End If
 
         'here we have to add the scale to the left
@@ -440,15 +450,15 @@ Friend Class clsPolarPlot
 
         End If
 
-        ' The max plane is skipped when its angle equals 0, 90, 180, 270 or a user angle. That
-        ' test does not read the Cd0_180 or Cd90_270 flags, so a max plane at one of those angles
-        ' is never drawn here.
+        ' The max plane is skipped when its angle equals 0 or 180 with Cd0_180 on, 90 or 270 with
+        ' Cd90_270 on, or a user angle. A max plane at a fixed angle whose option is off is drawn
+        ' here.
         If gShowMaxCA Then
             'Check to see if its already being displayed
-            If DC.C.Horizontals(DC.C.MaxCdHorIndex) = 0 Or _
-            DC.C.Horizontals(DC.C.MaxCdHorIndex) = 90 Or _
-            DC.C.Horizontals(DC.C.MaxCdHorIndex) = 180 Or _
-            DC.C.Horizontals(DC.C.MaxCdHorIndex) = 270 Or _
+            If (gdCd0_180 And (DC.C.Horizontals(DC.C.MaxCdHorIndex) = 0 Or _
+            DC.C.Horizontals(DC.C.MaxCdHorIndex) = 180)) Or _
+            (gdCd90_270 And (DC.C.Horizontals(DC.C.MaxCdHorIndex) = 90 Or _
+            DC.C.Horizontals(DC.C.MaxCdHorIndex) = 270)) Or _
             DC.C.Horizontals(DC.C.MaxCdHorIndex) = gCdUser1 Or _
             DC.C.Horizontals(DC.C.MaxCdHorIndex) = gCdUser2 Or _
              DC.C.Horizontals(DC.C.MaxCdHorIndex) = gCdUser3 Then
@@ -507,7 +517,7 @@ Friend Class clsPolarPlot
         'Check for like pairs -90 will not skip but will use
         'the next cd vale down in the array
         '-91 will skip this parameter
-        If SkipAngle(0) = SkipAngle(1) And SkipAngle(0) <> -91 Then
+        If SkipAngle(0) = SkipAngle(1) And SkipAngle(0) <> -91 And SkipAngle(0) <> -1 Then
             ' When the first two user angles match, only the first is drawn, in red, and users 2
             ' and 3 are set to -91 so they are neither drawn nor listed. bColor(0) is changed so
             ' the legend square matches. j is still 0 here, so SkipAngle(j) is the first user
@@ -565,10 +575,8 @@ Friend Class clsPolarPlot
                 'horizontal angle is >=0 otherwise skipped
                 If SkipAngle(j) >= 0 Then
                     'First check to see if its already being displayed
-                    If SkipAngle(j) = 0 Or _
-                    SkipAngle(j) = 90 Or _
-                    SkipAngle(j) = 180 Or _
-                    SkipAngle(j) = 270 Or _
+                    If (gdCd0_180 And (SkipAngle(j) = 0 Or SkipAngle(j) = 180)) Or _
+                    (gdCd90_270 And (SkipAngle(j) = 90 Or SkipAngle(j) = 270)) Or _
                     SkipAngle(j) = DC.C.Horizontals(mxHAng) Then
                         SkipAngle(j) = -91
                     Else
@@ -715,7 +723,9 @@ Friend Class clsPolarPlot
                     'for instance Ha at -1 when ly is negative for 359.
                     If ly <= 0 Then ly = 0
                     If LastX <= 0 Then LastX = 0
-                    g.DrawLine(New Pen(gc_Gray), gCenterX - LastX, gCenterY + LastY, gCenterX - ly, gCenterY + lx)
+                    Using axisPen As New Pen(gc_Gray)
+                        g.DrawLine(axisPen, gCenterX - LastX, gCenterY + LastY, gCenterX - ly, gCenterY + lx)
+                    End Using
                 End If
                 'ok save last without sign - and always positive or negative 
                 LastX = ly
