@@ -116,6 +116,8 @@ Friend Class clsPolarPlotHalf
         rect = New Rectangle(0, 0, mWidth - 1, m_Height - 1)
 
         ' The final bitmap replaces the measuring one, and g now draws on it.
+        g.Dispose()
+        timg.Dispose()
         timg = New Bitmap(mWidth, m_Height)
         g = Graphics.FromImage(timg)
         SetDrawQuality(g)
@@ -127,18 +129,28 @@ Friend Class clsPolarPlotHalf
             pbrush2 = New LinearGradientBrush(gPlotrect, ss.gc_TopGradWin, ss.gc_BottomGradWin, Drawing2D.LinearGradientMode.BackwardDiagonal)
             g.FillRectangle(pbrush, rect)
             g.FillRectangle(pbrush2, gPlotrect)
+            pbrush.Dispose()
+            pbrush2.Dispose()
         End If
         'draw the "inside" rect
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using rectPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(rectPen, gPlotrect)
+        End Using
         'draw a border aroung everything
-        If (mShowTicks) Then g.DrawRectangle(New Pen(ss.Color_Border), rect)
+        If (mShowTicks) Then
+            Using borderPen As New Pen(ss.Color_Border)
+                g.DrawRectangle(borderPen, rect)
+            End Using
+        End If
 
         Dim titleRect As RectangleF
         If Title <> "" Then
             titleRect = New RectangleF(0, 1, mWidth - 1, plotTop)
 
             format.Alignment = StringAlignment.Center
-            g.DrawString(Title, gdTitleFont, New SolidBrush(ss.Color_TextTitle), titleRect, format)
+            Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+                g.DrawString(Title, gdTitleFont, titleBrush, titleRect, format)
+            End Using
         End If
 
         '####################################################################################
@@ -279,6 +291,7 @@ Friend Class clsPolarPlotHalf
         g.SmoothingMode = SmoothingMode.HighSpeed
         ' do the legend
         If mShowLegend Then DrawLegend()
+        g.Dispose()
         Return timg
     End Function
 
@@ -361,10 +374,10 @@ Friend Class clsPolarPlotHalf
         If gShowMaxCA Then
             ' The max plane is skipped when it coincides with a standard or user plane, to avoid
             ' drawing the same curve twice.
-            If DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 0 Or _
-            DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 90 Or _
-            DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 180 Or _
-            DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 270 Or _
+            If (gdCd0_180 And DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 0) Or _
+            (gdCd90_270 And DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 90) Or _
+            (gdCd0_180 And DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 180) Or _
+            (gdCd90_270 And DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 270) Or _
             DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = gCdUser1 Or _
             DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = gCdUser2 Or _
             DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = gCdUser3 Then
@@ -388,10 +401,12 @@ Friend Class clsPolarPlotHalf
         a(0) = gCdUser1
         a(1) = gCdUser2
         a(2) = gCdUser3
-        ' When the first two user planes are equal, only the first is drawn, in red. ptIndex is
+        ' When the first two user planes are equal and the third is unset or the same, only the
+        ' first is drawn, in red. ptIndex is
         ' still 0 here, so a(ptIndex) is a(0).
         If a(0) = a(1) _
-        And a(0) <> -91 Then
+        And a(0) <> -91 _
+        And (a(2) = a(0) Or a(2) < 0) Then
             bColor(0) = gc_Red
             a(1) = -91
             a(2) = -91
@@ -407,13 +422,14 @@ Friend Class clsPolarPlotHalf
                 a(ptIndex) = -91
             End If
         Else
+            If a(0) = a(1) Then a(1) = -91
             For ptIndex = 0 To 2
                 ' Negative slots are treated as unset.
                 If a(ptIndex) >= 0 Then
-                    If a(ptIndex) = 0 _
-                    Or a(ptIndex) = 90 _
-                    Or a(ptIndex) = 180 _
-                    Or a(ptIndex) = 270 _
+                    If (gdCd0_180 And a(ptIndex) = 0) _
+                    Or (gdCd90_270 And a(ptIndex) = 90) _
+                    Or (gdCd0_180 And a(ptIndex) = 180) _
+                    Or (gdCd90_270 And a(ptIndex) = 270) _
                     Or a(ptIndex) = DC.C.Horizontals(CInt(maxHIndex)) Then
                         ' A plane that is already drawn as a standard or max curve gets no second
                         ' curve and no legend entry.
