@@ -77,10 +77,14 @@ Friend Class clsRoomGraphic
                                                  ss.gc_BottomGrad,
                                                  LinearGradientMode.BackwardDiagonal)
         g.FillRectangle(lgpLegend, rectImage)
-        g.DrawRectangle(New Pen(ss.Color_Border), rectImage)
+        Using borderPen As New Pen(ss.Color_Border)
+            g.DrawRectangle(borderPen, rectImage)
+        End Using
 
         sfTitle.Alignment = StringAlignment.Near
-        g.DrawString(MyTitle, gdTitleFont, New SolidBrush(ss.Color_TextTitle), rectTitle, sfTitle)
+        Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, gdTitleFont, titleBrush, rectTitle, sfTitle)
+        End Using
 
         ' MakePlanView must run before MakeElevView because it sets mWidth, which the elevation
         ' uses for the room width and the label positions.
@@ -94,6 +98,11 @@ Friend Class clsRoomGraphic
         Catch
             ' A failed save is re-raised as error 808 with the original description appended.
             Err.Raise(808, "RoadwayPlot", "Error saving output(" & Err.Description & ")")
+        Finally
+            lgpLegend.Dispose()
+            sfTitle.Dispose()
+            g.Dispose()
+            MyImage.Dispose()
         End Try
 
         g = Nothing
