@@ -94,11 +94,14 @@ Class clsSimpleLCSPlot
         If Not mTransParent Then
             Dim bBrush As New SolidBrush(Color.White)
             g.FillRectangle(bBrush, imgRect)
+            bBrush.Dispose()
         End If
 
 
         sfmt.Alignment = StringAlignment.Near
-        g.DrawString(MyTitle, New Font("Tahoma", 10, FontStyle.Bold, GraphicsUnit.Pixel), New SolidBrush(ss.Color_TextTitle), Titlerect, sfmt)
+        Using titleFont As New Font("Tahoma", 10, FontStyle.Bold, GraphicsUnit.Pixel), titleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, titleFont, titleBrush, Titlerect, sfmt)
+        End Using
 
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
 
@@ -165,6 +168,7 @@ Class clsSimpleLCSPlot
         DrawLegend()
 
 
+        g.Dispose()
         Return bMap
 
 
@@ -225,7 +229,10 @@ Class clsSimpleLCSPlot
 
         ' The label anchor lies loc/2 pixels inside the outer edge.
         lp = PointFromCenter(ang, (gPlotrect.Width - loc) / 2)
-        g.DrawString(txt, afont, New SolidBrush(Color.Black), lp.X, lp.Y, sfm)
+        Using labelBrush As New SolidBrush(Color.Black)
+            g.DrawString(txt, afont, labelBrush, lp.X, lp.Y, sfm)
+        End Using
+        afont.Dispose()
     End Sub
     Private Sub DrawScaleCircle(ByVal mult As Single)
 
