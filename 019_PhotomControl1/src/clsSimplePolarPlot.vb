@@ -54,6 +54,7 @@ Friend Class clsSimplePolarPlot
         gCdUser1 = -1
         gCdUser2 = -1
         gCdUser3 = -1
+        Array.Clear(IsPlotLine, 0, IsPlotLine.Length)
         ' A zero maximum would make the pixels-per-candela factor below divide by zero, so the
         ' error is raised before anything is drawn.
         If m_ScaleMax = 0.0 Then Err.Raise(Number:=vbObjectError, Source:="ScaleMax", Description:="Plot scale max cannot equal zero")
@@ -142,7 +143,9 @@ Friend Class clsSimplePolarPlot
             g.DrawLine(Pen1, gCenterX, gCenterY, gCenterX + xLen, gPlotrect.Top)
             i3 = i3 + 10
         Next i2
-        g.DrawRectangle(New Pen(ss.Color_Gridline), gPlotrect)
+        Using framePen As New Pen(ss.Color_Gridline)
+            g.DrawRectangle(framePen, gPlotrect)
+        End Using
 
         ' Curves are drawn after the grid so they sit on top of it. Only the curves are
         ' anti-aliased.
@@ -154,6 +157,8 @@ Friend Class clsSimplePolarPlot
         MakeHorAxis()
         ' The legend is drawn in the rows below the square that the height calculation reserved.
         If LegendStyle <> Enums.LegendStyle.None Then MakeLegend()
+        Pen1.Dispose()
+        g.Dispose()
         Return b
 
     End Function
@@ -242,15 +247,15 @@ Friend Class clsSimplePolarPlot
 
         If gShowMaxCA Then
             '\\ plot a line going from center to max point going up
-            If DC.C.Horizontals(DC.C.MaxCdHorIndex) = 0 Or _
-               DC.C.Horizontals(DC.C.MaxCdHorIndex) = 90 Or _
-               DC.C.Horizontals(DC.C.MaxCdHorIndex) = 180 Or _
-               DC.C.Horizontals(DC.C.MaxCdHorIndex) = 270 Or _
+            If (DC.C.Horizontals(DC.C.MaxCdHorIndex) = 0 And gdCd0_180) Or _
+               (DC.C.Horizontals(DC.C.MaxCdHorIndex) = 90 And gdCd90_270) Or _
+               (DC.C.Horizontals(DC.C.MaxCdHorIndex) = 180 And gdCd0_180) Or _
+               (DC.C.Horizontals(DC.C.MaxCdHorIndex) = 270 And gdCd90_270) Or _
                DC.C.Horizontals(DC.C.MaxCdHorIndex) = gCdUser1 Or _
                DC.C.Horizontals(DC.C.MaxCdHorIndex) = gCdUser2 Or _
                DC.C.Horizontals(DC.C.MaxCdHorIndex) = gCdUser3 Then
-                ' The peak plane is skipped when it equals 0, 90, 180, 270 or a user plane. This
-                ' check ignores whether those planes were selected.
+                ' The peak plane is skipped when it equals a selected 0, 90, 180 or 270 plane, or
+                ' a user plane.
                 IsPlotLine(4) = False
             Else
                 HorIndex = DC.C.MaxCdHorIndex
@@ -464,6 +469,7 @@ Friend Class clsSimplePolarPlot
             ' LastX and LastY are shared with the curve drawing, so they are reset here so the
             ' cone does not join the last curve.
             LastX = 0 : LastY = 0
+            Dim conePen As New Pen(gc_Gray)
 
             For ivOff = 0 To DC.C.HorizontalCount - 1
                 Ha = DC.C.Horizontals(ivOff)
@@ -480,13 +486,14 @@ Friend Class clsSimplePolarPlot
                         '\\' only from 270 to 90 (Ha to 180)
                         If x <= 0 Then x = 0
                         If LastX <= 0 Then LastX = 0
-                        g.DrawLine(New Pen(gc_Gray), gCenterX - LastX, gCenterY + LastY, gCenterX - x, gCenterY + y)
+                        g.DrawLine(conePen, gCenterX - LastX, gCenterY + LastY, gCenterX - x, gCenterY + y)
                     End If
                     LastX = x
                     LastY = y
 
                 End If
             Next ivOff
+            conePen.Dispose()
     End Sub
 
 
