@@ -65,6 +65,7 @@ Friend Class clsSpectralFluxGraph
             digits = 3
         Else
             gScaleMax = c.GetPlotExtentsFromCd(gScaleMax)
+            digits = 2
         End If
         c = Nothing
         If MyTitle = "" Then
@@ -106,13 +107,21 @@ Friend Class clsSpectralFluxGraph
         Dim MyGridBrush As New LinearGradientBrush(TextRect, ss.gc_TopGrad, ss.gc_BottomGrad, LinearGradientMode.BackwardDiagonal)
         Dim MyGraphBrush As New LinearGradientBrush(gPlotrect, ss.gc_TopGradWin, ss.gc_BottomGradWin, LinearGradientMode.BackwardDiagonal)
         g.FillRectangle(MyGridBrush, TextRect)
-        g.DrawRectangle(New Pen(ss.Color_Border), TextRect)
+        Using borderPen As New Pen(ss.Color_Border)
+            g.DrawRectangle(borderPen, TextRect)
+        End Using
         g.FillRectangle(MyGraphBrush, gPlotrect)
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using rectPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(rectPen, gPlotrect)
+        End Using
+        MyGridBrush.Dispose()
+        MyGraphBrush.Dispose()
         '-----------Draws Plot background
 
         TextFormat.Alignment = StringAlignment.Center
-        g.DrawString(MyTitle, gdTitleFont, New SolidBrush(ss.Color_TextTitle), TitleRect, TextFormat)
+        Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, gdTitleFont, titleBrush, TitleRect, TextFormat)
+        End Using
 
         'Vert Axis (scan range)
         Dim i As Integer
@@ -132,6 +141,7 @@ Friend Class clsSpectralFluxGraph
             StrHeight = (IncValue * i) + gPlotrect.Left
             g.DrawLine(mPen, StrHeight, gPlotrect.Top, StrHeight, gPlotrect.Bottom)
         Next
+        mPen.Dispose()
         Dim MyText As String
         ' Ten labels run from the scale max at the top down to 0 at the bottom.
         For i = 0 To CInt(cycles) 'draw labels and tens
@@ -161,19 +171,22 @@ Friend Class clsSpectralFluxGraph
 
         gIsFirstPlot = True
         For i = 0 To wl.Length - 2
-            ' Wavelengths are passed as offsets from 350, the left edge used in cCoord.
-            cCoord((wl(i) - 350), flux(i))
+            ' Wavelengths are passed as offsets from the first wavelength, the left edge used in cCoord.
+            cCoord((wl(i) - gVertAngMin), flux(i))
         Next
         g.SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
         MakeLegend()
+        g.Dispose()
+        TextFormat.Dispose()
+        StrFormat.Dispose()
         Return img
     End Function
 
     Private Sub cCoord(ByVal Va As Single, ByVal CA As Single)
         Dim GX, GY As Single
-        ' For example, with gVertAngMax 750 and a width of 200, an offset of 200 lands 100 pixels
-        ' right of the left edge.
-        GX = (Va * (gPlotrect.Width / (gVertAngMax - 350))) + gPlotrect.Left
+        ' For example, with gVertAngMin 350, gVertAngMax 750 and a width of 200, an offset of 200
+        ' lands 100 pixels right of the left edge.
+        GX = (Va * (gPlotrect.Width / (gVertAngMax - gVertAngMin))) + gPlotrect.Left
         GY = gPlotrect.Bottom - (CA * (gPlotrect.Height / gScaleMax))
         ' Values above the scale would go negative, so they clamp to the top of the image.
         If Not (GY > 0) Then GY = 0.0F
@@ -200,6 +213,7 @@ Friend Class clsSpectralFluxGraph
         GridLeft = gPlotrect.Left
         Dim MyText As String = "- uW/nm"
         g.FillRectangle(mybrush, GridLeft, StrHeight, 9, 9)
+        mybrush.Dispose()
         g.DrawString(MyText, gdLegFont, ss.Brush_Legend, GridLeft + 13, StrHeight - 2)
 
         StrHeight = gPlotrect.Bottom + 25
