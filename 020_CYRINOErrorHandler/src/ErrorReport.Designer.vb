@@ -128,6 +128,7 @@ Partial Class ErrorReport
         Me.PictureBox1.Size = New System.Drawing.Size(64, 62)
         Me.PictureBox1.TabIndex = 9
         Me.PictureBox1.TabStop = False
+        Me.PictureBox1.Visible = False
         '
         'ErrorReport
         '
