@@ -90,7 +90,7 @@ Public Class ConnectionManager
 
         If String.IsNullOrEmpty(errorMessage) Then
 
-            errorMessage = ex.Message
+            errorMessage = If(ex Is Nothing, String.Empty, ex.Message)
         End If
         ' A message mentioning "endpoint" is kept as is; otherwise an inner exception's message
         ' replaces it.
