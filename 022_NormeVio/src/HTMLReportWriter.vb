@@ -87,10 +87,12 @@ Public Class HTMLReportWriter
 
             If photom.GUID <> "" Then
                 Dim noDBConnection = True
+                Dim conDB As SqlCeConnection = Nothing
+                Dim objDR As SqlCeDataReader = Nothing
                 Try
-                    noDBConnection = False
                     'FILTERING: Use photom's brand acronym and photom GUID
-                    Dim conDB As SqlCeConnection = frm.cDataBase.GetDBConnection(photom.Manufac)
+                    conDB = frm.cDataBase.GetDBConnection(photom.Manufac)
+                    noDBConnection = False
                     Dim sql = "SELECT Photometry.FileBlob, Photometry.FamilyID, Photometry.ImageSmallID, Photometry.BrandAcronym, Photometry.SpecSheetID, Photometry.ModelID, Photometry.ReportType, Photometry.ApplicationType, Brands.BrandImage, Structure.Family, Structure.ThumbnailID, Structure.Website, Files.FileBlob as ImageFileBlob, Files.FileID " &
                "FROM Photometry " &
                "LEFT JOIN Brands ON Photometry.BrandAcronym = Brands.Acronym " &
@@ -99,7 +101,7 @@ Public Class HTMLReportWriter
                "WHERE Photometry.GUID = @guid"
                     Dim cmd As New SqlCeCommand(sql, conDB)
                     cmd.Parameters.AddWithValue("@guid", photom.GUID)
-                    Dim objDR As SqlCeDataReader = cmd.ExecuteReader
+                    objDR = cmd.ExecuteReader
                     objDR.Read()
                     thumbPath = tempDir & objDR("BrandAcronym").ToString.Trim & ".png"
                     webpage = tempDir & "Thumbnail_" & photom.FamilyID & "_" & objDR("ThumbnailID").ToString & ".png"
@@ -113,6 +115,7 @@ Public Class HTMLReportWriter
                             Dim imgbytes() As Byte = DirectCast(objDR("ImageFileBlob"), Byte())
                             Dim memstream = New MemoryStream(imgbytes, 0, imgbytes.Length)
                             memstream.Write(imgbytes, 0, imgbytes.Length)
+                            memstream.Position = 0
                             Dim img As Image = Image.FromStream(memstream, True)
                             img.Save(webpage, ImageFormat.Png)
                         Catch ex As Exception
@@ -156,6 +159,9 @@ Public Class HTMLReportWriter
                             Return WriteHTMLError("Preview: Cannot parse photometric file from database: '" & photom.LumCat & "'.", ex.Message)
                         End If
                     End If
+                Finally
+                    If objDR IsNot Nothing Then objDR.Close()
+                    If conDB IsNot Nothing Then conDB.Close()
                 End Try
 
             ElseIf photom.PhotometryID > 0 Then
@@ -455,7 +461,7 @@ Public Class HTMLReportWriter
                 Dim lnk = frm.lnkProdLinks
                 If website.Contains("http://") = False Then website = "http://" & website
                 If Not (IsNothing(specsheet)) Then
-                    If specsheet.Contains("http://") = False Then specsheet = "http://" & specsheet
+                    If specsheet <> "" AndAlso specsheet.Contains("http://") = False Then specsheet = "http://" & specsheet
                     Dim linkString = website
                     lnk.Visible = True
                     lnk.Links.Clear()
@@ -505,6 +511,7 @@ Public Class HTMLReportWriter
         frm.DalleNia.Visible = bImageExists
         If bImageExists Then
             searchFolder = brandImageURL
+            frm.DalleNia.Image = Image.FromStream(New MemoryStream(File.ReadAllBytes(brandImageURL)))
         End If
 
         info.AppendLine("<table border=0 width=100% cellpadding=4><tr>")
@@ -587,6 +594,7 @@ Public Class HTMLReportWriter
                 Dim imgbytes() As Byte = DirectCast(objDR("BrandImage"), Byte())
                 Dim memstream = New MemoryStream(imgbytes, 0, imgbytes.Length)
                 memstream.Write(imgbytes, 0, imgbytes.Length)
+                memstream.Position = 0
                 Dim img As Image = Image.FromStream(memstream, True)
 
                 frm.DalleNia.Image = img
@@ -600,6 +608,7 @@ Public Class HTMLReportWriter
                     Dim imgbytes() As Byte = DirectCast(objDR("FileBlob"), Byte())
                     Dim memstream = New MemoryStream(imgbytes, 0, imgbytes.Length)
                     memstream.Write(imgbytes, 0, imgbytes.Length)
+                    memstream.Position = 0
                     Dim img As Image = Image.FromStream(memstream, True)
                     img.Save(thumbPath, ImageFormat.Png)
                 Catch ex As Exception
@@ -647,7 +656,7 @@ Public Class HTMLReportWriter
 
 
         Catch ex As Exception
-
+            info.AppendLine(WriteHTMLError("Cannot load family information.", ex.Message))
         End Try
         Try
             conDB.Close()
@@ -693,8 +702,8 @@ Public Class HTMLReportWriter
         Dim info As New StringBuilder
         info.AppendLine("<html>")
         info.AppendLine("<head>")
-        info.AppendLine("<meta http-equiv=""""X-UA-Compatible"""" content=""""IE=edge, chrome = 1"""" />")
-        info.AppendLine("<meta http-equiv=""""Content-Type"""" content=""""text/html; charset=utf-8"""" />")
+        info.AppendLine("<meta http-equiv=""X-UA-Compatible"" content=""IE=edge, chrome = 1"" />")
+        info.AppendLine("<meta http-equiv=""Content-Type"" content=""text/html; charset=utf-8"" />")
         info.AppendLine("<style>")
         info.AppendLine("body {margin: 5px; background-color: White;FONT-SIZE: 0.7em; overflow: hidden;")
         info.AppendLine("font-family: " & m_FormFont.FontFamily.Name & ";}")
@@ -733,7 +742,7 @@ Public Class HTMLReportWriter
                 End If
             Next
         Catch ex As Exception
-            MsgBox("Cannot load data type at element: " & PropertyName & ", from node: " & Node.Value & ".", ex.Message, "GetElementValue")
+            MsgBox("Cannot load data type at element: " & PropertyName & ", from node: " & If(Node Is Nothing, "", Node.Value) & "." & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "GetElementValue")
             Return Nothing
         End Try
         Return Nothing
