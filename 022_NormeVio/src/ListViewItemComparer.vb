@@ -219,8 +219,9 @@ Friend Class ListViewItemComparer
                 Dim s2Y As String = sY.Chars(0)
                 If Not IsNumeric(s2X) AndAlso Not IsNumeric(s2Y) Then
                     ' Both texts start with the same non-digit character. The scan looks for the
-                    ' first position where both have differing digits and trims each text back to
-                    ' the start of that digit run. Example: "A2" against "A10" compares 2 with 10
+                    ' first position where both have differing digits, or else takes the digit run
+                    ' the scan ends in, and trims each text back to the start of that digit run.
+                    ' Example: "A2" against "A10" compares 2 with 10
                     ' instead of the text "2" against "10".
                     If s2X = s2Y Then  'begin with same text: compare numbers, if any
                         Dim minLen As Integer
@@ -237,6 +238,7 @@ Friend Class ListViewItemComparer
                             Dim s2 As String = sY.Chars(i)
                             If IsNumeric(s1) AndAlso IsNumeric(s2) Then
                                 isSameNu = True
+                                If s2X = "" Then start1 = i
                                 s2X = s2X & s1
                                 s2Y = s2Y & s2
                                 If s1 <> s2 Then
@@ -266,12 +268,14 @@ Friend Class ListViewItemComparer
                                 Exit For
                             End If
                         Next
+                        If IsNumeric(s2X) AndAlso Not IsNumeric(sX.Chars(0)) Then
+                            sX = sX.Substring(start1)
+                            sY = sY.Substring(start1)
+                        End If
                     End If
                 End If
-                ' Single holds about seven significant digits, so longer digit runs can parse as
-                ' equal values.
-                Dim numX As Single
-                Dim numY As Single
+                Dim numX As Double
+                Dim numY As Double
                 ' Also reached when both texts start with a digit; their leading numbers are then
                 ' compared by value.
                 If IsNumeric(s2X) AndAlso IsNumeric(s2Y) Then
@@ -289,8 +293,8 @@ Friend Class ListViewItemComparer
                         End If
                     Next
                     s2Y = sY.Substring(0, j2)
-                    numX = Single.Parse(s2X)
-                    numY = Single.Parse(s2Y)
+                    numX = Double.Parse(s2X)
+                    numY = Double.Parse(s2Y)
                     If numX <> numY Then
                         If thisSortOrder = SortType.Desc Then
                             Return numX.CompareTo(numY)
@@ -298,10 +302,10 @@ Friend Class ListViewItemComparer
                             Return numY.CompareTo(numX)
                         End If
                     Else  'numbers are equal: compare remaining texts, or if no remaining text compare the end numbers 
-                        ' Drops the number and the one character after it, then compares the rest
+                        ' Drops the number, then compares the rest
                         ' as text.
-                        sX = sX.Substring(j1 + 1, sX.Length - j1 - 1)
-                        sY = sY.Substring(j2 + 1, sY.Length - j2 - 1)
+                        sX = sX.Substring(j1)
+                        sY = sY.Substring(j2)
                         If thisSortOrder = SortType.Desc Then
                             Return String.Compare(sX, sY)
                         Else
@@ -323,9 +327,9 @@ Friend Class ListViewItemComparer
                 End If
 
             Else
-                Dim qX As Single = Single.Parse(CType(x,
+                Dim qX As Double = Double.Parse(CType(x,
                     ListViewItem).SubItems(Me.col).Text)
-                Dim qY As Single = Single.Parse(CType(y,
+                Dim qY As Double = Double.Parse(CType(y,
                     ListViewItem).SubItems(Me.col).Text)
                 If thisSortOrder = SortType.Desc Then
                     Return qX.CompareTo(qY)
@@ -336,10 +340,20 @@ Friend Class ListViewItemComparer
             End If
 
         Catch
-            ' Any failure, such as empty text or an unparseable number, returns 0 (equal) and
-            ' switches this comparer to string mode for all later comparisons.
-            ColumnType = ColumnTypes.String
+            ' Any failure, such as empty text or an unparseable number, compares the whole texts
+            ' as strings, with a missing sub-item counting as empty text.
+            If thisSortOrder = SortType.Desc Then
+                Return String.Compare(ItemText(x), ItemText(y))
+            Else
+                Return String.Compare(ItemText(y), ItemText(x))
+            End If
         End Try
+    End Function
+
+    Private Function ItemText(ByVal item As Object) As String
+        Dim lvi As ListViewItem = CType(item, ListViewItem)
+        If Me.col < lvi.SubItems.Count Then Return lvi.SubItems(Me.col).Text
+        Return ""
     End Function
 
 End Class
