@@ -39,12 +39,14 @@ Public Class clsMangeFiles
             Dim directoryName As String = m_ProjectDirectory & "products\" & frm.cDataBase.RemoveInvalidURLChars(item.LumCat, True) & "\"
             If item.fileSource = frmBrowseDialog.FileSources.localDB Then
                 frm.Settings.Items.LastPhotomGUID = item.GUID
+                Dim SQLCon As SqlCeConnection = Nothing
+                Dim SQLDR As SqlCeDataReader = Nothing
                 Try
-                    Dim SQLCon As SqlCeConnection = frm.cDataBase.GetDBConnection(item.Manufac)
+                    SQLCon = frm.cDataBase.GetDBConnection(item.Manufac)
                     Dim SQLStr = "SELECT FileBlob, Filename FROM Photometry WHERE GUID = @guid"
                     Dim SQLCmd As New SqlCeCommand(SQLStr, SQLCon)
                     SQLCmd.Parameters.AddWithValue("@guid", item.GUID)
-                    Dim SQLDR As SqlCeDataReader = SQLCmd.ExecuteReader
+                    SQLDR = SQLCmd.ExecuteReader
                     SQLDR.Read()
                     item.FileNameOnly = SQLDR("Filename").ToString()
 
@@ -57,14 +59,16 @@ Public Class clsMangeFiles
                     Catch ex As Exception
                     End Try
 
-                    Dim Encoder As New ASCIIEncoding
-                    My.Computer.FileSystem.WriteAllText(item.File, Encoder.GetString(SQLDR("FileBlob")), False)
+                    File.WriteAllBytes(item.File, CType(SQLDR("FileBlob"), Byte()))
                     SaveToRecent(item.File, frm.cDataBase.DBDirectory)
                     SaveToHistory(frm.cDataBase.DBDirectory, item.GUID, item.BrandAcronym)
                     SQLDR.Close()
                     SQLCon.Close()
                 Catch ex As Exception
                     ErrorHandle("Cannot save photometric file from database, file: '" & item.LumCat & "'", ex, "", "", False, True, "", True)
+                Finally
+                    If SQLDR IsNot Nothing Then SQLDR.Close()
+                    If SQLCon IsNot Nothing Then SQLCon.Close()
                 End Try
 
             ElseIf item.fileSource = frmBrowseDialog.FileSources.cloudService Then
@@ -73,7 +77,7 @@ Public Class clsMangeFiles
                 Dim prodData = cloudClient.GetPhotometryFileByID(item.PhotometryID, item.BrandAcronym, item.File)
                 If IsNothing(prodData) Then
                     frm.ShowError(String.Format("Cannot find product data by: {0}, {1}", item.LumCat, item.BrandAcronym), Nothing, "")
-                    Return False
+                    Continue For
                 End If
 
                 If Not IsNothing(prodData) Then
@@ -101,12 +105,10 @@ Public Class clsMangeFiles
 
                     'download ixrarix content
                     frm.ProgressUpdate2(prodData.Catalog & " downloading additional content...")
-                    Dim encoder As ASCIIEncoding = New ASCIIEncoding()
                     If b3DFile Then
                         File.WriteAllBytes(item.File, prodData.FileBlob)
                     Else
-                        My.Computer.FileSystem.WriteAllText(item.File,
-                                            encoder.GetString(prodData.FileBlob), False)
+                        File.WriteAllBytes(item.File, prodData.FileBlob)
                         SaveToRecent(item.File, frm.cDataBase.DBDirectory)
                         SaveToHistory(frm.cDataBase.DBDirectory, prodData.PhotometryGUID, item.BrandAcronym)
                     End If
@@ -180,8 +182,9 @@ Public Class clsMangeFiles
 
             If item.fileSource = frmBrowseDialog.FileSources.localDB Then
                 frm.ProgressUpdate2("Saving additional content...")
+                Dim SQLCon As SqlCeConnection = Nothing
                 Try
-                    Dim SQLCon As SqlCeConnection = frm.cDataBase.GetDBConnection(item.Manufac)
+                    SQLCon = frm.cDataBase.GetDBConnection(item.Manufac)
 
                     Dim SQLStr = "SELECT Photometry.PhotometryID, Brands.Name, Photometry.FileBlob, Structure.Family, Photometry.ImageLargeID, Photometry.ImageSmallID, Photometry.ModelID, Photometry.SpecSheetID FROM Photometry INNER JOIN Brands ON Photometry.BrandAcronym = Brands.Acronym INNER JOIN Structure on Photometry.FamilyID=Structure.FamilyID WHERE Photometry.GUID = @guid"
                     Dim SQLCmd As New SqlCeCommand(SQLStr, SQLCon)
@@ -250,12 +253,13 @@ Public Class clsMangeFiles
                         End Try
 
                         'Check for Model2D file, if so copy it too
+                        Dim SQLDR2 As SqlCeDataReader = Nothing
                         Try
                             Dim model2DID As Integer = 0
                             SQLStr = "SELECT * FROM Photometry WHERE Photometry.GUID = @guid"
                             SQLCmd = New SqlCeCommand(SQLStr, SQLCon)
                             SQLCmd.Parameters.AddWithValue("@guid", item.GUID)
-                            Dim SQLDR2 As SqlCeDataReader = SQLCmd.ExecuteReader()
+                            SQLDR2 = SQLCmd.ExecuteReader()
                             SQLDR2.Read()
 
                             Try
@@ -270,6 +274,7 @@ Public Class clsMangeFiles
 
                         Catch ex As Exception
                             SQLDR.Close()
+                            If SQLDR2 IsNot Nothing Then SQLDR2.Close()
                         End Try
 
 
@@ -280,6 +285,8 @@ Public Class clsMangeFiles
 
 
                 Catch ex As Exception
+                Finally
+                    If SQLCon IsNot Nothing Then SQLCon.Close()
                 End Try
             ElseIf item.fileSource = frmBrowseDialog.FileSources.cloudService Then
 
@@ -354,7 +361,7 @@ Public Class clsMangeFiles
 
                     For Each node As XmlNode In docElem2.ChildNodes
                         Dim namesstring = node.ChildNodes(0).InnerText
-                        If i > 30 Then
+                        If i > 30 AndAlso filename <> namesstring Then
                             Try
                                 File.Delete(projectDir & namesstring)
                             Catch ex As Exception
@@ -438,10 +445,10 @@ Public Class clsMangeFiles
         If Not File.Exists(srcImage) Then srcImage = srcDir & "\image.png"
         If File.Exists(srcImage) Then
             Try
-                Dim bm As New Bitmap(srcImage)
+                Using bm As New Bitmap(srcImage)
                 bm.Save(newDir & "image.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
                 bm.Save(newDir & "thumbnail.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
-                bm = Nothing
+                End Using
             Catch ex As Exception
             End Try
         End If
@@ -459,7 +466,7 @@ Public Class clsMangeFiles
         End If
 
         If spec <> "" Then
-            If Not spec.Contains("http://") Then spec = "http://" & spec
+            If Not spec.Contains("http://") AndAlso Not spec.Contains("https://") Then spec = "http://" & spec
             spec = spec.Replace("&amp;", "&")
             Dim structDownloads = New clsThreadFileDownload.structDownloads
             structDownloads.URL = spec
@@ -533,7 +540,6 @@ Public Class clsMangeFiles
         Dim ExportFolder = String.Format("{0}\Jalrotra Brands Photometry Export\{1}\{2}\", sFolder, manufac, familyname)
 
         Dim i = 0
-        Dim Encoder As New ASCIIEncoding
         For Each item In list
             frm.ProgressUpdate2("Acquiring photometry (" & i + 1 & ")...")
             Try
@@ -552,7 +558,7 @@ Public Class clsMangeFiles
                 Catch ex As Exception
 
                 End Try
-                My.Computer.FileSystem.WriteAllText(item.File, Encoder.GetString(SQLDR("FileBlob")), False)
+                File.WriteAllBytes(item.File, CType(SQLDR("FileBlob"), Byte()))
                 SQLDR.Close()
             Catch ex As Exception
                 ErrorHandle("Cannot export photometric file from database, file: '" & item.LumCat & "'", ex, "", "", False, True, "", True)
