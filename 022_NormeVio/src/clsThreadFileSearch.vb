@@ -86,6 +86,7 @@ Public Class clsThreadFileSearch
         EnableUI(True)
 
         Dim msg As String = "Copy is complete."
+        If e.Error IsNot Nothing Then msg = "Search stopped: " & e.Error.Message
 
         RaiseEvent Complete(msg)
     End Sub
@@ -148,8 +149,7 @@ Public Class clsThreadFileSearch
                                     TestWorker.ReportProgress(0, strFile)
                                 End If
                             Catch ex As Exception
-                                'A corrupt file
-                                TestWorker.CancelAsync()
+                                'A corrupt file is skipped and the search goes on
                             End Try
                         End If
                     End If
