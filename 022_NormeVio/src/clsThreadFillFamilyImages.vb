@@ -96,7 +96,7 @@ Public Class clsThreadFillFamilyImages
             Dim sLastBrand As String = "-"
             For Each inf As ImageItem In arg
                 If threadWorker.CancellationPending() Then
-                    Exit Sub
+                    Exit For
                 End If
                 If sLastBrand <> inf.Brand Then
                     Try
@@ -118,6 +118,7 @@ Public Class clsThreadFillFamilyImages
                         Dim bytes As Byte() = readerBLOB.Item("FileBlob")
                         Dim stream As New MemoryStream(bytes, 0, bytes.Length)
                         stream.Write(bytes, 0, bytes.Length)
+                        stream.Position = 0
                         Dim img As Image = Image.FromStream(stream, True)
                         If img IsNot Nothing Then
                             inf.image = img
