@@ -160,14 +160,17 @@ Public Class clsThreadFillWebListBySearch
         End Try
 
         If cn IsNot Nothing Then
+            Dim sqlComm As System.Data.SqlServerCe.SqlCeCommand = Nothing
+            Dim readerFam As System.Data.SqlServerCe.SqlCeDataReader = Nothing
+            Try
             ' The INNER JOIN on Files drops families without a thumbnail row. TOP caps the rows,
             ' but the loop below stops after 51 families.
             Dim sqlQuery As String = "SELECT TOP (" & recordLimit & ") Structure.BrandAcronym, Structure.Family, Structure.FamilyID, Brands.Name, Files.FileBlob FROM Structure INNER JOIN Brands ON Structure.BrandAcronym = Brands.Acronym INNER JOIN Files ON Files.FileID = Structure.ThumbnailID WHERE Family LIKE @search OR Category LIKE @search OR FamilyDescription LIKE @search OR IntendedUse LIKE @search OR Features LIKE @search OR Keywords LIKE @search Order By ProductType, Category, Family"
-            Dim sqlComm As New System.Data.SqlServerCe.SqlCeCommand(sqlQuery, cn)
+            sqlComm = New System.Data.SqlServerCe.SqlCeCommand(sqlQuery, cn)
             ' The text is passed as a parameter and wrapped in % for a substring match. Any % or _
             ' inside the text still act as LIKE wildcards.
             sqlComm.Parameters.AddWithValue("@search", "%" & SearchText & "%")
-            Dim readerFam As System.Data.SqlServerCe.SqlCeDataReader = sqlComm.ExecuteReader()
+            readerFam = sqlComm.ExecuteReader()
             While readerFam.Read()
                 Dim fatem As New LocalFamilyItem
                 fatem.name = readerFam("Family").ToString()
@@ -196,6 +199,7 @@ Public Class clsThreadFillWebListBySearch
                 returnedPhotometry = True
                 sqlQuery = "SELECT TOP (" & recordLimit & ") GUID, LumCat, Luminaire, LampCat, LampLumens, Distribution, FamilyID, Manufac, BrandAcronym FROM Photometry WHERE LumCat LIKE @search OR Luminaire LIKE @search OR LampCat LIKE @search OR Distribution LIKE @search OR LampType LIKE @search Order By LumCat"
                 Dim cnt As Integer = 0
+                sqlComm.Dispose()
                 sqlComm = New System.Data.SqlServerCe.SqlCeCommand(sqlQuery, cn)
                 sqlComm.Parameters.AddWithValue("@search", "%" & SearchText & "%")
                 readerFam = sqlComm.ExecuteReader()
@@ -224,7 +228,11 @@ Public Class clsThreadFillWebListBySearch
                 readerFam.Close()
             End If
 
-            cn.Close()
+            Finally
+                If readerFam IsNot Nothing Then readerFam.Close()
+                If sqlComm IsNot Nothing Then sqlComm.Dispose()
+                cn.Close()
+            End Try
         End If
         Return ret
     End Function
