@@ -196,6 +196,7 @@ Partial Public Class frmBrowseDialog
         col.Name = "column_" & text
         col.Tag = key
         col.TextAlign = align
+        col.Width = defWidth
         Return col
     End Function
 
@@ -403,6 +404,7 @@ Partial Public Class frmBrowseDialog
             count += 1
 
         Next
+        g.Dispose()
 
         ' The measured width is clamped. Anything under 75 becomes 75, and anything over 500 drops
         ' to 200, not 500. With the 23 added below, a 60-pixel text gives 98 and a 620-pixel text
