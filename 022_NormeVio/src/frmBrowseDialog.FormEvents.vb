@@ -35,11 +35,12 @@ Partial Public Class frmBrowseDialog
                 "FROM Photometry INNER JOIN Brands ON Photometry.BrandAcronym = Brands.Acronym " & _
                 "WHERE FamilyID = @FamilyID order by Photometry.LumCat"
 
+            cmd.Dispose()
             cmd = New SqlServerCe.SqlCeCommand(SQL, con)
             cmd.Parameters.AddWithValue("@FamilyID", fam.ID)
 
-            Dim PhotometryDR As SqlServerCe.SqlCeDataReader
-            PhotometryDR = cmd.ExecuteReader
+            Using cmd
+            Using PhotometryDR As SqlServerCe.SqlCeDataReader = cmd.ExecuteReader
             While PhotometryDR.Read
                 Dim tmp As New PhotometricItem
                 tmp.GUID = PhotometryDR("GUID").ToString
@@ -59,6 +60,8 @@ Partial Public Class frmBrowseDialog
                 photomList.Add(tmp)
             End While
             PhotometryDR.Close()
+            End Using
+            End Using
 
         Catch ex As Exception
             ShowError("Cannot fill photometry list from Series(" & fam.ID & "). ", ex, "")
@@ -253,6 +256,10 @@ Partial Public Class frmBrowseDialog
 
     Private m_ShowExtensions As Boolean
 
+    <DllImport("user32.dll")>
+    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
+    End Function
+
     Public Property FileName As String
         Get
             Return lstFile
@@ -388,7 +395,11 @@ Partial Public Class frmBrowseDialog
         swCloudSwitcher.Value = (cloudClient.CurrentDataMode = IXRARIX.CloudServices.ProductDataClient.dataModes.cloud)
 
         Dim icon1 As Bitmap = My.Resources.folder_horizontal_open
-        Me.Icon = System.Drawing.Icon.FromHandle(icon1.GetHicon())
+        Dim hIcon As IntPtr = icon1.GetHicon()
+        Using tmpIcon As Icon = System.Drawing.Icon.FromHandle(hIcon)
+            Me.Icon = CType(tmpIcon.Clone(), Icon)
+        End Using
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then DestroyIcon(hIcon)
         icon1.Dispose()
 
         'set the applications data folder to reside in the coomon application data folder
@@ -514,12 +525,12 @@ Partial Public Class frmBrowseDialog
         itPnlThumbnails.Height = pnlBrowsePanel.Height
         itPnlThumbnails.Width = pnlBrowsePanel.Width
 
+        BrowseList.Width = pnlBrowsePanel.Width - BrowseList.Left
         With pnlPreview
             .Height = 200
             .Left = BrowseList.Left
             .Width = BrowseList.Width
         End With
-        BrowseList.Width = pnlBrowsePanel.Width - BrowseList.Left
 
         ' The list leaves room for the 200-pixel preview plus a 10-pixel gap. For example, with a
         ' panel height of 600 and a list top of 30, the list is 360 high and the preview starts at
@@ -596,7 +607,8 @@ Partial Public Class frmBrowseDialog
 
     Public Sub SetCloudPreviewAsync(brand As IXRARIX.CloudServices.VisualPublicProdData.brandItem, familyID As Integer, selPhotom As PhotometricItem)
         Try
-            WebBrowser1.DocumentText = GetCloudPreview(brand, familyID, selPhotom)
+            Dim html As String = GetCloudPreview(brand, familyID, selPhotom)
+            Me.BeginInvoke(Sub() WebBrowser1.DocumentText = html)
         Catch ex As Exception
             ShowError("Cannot set preview", ex, "")
         End Try
