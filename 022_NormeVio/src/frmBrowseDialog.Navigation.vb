@@ -113,15 +113,15 @@ Partial Public Class frmBrowseDialog
     Private Sub tmr_Progress_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmr_Progress.Tick
         Dim text As String = Label3.Text
         If text.EndsWith(".....") Then
-            text = text.Replace(".....", ".")
+            text = text.Substring(0, text.Length - 5) & "."
         ElseIf text.EndsWith("....") Then
-            text = text.Replace("....", ".....")
+            text = text & "."
         ElseIf text.EndsWith(("...")) Then
-            text = text.Replace("...", "....")
+            text = text & "."
         ElseIf text.EndsWith("..") Then
-            text = text.Replace("..", "...")
+            text = text & "."
         ElseIf text.EndsWith(".") Then
-            text = text.Replace(".", "..")
+            text = text & "."
         Else
         End If
         Label3.Text = text
@@ -158,7 +158,7 @@ Partial Public Class frmBrowseDialog
         ' Selection is cleared and set again so SelectionChanged fires and the content reloads
         ' with any updated data. Reassigning the same node alone would not change the selection.
         Dim prevNode As Node = AdvTree1.SelectedNode
-        If TypeOf prevNode.Tag Is LocalBrandItem Then
+        If Not IsNothing(prevNode) AndAlso TypeOf prevNode.Tag Is LocalBrandItem Then
             AdvTree1.SelectedNode = Nothing
             AdvTree1.SelectedNode = prevNode
         Else
@@ -491,11 +491,11 @@ Partial Public Class frmBrowseDialog
         Try
             Dim prev As Node = selNode.Parent
             For j As Integer = 0 To 3
-                s = prev.Text & " / " & s
-                prev = prev.Parent
                 If IsNothing(prev.Parent) Then
                     Exit For
                 End If
+                s = prev.Text & " / " & s
+                prev = prev.Parent
             Next
         Catch ex As Exception
         End Try
@@ -545,7 +545,7 @@ Partial Public Class frmBrowseDialog
                         Else
                             Dim it As VisualPublicProdData.webPageItem = nd.Tag
                             If IsNothing(it) OrElse it.BrandAcronym.StartsWith("VL_") Then 'temporary test
-                                Exit Sub
+                                Continue For
                             End If
                             Dim img As Image = GetProductImage(it.WebpageID, it.BrandAcronym)
                             If c = 0 Then
