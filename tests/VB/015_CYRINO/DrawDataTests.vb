@@ -43,6 +43,18 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub APolygonBackInsideTheClipIsDrawnClosedAgain()
+            Dim dd As New DrawData(True)
+            dd.CollectionPolygon.AddSingleFromStream(Vertices(-20, 20, 0, 20, 20, 0, 20, 80, 0, -20, 80, 0), 0, 1, 0, False, 0, 2, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+            Dim vs As New ViewSystem With {.HorizontalAngle = 0, .VerticalAngle = 0, .VPCenter = Assign2D(0, 100)}
+            dd.ViewSystem3D = vs
+            dd.UpdateViewSystem(New Rectangle(0, 0, 100, 100))
+            dd.ViewSystem3D = vs
+            dd.UpdateViewSystem(New Rectangle(-50, 0, 150, 100))
+            Assert.False(dd.CollectionPolygon.PolygonCollection(0).isBrokenLine)
+        End Sub
+
+        <Fact>
         Public Sub LoadGeometryFileReachesTheLoaderOfVisualObjectsByName()
             Dim dd As New DrawData(True)
             dd.CollectionPolyline.AddLine(New Point(0, 0), New Point(5, 5), Color.Black, 1, 0)
