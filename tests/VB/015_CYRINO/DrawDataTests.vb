@@ -55,6 +55,15 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub AnImageWithNoVerticesLoadsAndTakesAViewUpdate()
+            Dim dd As New DrawData(True)
+            dd.CollectionImage.AddImageFromStream(New Bitmap(4, 4), 0, Vertices())
+            dd.ViewSystem3D = New ViewSystem
+            dd.UpdateViewSystem(Rectangle.Empty)
+            Assert.Equal(1, dd.CollectionImage.ItemCount)
+        End Sub
+
+        <Fact>
         Public Sub LoadGeometryFileReachesTheLoaderOfVisualObjectsByName()
             Dim dd As New DrawData(True)
             dd.CollectionPolyline.AddLine(New Point(0, 0), New Point(5, 5), Color.Black, 1, 0)
