@@ -64,6 +64,20 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub PointsStillDrawAfterABinarySaveAndLoad()
+            Dim dd As New DrawData(False)
+            dd.CollectionPoint.AddSingle(New Point(80, 20), Color.Green, 9, Enums.PointStyles.Point, 1)
+            Dim bf As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            Dim ms As New MemoryStream : bf.Serialize(ms, dd) : ms.Position = 0
+            Dim dd2 = DirectCast(bf.Deserialize(ms), DrawData)
+            Using bmp As New Bitmap(150, 120), g = Graphics.FromImage(bmp)
+                g.Clear(Color.White)
+                dd2.Draw(g, 0, 0)
+                Assert.Equal(Color.Green.ToArgb(), bmp.GetPixel(80, 20).ToArgb())
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub LoadGeometryFileReachesTheLoaderOfVisualObjectsByName()
             Dim dd As New DrawData(True)
             dd.CollectionPolyline.AddLine(New Point(0, 0), New Point(5, 5), Color.Black, 1, 0)
