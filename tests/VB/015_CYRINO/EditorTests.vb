@@ -72,6 +72,19 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub TableEditorColumnCommandsReportHandledAndLeaveOtherColumnsAlone()
+            Dim ds As New TestSurface()
+            Dim t = BoundTable(ds, "<dataset><row id='1'><a>x</a><b>2</b></row></dataset>")
+            Render(t).Dispose()
+            Dim ed As New TableGraphicEditor(t, ds)
+            t.SelectedColumn = t.Columns(1)
+            ed.Command("valignbottom", False)
+            Assert.NotEqual(Enums.VerticalAlignments.Far, t.Rows(0).Cells(0).TextVerticalAlign)
+            Assert.True(ed.Command("column_b", False))
+            Assert.False(t.Columns(1).Visible)
+        End Sub
+
+        <Fact>
         Public Sub SetActualScaleDialogTurnsFeetIntoInchesOverTheImageWidth()
             Dim ds As New TestSurface()
             Dim img = ds.Place(New ImageGraphic With {.Image = New Bitmap(800, 400)}, 48, 48)
