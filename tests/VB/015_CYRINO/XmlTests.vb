@@ -39,6 +39,18 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub AnIconBoundToADataSourceGetsItsImageBackFromXml()
+            Dim ds As New TestSurface()
+            Using pic As New Bitmap(30, 20) : pic.Save(ds.WorkingDirectory & "logo.png", Drawing.Imaging.ImageFormat.Png) : End Using
+            Dim icon = ds.Place(New IconGraphicObject With {.Image = New Bitmap(30, 20), .DataSource = "logo.png"}, 48, 48)
+            Dim doc As New XmlDocument
+            ' A panel or title block reads its items this way, without reloading their data sources.
+            Dim copy As New IconGraphicObject With {.DesignSurface = ds}
+            copy.FromXMLNode(icon.ToXMLNode(doc, New ToXMLUtility(doc), Enums.XMLSaveModes.Full), New FromXMLUtility)
+            Assert.Equal(New Size(30, 20), copy.Image.Size)
+        End Sub
+
+        <Fact>
         Public Sub ObjectsFromXmlFileAndStringAddTheItemsToTheSurface()
             Dim ds As New TestSurface()
             Dim lbl = ds.Place(New LabelGraphic With {.Text = "from file"}, 10, 10)
