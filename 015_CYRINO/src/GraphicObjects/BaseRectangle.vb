@@ -211,16 +211,16 @@ BindableAttribute(False),
         ''' object.
         ''' </summary>
         Public Overrides Function HitTest(pt As Point) As GraphicObject
-            Dim _path As New System.Drawing.Drawing2D.GraphicsPath
-            Dim _matrix As New System.Drawing.Drawing2D.Matrix
+            Using _path As New System.Drawing.Drawing2D.GraphicsPath, _matrix As New System.Drawing.Drawing2D.Matrix
 
-            _path.AddRectangle(New Rectangle(X, Y, Width, Height))
-            _path.AddRectangle(m_CaptionRectangle)
+                _path.AddRectangle(New Rectangle(X, Y, Width, Height))
+                _path.AddRectangle(m_CaptionRectangle)
 
-            _path.Transform(_matrix)
-            If _path.IsVisible(pt) Then
-                Return Me
-            End If
+                _path.Transform(_matrix)
+                If _path.IsVisible(pt) Then
+                    Return Me
+                End If
+            End Using
 
             Return Nothing
         End Function
