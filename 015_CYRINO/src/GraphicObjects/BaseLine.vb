@@ -175,16 +175,16 @@ Namespace GraphicObjects
         ''' crossing the rectangle's edge is not returned.
         ''' </summary>
         Public Overrides Function HitTest(rect As Rectangle) As GraphicObject
-            Dim _path As New System.Drawing.Drawing2D.GraphicsPath
-            Dim _matrix As New System.Drawing.Drawing2D.Matrix
+            Using _path As New System.Drawing.Drawing2D.GraphicsPath, _matrix As New System.Drawing.Drawing2D.Matrix
 
-            _path.AddLine(StartPoint, EndPoint)
-            _path.Transform(_matrix)
-            Dim r As Rectangle = Rectangle.Round(_path.GetBounds)
+                _path.AddLine(StartPoint, EndPoint)
+                _path.Transform(_matrix)
+                Dim r As Rectangle = Rectangle.Round(_path.GetBounds)
 
-            If rect.Contains(r) Then
-                Return Me
-            End If
+                If rect.Contains(r) Then
+                    Return Me
+                End If
+            End Using
 
             Return Nothing
         End Function
