@@ -199,6 +199,8 @@ Namespace GraphicObjects
             Path.AddRectangle(GetBounds)
             Path.Transform(MyMatrix)
             tmpRect = Rectangle.Round(Path.GetBounds)
+            Path.Dispose()
+            MyMatrix.Dispose()
 
             If rect.Contains(tmpRect) = True Then
                 Return Me
