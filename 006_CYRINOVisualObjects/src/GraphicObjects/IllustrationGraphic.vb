@@ -1141,18 +1141,18 @@ Namespace GraphicObjects
                     Return obj
                 End If
             End If
-            Dim myPath As New System.Drawing.Drawing2D.GraphicsPath
-            Dim myMatrix As New System.Drawing.Drawing2D.Matrix
-            myPath.AddRectangle(GetBounds)
-            myPath.Transform(myMatrix)
+            Using myPath As New System.Drawing.Drawing2D.GraphicsPath, myMatrix As New System.Drawing.Drawing2D.Matrix
+                myPath.AddRectangle(GetBounds)
+                myPath.Transform(myMatrix)
 
-            Try
-                If myPath.IsVisible(pt) = True Then
-                    Return Me
-                End If
-            Catch ex As Exception
+                Try
+                    If myPath.IsVisible(pt) = True Then
+                        Return Me
+                    End If
+                Catch ex As Exception
 
-            End Try
+                End Try
+            End Using
             Return Nothing
         End Function
 
