@@ -347,9 +347,7 @@ Public Class UnpackProducts
 
             End Try
 
-            ' The blob is decoded as ASCII text, so any byte above 127 is written as '?'.
-            Dim a As New System.Text.ASCIIEncoding
-            My.Computer.FileSystem.WriteAllText(prodDirectory & IXRARIXFileName, a.GetString(pf.FileBlob), False)
+            IO.File.WriteAllBytes(prodDirectory & IXRARIXFileName, pf.FileBlob)
 
             If Not String.IsNullOrEmpty(pf.ImageURL) Then
                 Dim webItem As New clsThreadFileDownload.structDownloads
