@@ -461,7 +461,7 @@ Public Class HTMLReportWriter
                 Dim lnk = frm.lnkProdLinks
                 If website.Contains("http://") = False Then website = "http://" & website
                 If Not (IsNothing(specsheet)) Then
-                    If specsheet <> "" AndAlso specsheet.Contains("http://") = False Then specsheet = "http://" & specsheet
+                    If specsheet <> "" AndAlso specsheet.Contains("http://") = False AndAlso specsheet.Contains("https://") = False Then specsheet = "http://" & specsheet
                     Dim linkString = website
                     lnk.Visible = True
                     lnk.Links.Clear()
