@@ -180,6 +180,7 @@ Public Class clsThreadFillWebListBySearch
                 Dim bytes As Byte() = readerFam.Item("FileBlob")
                 Dim stream As New MemoryStream(bytes, 0, bytes.Length)
                 stream.Write(bytes, 0, bytes.Length)
+                stream.Position = 0
                 Dim img As Image = Image.FromStream(stream, True)
                 If img IsNot Nothing Then
                     fatem.FamImage = img
