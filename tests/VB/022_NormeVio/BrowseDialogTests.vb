@@ -83,4 +83,20 @@ Public Class BrowseDialogTests
         Assert.StartsWith("IXRARIX:LM-63-2002", File.ReadAllText(Path.Combine(proj, "products", "NL-DL6", "NL-DL6.ixrarix")))
         Assert.Contains("<filename>NL-DL6.ixrarix</filename>", File.ReadAllText(Path.Combine(data, "ProductData", "recent", "Recent.xml")))
     End Sub
+
+    <Fact>
+    Public Sub SavingADatabaseProductKeepsTheFileBytes()
+        Dim data = SampleDataCopy(), proj = Path.Combine(data, "proj")
+        Dim blob = Text.Encoding.GetEncoding("iso-8859-1").GetBytes("IXRARIX:LM-63-2002" & vbLf & "[LUMINAIRE] Encastr" & ChrW(233) & vbLf)
+        Using con As New Data.SQLite.SQLiteConnection("Data Source=" & Path.Combine(data, "ProductData", "Northlight_sqlite.db") & ";Version=3;"), cmd As New Data.SQLite.SQLiteCommand("UPDATE Photometry SET FileBlob = @b", con)
+            con.Open()
+            cmd.Parameters.AddWithValue("@b", blob)
+            cmd.ExecuteNonQuery()
+        End Using
+        Using dlg As New TelsaTra.frmBrowseDialog With {.AppDataPath = data & "/", .cDataBase = New CYRINO.ProductSelection.ProductDataBase(data)}
+            dlg.SelectedItems.Add(New TelsaTra.frmBrowseDialog.PhotometricItem With {.GUID = SampleGuid, .Manufac = "Northlight", .LumCat = "NL-DL6", .fileSource = TelsaTra.frmBrowseDialog.FileSources.localDB})
+            Call New TelsaTra.clsMangeFiles(proj & "/").CreateResultsFile(dlg, Nothing)
+        End Using
+        Assert.Equal(blob, File.ReadAllBytes(Path.Combine(proj, "products", "NL-DL6", "NL-DL6.ixrarix")))
+    End Sub
 End Class
