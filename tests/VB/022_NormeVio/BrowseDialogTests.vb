@@ -99,4 +99,17 @@ Public Class BrowseDialogTests
         End Using
         Assert.Equal(blob, File.ReadAllBytes(Path.Combine(proj, "products", "NL-DL6", "NL-DL6.ixrarix")))
     End Sub
+
+    <Fact>
+    Public Sub SortsBrowseListTextsByTheirNumbers()
+        ' A list sorted "descending" compares x with y, so smaller values come first.
+        Dim lv As New ListView With {.Sorting = SortOrder.Descending}
+        lv.Items.AddRange({New ListViewItem("A1"), New ListViewItem("A10"), New ListViewItem("12a"), New ListViewItem("12b")})
+        Dim cmp As New TelsaTra.ListViewItemComparer(0, lv)
+        Assert.True(cmp.Compare(lv.Items(0), lv.Items(1)) < 0)
+        Assert.True(cmp.Compare(lv.Items(2), lv.Items(3)) < 0)
+        Dim ids As New ListView With {.Sorting = SortOrder.Descending}
+        ids.Items.AddRange({New ListViewItem("123456789"), New ListViewItem("123456790")})
+        Assert.True(New TelsaTra.ListViewItemComparer(0, ids).Compare(ids.Items(0), ids.Items(1)) < 0)
+    End Sub
 End Class
