@@ -75,7 +75,7 @@ Public Class clsThreadFillStructure
         ' ParentNode.
         Select Case lvl
             Case Else
-                sql = "SELECT Files.FileBlob, Structure.ProductType, Structure.Category, Structure.SubCategory, Structure.FamilyID, Structure.Family FROM Files INNER JOIN Structure ON Structure.ThumbnailID = Files.FileID Order By ProductType"
+                sql = "SELECT Files.FileBlob, Structure.ProductType, Structure.Category, Structure.SubCategory, Structure.FamilyID, Structure.Family FROM Files INNER JOIN Structure ON Structure.ThumbnailID = Files.FileID Order By ProductType, Category, SubCategory"
         End Select
 
         Dim cmd = New SqlCeCommand(sql, con)
@@ -129,8 +129,8 @@ Public Class clsThreadFillStructure
             End If
 
             ' A new folder node is made whenever a value differs from the previous row's, so
-            ' grouping depends on rows with equal values arriving together; the query only orders
-            ' by ProductType.
+            ' grouping depends on rows with equal values arriving together; the query orders by
+            ' ProductType, Category and SubCategory.
             If cat <> lastCat Then ' Level 2
                 catNode = New DevComponents.AdvTree.Node(cat)
                 catNode.Image = My.Resources.folder_horizontal
@@ -210,7 +210,7 @@ Public Class clsThreadFillStructure
             If fi.Name = lastFamName Then
                 ' Expansion errors are swallowed so the fill always continues.
                 Try
-                    PTNode.Expand()
+                    If Not PTNode Is Nothing Then PTNode.Expand()
                     If Not ProdTypeNode Is Nothing Then ProdTypeNode.Expand()
                     If Not catNode Is Nothing Then catNode.Expand()
                     subCatNode.Expand()
