@@ -573,6 +573,7 @@ Public Class clsFileOpen
                                     Catch ex As Exception
 
                                     End Try
+                                    img.Dispose()
                                 End If
                             Catch ex As Exception
 
