@@ -33,5 +33,16 @@ Namespace CYRINO006
             Assert.True(tb.CopyFieldsToTitleBlock(tb, blank))
             Assert.Equal("Office 2", CType(CType(blank.ObjectCollection(0), PanelObject).ObjectCollection(0), LabelGraphic).Text)
         End Sub
+
+        <Fact>
+        Public Sub FourSectionsDrawsItsVerticalSplitWhereSideBySideDoes()
+            Dim ds = IllustrationTests.NewSurface()
+            Dim splitX = Function(split As TitleBlockGraphic.PageSplits)
+                             Dim tb As New TitleBlockGraphic With {.DesignSurface = ds, .PageSplit = split}
+                             tb.UpdateDrawData(Nothing)
+                             Return tb.DrawData.CollectionPolyline.PolylineCollection(0).DrawingPoints(0).X
+                         End Function
+            Assert.Equal(splitX(TitleBlockGraphic.PageSplits.SideBySide), splitX(TitleBlockGraphic.PageSplits.FourSections))
+        End Sub
     End Class
 End Namespace
