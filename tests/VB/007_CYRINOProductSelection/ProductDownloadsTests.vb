@@ -64,6 +64,37 @@ Public Class ProductDownloadsTests
         Directory.Delete(root, True)
     End Sub
 
+    ''' <summary>Silent update: a downloaded script that is not the brands list (a proxy page) is refused and the local script kept.</summary>
+    <Fact>
+    Public Sub ACorruptDownloadedScriptLeavesTheLocalScriptAsItWas()
+        Dim root As String = Path.Combine(Path.GetTempPath(), "pdu" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(root)
+        Dim db As New ProductDataBase(root)
+        Dim localScript As String = db.DBDirectory & db.DBXMlScriptFileName
+        Directory.CreateDirectory(db.DBDirectory)
+        File.WriteAllText(localScript, "<brands></brands>")
+        Dim script As String = Path.Combine(root, "script.xml")
+        File.WriteAllText(script, "<html>Proxy login</html>")
+        ProductDataBase.ProductInfoURL = New Uri(script).AbsoluteUri
+        Dim ui As New Thread(Sub()
+                                 Dim here As New Control, auto As Boolean = WindowsFormsSynchronizationContext.AutoInstall
+                                 here.CreateControl()
+                                 SynchronizationContext.SetSynchronizationContext(New ControlContext(here))
+                                 WindowsFormsSynchronizationContext.AutoInstall = False
+                                 Try
+                                     Call New ProductDataBaseUpdates(db).ShowDialog("BA", False, True, True)
+                                 Finally
+                                     WindowsFormsSynchronizationContext.AutoInstall = auto
+                                     here.Dispose()
+                                 End Try
+                             End Sub) With {.IsBackground = True}
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.Start()
+        Assert.True(ui.Join(60000), "dialog did not finish")
+        Assert.Equal("<brands></brands>", File.ReadAllText(localScript))
+        Directory.Delete(root, True)
+    End Sub
+
     ''' <summary>Posts to the thread of a control (the 024 tests use it too).</summary>
     Friend Class ControlContext
         Inherits SynchronizationContext
