@@ -201,19 +201,21 @@ Public Class BPhotometry : Inherits BasePhotometry
     Public Sub TiltTypeBCdTable(ByVal VertAngle As Single)
         Dim Hindex, Vindex As Integer
         Dim zeroisOK As Single
+        Dim NewCd(VerticalCount - 1, HorizontalCount - 1) As Single
         For Vindex = 0 To VerticalCount - 1
             For Hindex = 0 To HorizontalCount - 1
                 zeroisOK = Verticals(Vindex) - VertAngle
                 ' Example: a cell at 30° with VertAngle 20 takes the value at 10°. A cell at
                 ' 60° with VertAngle -40 maps to 100°, which is past 90, so it is set to 0.
                 If zeroisOK > 90 Then
-                    Candelas(Vindex, Hindex) = 0
+                    NewCd(Vindex, Hindex) = 0
                 Else
-                    Candelas(Vindex, Hindex) = GetCAFromB(zeroisOK, Horizontals(Hindex))
+                    NewCd(Vindex, Hindex) = GetCAFromB(zeroisOK, Horizontals(Hindex))
                 End If
 
             Next Hindex
         Next Vindex
+        Candelas = NewCd
     End Sub
 
     Public Function CalculatePhotometricWeb() As Boolean
@@ -426,7 +428,7 @@ Public Class BPhotometry : Inherits BasePhotometry
                     ' With fewer than three columns the first access throws and the Catch
                     ' swallows it. Both sums then stay 0, and the data counts as left-right
                     ' symmetric.
-                    QSum(0) = QSum(0) + DC.B.Candelas(CdVI, DC.B.HorizontalCenterIndex - 1) + DC.B.Candelas(CdVI, 1)
+                    QSum(0) = QSum(0) + DC.B.Candelas(CdVI, DC.B.HorizontalCenterIndex - 1) + DC.B.Candelas(CdVI, 0)
                     QSum(1) = QSum(1) + DC.B.Candelas(CdVI, DC.B.HorizontalCenterIndex + 1) + DC.B.Candelas(CdVI, DC.B.HorizontalCount - 1)
                 Next CdVI
             Catch ex As Exception
@@ -440,7 +442,7 @@ Public Class BPhotometry : Inherits BasePhotometry
             For CdHI = 0 To DC.B.HorizontalCount - 1
                 ' This loop is not inside the Try, so a grid with fewer than three vertical
                 ' rows throws out of this function.
-                QSum(2) = QSum(2) + DC.B.Candelas(DC.B.VerticalCenterIndex - 1, CdHI) + DC.B.Candelas(1, CdHI)
+                QSum(2) = QSum(2) + DC.B.Candelas(DC.B.VerticalCenterIndex - 1, CdHI) + DC.B.Candelas(0, CdHI)
                 QSum(3) = QSum(3) + DC.B.Candelas(DC.B.VerticalCenterIndex + 1, CdHI) + DC.B.Candelas(DC.B.VerticalCount - 1, CdHI)
             Next CdHI
             Me.Quadrants(2) = Not (QSum(2) = QSum(3))
@@ -771,6 +773,10 @@ Public Class BPhotometry : Inherits BasePhotometry
                 Exit For
             End If
         Next
+        If Not (Verticals(VLow) = v Or (Verticals(VLow) > v And Verticals(VHigh) < v)) Then
+            If Verticals(VerticalCount - 1) <> v Then Return 0
+            VLow = VerticalCount - 1
+        End If
         VPct = -1
         For Index = 0 To HorizontalCount - 1
             HLow = Index
