@@ -74,7 +74,7 @@ Friend Class COU
         wArray(0) = 0.7!
         wArray(1) = 0.5!
         wArray(2) = 0.3!
-        wArray(3) = 0.0!
+        wArray(3) = 0.1!
         output.AppendLine("<td class='bCUData'><table class='bCUTable' cellSpacing='0' cellPadding='0' border='0' width='100%'><tr>")
         For idx = 0 To 3
             output.Append("<td class='bCUHeader2'><u>" & (wArray(idx) * 100) & "</u></td>")
@@ -94,7 +94,7 @@ Friend Class COU
         wArray(0) = 0.7!
         wArray(1) = 0.5!
         wArray(2) = 0.3!
-        wArray(3) = 0.0!
+        wArray(3) = 0.1!
         output.AppendLine("<td class='bCUData'><table class='bCUTable' cellSpacing='0' cellPadding='0' border='0' width='100%'><tr>")
         For idx = 0 To 3
             output.Append("<td class='bCUHeader2'><u>" & (wArray(idx) * 100) & "</u></td>")
@@ -113,7 +113,7 @@ Friend Class COU
         '   Next Column Block
         wArray(0) = 0.5!
         wArray(1) = 0.3!
-        wArray(2) = cref
+        wArray(2) = 0.1!
         output.AppendLine("<td class='bCUData'><table class='bCUTable' cellSpacing='0' cellPadding='0' border='0' width='100%'><tr>")
         For idx = 0 To 2
             output.Append("<td class='bCUHeader2'><u>" & (wArray(idx) * 100) & "</u></td>")
@@ -132,7 +132,7 @@ Friend Class COU
         '   Next Column Block
         wArray(0) = 0.5!
         wArray(1) = 0.3!
-        wArray(2) = cref
+        wArray(2) = 0.1!
         output.AppendLine("<td class='bCUData'><table class='bCUTable' cellSpacing='0' cellPadding='0' border='0' width='100%'><tr>")
         For idx = 0 To 2
             output.Append("<td class='bCUHeader2'><u>" & (wArray(idx) * 100) & "</u></td>")
@@ -151,7 +151,7 @@ Friend Class COU
         '   Next Column Block
         wArray(0) = 0.5!
         wArray(1) = 0.3!
-        wArray(2) = cref
+        wArray(2) = 0.1!
         output.AppendLine("<td class='bCUData'><table class='bCUTable' cellSpacing='0' cellPadding='0' border='0' width='100%'><tr>")
         For idx = 0 To 2
             output.Append("<td class='bCUHeader2'><u>" & (wArray(idx) * 100) & "</u></td>")
