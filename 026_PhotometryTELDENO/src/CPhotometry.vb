@@ -326,7 +326,7 @@ Public Class CPhotometry
                     hEnd = Horizontals(jNext)
                     hr = (h - hStart) / (hEnd - hStart)
                     Exit For
-                ElseIf j + 1 = HorizontalCount - 1 And Horizontals(j) > 270 Then
+                ElseIf j = HorizontalCount - 1 And Horizontals(j) > 270 Then
                     'Go to 0 for asymmetrical
                     hr = (h - Horizontals(j)) / (360 - Horizontals(j))
                     ' Wrap-around case: interpolates from Horizontals(j) toward 360, with column 0
@@ -873,9 +873,9 @@ Public Class CPhotometry
                 temp = temp + (Candelas(i, HorizontalCount - 1)) * h
                 c = 360
             End If
-            For j = 0 To HorizontalCount - 2
-                h = (Horizontals(j + 1) - Horizontals(j)) / 2
-                temp = temp + (Candelas(i, j + 1)) * h
+            For j = 1 To HorizontalCount - 2
+                h = (Horizontals(j + 1) - Horizontals(j - 1)) / 2
+                temp = temp + (Candelas(i, j)) * h
             Next j
             ' Dividing by the span covered (90, 180 or 360) turns the weighted sum into an
             ' average.
