@@ -18,7 +18,7 @@ Public Class ChartScales
     Public Function GetEvenScale(ByVal val As Single) As ScaleType
         ' Return X,Y, and increments
 
-        Dim onestep As Integer = -1
+        Dim onestep As Single = -1
         Dim numOfSteps As Integer = 6
 
         If val <= 1000 Then
@@ -33,8 +33,7 @@ Public Class ChartScales
                     End If
                 ElseIf val < 1 Then
                     val = Math.Round(val, 1)
-                    ' onestep is an Integer, so this fraction is rounded to a whole number.
-                    onestep = CInt(Math.Round(val / numOfSteps, 1))
+                    onestep = Math.Round(val / numOfSteps, 1)
                 End If
             End If
         End If
@@ -58,8 +57,8 @@ Public Class ChartScales
             End If
         Next
 
-        ' With no even divisor, the step is val / numOfSteps rounded to an Integer: 1003 gives 6
-        ' steps of 167.
+        ' With no even divisor, the step is val / numOfSteps and may be fractional: 1003 gives 6
+        ' steps of 167.17.
         If onestep = -1 Then
             onestep = val / numOfSteps
         End If
