@@ -631,14 +631,16 @@ Public Class DataClass
         End Get
     End Property
     Public Overridable Function Clone() As Object
-        ' MemberwiseClone shares every reference with this instance, including Report, Indoor,
-        ' OutDoor, KeyWords arrays and tilt arrays. Only the angle lists, the intensity table and
+        ' MemberwiseClone shares every reference with this instance, including Report, KeyWords
+        ' arrays and tilt arrays. Only Indoor, OutDoor, the angle lists, the intensity table and
         ' OWL are given their own copies below.
         Dim Copy As DataClass = CType(Me.MemberwiseClone, DataClass)
         ' The copied mC and mB still belong to this instance. Clearing the flags makes the copy
         ' build its own calculators on first read.
         Copy.mhasCInitialized = False
         Copy.mhasBInitialized = False
+        Copy.mIndoor = New Indoor(Copy)
+        Copy.mOutDoor = New Outdoor(Copy)
 
         Copy.lHorNum = Me.lHorNum
         ' A count of 0 gives New Single(-1) {}, an empty array, so an empty table clones without
