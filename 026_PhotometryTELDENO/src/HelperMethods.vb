@@ -5,10 +5,11 @@ Public Class HelperMethods
         If Not Directory.Exists(localFile) Then
             Directory.CreateDirectory(Path.GetDirectoryName(localFile))
         End If
-        Dim client As New WebClient()
-        Dim credential As System.Net.NetworkCredential = CredentialCache.DefaultNetworkCredentials
-        client.Credentials = credential
-        client.DownloadFile(url, localFile)
+        Using client As New WebClient()
+            Dim credential As System.Net.NetworkCredential = CredentialCache.DefaultNetworkCredentials
+            client.Credentials = credential
+            client.DownloadFile(url, localFile)
+        End Using
         ' A failed download throws from DownloadFile rather than returning False.
         Return True
     End Function
@@ -60,7 +61,7 @@ Public Class HelperMethods
             Dim wr As WebRequest = WebRequest.Create(uriName)
             ' Any failure, including this two-second timeout, counts as unavailable.
             wr.Timeout = 2000
-            wr.GetResponse()
+            wr.GetResponse().Close()
             usable = True
         Catch
             usable = False
