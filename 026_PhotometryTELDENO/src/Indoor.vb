@@ -99,8 +99,8 @@ Public Class Indoor
                 For i = 0 To DC.C.VerticalCount - 1
                     A(i) = DC.C.Candelas(i, Hindex2)
                 Next
-                SCSum += CalcSingleSC(A, 2)
-                SC_0 = SCSum / 2
+                Dim Sp180 As Single = CalcSingleSC(A, 2)
+                If SCSum = -1 Or Sp180 = -1 Then SC_0 = -1 Else SC_0 = (SCSum + Sp180) / 2
             Case Enums.HorTypes.ASYM_360
                 '----------------------------------
                 ' Symmetry, Asym. ,Two 0-180,90-90,three or four td's
@@ -121,14 +121,20 @@ Public Class Indoor
                 SC_0 = SCSum / 2
                 SCSum = 0
                 X2 = 0
+                Dim NF As Boolean = False
 
                 Try
                     X = DC.C.GetHorizontalIndex(90)
                     For i = 0 To DC.C.VerticalCount - 1
                         A(i) = DC.C.Candelas(i, X)
                     Next
-                    SCSum = CalcSingleSC(A, 2)
-                    X2 += 1
+                    Dim R As Single = CalcSingleSC(A, 2)
+                    If R = -1 Then
+                        NF = True
+                    Else
+                        SCSum = R
+                        X2 += 1
+                    End If
                 Catch ex As Exception
                 End Try
                 Try
@@ -136,15 +142,22 @@ Public Class Indoor
                     For i = 0 To DC.C.VerticalCount - 1
                         A(i) = DC.C.Candelas(i, hIndex3)
                     Next
-                    SCSum += CalcSingleSC(A, 2)
-                    X2 += 1
+                    Dim R As Single = CalcSingleSC(A, 2)
+                    If R = -1 Then
+                        NF = True
+                    Else
+                        SCSum += R
+                        X2 += 1
+                    End If
                 Catch ex As Exception
                 End Try
 
-                ' X2 counts the planes among 90 and 270 that were found; with neither, SC_90 ends
-                ' as 0.
+                ' X2 counts the planes among 90 and 270 with a result. With neither, SC_90 ends
+                ' as -1 when a search found no crossing, and as 0 when neither plane was found.
                 If X2 = 2 Then
                     SC_90 = SCSum / 2
+                ElseIf X2 = 0 And NF Then
+                    SC_90 = -1
                 Else
                     SC_90 = SCSum
                 End If
@@ -210,7 +223,7 @@ Public Class Indoor
             mTest = cd2
         Next
         If i > DC.C.VerticalCount - 1 Then  'no vertical angle falls below the threshold
-            Return -1
+            Return SC
         End If
 
         X = (((cd1 / 4) - mTest) / (cd2 - mTest))
