@@ -134,7 +134,7 @@ Public Class OWLPhotometry
     End Sub
 
     ''' <summary>
-    ''' Copies into owl, but the photometry type and string are saved on this instance, not on owl.
+    ''' Copies into owl, with the photometry type and string that RestoreMyDataClass puts back.
     ''' </summary>
     Public Sub CopyDataClassArrays(ByVal owl As OWLPhotometry)
         Dim i, j As Integer
@@ -161,8 +161,8 @@ Public Class OWLPhotometry
                 owl.Candelas(j, i) = tempCd
             Next
         Next
-        mOriginalPhotometryType = DC.PhotometryType
-        mOriginalPhotometryString = DC.PhotometryTypeStr
+        owl.mOriginalPhotometryType = DC.PhotometryType
+        owl.mOriginalPhotometryString = DC.PhotometryTypeStr
     End Sub
     Sub New(ByVal myDataClass As DataClass)
         DC = myDataClass
