@@ -194,17 +194,18 @@ Public Class Outdoor
     End Function
 
     ''' <summary>
-    ''' Same lookup fixed at 90°. With no 90° vertical, row 0 is read instead.
+    ''' Same lookup fixed at 90°. With no 90° vertical, 0 is returned.
     ''' </summary>
     Private Function FindCD_Max90Vert() As Single
         Dim MaxCandela As Single
-        Dim v As Integer, VAnglePosMax As Integer
+        Dim v As Integer, VAnglePosMax As Integer = -1
         For v = 0 To DC.C.VerticalCount - 1
             If DC.C.Verticals(v) = 90 Then
                 VAnglePosMax = v
                 Exit For
             End If
         Next
+        If VAnglePosMax = -1 Then Return MaxCandela
         For v = 0 To DC.C.HorizontalCount - 1
             If DC.C.Candelas(VAnglePosMax, v) > MaxCandela Then MaxCandela = DC.C.Candelas(VAnglePosMax, v)
         Next
@@ -276,7 +277,7 @@ Public Class Outdoor
             Dim s = CStr(i) & vbTab
             AvgLumens = 0
             For r As Integer = 0 To 7
-                AvgLumens += QZoneArray(r)
+                If QZoneArray(r) <> -1 Then AvgLumens += QZoneArray(r)
                 s &= CStr(QZoneArray(r)) & vbTab
                 If QZoneArray(r) <> -1 Then QuadZones += 1
             Next
@@ -617,7 +618,7 @@ dtimeexit:
                 Exit For
             End If
             If LCS.UL = 0 Then
-                URating = 0
+                If n > URating Then URating = n
                 Exit For
             End If
             If n = UpperIndex AndAlso n > URating Then URating = n
@@ -894,10 +895,10 @@ dtimeexit:
         ' Loop indices are Int16, so vertical or horizontal counts above 32767 overflow.
         Dim v, h, z As Int16
         Dim CdRight, CdLeft, ZoneLumens As Single
-        ' These arrays have VerticalCount + 1 slots because VB array bounds are upper bounds,
-        ' not lengths.
+        ' VMid has VerticalCount + 1 slots because VB array bounds are upper bounds, not
+        ' lengths; ZoneSums has one slot per 10° zone.
         Dim VMid(DC.C.VerticalCount) As Single
-        Dim ZoneSums(DC.C.VerticalCount) As Single
+        Dim ZoneSums(18) As Single
         Dim Total As Single
         Dim HMax As Single = DC.C.Horizontals(DC.C.HorizontalCount - 1)
         For v = 0 To DC.C.VerticalCount - 2
@@ -925,8 +926,6 @@ dtimeexit:
                     ' of 45 goes to z = 4, since 40 < 45 ≤ 50. A midpoint of exactly 0 is not
                     ' binned.
                     If VMid(v) > z * 10 And VMid(v) <= (z + 1) * 10 Then
-                        ' An index past ZoneSums raises an exception, which is caught, so that
-                        ' band's lumens are dropped from the total.
                         Try
                             ZoneSums(z) = ZoneSums(z) + ZoneLumens
                         Catch ex As Exception
