@@ -147,7 +147,9 @@ Public Class PhotoDataOps
         '   ** Find total surface area of luminous polygons in direction of viewing angle.
         '   ***********************************************************************************************
         CalcApparentArea = 0.0#
-        For l_PolygonIndex = 0 To mudt_LumPolygons.l_NumberPolygons - 1
+        For l_PolygonIndex = 0 To mudt_LumPolygons.l_NumberPolygons
+            '   ** Shapes stored from element 1 leave element 0 without vertices.
+            If mudt_LumPolygons.udt_Polygon(l_PolygonIndex).udt_Vertex Is Nothing Then Continue For
 
             '   *******************************************************************************************************
             '   ** Calculate normal and area of polygon.
@@ -197,21 +199,24 @@ Public Class PhotoDataOps
         '   **  VB_CONTROLS_USED: Nothing.
         '   ********************************************************************************************************************************************************************
         Dim l_VertIndex As Long
+        Dim l_First As Long
         Dim b_ErrorFlag As Boolean
         Dim udt_Edge1 As type_3D
         Dim udt_Edge2 As type_3D
         Dim udt_Sum As type_3D = Assign3D(0.0#, 0.0#, 0.0#)
 
 
-        udt_Edge2 = VectorsSubtract(xu_Polygon.udt_Vertex(1), xu_Polygon.udt_Vertex(0))
+        '   ** The vertices are the last l_NumberVertices elements of the array.
+        l_First = xu_Polygon.udt_Vertex.GetUpperBound(0) - xu_Polygon.l_NumberVertices + 1
+        udt_Edge2 = VectorsSubtract(xu_Polygon.udt_Vertex(l_First + 1), xu_Polygon.udt_Vertex(l_First))
 
         '   *******************************************************************************************************
         '   ** Sum the area vectors of the triangles fanned out from the first vertex.
         '   *******************************************************************************************************
-        For l_VertIndex = 1 To xu_Polygon.l_NumberVertices - 2
+        For l_VertIndex = l_First + 1 To l_First + xu_Polygon.l_NumberVertices - 2
 
             udt_Edge1 = udt_Edge2
-            udt_Edge2 = VectorsSubtract(xu_Polygon.udt_Vertex(l_VertIndex + 1), xu_Polygon.udt_Vertex(0))
+            udt_Edge2 = VectorsSubtract(xu_Polygon.udt_Vertex(l_VertIndex + 1), xu_Polygon.udt_Vertex(l_First))
             udt_Sum = VectorsAdd(udt_Sum, VectorRealDivide(VectorsCross(udt_Edge1, udt_Edge2), 2.0#))
 
         Next l_VertIndex
@@ -648,16 +653,16 @@ Public Class PhotoDataOps
                         .l_NumberPolygons = 1
                         ReDim .udt_Polygon(0 To .l_NumberPolygons)
 
-                        .udt_Polygon(0).l_NumberVertices = 3
-                        ReDim .udt_Polygon(0).udt_Vertex(0 To .udt_Polygon(0).l_NumberVertices)
+                        .udt_Polygon(0).l_NumberVertices = 4
+                        ReDim .udt_Polygon(0).udt_Vertex(0 To .udt_Polygon(0).l_NumberVertices - 1)
 
                         .udt_Polygon(0).udt_Vertex(0) = Assign3D(-DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, 0.0#)
                         .udt_Polygon(0).udt_Vertex(1) = Assign3D(-DC.LuminousWidth / 2.0#, DC.LuminousLength / 2.0#, 0.0#)
                         .udt_Polygon(0).udt_Vertex(2) = Assign3D(DC.LuminousWidth / 2.0#, DC.LuminousLength / 2.0#, 0.0#)
                         .udt_Polygon(0).udt_Vertex(3) = Assign3D(DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, 0.0#)
 
-                        .udt_Polygon(1).l_NumberVertices = 3
-                        ReDim .udt_Polygon(1).udt_Vertex(0 To .udt_Polygon(1).l_NumberVertices)
+                        .udt_Polygon(1).l_NumberVertices = 4
+                        ReDim .udt_Polygon(1).udt_Vertex(0 To .udt_Polygon(1).l_NumberVertices - 1)
 
                         .udt_Polygon(1).udt_Vertex(0) = Assign3D(-DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, 0.0#)
                         .udt_Polygon(1).udt_Vertex(1) = Assign3D(DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, 0.0#)
@@ -677,8 +682,8 @@ Public Class PhotoDataOps
                         .l_NumberPolygons = 5
                         ReDim .udt_Polygon(0 To .l_NumberPolygons)
 
-                        .udt_Polygon(0).l_NumberVertices = 3
-                        ReDim .udt_Polygon(0).udt_Vertex(0 To .udt_Polygon(0).l_NumberVertices)
+                        .udt_Polygon(0).l_NumberVertices = 4
+                        ReDim .udt_Polygon(0).udt_Vertex(0 To .udt_Polygon(0).l_NumberVertices - 1)
 
                         .udt_Polygon(0).udt_Vertex(0) = Assign3D(-DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, -DC.LuminousHeight / 2.0#)
                         .udt_Polygon(0).udt_Vertex(1) = Assign3D(-DC.LuminousWidth / 2.0#, DC.LuminousLength / 2.0#, -DC.LuminousHeight / 2.0#)
@@ -686,8 +691,8 @@ Public Class PhotoDataOps
                         .udt_Polygon(0).udt_Vertex(3) = Assign3D(DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, -DC.LuminousHeight / 2.0#)
 
 
-                        .udt_Polygon(1).l_NumberVertices = 3
-                        ReDim .udt_Polygon(1).udt_Vertex(0 To .udt_Polygon(1).l_NumberVertices)
+                        .udt_Polygon(1).l_NumberVertices = 4
+                        ReDim .udt_Polygon(1).udt_Vertex(0 To .udt_Polygon(1).l_NumberVertices - 1)
 
                         .udt_Polygon(1).udt_Vertex(0) = Assign3D(-DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, DC.LuminousHeight / 2.0#)
                         .udt_Polygon(1).udt_Vertex(1) = Assign3D(DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, DC.LuminousHeight / 2.0#)
@@ -695,8 +700,8 @@ Public Class PhotoDataOps
                         .udt_Polygon(1).udt_Vertex(3) = Assign3D(-DC.LuminousWidth / 2.0#, DC.LuminousLength / 2.0#, DC.LuminousHeight / 2.0#)
 
 
-                        .udt_Polygon(2).l_NumberVertices = 3
-                        ReDim .udt_Polygon(2).udt_Vertex(0 To .udt_Polygon(2).l_NumberVertices)
+                        .udt_Polygon(2).l_NumberVertices = 4
+                        ReDim .udt_Polygon(2).udt_Vertex(0 To .udt_Polygon(2).l_NumberVertices - 1)
 
                         .udt_Polygon(2).udt_Vertex(0) = Assign3D(-DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, DC.LuminousHeight / 2.0#)
                         .udt_Polygon(2).udt_Vertex(1) = Assign3D(-DC.LuminousWidth / 2.0#, DC.LuminousLength / 2.0#, DC.LuminousHeight / 2.0#)
@@ -704,8 +709,8 @@ Public Class PhotoDataOps
                         .udt_Polygon(2).udt_Vertex(3) = Assign3D(-DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, -DC.LuminousHeight / 2.0#)
 
 
-                        .udt_Polygon(3).l_NumberVertices = 3
-                        ReDim .udt_Polygon(3).udt_Vertex(0 To .udt_Polygon(3).l_NumberVertices)
+                        .udt_Polygon(3).l_NumberVertices = 4
+                        ReDim .udt_Polygon(3).udt_Vertex(0 To .udt_Polygon(3).l_NumberVertices - 1)
 
                         .udt_Polygon(3).udt_Vertex(0) = Assign3D(DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, -DC.LuminousHeight / 2.0#)
                         .udt_Polygon(3).udt_Vertex(1) = Assign3D(DC.LuminousWidth / 2.0#, DC.LuminousLength / 2.0#, -DC.LuminousHeight / 2.0#)
@@ -713,8 +718,8 @@ Public Class PhotoDataOps
                         .udt_Polygon(3).udt_Vertex(3) = Assign3D(DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, DC.LuminousHeight / 2.0#)
 
 
-                        .udt_Polygon(4).l_NumberVertices = 3
-                        ReDim .udt_Polygon(4).udt_Vertex(0 To .udt_Polygon(4).l_NumberVertices)
+                        .udt_Polygon(4).l_NumberVertices = 4
+                        ReDim .udt_Polygon(4).udt_Vertex(0 To .udt_Polygon(4).l_NumberVertices - 1)
 
                         .udt_Polygon(4).udt_Vertex(0) = Assign3D(-DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, DC.LuminousHeight / 2.0#)
                         .udt_Polygon(4).udt_Vertex(1) = Assign3D(-DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, -DC.LuminousHeight / 2.0#)
@@ -722,8 +727,8 @@ Public Class PhotoDataOps
                         .udt_Polygon(4).udt_Vertex(3) = Assign3D(DC.LuminousWidth / 2.0#, -DC.LuminousLength / 2.0#, DC.LuminousHeight / 2.0#)
 
 
-                        .udt_Polygon(5).l_NumberVertices = 3
-                        ReDim .udt_Polygon(5).udt_Vertex(0 To .udt_Polygon(5).l_NumberVertices)
+                        .udt_Polygon(5).l_NumberVertices = 4
+                        ReDim .udt_Polygon(5).udt_Vertex(0 To .udt_Polygon(5).l_NumberVertices - 1)
 
                         .udt_Polygon(5).udt_Vertex(0) = Assign3D(DC.LuminousWidth / 2.0#, DC.LuminousLength / 2.0#, DC.LuminousHeight / 2.0#)
                         .udt_Polygon(5).udt_Vertex(1) = Assign3D(DC.LuminousWidth / 2.0#, DC.LuminousLength / 2.0#, -DC.LuminousHeight / 2.0#)
