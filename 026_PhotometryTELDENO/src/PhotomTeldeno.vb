@@ -641,11 +641,11 @@ Public Class PhotomTeldeno
 
         Dim newPlot As New Photometry.clsSimplePolarPlot(Me.DataClass, ss)
         Try
-            Dim MyImage As Image = newPlot.DrawPlot(LegendStyle, BackColor, CdMaxHor, Cd0_180, Cd90_270, PlotWidth)
             newPlot.Width = Width
             newPlot.ShowLegend = ShowLegend
             newPlot.Transparent = MakeXParent 'Default True
             newPlot.ShowTicks = ShowTicks
+            Dim MyImage As Image = newPlot.DrawPlot(LegendStyle, BackColor, CdMaxHor, Cd0_180, Cd90_270, PlotWidth)
             Return MyImage
         Catch
             Err.Raise(808, "PhotomTELDENO.MakeSimplePolarPlot", "Error saving output(" & Err.Description & ")")
@@ -803,10 +803,14 @@ Public Class PhotomTeldeno
                                              ) As Drawing.Image
         If Not InitOK Then Return Nothing
         Dim myDataclass As DataClass
+        Dim origB As Photometry.BPhotometry = Nothing
+        Dim origC As Photometry.CPhotometry = Nothing
         ' The order matters. B is tilted first, then C is rebuilt from the tilted B, so the large
         ' iso chart sees the tilted distribution. TiltTB is also passed to DrawPlot.
         If TiltTB <> 0 Then
             myDataclass = Me.DataClass
+            origB = Me.DataClass.B
+            origC = Me.DataClass.C
             myDataclass.B = CType(Me.DataClass.B.Clone, Photometry.BPhotometry)
             myDataclass.C = CType(Me.DataClass.C.Clone, Photometry.CPhotometry)
             myDataclass.B.TiltTypeBCdTable(TiltTB)
@@ -821,8 +825,16 @@ Public Class PhotomTeldeno
         newPlot.ShowLegend = ShowLegend
         newPlot.Transparent = MakeXParent 'Default True
         newPlot.ShowTicks = ShowTicks
-        ' There is no Try here, so errors from DrawPlot reach the caller unwrapped.
-        Return newPlot.DrawPlot(GraphTitle, MountHeight, GridWidthINT, PlotLines, TiltTB, LocationINT, fcPinX, fcPinY, UseStreetLabels, UseMaxFCLine, LLF)
+        ' Errors from DrawPlot reach the caller unwrapped; the loaded B and C are put back after a
+        ' tilt.
+        Try
+            Return newPlot.DrawPlot(GraphTitle, MountHeight, GridWidthINT, PlotLines, TiltTB, LocationINT, fcPinX, fcPinY, UseStreetLabels, UseMaxFCLine, LLF)
+        Finally
+            If TiltTB <> 0 Then
+                Me.DataClass.B = origB
+                Me.DataClass.C = origC
+            End If
+        End Try
 
     End Function
     ''' <summary>
