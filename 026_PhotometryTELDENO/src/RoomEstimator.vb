@@ -102,9 +102,9 @@ Public Class RoomEstimator
             Result.Illuminance = (CInt(Result.NumOfFixtures)) / (((RoomX * DistMult) * (RoomY * DistMult)) / ((TotalLampLumens * Result.CU * LLF))) / IllumMult
         Else
             If FixtureCount < 1 Or FixtureCount > 10000 Then Err.Raise(102, "Room Estimator", "Desired fixture count must be between 1 and 10,000.")
-            Result.Illuminance = (FixtureCount) / (((RoomX * DistMult) * (RoomY * DistMult)) / ((TotalLampLumens * Result.CU * LLF)))
+            Result.Illuminance = (FixtureCount) / (((RoomX * DistMult) * (RoomY * DistMult)) / ((TotalLampLumens * Result.CU * LLF))) / IllumMult
             ' Recovers FixtureCount from the level just found.
-            Result.NumOfFixtures = (RoomX * DistMult * (RoomY * DistMult) * Result.Illuminance) / ((TotalLampLumens * Result.CU * LLF))
+            Result.NumOfFixtures = (RoomX * DistMult * (RoomY * DistMult) * (Result.Illuminance * IllumMult)) / ((TotalLampLumens * Result.CU * LLF))
         End If
 
         ' Uses unscaled room sizes. A non-numeric InputWattage is swallowed and LPD stays at zero.
