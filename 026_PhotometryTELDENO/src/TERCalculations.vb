@@ -192,7 +192,7 @@ Public Class TERCalculations
                      LookupName.Contains("INCAND"),
                      LookupName.Contains("MR16"),
                      LookupName.Contains("CFL"),
-                     LookupName.Contains("KYRPTON"),
+                     LookupName.Contains("KRYPTON"),
                      LookupName.Contains("HALOGEN"),
                      LookupName.Contains("FLUORESCENT")
                     'Valid Incand and CFL type allowed to calculate equal watts.
@@ -370,7 +370,7 @@ Public Class TERCalculations
             End If
         Next
         ' CHECK TO SEE IF AA IS WITHIN BOUNDS OF A() ARRAY
-        If aa < a(1) Or aa > a(na - 1) Then
+        If aa < a(0) Or aa > a(na - 1) Then
             ' On any error aai and per keep whatever values the caller passed in.
             response = "AA is out-of-range "
             aerror = 2
