@@ -15,24 +15,26 @@ Partial Public Class UK_UGICalcs
         Dim xl_HiBound1 As Long
         Dim xl_LoBound2 As Long
         Dim xl_HiBound2 As Long
+        Dim xl_HiRow2 As Long
 
         ' Both axis arrays must be ascending, with each target inside its range.
         Call LocateValueBoundary(xf_Target1, xf_1DArray1, xl_NumArray1, xl_LoBound1, xl_HiBound1)
         Call LocateValueBoundary(xf_Target2, xf_1DArray2, xl_NumArray2, xl_LoBound2, xl_HiBound2)
+        xl_HiRow2 = Math.Min(xl_HiBound2, xl_NumArray2 - 1)
         ' xd_2DArray is indexed as (position in xf_1DArray2, position in xf_1DArray1). When both
         ' bound values are equal, the zero divisor is skipped and no interpolation is done along
         ' that axis.
-        If (xf_1DArray1(xl_HiBound1 - 1) <> xf_1DArray1(xl_LoBound1)) Then
-            'Interpolate the LoBound2 column
-            xd_Slope1 = xd_2DArray(xl_HiBound2 - 1, xl_HiBound1 - 1) - xd_2DArray(xl_LoBound2, xl_HiBound1 - 1)
-            xd_Fraction1 = (xf_Target1 - xf_1DArray1(xl_LoBound1)) / (xf_1DArray1(xl_HiBound1 - 1) - xf_1DArray1(xl_LoBound1))
-            xd_Temp1 = xd_2DArray(xl_LoBound2, xl_HiBound1 - 1) + xd_Slope1 * xd_Fraction1
+        If xl_HiBound1 < xl_NumArray1 AndAlso (xf_1DArray1(xl_HiBound1) <> xf_1DArray1(xl_LoBound1)) Then
+            'Interpolate the HiBound2 row
+            xd_Slope1 = xd_2DArray(xl_HiRow2, xl_HiBound1) - xd_2DArray(xl_HiRow2, xl_LoBound1)
+            xd_Fraction1 = (xf_Target1 - xf_1DArray1(xl_LoBound1)) / (xf_1DArray1(xl_HiBound1) - xf_1DArray1(xl_LoBound1))
+            xd_Temp1 = xd_2DArray(xl_HiRow2, xl_LoBound1) + xd_Slope1 * xd_Fraction1
 
-            'Interpolate the HiBound2 column
-            xd_Slope2 = xd_2DArray(xl_HiBound2 - 1, xl_LoBound1) - xd_2DArray(xl_LoBound2, xl_LoBound1)
+            'Interpolate the LoBound2 row
+            xd_Slope2 = xd_2DArray(xl_LoBound2, xl_HiBound1) - xd_2DArray(xl_LoBound2, xl_LoBound1)
             xd_Temp2 = xd_2DArray(xl_LoBound2, xl_LoBound1) + xd_Slope2 * xd_Fraction1
         Else
-            xd_Temp1 = xd_2DArray(xl_LoBound2, xl_HiBound1 - 1)
+            xd_Temp1 = xd_2DArray(xl_HiRow2, xl_LoBound1)
             xd_Temp2 = xd_2DArray(xl_LoBound2, xl_LoBound1)
         End If
 
@@ -272,7 +274,7 @@ Partial Public Class UK_UGICalcs
                 xf_YArray2(l_Count2) = f_deltax2 * f_denominator
                 xf_DiffArray(l_Count2) = f_deltax * f_denominator
             Next
-            If (2 * l_NearIndex) < (xl_NumElements - l_Count1) Then
+            If (2 * (l_NearIndex + 1)) < (xl_NumElements - l_Count1 - 1) Then
                 xf_Error = xf_DiffArray(l_NearIndex + 1)
             Else
                 xf_Error = xf_YArray2(l_NearIndex)
@@ -658,7 +660,7 @@ Partial Public Class UK_UGITable
         ElseIf xf_New_Luminaire.Z = 0 Then
             xf_VAngle = 90
         Else
-            xf_VAngle = 180 - Math.Atan(Math.Pow((Math.Pow(xf_New_Luminaire.X, 2) + Math.Pow((xf_New_Luminaire.Y), 2)), 0.5) / xf_New_Luminaire.Z) / CSng(Math.PI / 180)
+            xf_VAngle = 180 + Math.Atan(Math.Pow((Math.Pow(xf_New_Luminaire.X, 2) + Math.Pow((xf_New_Luminaire.Y), 2)), 0.5) / xf_New_Luminaire.Z) / CSng(Math.PI / 180)
         End If
     End Function
 #End Region
