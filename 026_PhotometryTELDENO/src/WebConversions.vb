@@ -155,18 +155,18 @@ Public Class WebConversions
 				' Fills I * 0.5 for I = 0 to 180, so the angles run from 0 to 90 in half-degree
 				' steps.
 				Dim vInc As Single = 0.5
-				DC.C.VerticalCount = 90 / vInc
+				DC.C.VerticalCount = 90 / vInc + 1
 				ReDim DC.C.Verticals(0 To DC.C.VerticalCount)
-				For I As Integer = 0 To DC.C.VerticalCount
+				For I As Integer = 0 To DC.C.VerticalCount - 1
 					DC.C.Verticals(I) = I * vInc
 				Next I
 				vInc = vInc
 
 			Case CAngleTypes.Zeroto180atHalfDegree
 				Dim vInc As Single = 0.5
-				DC.C.VerticalCount = 180 / vInc
+				DC.C.VerticalCount = 180 / vInc + 1
 				ReDim DC.C.Verticals(0 To DC.C.VerticalCount)
-				For I As Integer = 0 To DC.C.VerticalCount
+				For I As Integer = 0 To DC.C.VerticalCount - 1
 					DC.C.Verticals(I) = I * vInc
 				Next I
 				vInc = vInc
@@ -239,7 +239,7 @@ Public Class WebConversions
 		' Math.Abs(X) drops the sign of cos Vc, so the result alone never exceeds 90. Example: Vc
 		' = 135 and L = 0 give 45 before this step and 135 after it.
 		If Vc > 90 Then
-			Vb = Vb + 90
+			Vb = 180 - Vb
 		End If
 
 	End Sub
@@ -359,8 +359,8 @@ Public Class WebConversions
 				If DC.C.Quadrants(2) = False Then
 					If DC.C.Quadrants(1) = True Then
 						VC = 90 - VC + 90
-					ElseIf DC.C.Quadrants(1) = True Then
-						VC = VC + 180 + 90
+					ElseIf DC.C.Quadrants(3) = True Then
+						VC = (90 - VC) + 270
 					End If
 				Else
 					VC = VC + 180
