@@ -901,7 +901,7 @@ Public Class WebTransorms
         Dim xf_PercentHi As Single
 
         ll_Lo = 0 'mimic index base 0 here.  Py dflt
-        ll_Hi = xl_NumElements
+        ll_Hi = xl_NumElements - 1
 
         Do
             If ll_Hi - ll_Lo <= 1 Then Exit Do
@@ -975,9 +975,9 @@ Public Class WebTransorms
                 - xd_IntepolationArray(xl_NumElements - 1)) / (xf_KnownArray(xl_NumElements) - xf_KnownArray(xl_NumElements - 1)))
         End If
 
-        xf_Y2(xl_NumElements) = (Un - Qn * xd_u(xl_NumElements - 1)) / (Qn * xf_Y2(xl_NumElements - 1) + 1)
+        xf_Y2(xl_NumElements - 1) = (Un - Qn * xd_u(xl_NumElements - 2)) / (Qn * xf_Y2(xl_NumElements - 2) + 1)
 
-        For ll_ElementX = xl_NumElements - 3 To 0 Step -1
+        For ll_ElementX = xl_NumElements - 2 To 0 Step -1
             xf_Y2(ll_ElementX) = xf_Y2(ll_ElementX) * xf_Y2(ll_ElementX + 1) + xd_u(ll_ElementX)
         Next
 
@@ -1617,7 +1617,7 @@ Public Class WebTransorms
         Dim Cd As Single
 
         For currentHori As Integer = 0 To DC.lHorNum - 1
-            For currentVertical As Integer = 0 To DC.lVertNum - 2
+            For currentVertical As Integer = 0 To DC.lVertNum - 1
                 Cd = DC.C.Candelas(currentVertical, currentHori)
                 DC.lData(currentVertical, currentHori) = Cd
             Next
