@@ -177,6 +177,39 @@ Public Class PhotometryTests
         Dim row = System.Text.RegularExpressions.Regex.Matches(glare.Split({"<TR>"}, StringSplitOptions.None)(7), ">([^<H&]+)</TD>")
         Assert.NotEqual(row(2).Groups(1).Value, row(3).Groups(1).Value) ' the 50/50 and 50/30 columns
     End Sub
+
+    ' --- Issue 33 (helper d): mends of 026 copied from 019 ---
+
+    <Fact>
+    Public Sub CandelaBetweenTheLastTwoPlanesOfAFullCircleIsInterpolatedBetweenThem()
+        Dim c As New CPhotometry(New DataClass) With {.VerticalCount = 2, .Verticals = New Single() {0, 90}, .HorizontalCount = 12,
+            .Horizontals = Enumerable.Range(0, 12).Select(Function(i) CSng(i * 30)).ToArray(), .Candelas = New Single(1, 11) {}}
+        For h = 0 To 11
+            c.Candelas(0, h) = h * 30
+        Next
+        Assert.Equal(315.0F, c.GetCAFromC(0, 315), 1)
+    End Sub
+
+    <Fact>
+    Public Sub LuxFromAFixtureCountGivesBackThatCount()
+        Dim room As New RoomEstimator(Loaded()) With {.RoomX = 6, .RoomY = 9, .RoomZ = 3, .Workplane = 0.8, .MH = 2.7, .CeilingReflectance = 0.8,
+            .WallReflectance = 0.5, .FloorReflectance = 0.2, .LLF = 0.8, .UnitsOfDistance = DistanceTypes.Meters,
+            .UnitsOfIlumination = IlluminationTypes.Lux, .CalculationType = RoomCalculationTypes.byFixtureCount, .FixtureCount = 12}
+        room.GetResults()
+        room.CalculationType = RoomCalculationTypes.byIlluminanceLevel
+        room.IlluminationLevel = room.Result.Illuminance
+        room.GetResults()
+        Assert.Equal(12, room.Result.NumOfFixtures, 1)
+    End Sub
+
+    <Fact>
+    Public Sub GlareTableOfARoundLuminaireHasValues()
+        Dim p As New PhotomTeldeno
+        Assert.Equal("", p.ParseFile(Write("round.ixrarix", File.ReadAllText(KeywordFile()).Replace("3 1 1 1 1 0", "3 1 1 -1 -1 0")), True, True))
+        Dim glare = p.WriteGlareTable()
+        Assert.Equal(19 + 7, System.Text.RegularExpressions.Regex.Matches(glare, "<TR>").Count)
+        Assert.DoesNotContain(">NaN<", glare)
+    End Sub
 End Class
 
 ' A wrong key clears the shared licence flag, so this runs alone, with no other test in parallel.
