@@ -116,17 +116,21 @@ Public Class clsExport
                 Case ".dxf"
                     OK = CreateCADFile(ds, Filename, cadEnum)
                 Case ".bmp"
-                    Dim OutputBmp As Bitmap = ds.SaveAsUtility.ToImage(ds)
-                    OutputBmp.Save(Filename, ImageFormat.Bmp)
+                    Using OutputBmp As Bitmap = ds.SaveAsUtility.ToImage(ds)
+                        OutputBmp.Save(Filename, ImageFormat.Bmp)
+                    End Using
                 Case ".png"
-                    Dim OutputBmp As Bitmap = ds.SaveAsUtility.ToImage(ds)
-                    OutputBmp.Save(Filename, ImageFormat.Png)
+                    Using OutputBmp As Bitmap = ds.SaveAsUtility.ToImage(ds)
+                        OutputBmp.Save(Filename, ImageFormat.Png)
+                    End Using
                 Case ".gif"
-                    Dim OutputBmp As Bitmap = ds.SaveAsUtility.ToImage(ds)
-                    OutputBmp.Save(Filename, ImageFormat.Gif)
+                    Using OutputBmp As Bitmap = ds.SaveAsUtility.ToImage(ds)
+                        OutputBmp.Save(Filename, ImageFormat.Gif)
+                    End Using
                 Case ".jpg", ".jpeg"
-                    Dim OutputBmp As Bitmap = ds.SaveAsUtility.ToImage(ds)
-                    OutputBmp.Save(Filename, ImageFormat.Jpeg)
+                    Using OutputBmp As Bitmap = ds.SaveAsUtility.ToImage(ds)
+                        OutputBmp.Save(Filename, ImageFormat.Jpeg)
+                    End Using
                 Case ".tif", ".tiff"
                     ' Writes to the path held in thisFileName with ".tif", not to Filename.
                     CreateTiff(ds)
