@@ -120,5 +120,19 @@ Namespace CYRINO015
             ds.ClearAllObjects()
             Assert.Equal(0, ds.Objects.Count)
         End Sub
+
+        <Fact>
+        Public Sub SelectingWithMultiSelectOffFocusesTheItem()
+            Dim ds As New TestSurface With {.AllowMultiSelect = False}
+            Dim l = TwoLabels(ds)
+            ds.SelectedObject = l(0)
+            Assert.Same(l(0), ds.SelectedObject)
+            Assert.True(l(0).IsFocused)
+        End Sub
+
+        <Fact>
+        Public Sub SnapTakesTheNearestGridLineForAFractionalValue()
+            Assert.Equal(24.0F, New TestSurface().Surface.FindSnap(24.3F))
+        End Sub
     End Class
 End Namespace
