@@ -71,5 +71,30 @@ Namespace CYRINO015
             Render(t).Dispose()
             Assert.Equal(3, t.lastRowIndex)
         End Sub
+
+        <Fact>
+        Public Sub ACellSpanningTwoColumnsCoversOnlyTheNextCell()
+            Dim ds As New TestSurface()
+            Dim t = BoundTable(ds, Groups)
+            t.Columns.Add(New TableColumn With {.HeaderText = "Note", .ColumnKey = "c", .ColumnWidth = 60})
+            Dim row = t.Rows(1)
+            row.AddCell("n")
+            row.Cells(0).ColumnSpan = 2
+            Using bmp As New Bitmap(10, 10), g = Graphics.FromImage(bmp)
+                row.Cells(0).GetCellHeight(g, 120, 0, row, t, True, 1)
+            End Using
+            Assert.True(row.Cells(1).Hidden)
+            Assert.False(row.Cells(2).Hidden)
+        End Sub
+
+        <Fact>
+        Public Sub ARowWithMoreCellsThanColumnsIsMeasured()
+            Dim ds As New TestSurface()
+            Dim t = BoundTable(ds, Groups)
+            t.Rows(1).AddCell("extra")
+            Using bmp As New Bitmap(10, 10), g = Graphics.FromImage(bmp)
+                Assert.True(t.Rows(1).GetRowHeight(g, t, 1) > 0)
+            End Using
+        End Sub
     End Class
 End Namespace
