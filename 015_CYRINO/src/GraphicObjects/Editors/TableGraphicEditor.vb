@@ -65,7 +65,7 @@ Optional ByVal IData As Object = Nothing) As Boolean
             ' ToLower. "columngroup_" does not start with "column_", so the two branches never
             ' overlap.
             If strCMD.StartsWith("column_") Then
-                Dim sColName As String = strCMD.Replace("column_", "")
+                Dim sColName As String = strCMD.Substring("column_".Length)
                 Dim TC As TableColumn = Table.Columns(sColName)
                 TC.Visible = bState
                 Table.EditState = TableGraphic.editStates.ColumnSizeChanged
