@@ -82,6 +82,9 @@ Namespace CYRINO015
             Assert.NotEqual(Enums.VerticalAlignments.Far, t.Rows(0).Cells(0).TextVerticalAlign)
             Assert.True(ed.Command("column_b", False))
             Assert.False(t.Columns(1).Visible)
+            t.InsertColumn(2, "c")
+            Assert.True(ed.Command("column_" & t.Columns(2).ColumnKey, False))
+            Assert.False(t.Columns(2).Visible)
         End Sub
 
         <Fact>
