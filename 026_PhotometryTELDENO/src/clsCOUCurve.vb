@@ -73,10 +73,6 @@ Friend Class clsCOUCurve
                 WriteERRORMsg("Type B Coordinates are not available.")
             Else
 
-                DrawGridLines()
-
-                g.SmoothingMode = SmoothingMode.HighQuality
-
                 DrawPlotLines()
 
                 If mShowLegend Then DrawLegend(g)
@@ -84,6 +80,7 @@ Friend Class clsCOUCurve
 
         End If
 
+        g.Dispose()
         g = Nothing
         Return bitmap1
     End Function
@@ -138,6 +135,7 @@ Friend Class clsCOUCurve
         Dim haCrit, haNCrit As Single
         Dim CritPoint(50), NCritPoint(50) As Single
 
+        plotScale = 0.5
         Dim HaveCritQuad As Boolean = DC.C.Quadrants(1)
         Dim HaveNCritQuad As Boolean = DC.C.Quadrants(0)
 
@@ -174,7 +172,11 @@ Friend Class clsCOUCurve
                 CritPoint(j) = (myStep * 2.0F) / DC.LampLUTotal
                 ' plotScale only ever rises here, widening the Y axis so the curve stays inside
                 ' the plot.
-                If CritPoint(j) > 0.6 Then plotScale = 0.7
+                If CritPoint(j) > 0.5 Then plotScale = Math.Max(plotScale, 0.6F)
+                If CritPoint(j) > 0.6 Then plotScale = Math.Max(plotScale, 0.7F)
+                If CritPoint(j) > 0.7 Then plotScale = Math.Max(plotScale, 0.8F)
+                If CritPoint(j) > 0.8 Then plotScale = Math.Max(plotScale, 0.9F)
+                If CritPoint(j) > 0.9 Then plotScale = Math.Max(plotScale, 1.0F)
                 myStep = 0
             Next j
         End If
@@ -199,14 +201,18 @@ Friend Class clsCOUCurve
                 Next i
 
                 NCritPoint(j) = (myStep * 2.0F) / DC.LampLUTotal
-                If NCritPoint(j) > 0.5 Then plotScale = 0.6
-                If NCritPoint(j) > 0.6 Then plotScale = 0.7
-                If NCritPoint(j) > 0.7 Then plotScale = 0.8
-                If NCritPoint(j) > 0.8 Then plotScale = 0.9
-                If NCritPoint(j) > 0.9 Then plotScale = 1.0
+                If NCritPoint(j) > 0.5 Then plotScale = Math.Max(plotScale, 0.6F)
+                If NCritPoint(j) > 0.6 Then plotScale = Math.Max(plotScale, 0.7F)
+                If NCritPoint(j) > 0.7 Then plotScale = Math.Max(plotScale, 0.8F)
+                If NCritPoint(j) > 0.8 Then plotScale = Math.Max(plotScale, 0.9F)
+                If NCritPoint(j) > 0.9 Then plotScale = Math.Max(plotScale, 1.0F)
                 myStep = 0
             Next j
         End If
+
+        DrawGridLines()
+
+        g.SmoothingMode = SmoothingMode.HighQuality
 
         ' Reset before each curve so its first point does not join the end of the previous curve.
         gIsFirstPlot = True
@@ -261,7 +267,9 @@ Friend Class clsCOUCurve
         If gIsFirstPlot Then
             gIsFirstPlot = False
         Else
-            g.DrawLine(New Pen(LineColor, 1), gLastX, gLastY, x, y)
+            Using pn As New Pen(LineColor, 1)
+                g.DrawLine(pn, gLastX, gLastY, x, y)
+            End Using
         End If
 
         gLastX = x
