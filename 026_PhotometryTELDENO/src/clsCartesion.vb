@@ -112,6 +112,8 @@ Friend Class clsCartesion
         m_Height = plotTop + Legheight + gPlotrect.Height + 12 + 6
         rArea = New Rectangle(0, 0, mWidth - 1, m_Height - 1)
 
+        BMGraphic.Dispose()
+        BM.Dispose()
         BM = New Bitmap(mWidth, m_Height)
 
         ' The bitmap only receives the drawing when no surface was supplied.
@@ -128,14 +130,20 @@ Friend Class clsCartesion
 
             'fills the grid area
             g.FillRectangle(BrushGridBK, gPlotrect)
+            BrushBK.Dispose()
+            BrushGridBK.Dispose()
         End If
         'border for the window
-        g.DrawRectangle(New Pen(ss.Color_Border), rArea)
-        'border the grid area
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using borderPen As New Pen(ss.Color_Border), gridPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(borderPen, rArea)
+            'border the grid area
+            g.DrawRectangle(gridPen, gPlotrect)
+        End Using
 
         sfL.Alignment = StringAlignment.Center
-        g.DrawString(MyTitle, gdTitleFont, New SolidBrush(ss.Color_TextTitle), TextRect, sfL)
+        Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, gdTitleFont, titleBrush, TextRect, sfL)
+        End Using
 
         ' Nine divisions give eight interior lines per direction and ten value labels.
         NumTicks = 9
@@ -156,6 +164,7 @@ Friend Class clsCartesion
             i = Increment * ia + gPlotrect.Left
             g.DrawLine(pen, i, gPlotrect.Top, i, gPlotrect.Bottom)
         Next ia
+        pen.Dispose()
 
         Dim DigitsBehind As Integer
         ' With small maxima the steps are fractional (5 / 9 ≈ 0.56), so one decimal keeps the
@@ -302,9 +311,7 @@ Friend Class clsCartesion
                 PlotPen.DashPattern = dashValues
                 gIsFirstPlot = True
                 For VerInd = 0 To DC.B.VerticalCount - 1
-                    ' The candela row is read from the last vertical down while x runs
-                    ' forward.
-                    cCoord(90 + DC.B.Verticals(VerInd), 90 + DC.B.Horizontals(DC.B.MaxCdHorIndex), CSng(DC.B.Candelas(DC.B.VerticalCount - VerInd - 1, DC.B.MaxCdHorIndex)))
+                    cCoord(90 + DC.B.Verticals(VerInd), 90 + DC.B.Horizontals(DC.B.MaxCdHorIndex), CSng(DC.B.Candelas(VerInd, DC.B.MaxCdHorIndex)))
                 Next VerInd
                 IsPlotLine(2) = True
             End If
@@ -445,7 +452,7 @@ Friend Class clsCartesion
             End If
 
 
-            If IsPlotLine(2) Then
+            If gShowMaxCA And IsPlotLine(2) Then
                 LegY = posY
                 LegX = gCenterX - 9
                 LegentText = "- Max " & DC.Report.CandelaAbbrev & ": " & DC.B.Horizontals(DC.B.MaxCdHorIndex) & DegSymb & " V"
