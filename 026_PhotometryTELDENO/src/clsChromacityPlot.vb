@@ -142,13 +142,19 @@ Friend Class clsChromacityPlot
         Dim gbr As New Drawing2D.LinearGradientBrush(i, ss.gc_TopGrad, ss.gc_BottomGrad, LinearGradientMode.BackwardDiagonal)
         Dim gbr2 As New Drawing2D.LinearGradientBrush(gPlotrect, ss.gc_TopGradWin, ss.gc_BottomGradWin, LinearGradientMode.BackwardDiagonal)
         g.FillRectangle(gbr, i) 'fill background
-        g.DrawRectangle(New Pen(ss.Color_Border), i)
+        Using borderPen As New Pen(ss.Color_Border)
+            g.DrawRectangle(borderPen, i)
+        End Using
         g.FillRectangle(gbr2, gPlotrect) 'fill plot shell
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using gridBorderPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(gridBorderPen, gPlotrect)
+        End Using
 
 
         sf.Alignment = StringAlignment.Center
-        g.DrawString(MyTitle, gdTitleFont, New SolidBrush(ss.Color_TextTitle), j, sf)
+        Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, gdTitleFont, titleBrush, j, sf)
+        End Using
         ' Nine divisions over 0..0.9 give 0.1 per division.
         Dim numDiv1 As Single = 9
         Dim gridColor As New Pen(Color.FromArgb(80, ss.gc_GridLine), 1)
@@ -230,6 +236,10 @@ Friend Class clsChromacityPlot
         DrawPointTarget(temp.X, temp.Y, CCT)
 
         MakeLegend()
+        gbr.Dispose()
+        gbr2.Dispose()
+        gridColor.Dispose()
+        g.Dispose()
 
         Return bm
 
@@ -272,6 +282,7 @@ Friend Class clsChromacityPlot
             Dim gpen As New Pen(Color.FromArgb(100, Color.Black), 1)
 
             g.DrawLine(gpen, LastX, LastY, tx, ty)
+            gpen.Dispose()
         End If
         LastX = tx
         LastY = ty
@@ -296,7 +307,9 @@ Friend Class clsChromacityPlot
         s = ToPrettyNumber(Temp, 0) & "°K"
         width = g.MeasureString(s, fnt).Width
 
-        g.FillEllipse(New SolidBrush(Color.FromArgb(100, Color.Black)), rct)
+        Using dotBrush As New SolidBrush(Color.FromArgb(100, Color.Black))
+            g.FillEllipse(dotBrush, rct)
+        End Using
         ' Clears any earlier transform so the three steps below compose from identity.
         g.ResetTransform()
         g.ScaleTransform(1.05, 1.05)
@@ -305,9 +318,13 @@ Friend Class clsChromacityPlot
         ' px under it.
         g.RotateTransform(270, Drawing2D.MatrixOrder.Append)
         g.TranslateTransform(tx - 5, ty + width + 14, Drawing2D.MatrixOrder.Append)
-        g.DrawString(s, fnt, New SolidBrush(Color.Black), 0, 0)
+        Using textBrush As New SolidBrush(Color.Black)
+            g.DrawString(s, fnt, textBrush, 0, 0)
+        End Using
         ' Reset so that later drawing is not rotated.
         g.ResetTransform()
+        fnt.Dispose()
+        penn.Dispose()
 
     End Sub
 
@@ -339,8 +356,12 @@ Friend Class clsChromacityPlot
         ' The label starts 14 px above the centre and runs upward, which clears the 9 px top arm
         ' of the cross.
         g.TranslateTransform(tx - 8, ty - height, Drawing2D.MatrixOrder.Append)
-        g.DrawString(s, fnt, New SolidBrush(Color.Blue), 0, 0)
+        Using textBrush As New SolidBrush(Color.Blue)
+            g.DrawString(s, fnt, textBrush, 0, 0)
+        End Using
         g.ResetTransform()
+        fnt.Dispose()
+        penn.Dispose()
     End Sub
     ''' <summary>
     ''' Draws the "Y" and "X" axis letters. It returns no value.
@@ -366,6 +387,7 @@ Friend Class clsChromacityPlot
         x = gCenterY - 2
         s = "X"
         g.DrawString(s, gdLegFont, ss.Brush_Legend, x + 13, y - 2)
+        sampleBrush.Dispose()
     End Function
 
     ' Draw the diagram.
@@ -726,7 +748,7 @@ Friend Class clsChromacityPlot
             ' stay 0.
             If comma_index = 0 Or comma_index = -1 Or count_2 > bound1 Then Exit Do
             Dim num As Single
-            num = CSng(s.Substring(last_comma_index, comma_index - last_comma_index))
+            num = Single.Parse(s.Substring(last_comma_index, comma_index - last_comma_index), System.Globalization.CultureInfo.InvariantCulture)
             values(CLng(count_2), CLng(count)) = num
             last_comma_index = comma_index + 1
             count += 1
