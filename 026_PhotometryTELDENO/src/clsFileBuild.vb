@@ -245,6 +245,7 @@ Friend Class clsFileBuild
                     WorkString &= CStr(Verticals) & LumSpacing
                 Next
                 'save vertical values in string
+                WorkString = WorkString.Replace(",", ".")
                 sb.AppendLine(WorkString)
 
             Else
@@ -257,6 +258,7 @@ Friend Class clsFileBuild
                     WorkString &= CStr(Verticals) & LumSpacing
                 Next
                 'save vertical values in string
+                WorkString = WorkString.Replace(",", ".")
                 sb.AppendLine(WorkString)
             End If
 
@@ -277,7 +279,11 @@ Friend Class clsFileBuild
             For X As Integer = 0 To dc.B.HorizontalCount - 1
                 For Z As Integer = 0 To dc.B.VerticalCount - 1
 
-                    CandelaVlaue = dc.B.Candelas(Z, X)
+                    If dc.B.Verticals(0) < 0 Then
+                        CandelaVlaue = dc.B.Candelas(Z, X)
+                    Else
+                        CandelaVlaue = dc.B.Candelas(dc.B.VerticalCount - 1 - Z, X)
+                    End If
                     CandelaVlaue = (CandelaVlaue / dc.CandelaMult)
                     'round to 2 points
                     CandelaVlaue = Math.Round(CandelaVlaue, 2)
@@ -487,6 +493,7 @@ Friend Class clsFileBuild
             'change the number of C planes to 24 so an LDT file can be created for this file type
             NumOfCs = 24
             HorzScatterAngle = 15
+            HorzInterval = 15
         ElseIf dc.C.Quadrants(0) And dc.C.Quadrants(1) And dc.C.Quadrants(2) And dc.C.Quadrants(3) Then
             'All quadrants with data therefore no Le is = Lw
             PlaneCode = 0 'the first plane has been measured with an C0-C180 symmetry
@@ -540,9 +547,9 @@ Friend Class clsFileBuild
         sbLuminaireData.AppendLine(CStr(Symmetry))
         sbLuminaireData.AppendLine(CStr(PlaneCode))
         sbLuminaireData.AppendLine(CStr(NumOfCs))
-        sbLuminaireData.AppendLine(CStr(HorzInterval))
+        sbLuminaireData.AppendLine(cString(HorzInterval))
         sbLuminaireData.AppendLine(CStr(dc.C.VerticalCount))
-        sbLuminaireData.AppendLine(CStr(VertInterval))
+        sbLuminaireData.AppendLine(cString(VertInterval))
         sbLuminaireData.AppendLine(dc.KeyWords.TEST)
         LuminaireName = TrimChars(dc.KeyWords.LUMINAIRE) 'use luminaire field for what eulumdat calls name
         sbLuminaireData.AppendLine(LuminaireName)
@@ -554,17 +561,17 @@ Friend Class clsFileBuild
         sbLuminaireData.AppendLine(EulumdatFileName)
         sbLuminaireData.AppendLine(dc.KeyWords.TESTDATE)
 
-        sbLuminaireData.AppendLine(CStr(Math.Abs(PhyLength)))
-        sbLuminaireData.AppendLine(CStr(Math.Abs(PhyWidth)))
-        sbLuminaireData.AppendLine(CStr(Math.Abs(PhyHeight)))
+        sbLuminaireData.AppendLine(cString(Math.Abs(PhyLength)))
+        sbLuminaireData.AppendLine(cString(Math.Abs(PhyWidth)))
+        sbLuminaireData.AppendLine(cString(Math.Abs(PhyHeight)))
 
         'put in dimensional data
-        sbLuminaireData.AppendLine(CStr(EUL_U_Width))
-        sbLuminaireData.AppendLine(CStr(EUL_U_Length))
-        sbLuminaireData.AppendLine(CStr(EUL_U_Height1))
-        sbLuminaireData.AppendLine(CStr(EUL_U_Height2))
-        sbLuminaireData.AppendLine(CStr(EUL_U_Height3))
-        sbLuminaireData.AppendLine(CStr(EUL_U_Height4))
+        sbLuminaireData.AppendLine(cString(EUL_U_Width))
+        sbLuminaireData.AppendLine(cString(EUL_U_Length))
+        sbLuminaireData.AppendLine(cString(EUL_U_Height1))
+        sbLuminaireData.AppendLine(cString(EUL_U_Height2))
+        sbLuminaireData.AppendLine(cString(EUL_U_Height3))
+        sbLuminaireData.AppendLine(cString(EUL_U_Height4))
 
         ' CInt rounds to the nearest integer, with ties to even: 80.5 becomes 80. A zero
         ' LumenZoneTotal makes the ratio NaN or Infinity, and CInt then throws OverflowException.
@@ -577,12 +584,12 @@ Friend Class clsFileBuild
         '-------------------------------------------------------------------------------------------
         sbLuminaireData.AppendLine("0")
         sbLuminaireData.AppendLine("1")
-        sbLuminaireData.AppendLine(CStr(dc.NumOfLamps))
+        sbLuminaireData.AppendLine(CStr(NumLampsReported))
         sbLuminaireData.AppendLine(TrimChars(dc.KeyWords.LAMPCAT))
-        sbLuminaireData.AppendLine(CStr(TotalLampRatedLumens))
+        sbLuminaireData.AppendLine(cString(TotalLampRatedLumens))
         sbLuminaireData.AppendLine(CCT)
         sbLuminaireData.AppendLine(CRI)
-        sbLuminaireData.AppendLine(CStr(dc.InputWattage))
+        sbLuminaireData.AppendLine(cString(dc.InputWattage))
 
         ' The ten direct ratio values are always written as 1.00.
         For i As Integer = 0 To 9
@@ -598,7 +605,7 @@ Friend Class clsFileBuild
         ' iteration is discarded, and that angle is skipped.
         If HorzScatterAngle = 0 Then
             For i As Integer = 0 To dc.C.HorizontalCount - 1
-                sbLuminaireData.AppendLine(CStr(dc.C.Horizontals(i)))
+                sbLuminaireData.AppendLine(cString(dc.C.Horizontals(i)))
             Next
 
             'create full spehere
@@ -609,7 +616,7 @@ Friend Class clsFileBuild
                 Try
                     FindVal = dc.C.Horizontals(i + 1) + LastVal
                     If FindVal <= 360 Then
-                        sbLuminaireData.AppendLine(CStr(FindVal))
+                        sbLuminaireData.AppendLine(cString(FindVal))
                     End If
                 Catch ex As Exception
 
@@ -623,10 +630,10 @@ Friend Class clsFileBuild
             For i As Integer = 0 To HorzIntervals
                 If Cangle = 360 Then
                     If PlaneCode = 0 Or PlaneCode = 2 Then
-                        sbLuminaireData.AppendLine(CStr(Cangle))
+                        sbLuminaireData.AppendLine(cString(Cangle))
                     End If
                 Else
-                    sbLuminaireData.AppendLine(CStr(Cangle))
+                    sbLuminaireData.AppendLine(cString(Cangle))
                 End If
 
 
@@ -634,7 +641,7 @@ Friend Class clsFileBuild
             Next
         End If
         For i As Integer = 0 To dc.C.VerticalCount - 1
-            sbLuminaireData.AppendLine(CStr(dc.C.Verticals(i)))
+            sbLuminaireData.AppendLine(cString(dc.C.Verticals(i)))
         Next
 
         ''create candelas that must be put in by horizontlas first then down verticals
@@ -652,7 +659,7 @@ Friend Class clsFileBuild
                 ' so all values of one C plane are written together.
                 Lumens = dc.C.Candelas(VerCount, HorzCount) / CandelaMultipler
                 Lumens = Math.Round(Lumens, 2)
-                sbLuminaireData.AppendLine(CStr(Lumens))
+                sbLuminaireData.AppendLine(cString(Lumens))
             Next
         Next
 
