@@ -165,12 +165,12 @@ Friend Class clsFileEulumdat
 
             '3/28/2014
             Try
-                DC.PhysicalLength = List(13)
-                DC.PhysicalWidth = List(14)
-                DC.PhysicalHeight = List(15)
                 'Convert from mm to feet
+                DC.PhysicalLength = List(13)
                 If DC.PhysicalLength <> 0 Then DC.PhysicalLength = CSng(DC.PhysicalLength / 1000 * 3.28084)
+                DC.PhysicalWidth = List(14)
                 If DC.PhysicalWidth <> 0 Then DC.PhysicalWidth = CSng(DC.PhysicalWidth / 1000 * 3.28084)
+                DC.PhysicalHeight = List(15)
                 If DC.PhysicalHeight <> 0 Then DC.PhysicalHeight = CSng(DC.PhysicalHeight / 1000 * 3.28084)
             Catch ex As Exception
 
@@ -202,14 +202,14 @@ Friend Class clsFileEulumdat
             rowStr = "calculate symmetry and angle arrays"
             ' Sets how many C-planes are stored for each symmetry code, using VB's banker's
             ' rounding in CInt. E.g. with 24 planes: code 3 gives CInt(20.2) = 20, code 4 gives 24
-            ' / 4 + 1 = 7, and code 2 gives CInt(11.5) = 12.
+            ' / 4 + 1 = 7, and code 2 gives 24 / 2 + 1 = 13.
             Select Case Symmetry
                 Case 0
                     lN = SampledHorAngles
                 Case 1
                     lN = 1
                 Case 2
-                    lN = CInt((SampledHorAngles - 1) / 2)
+                    lN = CInt(SampledHorAngles / 2 + 1)
                     If lN Mod 2 = 0 Then
 
                     End If
@@ -266,16 +266,18 @@ Friend Class clsFileEulumdat
 
             ' Only lHorNum of the file's C angles are read, but the file lists all of them. The
             ' scan walks on while values keep rising and stops at the first drop, which is taken
-            ' as the first gamma angle. The search ends at row 1000.
+            ' as the first gamma angle. Without a drop, the gamma angles start right after all
+            ' listed C angles.
             LastA = List(cRow)
 
-            For r = cRow + 1 To 1000
+            For r = cRow + 1 To HorAStart + SampledHorAngles
                 If CDbl(List(r)) < LastA Then
                     cRow = r
                     Exit For
                 End If
                 LastA = List(r)
             Next r
+            If r > HorAStart + SampledHorAngles Then cRow = HorAStart + SampledHorAngles
 
             'assign current points to the LDT arrays
             'get candela array
@@ -302,12 +304,12 @@ Friend Class clsFileEulumdat
                         ' Intensities are read C-plane by C-plane, lVertNum gamma values per
                         ' plane, so a plane's values sit in consecutive rows and fill one column
                         ' of lData.
-                        Vang = Double.Parse(List(cRow).ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        Vang = Double.Parse(List(cRow), System.Globalization.CultureInfo.InvariantCulture)
                         DC.lData(r, c) = Vang * DC.CandelaMult
-                        cRow = cRow + 1
                     Catch ex As Exception
 
                     End Try
+                    cRow = cRow + 1
 
                 Next r
             Next c
@@ -438,6 +440,7 @@ Friend Class clsFileEulumdat
 
             '180- Horizontal
             tH = 180 - DC.lhorA(J)
+            If tH < 0 Then tH += 360.0!
 
             'Loop through all the vertical angles for each Horizontal angle
             For I = 0 To DC.lVertNum - 1
@@ -496,6 +499,10 @@ Friend Class clsFileEulumdat
                 Exit For
             End If
         Next X
+        If DC.lVertA(DC.lVertNum - 1) = v Then
+            VLIndex = DC.lVertNum - 1
+            vRatio = 1
+        End If
 
         ' Starts at -1 so that a missing horizontal match is never taken as an exact hit.
         HRatio = -1
