@@ -29,6 +29,7 @@ Class clsFileOWL
 
       Dim myReader2 As IO.StreamReader = IO.File.OpenText(MyFileName)
 
+      rows = 0
       Do While myReader2.Peek >= 0
          rows += 1
          List(rows) = myReader2.ReadLine()
@@ -171,9 +172,9 @@ Class clsFileOWL
       Dim CurVert As Integer = -1
       Dim Sindex As Integer = 0
       Try
-         ' The last slot is skipped. It is Nothing after Openfile, and usually the empty tail
-         ' after a final line break when parsed from a string.
-         For i = index To List.Length - 2
+         ' The loop stops at the last stored line. For files read from disk, the unused extra
+         ' slot in List is not read.
+         For i = index To CInt(rows)
             If List(i).Trim() <> "" Then
                ' Values for one plane may span several lines, so CurVert carries over until the
                ' next "Plane=" line.
@@ -258,7 +259,7 @@ Class clsFileOWL
 
       Dim ret As String = ""
       Dim bSectionFound As Boolean = False
-      For i As Integer = 1 To List.Length - 1
+      For i As Integer = 1 To CInt(rows)
          ' The [LIST-OF sections follow the keyword sections, so reaching one ends the search with
          ' "".
          If List(i).StartsWith("[LIST-OF") Then
@@ -289,7 +290,7 @@ Class clsFileOWL
       Dim ret As String = ""
       Dim c As Integer = 0
       Dim bSectionFound As Boolean = False
-      For i As Integer = 1 To List.Length - 1
+      For i As Integer = 1 To CInt(rows)
 
          If List(i).StartsWith(section) Then
             bSectionFound = True
@@ -308,7 +309,7 @@ Class clsFileOWL
       Return ret
    End Function
    Private Function GetSectionIndex(ByVal section As String) As Integer
-      For i As Integer = 1 To List.Length - 1
+      For i As Integer = 1 To CInt(rows)
          If List(i).StartsWith(section) Then
             Return i
          End If
