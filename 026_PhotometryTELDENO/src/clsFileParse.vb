@@ -62,6 +62,7 @@ Friend Class clsFileParse
             ''(more than large enough)
             Dim Reader As StreamReader = System.IO.File.OpenText(MyFileName)
             ' Read file one line at a time.
+            rows = 0
             Do While Reader.Peek >= 0
                 rows += 1
                 List(rows) = Reader.ReadLine().Replace("�", "")
@@ -109,6 +110,7 @@ Friend Class clsFileParse
     Private Function ParseText(ByVal ParseComplete As Boolean, Optional ByVal SearchText As String = "", Optional ByVal UseMultFactor As Boolean = True) As String
         ' Resets the candela counter for this parse.
         CdIndex = 0
+        _ScaleMax = 0
 
         'Every value in the text takes at least one character, so the total
         'character count bounds how many values any count in the file can describe
@@ -457,9 +459,8 @@ Friend Class clsFileParse
                     For x = cRow + 1 To rows
                         Dim IsIncludeAddition As Boolean = False
                         ' ParseLine returns False once a partial parse has read the input wattage,
-                        ' or once the candela table is full. Either way, parsing ends here with an
-                        ' empty result.
-                        If Not ParseLine(Trim(List(x)), IsIncludeAddition) Then Return ""
+                        ' or once the candela table is full. Either way, reading lines ends here.
+                        If Not ParseLine(Trim(List(x)), IsIncludeAddition) Then Exit For
                     Next
                     IsTILTParsed = True
                     Exit For
@@ -475,7 +476,7 @@ Friend Class clsFileParse
             ' This handles text where the whole header and TILT sit on one line. Nine is the
             ' length of "TILT=NONE", so the numbers after its last occurrence are parsed. A match
             ' at position 0 is not taken.
-            If List(0).IndexOf("TILT=NONE") > 0 Then
+            If List(0) IsNot Nothing AndAlso List(0).IndexOf("TILT=NONE") > 0 Then
                 Dim s As Integer = List(0).LastIndexOf("TILT=NONE") + 9
                 Dim myText As String = List(0).Substring(s)
                 Dim IsIncludeAddition As Boolean = False
@@ -553,9 +554,9 @@ Friend Class clsFileParse
         If Not String.IsNullOrEmpty(strFinal.Trim()) AndAlso strFinal <> " " Then
             If strFinal.StartsWith(".") Then strFinal = "0" & strFinal
             Try
-                SelectVar(GetSingleFromString(strFinal))
+                If Not SelectVar(GetSingleFromString(strFinal)) Then Return False
             Catch ex As Exception
-
+                Err.Raise(vbObjectError, "FileParse.ParseLine", "A non-numeric value '" & strFinal & "' was detected following the TILT line.")
             End Try
 
             sTest = sTest + 1
