@@ -47,7 +47,7 @@ Friend Class clsHTML
             HorIG = CShort(DC.B.HorizontalCount - 1)
 
             If HorAngleIncrement > 0 Then
-                HorIG = 0
+                HorIG = -1
                 For HorIndex = 0 To CShort(DC.B.HorizontalCount - 1)
                     ' Only angles that are exact multiples of the increment count. Example: with
                     ' increment 10, 22.5 leaves a non-zero remainder and its column is dropped.
@@ -67,7 +67,7 @@ Friend Class clsHTML
 			' Without flood data, only the header row and a message are returned; no candela rows
 			' follow.
 			If DC.HasFloodData = False Then
-                myb.AppendLine("<td NOWRAP class='bCAHeaderTop'>No Type B Data Available, check amount of down light.</td>")
+                myb.AppendLine("<td NOWRAP class='bCAHeaderTop'>No Type B Data Available, check amount of down light.</td></tr></table>")
                 Return myb.ToString
 			End If
 
@@ -166,7 +166,7 @@ Friend Class clsHTML
                 ' The guard stops a single-angle set from listing index 0 twice.
                 If (DC.C.HorizontalCount > 1) Then Columns.Add(c1)
 
-                HorIG = CShort(Columns.Count)
+                HorIG = CShort(Columns.Count - 1)
             Else
                 HorIG = CShort(DC.C.HorizontalCount - 1)
                 For HorIndex = 0 To CShort(DC.C.HorizontalCount - 1)
