@@ -207,6 +207,7 @@ Friend Class clsILLConePlot
             WriteERRORMsg("Plotting Uplight" & vbNewLine & "Test angles rotated 180 degrees.", _
             gPlotrect.Top + 8)
         End If
+        g.Dispose()
         Return b
 
     End Function
@@ -274,6 +275,7 @@ Friend Class clsILLConePlot
 
             End If
         Next
+        fntFC3.Dispose()
     End Sub
 
     Private Sub MakePlot()
@@ -283,7 +285,7 @@ Friend Class clsILLConePlot
 
         ' This is the pixels per base distance unit, used to turn a cone width into a triangle
         ' half-width in pixels.
-        Dim PlotScale As Single = CSng((((gPlotrect.Height - gPlotrect.Top) / (scale.Max / DistMult))))
+        Dim PlotScale As Single = CSng(((gPlotrect.Height / (scale.Max / DistMult))))
 
         ' The triangle width comes from the fifth distance (index 4).
         angleSpacing = pWidthHor(4) / 2
