@@ -93,6 +93,7 @@ Class clsIsoCA
         '---------------------------------------------------------------
 
         plotImage = New Bitmap(1, 1)
+        If g IsNot Nothing Then g.Dispose()
         g = Graphics.FromImage(plotImage)
 
         gTextFormat.Alignment = StringAlignment.Near
@@ -127,6 +128,8 @@ Class clsIsoCA
         BorderRect = New Rectangle(0, 0, mWidth - 1, m_Height - 1)
 
         ' This is the bitmap that is returned. The 1 x 1 one only served for measuring text.
+        g.Dispose()
+        plotImage.Dispose()
         plotImage = New Bitmap(mWidth, m_Height)
         g = Graphics.FromImage(plotImage)
         SetDrawQuality(g)
@@ -151,6 +154,8 @@ Class clsIsoCA
                   LinearGradientMode.BackwardDiagonal)
             g.FillRectangle(myBrush, BorderRect)
             g.FillRectangle(myBrushSmallR, gPlotrect)
+            myBrush.Dispose()
+            myBrushSmallR.Dispose()
         End If
 
         ' With 9 we got a 1 pixel high line at bottom
@@ -158,17 +163,23 @@ Class clsIsoCA
         '--------------------------------------------------
         ' Now we can paint proper transparency over things
         '--------------------------------------------------
-        g.DrawRectangle(New Pen(ss.Color_Border), BorderRect)
+        Using BorderPen As New Pen(ss.Color_Border)
+            g.DrawRectangle(BorderPen, BorderRect)
+        End Using
         ' Borders are drawn after the gradient fills so the fills do not cover them.
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using PlotBorderPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(PlotBorderPen, gPlotrect)
+        End Using
        
         MyStringFormat.Alignment = StringAlignment.Center
 
         '------------------------------------------------------
         ' K Now we know plot values and an idea of size needed
         '------------------------------------------------------
-        g.DrawString(MyTitle, gdTitleFont, _
-          New SolidBrush(ss.Color_TextTitle), TitleRect, MyStringFormat)
+        Using TitleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, gdTitleFont, _
+              TitleBrush, TitleRect, MyStringFormat)
+        End Using
 
         '-------------------------------------------------------
         ' Now set up vertical grid lines and get info for plots
@@ -266,6 +277,7 @@ Class clsIsoCA
                        CSng(gCenterY - (TickSize / 2)), t, _
                        CSng(gCenterY + (TickSize / 2)))
         Next
+        PlotPen.Dispose()
 
         If DC.HasFloodData = False Then
             WriteERRORMsg("Type B Coords not available.", 0)
@@ -317,7 +329,9 @@ Class clsIsoCA
                       CInt(gPlotrect.Top + y - 2), _
                       4, 4)
 
-        g.FillEllipse(New SolidBrush(Color.Blue), q)
+        Using CircleBrush As New SolidBrush(Color.Blue)
+            g.FillEllipse(CircleBrush, q)
+        End Using
 
 
     End Sub
@@ -394,12 +408,17 @@ Class clsIsoCA
 
             sweepAngleV1 = y / gdScale * (m_maxAngle * 2) - m_maxAngle
             ' xRatio = 1 marks an exact hit on a vertical angle. If no pair brackets the angle, it
-            ' stays 1 and yLow keeps the last pair tried.
-            xRatio = 1          'Start out as exact match
+            ' stays -1 and the row is not plotted.
+            xRatio = -1
             For i = 1 To DC.B.VerticalCount - 1
                 yLow = i - 1
                 yHigh = i
                 If DC.B.Verticals(yLow) = sweepAngleV1 Then     'Right on
+                    xRatio = 1
+                    Exit For
+                ElseIf DC.B.Verticals(yHigh) = sweepAngleV1 Then
+                    yLow = yHigh
+                    xRatio = 1
                     Exit For
                 ElseIf DC.B.Verticals(yLow) > sweepAngleV1 And _
                        DC.B.Verticals(yHigh) < sweepAngleV1 Then
@@ -443,7 +462,7 @@ Class clsIsoCA
                 Next i
 
 
-                If yRatio <> -1 Or xRatio <> -1 Then
+                If yRatio <> -1 And xRatio <> -1 Then
 
                     If xRatio = 1 And yRatio = 1 Then
                         'Right on both
@@ -570,8 +589,10 @@ Class clsIsoCA
         yVal = gdScale - yVal
         Dim y As Single = CSng(((gPlotrect.Height / gdScale) * (yVal)))
         Dim x As Single = CSng(((gPlotrect.Width / gdScale) * (xVal)))
-        g.FillRectangle(New SolidBrush(MyColor), CSng(gPlotrect.Left + x), _
-                        CSng(gPlotrect.Top + y), 1, 1)
+        Using DotBrush As New SolidBrush(MyColor)
+            g.FillRectangle(DotBrush, CSng(gPlotrect.Left + x), _
+                            CSng(gPlotrect.Top + y), 1, 1)
+        End Using
 
     End Sub
 
@@ -608,8 +629,10 @@ Class clsIsoCA
         Dim TT As New RectangleF(CSng(gPlotrect.Left / 2), TextTop, gPlotrect.Right, 30)
 
         gTextFormat.Alignment = StringAlignment.Center
-        g.DrawString(s, gdLegFont, _
-               New SolidBrush(Color.Red), TT, gTextFormat)
+        Using MsgBrush As New SolidBrush(Color.Red)
+            g.DrawString(s, gdLegFont, _
+                   MsgBrush, TT, gTextFormat)
+        End Using
 
     End Sub
 
@@ -638,7 +661,9 @@ Class clsIsoCA
 
             If i = 4 Then y = legendTop
 
-            g.FillRectangle(New SolidBrush(PlotColor(i)), x, y, 9, 9)
+            Using LegBrush As New SolidBrush(PlotColor(i))
+                g.FillRectangle(LegBrush, x, y, 9, 9)
+            End Using
             g.DrawString(PlotDetails(i), gdLegFont, ss.Brush_Legend, x + 11, y - 2)
 
             y += 12
