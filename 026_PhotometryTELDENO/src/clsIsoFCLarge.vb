@@ -205,6 +205,10 @@ Friend Class clsIsoFCLarge
         ' The tilt box is drawn even when no contours were computed.
         If _Tilt <> 0 Then MakeSideBox(gPlotrect.Top + 12, gPlotrect.Right + 4, _Tilt, "Tilt Angle: " & _Tilt & "°")
 
+        rrrectangular.Dispose()
+        rrlin.Dispose()
+        aPen.Dispose()
+        g.Dispose()
 
         Return bm
     End Function
@@ -232,19 +236,19 @@ Friend Class clsIsoFCLarge
 
         gMountHeight = gdMH
         ' Lowers the mounting height one unit at a time until the illuminance in the
-        ' peak-candela direction exceeds PlotVal(PlotCount). This needs DeterminePlots to have
+        ' peak-candela direction exceeds PlotVal(PlotCount - 1). This needs DeterminePlots to have
         ' run first.
         For i = gdMH To 1 Step -1
             TestFc = DC.C.MaxCdValue / (gdMH ^ 2) * Math.Cos(DC.C.Verticals(DC.C.MaxCdVertIndex) / 57.32)
-            If TestFc > PlotVal(PlotCount) Then Exit For
+            If TestFc > PlotVal(PlotCount - 1) Then Exit For
             gdMH = CInt(gdMH) - 1
-            gdMHScale = gdMH / DistMult
+            gdMHScale = gdMH * DistMult
         Next
 
         ' If the height was lowered below 1, the requested height is restored.
         If gdMH < 1 Then
             gdMH = gMountHeight
-            gdMHScale = gdMH / DistMult
+            gdMHScale = gdMH * DistMult
         End If
         HalfS1 = gdScale / 2
 
@@ -371,9 +375,9 @@ Friend Class clsIsoFCLarge
                             iHoriz1 = i
                             iHoriz2 = (i + 1)
                             Exit For
-                        ElseIf (i + 1 = DC.C.HorizontalCount - 1) And DC.C.Horizontals(i) > 270 Then
-                            Perc2 = (hHorizDegrees - DC.C.Horizontals(i)) / (360 - DC.C.Horizontals(i))
-                            iHoriz1 = i
+                        ElseIf (i + 1 = DC.C.HorizontalCount - 1) And DC.C.Horizontals(i + 1) > 270 Then
+                            Perc2 = (hHorizDegrees - DC.C.Horizontals(i + 1)) / (360 - DC.C.Horizontals(i + 1))
+                            iHoriz1 = i + 1
                             iHoriz2 = 0
                             Exit For
                         End If
@@ -429,7 +433,7 @@ Friend Class clsIsoFCLarge
         Catch
             _fcPinValue = -1
         End Try
-        If gMaxFc < PlotVal(PlotCount) Then WriteERRORMsg("No sufficient fc found, check mount height.")
+        If gMaxFc < PlotVal(PlotCount - 1) Then WriteERRORMsg("No sufficient fc found, check mount height.")
 
     End Sub
 
@@ -477,7 +481,9 @@ Friend Class clsIsoFCLarge
         PlotY = CSng((gPlotrect.Height / gdScale) * yVal)
         PlotX = CSng((gPlotrect.Width / gdScale) * xVal)
 
-        g.FillRectangle(New SolidBrush(MyColor), gPlotrect.Left + PlotX, gPlotrect.Top + PlotY, 1, 1)
+        Using PixelBrush As New SolidBrush(MyColor)
+            g.FillRectangle(PixelBrush, gPlotrect.Left + PlotX, gPlotrect.Top + PlotY, 1, 1)
+        End Using
     End Sub
 
     ''' <summary>
@@ -754,7 +760,7 @@ Friend Class clsIsoFCLarge
             If LuminWidth <= (R2.Width / 2) Then
                 g.DrawLine(aPen, HalfX, R2.Top, HalfX + LuminWidth, R2.Bottom)
             Else
-                LuminWidth = (R2.Height / 2) * System.Math.Tan((90 - ang) / Radian)
+                LuminWidth = (R2.Width / 2) * System.Math.Tan((90 - ang) / Radian)
                 g.DrawLine(aPen, HalfX, R2.Top, R2.Right, R2.Top + LuminWidth)
             End If
             m.RotateAt(-ang, mp, Drawing2D.MatrixOrder.Append)
@@ -762,7 +768,7 @@ Friend Class clsIsoFCLarge
             If LuminWidth <= (R2.Width / 2) Then
                 g.DrawLine(aPen, HalfX, R2.Top, HalfX - LuminWidth, R2.Bottom)
             Else
-                LuminWidth = (R2.Height / 2) * System.Math.Tan((90 - Math.Abs(ang)) / Radian)
+                LuminWidth = (R2.Width / 2) * System.Math.Tan((90 - Math.Abs(ang)) / Radian)
                 g.DrawLine(aPen, HalfX, R2.Top, R2.Left, R2.Top + LuminWidth)
             End If
             ' 360 - ang equals -ang modulo 360, so both branches rotate the fixture square the
