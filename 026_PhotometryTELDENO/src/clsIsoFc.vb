@@ -80,9 +80,13 @@ Friend Class clsIsoFC
             If (sz.Width < Width) Then
                 Dim r As New RectangleF(1, 1, Width, sz.Height)
 
-                g.DrawString(title, f, New SolidBrush(ss.Color_TextTitle), r, titlefmt)
+                Using br As New SolidBrush(ss.Color_TextTitle)
+                    g.DrawString(title, f, br, r, titlefmt)
+                End Using
+                f.Dispose()
                 Return r
             End If
+            f.Dispose()
         Next
     End Function
 #End Region
@@ -217,6 +221,14 @@ Friend Class clsIsoFC
 
         m_Height = top + MyLegendHeight + gPlotrect.Height + 1
         r2 = New Rectangle(0, 0, mWidth - 1, m_Height - 1)
+        If m_Height > MyPlot.Height Then
+            g.Dispose()
+            MyPlot.Dispose()
+            MyPlot = New Bitmap(mWidth, m_Height)
+            g = Graphics.FromImage(MyPlot)
+            g.Clear(Color.Transparent)
+            SetDrawQuality(g)
+        End If
 
         'Draw background
         Dim wrk As Integer, row As Integer, col As Integer
@@ -457,8 +469,8 @@ Friend Class clsIsoFC
             If DC.Symmetry = Enums.Symmetry.Symmetrical Then
                 ' For symmetrical data the peak column is mirrored about the centre before
                 ' drawing.
-                Dim p As Integer = gPlotrect.Width / 2
-                sSpot = (p - gMaxCDH) + (p - gPlotrect.Left)
+                Dim p As Integer = CInt(gdScale / 2)
+                sSpot = (p - gMaxCDH) + p
             End If
             If sSpot <> 0 AndAlso gMaxCDV <> 0 Then
                 ' The row is flipped here because MakeTraceLine maps rows without the flip that
@@ -732,7 +744,7 @@ Friend Class clsIsoFC
                     If WorkCD >= gdCD50Percent Then
                         cDataTableCD(j, i) = 1
 
-                        If DC.Symmetry >= 0 Then
+                        If DC.Symmetry > 0 Then
                             cDataTableCD(j, gdScale - i) = 1
                             If DC.Symmetry = Enums.Symmetry.QuadSymmetrical Then
                                 cDataTableCD(lxo + (lxo - j), i) = 1
@@ -912,7 +924,9 @@ Friend Class clsIsoFC
         yVal = gdScale - yVal
         PlotY = (gPlotrect.Height / gdScale) * yVal
         PlotX = (gPlotrect.Width / gdScale) * xVal
-        g.FillRectangle(New SolidBrush(MyColor), gPlotrect.Left + PlotX, gPlotrect.Top + PlotY, 2, 2)
+        Using br As New SolidBrush(MyColor)
+            g.FillRectangle(br, gPlotrect.Left + PlotX, gPlotrect.Top + PlotY, 2, 2)
+        End Using
     End Sub
 
 
