@@ -131,6 +131,8 @@ Friend Class clsPolarPlot
         fullrect = New Rectangle(0, 0, mWidth - 1, m_Height - 1)
 
         Dim plot As Bitmap = Nothing
+        g.Dispose()
+        b.Dispose()
         plot = New Bitmap(mWidth, m_Height)
         g = Graphics.FromImage(plot)
 
@@ -145,20 +147,26 @@ Friend Class clsPolarPlot
 
             g.FillRectangle(BackPic, fullrect)
             g.FillRectangle(BackPicWin, gPlotrect)
-            BackPic = Nothing
-            BackPicWin = Nothing
+            BackPic.Dispose()
+            BackPicWin.Dispose()
         End If
 
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using rectPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(rectPen, gPlotrect)
+        End Using
 
         If mShowTicks Then
-            g.DrawRectangle(New Pen(ss.Color_Border), fullrect)
+            Using borderPen As New Pen(ss.Color_Border)
+                g.DrawRectangle(borderPen, fullrect)
+            End Using
         End If
 
 
         If Title <> "" Then
             FontFormat.Alignment = StringAlignment.Center
-            g.DrawString(Title, gdTitleFont, New SolidBrush(ss.Color_TextTitle), TitleErea, FontFormat)
+            Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+                g.DrawString(Title, gdTitleFont, titleBrush, TitleErea, FontFormat)
+            End Using
         End If
 
 
@@ -437,13 +445,13 @@ Friend Class clsPolarPlot
         '-------------------------------------------------------------------
         'Draw Verticals for Max Cd
         If gShowMaxCA = True Then
-            ' The max plane is not drawn when its angle equals 0, 90, 180, 270 or any user angle,
-            ' even if that plane was not selected. IsPlotLine(4) then stays False and the legend
+            ' The max plane is not drawn when its angle equals 0 or 180 with Cd0_180 on, 90 or 270
+            ' with Cd90_270 on, or any user angle. IsPlotLine(4) then stays False and the legend
             ' leaves it out.
-            If DC.C.Horizontals(DC.C.MaxCdHorIndex) = 0 Or
-                DC.C.Horizontals(DC.C.MaxCdHorIndex) = 90 Or
-                DC.C.Horizontals(DC.C.MaxCdHorIndex) = 180 Or
-                DC.C.Horizontals(DC.C.MaxCdHorIndex) = 270 Or
+            If (gdCd0_180 And (DC.C.Horizontals(DC.C.MaxCdHorIndex) = 0 Or
+                DC.C.Horizontals(DC.C.MaxCdHorIndex) = 180)) Or
+                (gdCd90_270 And (DC.C.Horizontals(DC.C.MaxCdHorIndex) = 90 Or
+                DC.C.Horizontals(DC.C.MaxCdHorIndex) = 270)) Or
                 DC.C.Horizontals(DC.C.MaxCdHorIndex) = gCdUser1 Or
                 DC.C.Horizontals(DC.C.MaxCdHorIndex) = gCdUser2 Or
                 DC.C.Horizontals(DC.C.MaxCdHorIndex) = gCdUser3 Then
@@ -498,7 +506,7 @@ Friend Class clsPolarPlot
         ' -91 marks a user slot as not drawn, and the legend lists only slots still 0 or more.
         ' When the first two user angles match, one red curve is drawn for slot 0 and slots 1 and
         ' 2 are dropped.
-        If (gdCdsUser(0) = gdCdsUser(1)) And gdCdsUser(0) <> -91 Then
+        If (gdCdsUser(0) = gdCdsUser(1)) And gdCdsUser(0) <> -91 And gdCdsUser(0) <> -1 Then
             gdCdColor(0) = gc_Red
             gdCdsUser(1) = -91
             gdCdsUser(2) = -91
@@ -544,10 +552,8 @@ Friend Class clsPolarPlot
                 If gdCdsUser(gdCdEntry) >= 0 Then
 
 
-                    If gdCdsUser(gdCdEntry) = 0 Or
-                        gdCdsUser(gdCdEntry) = 90 Or
-                        gdCdsUser(gdCdEntry) = 180 Or
-                        gdCdsUser(gdCdEntry) = 270 Or
+                    If (gdCd0_180 And (gdCdsUser(gdCdEntry) = 0 Or gdCdsUser(gdCdEntry) = 180)) Or
+                        (gdCd90_270 And (gdCdsUser(gdCdEntry) = 90 Or gdCdsUser(gdCdEntry) = 270)) Or
                         gdCdsUser(gdCdEntry) = DC.C.Horizontals(hCount) Then
 
                         ' A user angle that duplicates a fixed plane or the max plane is dropped,
@@ -689,7 +695,9 @@ Friend Class clsPolarPlot
             If Ha > 0 And Ha <= 180 Then
                 If Not (yPos > 0) Then yPos = 0
                 If Not (LastX > 0) Then LastX = 0
-                g.DrawLine(New Pen(gc_Gray), gCenterX - LastX, gCenterY + LastY, gCenterX - yPos, gCenterY + By)
+                Using axisPen As New Pen(gc_Gray)
+                    g.DrawLine(axisPen, gCenterX - LastX, gCenterY + LastY, gCenterX - yPos, gCenterY + By)
+                End Using
             End If
 
             LastX = yPos
