@@ -133,6 +133,8 @@ Friend Class clsPolarPlotHalf
         mWidth = (m_Height / 2) + 18
         rect = New Rectangle(0, 0, mWidth - 1, m_Height - 1)
 
+        g.Dispose()
+        NewBitMap.Dispose()
         CanvasIsHalf = New Bitmap(mWidth, m_Height)
         g = Graphics.FromImage(CanvasIsHalf)
 
@@ -144,16 +146,26 @@ Friend Class clsPolarPlotHalf
 
             g.FillRectangle(lgBrush, rect)
             g.FillRectangle(lgBrush2, gPlotrect)
+            lgBrush.Dispose()
+            lgBrush2.Dispose()
         End If
 
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using rectPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(rectPen, gPlotrect)
+        End Using
 
-        If mShowTicks = True Then g.DrawRectangle(New Pen(ss.Color_Border), rect)
+        If mShowTicks = True Then
+            Using borderPen As New Pen(ss.Color_Border)
+                g.DrawRectangle(borderPen, rect)
+            End Using
+        End If
 
         If Title <> "" Then
             Dim TitleRect As New RectangleF(0, 1, mWidth - 1, plotTop)
             sf.Alignment = StringAlignment.Center
-            g.DrawString(Title, gdTitleFont, New SolidBrush(ss.Color_TextTitle), TitleRect, sf)
+            Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+                g.DrawString(Title, gdTitleFont, titleBrush, TitleRect, sf)
+            End Using
         End If
 
         Dim DivCnt As Single = 12
@@ -299,6 +311,7 @@ Friend Class clsPolarPlotHalf
         g.SmoothingMode = SmoothingMode.HighSpeed
 
         If mShowLegend = True Then LegHt = DrawLegend()
+        g.Dispose()
 
         Return CanvasIsHalf
     End Function
@@ -379,10 +392,10 @@ Friend Class clsPolarPlotHalf
         If gShowMaxCA Then
             ' The max plane is not drawn again when it coincides with a standard or user plane,
             ' and its legend entry is suppressed.
-            If DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 0.0! Or _
-                    DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 90.0! Or _
-                    DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 180.0! Or _
-                    DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 270.0! Or _
+            If (gdCd0_180 And DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 0.0!) Or _
+                    (gdCd90_270 And DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 90.0!) Or _
+                    (gdCd0_180 And DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 180.0!) Or _
+                    (gdCd90_270 And DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = 270.0!) Or _
                     DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = gCdUser1 Or _
                     DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = gCdUser2 Or _
                     DC.C.Horizontals(CInt(DC.C.MaxCdHorIndex)) = gCdUser3 Then
@@ -409,9 +422,9 @@ Friend Class clsPolarPlotHalf
         a(2) = gCdUser3
 
         Dim j As Integer
-        ' When the first two user planes are equal, only the first is plotted, in red. j is still
-        ' 0 here.
-        If (a(0) = a(1) And a(0) <> -91) Then
+        ' When the first two user planes are equal and the third is unset or the same, only the
+        ' first is plotted, in red. j is still 0 here.
+        If (a(0) = a(1) And a(0) <> -91 And (a(2) = a(0) Or a(2) < 0)) Then
             bColor(0) = gc_Red
             a(1) = -91
             a(2) = -91
@@ -430,16 +443,17 @@ Friend Class clsPolarPlotHalf
                 a(j) = -91
             End If
         Else
+            If a(0) = a(1) Then a(1) = -91
             For j = 0 To 2
                 ' -91 marks a user plane as not plotted. DrawLegend only lists entries whose value
                 ' is still 0 or above.
                 If a(j) >= 0 Then
                     ' User planes equal to a standard plane or the max plane are skipped, so no
                     ' curve is drawn twice.
-                    If a(j) = 0.0! Or _
-                       a(j) = 90.0! Or _
-                       a(j) = 180.0! Or _
-                       a(j) = 270.0! Or _
+                    If (gdCd0_180 And a(j) = 0.0!) Or _
+                       (gdCd90_270 And a(j) = 90.0!) Or _
+                       (gdCd0_180 And a(j) = 180.0!) Or _
+                       (gdCd90_270 And a(j) = 270.0!) Or _
                        a(j) = DC.C.Horizontals(CInt(MaxHidx)) Then
                         a(j) = -91
                     Else
