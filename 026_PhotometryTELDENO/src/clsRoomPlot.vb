@@ -136,12 +136,16 @@ Class clsRoomGraphic
                                              LinearGradientMode.BackwardDiagonal)
 
         g.FillRectangle(pnler, rOuter)
-        g.DrawRectangle(New Pen(ss.Color_Border), rOuter)
+        Using borderPen As New Pen(ss.Color_Border)
+            g.DrawRectangle(borderPen, rOuter)
+        End Using
 
         TitleFormat.Alignment = StringAlignment.Near
-        g.DrawString(MyTitle, gdTitleFont,
-                     New SolidBrush(ss.Color_TextTitle),
-                     rTitle, TitleFormat)
+        Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, gdTitleFont,
+                         titleBrush,
+                         rTitle, TitleFormat)
+        End Using
 
 
         'Now draw room views
@@ -155,6 +159,11 @@ Class clsRoomGraphic
         Catch
             ' Re-raises the save failure as error 808 and keeps the original description.
             Err.Raise(808, "RoadwayPlot", "Error saving output(" & Err.Description & ")")
+        Finally
+            pnler.Dispose()
+            TitleFormat.Dispose()
+            g.Dispose()
+            n.Dispose()
         End Try
         g = Nothing
         n = Nothing
