@@ -100,9 +100,12 @@ Friend Class clsSimpleLCSPlot
         If Not mTransParent Then
             Dim b As New SolidBrush(Color.White)
             g.FillRectangle(b, MyPgRect)
+            b.Dispose()
         End If
         stTitleFmt.Alignment = StringAlignment.Near
-        g.DrawString(MyTitle, New Font("Tahoma", 10, FontStyle.Bold, GraphicsUnit.Pixel), New SolidBrush(ss.Color_TextTitle), TitleRect, stTitleFmt)
+        Using titleFont As New Font("Tahoma", 10, FontStyle.Bold, GraphicsUnit.Pixel), titleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, titleFont, titleBrush, TitleRect, stTitleFmt)
+        End Using
 
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
 
@@ -165,6 +168,7 @@ Friend Class clsSimpleLCSPlot
 
         DrawLegend()
 
+        g.Dispose()
         Return Bmp
 
     End Function
@@ -218,7 +222,10 @@ Friend Class clsSimpleLCSPlot
         ' loc pulls the label loc/2 pixels in from the outer ring.
         pt = PointFromCenter(ang, (gPlotrect.Width - loc) / 2)
 
-        g.DrawString(txt, fnt, New SolidBrush(Color.Black), pt.X, pt.Y, StringF)
+        Using labelBrush As New SolidBrush(Color.Black)
+            g.DrawString(txt, fnt, labelBrush, pt.X, pt.Y, StringF)
+        End Using
+        fnt.Dispose()
 
     End Sub
 
