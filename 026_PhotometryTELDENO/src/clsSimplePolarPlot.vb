@@ -99,6 +99,7 @@ Friend Class clsSimplePolarPlot
         gCdUser1 = -1
         gCdUser2 = -1
         gCdUser3 = -1
+        Array.Clear(IsPlotLine, 0, IsPlotLine.Length)
 
         ' Must run before lDiv is computed, because lDiv divides by m_ScaleMax.
         If m_ScaleMax = 0 Then
@@ -220,7 +221,9 @@ Friend Class clsSimplePolarPlot
             xtot = xtot + 10
         Next
 
-        g.DrawRectangle(New Pen(ss.Color_Gridline), gPlotrect)
+        Using framePen As New Pen(ss.Color_Gridline)
+            g.DrawRectangle(framePen, gPlotrect)
+        End Using
 
         '-------Put the data on the chart-----
         g.SmoothingMode = SmoothingMode.HighQuality
@@ -233,6 +236,8 @@ Friend Class clsSimplePolarPlot
         If LegendStyle <> Enums.LegendStyle.None Then
             MakeLegend()
         End If
+        LinePen.Dispose()
+        g.Dispose()
 
         DrawPlot = bmp
 
@@ -317,11 +322,11 @@ Friend Class clsSimplePolarPlot
         If gShowMaxCA Then
             'See if the Max CA line falls on top of Another Line
 
-            'See if the CA falls on top of 0, 90, 180, 270 or minimum
+            'See if the CA falls on top of a selected 0, 90, 180 or 270 plane or a user plane
             'If so, do not plot it.
 
-            If DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = 0 Or DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = 90 Or _
-               DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = 180 Or DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = 270 Or _
+            If (DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = 0 And gdCd0_180) Or (DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = 90 And gdCd90_270) Or _
+               (DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = 180 And gdCd0_180) Or (DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = 270 And gdCd90_270) Or _
                 DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = gCdUser1 Or DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = gCdUser2 Or _
                 DC.C.Horizontals.Value(CInt(DC.C.MaxCdHorIndex)) = gCdUser3 Then
                 IsPlotLine(4) = False
@@ -553,6 +558,7 @@ Friend Class clsSimplePolarPlot
                     ' last plane trace.
                     LastX = 0
                     LastY = 0
+                    Dim conePen As New Pen(gc_Gray)
                     For i = 0 To DC.C.HorizontalCount - 1
                         vHA = DC.C.Horizontals.Value(i)
                         ' Only horizontals from 0 to 180 are used, because the cone is drawn as
@@ -569,13 +575,14 @@ Friend Class clsSimplePolarPlot
                             If vHA > 0 And vHA <= 180 Then 'No line at zero
                                 If vSin <= 0 Then vSin = 0
                                 If LastX <= 0 Then LastX = 0 : XMax = 0
-                                g.DrawLine(New Pen(gc_Gray), gCenterX - LastX, gCenterY + LastY, gCenterX - vSin, gCenterY + vcos)
+                                g.DrawLine(conePen, gCenterX - LastX, gCenterY + LastY, gCenterX - vSin, gCenterY + vcos)
                             End If
 
                             LastX = vSin
                             LastY = vcos
                         End If
                     Next
+                    conePen.Dispose()
 
                 End If
             End If
