@@ -77,11 +77,10 @@ Class clsSpectralFluxGraph
                     End If
                 Next
                 gScaleMax = k
-                ' digits is a field and is not reset here, so three-decimal labels stay in effect
-                ' for later calls on this instance.
                 digits = 3
             Else
                 gScaleMax = D.GetPlotExtentsFromCd(gScaleMax)
+                digits = 2
             End If
             D = Nothing
 
@@ -127,12 +126,20 @@ Class clsSpectralFluxGraph
         tg = New Drawing2D.LinearGradientBrush(gPlotrect, ss.gc_TopGradWin, ss.gc_BottomGradWin, LinearGradientMode.BackwardDiagonal)
 
         g.FillRectangle(bg, r) 'draw background
-        g.DrawRectangle(New Pen(ss.Color_Border), r) 'draw border
+        Using borderPen As New Pen(ss.Color_Border)
+            g.DrawRectangle(borderPen, r) 'draw border
+        End Using
         g.FillRectangle(tg, gPlotrect)
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect) 'draw window rect
+        Using rectPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(rectPen, gPlotrect) 'draw window rect
+        End Using
+        bg.Dispose()
+        tg.Dispose()
         'draw title
         sf.Alignment = StringAlignment.Center
-        g.DrawString(MyTitle, gdTitleFont, New SolidBrush(ss.Color_TextTitle), TitleRect, sf)
+        Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, gdTitleFont, titleBrush, TitleRect, sf)
+        End Using
 
         Dim NumGrids As Single = 9
         GridPen = New Pen(ss.gc_GridLine, 1)
@@ -151,6 +158,7 @@ Class clsSpectralFluxGraph
             x = yGap * i + gPlotrect.Left
             g.DrawLine(GridPen, x, gPlotrect.Top, x, gPlotrect.Bottom)
         Next
+        GridPen.Dispose()
 
         'draw vertical axis labels
         For i = 0 To NumGrids
@@ -192,15 +200,18 @@ Class clsSpectralFluxGraph
         ' plot.
         gIsFirstPlot = True
         For LoopPnt = 0 To wl.Length - 2
-            ' The curve's x mapping assumes the axis starts at 350 nm. With a max of 780 and a 240
-            ' px plot, 565 nm lands (565-350)*240/430 = 120 px right of the left edge.
-            cCoord(wl(LoopPnt) - 350, flux(LoopPnt))
+            ' The curve's x mapping starts at the first wavelength. With 350 to 780 and a 240 px
+            ' plot, 565 nm lands (565-350)*240/430 = 120 px right of the left edge.
+            cCoord(wl(LoopPnt) - gVertAngMin, flux(LoopPnt))
         Next LoopPnt
 
         ' Smoothing is dropped after the curve, so the legend draws in high-speed mode.
         g.SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
 
         MakeLegend()
+        g.Dispose()
+        sf.Dispose()
+        lblSF.Dispose()
 
         Return bm
 
@@ -209,7 +220,7 @@ Class clsSpectralFluxGraph
     Private Sub cCoord(ByVal Va As Single, ByVal CA As Single)
         Dim sx, sy As Single
         'get scaled screen PlotLoc
-        sx = CSng((Va * (gPlotrect.Width / (gVertAngMax - 350)) + gPlotrect.Left))
+        sx = CSng((Va * (gPlotrect.Width / (gVertAngMax - gVertAngMin)) + gPlotrect.Left))
 
         sy = CSng(gPlotrect.Bottom - (CA * (gPlotrect.Height / gScaleMax)))
 
@@ -252,6 +263,7 @@ Class clsSpectralFluxGraph
 
         Label = Legend
         g.FillRectangle(solidBrush, sw, tYheight, 9, 9)
+        solidBrush.Dispose()
         g.DrawString(Label, gdLegFont, ss.Brush_Legend, sw + 13, tYheight - 2)
 
         tYheight = CSng(gPlotrect.Bottom) + 25
