@@ -13,6 +13,29 @@ Public Class PhotometryTests
         modGlobal.IsValidated = True
     End Sub
 
+    <Fact>
+    Public Sub TypeBFileReadsBackWithEachCandelaOnItsAngle()
+        Dim sb As New System.Text.StringBuilder
+        sb.AppendLine("IXRARIX:LM-63-2002").AppendLine("[TEST] TB").AppendLine("TILT=NONE").AppendLine("1 1000 1 19 5 1 1 1 1 0").AppendLine("1 1 20")
+        sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) i * 10))).AppendLine("0 90 180 270 360")
+        For Each f In {1.0, 1.2, 1.5, 1.8, 1.0}
+            sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) Math.Round(f * Cd(i * 10, 0), 1))))
+        Next
+        Dim p As New PhotomTeldeno
+        Assert.Equal("", p.ParseFile(Write("asym.ixrarix", sb.ToString), True))
+        Dim original = CType(p.DataClass.B.Candelas.Clone(), Single(,))
+        Dim typeB = Path.Combine(Dir, "typeb.ixrarix")
+        Assert.True(p.SaveFile(typeB, CoordSystemTypes.TypeB))
+        Dim q As New PhotomTeldeno
+        Assert.Equal("", q.ParseFile(typeB, True))
+        Assert.Equal(p.DataClass.B.Verticals, q.DataClass.B.Verticals)
+        For v = 0 To original.GetLength(0) - 1
+            For h = 0 To original.GetLength(1) - 1
+                Assert.InRange(q.DataClass.B.Candelas(v, h), original(v, h) - 0.01F, original(v, h) + 0.01F)
+            Next
+        Next
+    End Sub
+
     Private Shared Function Cd(v As Integer, h As Integer) As Single
         Return If(v < 90, CSng(Math.Round(250 * Math.Cos(v * Math.PI / 180) * (1 + h / 450.0), 1)), 0)
     End Function
