@@ -36,6 +36,19 @@ Public Class PhotometryTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub EulumdatSymmetricAboutC0C180KeepsThe180Plane()
+        Dim lines As New List(Of String) From {"ACME", "1", "2", "4", "90", "4", "30", "R1", "EUL luminaire", "EUL-2", "sym.ldt", "2020",
+            "600", "600", "80", "500", "500", "0", "0", "0", "0", "100", "80", "1", "0", "1", "1", "LED", "1000", "4000", "80", "25"}
+        lines.AddRange(Enumerable.Repeat("0.5", 10))
+        lines.AddRange({"0", "90", "180", "270", "0", "30", "60", "90"})
+        lines.AddRange({"400", "350", "200", "0", "400", "300", "150", "0", "400", "250", "100", "0"})
+        Dim p As New PhotomTeldeno
+        Assert.Equal("", p.ParseFileFromString(String.Join(vbCrLf, lines) & vbCrLf, True, True, FileTypes.Eulumdat, "sym.ldt"))
+        Dim c = p.DataClass.C
+        Assert.Equal(250.0F, c.Candelas(1, Array.IndexOf(c.Horizontals, 180.0F)))
+    End Sub
+
     Private Shared Function Cd(v As Integer, h As Integer) As Single
         Return If(v < 90, CSng(Math.Round(250 * Math.Cos(v * Math.PI / 180) * (1 + h / 450.0), 1)), 0)
     End Function
