@@ -49,6 +49,15 @@ Public Class PhotometryTests
         Assert.Equal(250.0F, c.Candelas(1, Array.IndexOf(c.Horizontals, 180.0F)))
     End Sub
 
+    <Fact>
+    Public Sub OwlTextWithoutAFinalLineBreakKeepsItsLastLine()
+        Dim p As New PhotomTeldeno
+        Assert.Equal("", p.ParseFile(OwlFile(), True))
+        Dim fromFile = CType(p.DataClass.C.Candelas.Clone(), Single(,))
+        Assert.Equal("", p.ParseFileFromString(File.ReadAllText(OwlFile()).TrimEnd(), True, True, FileTypes.OWLPhotometry, "o.pho"))
+        Assert.Equal(fromFile, p.DataClass.C.Candelas)
+    End Sub
+
     Private Shared Function Cd(v As Integer, h As Integer) As Single
         Return If(v < 90, CSng(Math.Round(250 * Math.Cos(v * Math.PI / 180) * (1 + h / 450.0), 1)), 0)
     End Function
