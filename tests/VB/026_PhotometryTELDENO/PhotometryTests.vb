@@ -58,6 +58,13 @@ Public Class PhotometryTests
         Assert.Equal(fromFile, p.DataClass.C.Candelas)
     End Sub
 
+    <Fact>
+    Public Sub BasicParseKeepsTheInputWattsAtTheEndOfTheirLine()
+        Dim p As New PhotomTeldeno
+        Assert.Equal("", p.ParseFile(KeywordFile(), False))
+        Assert.Equal(20.0F, p.DataClass.InputWattage)
+    End Sub
+
     Private Shared Function Cd(v As Integer, h As Integer) As Single
         Return If(v < 90, CSng(Math.Round(250 * Math.Cos(v * Math.PI / 180) * (1 + h / 450.0), 1)), 0)
     End Function
