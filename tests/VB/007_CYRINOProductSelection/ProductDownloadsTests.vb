@@ -39,23 +39,7 @@ Public Class ProductDownloadsTests
             ProductDataBase.ProductInfoURL = New Uri(script).AbsoluteUri
 
             Dim ok As Boolean, days As Integer = 7
-            ' Mono's WindowsFormsSynchronizationContext posts to a control of the thread that made the process's
-            ' first control (another test's, if it ran first), so the dialog's BackgroundWorkers post here instead.
-            Dim ui As New Thread(Sub()
-                                     Dim here As New Control, auto As Boolean = WindowsFormsSynchronizationContext.AutoInstall
-                                     here.CreateControl()
-                                     SynchronizationContext.SetSynchronizationContext(New ControlContext(here))
-                                     WindowsFormsSynchronizationContext.AutoInstall = False
-                                     Try
-                                         ok = New ProductDataBaseUpdates(New ProductDataBase(root)).ShowDialog("BA", True, False, True, days, "")
-                                     Finally
-                                         WindowsFormsSynchronizationContext.AutoInstall = auto
-                                         here.Dispose()
-                                     End Try
-                                 End Sub) With {.IsBackground = True}
-            ui.SetApartmentState(ApartmentState.STA)
-            ui.Start()
-            Assert.True(ui.Join(60000), "dialog did not finish")
+            OnUiThread(Sub() ok = New ProductDataBaseUpdates(New ProductDataBase(root)).ShowDialog("BA", True, False, True, days, ""))
             Assert.True(ok)
             Assert.Equal(7, days) ' the reminder list was filled and kept its choice
             Assert.Equal("/setup.exe", served)
@@ -76,13 +60,24 @@ Public Class ProductDownloadsTests
         Dim script As String = Path.Combine(root, "script.xml")
         File.WriteAllText(script, "<html>Proxy login</html>")
         ProductDataBase.ProductInfoURL = New Uri(script).AbsoluteUri
+        OnUiThread(Sub() Call New ProductDataBaseUpdates(db).ShowDialog("BA", False, True, True))
+        Assert.Equal("<brands></brands>", File.ReadAllText(localScript))
+        Directory.Delete(root, True)
+    End Sub
+
+    ''' <summary>
+    ''' Runs the dialog on a thread of its own. Mono's WindowsFormsSynchronizationContext posts to a control of the
+    ''' thread that made the process's first control (another test's, if it ran first), so the dialog's
+    ''' BackgroundWorkers post to this thread's control instead.
+    ''' </summary>
+    Private Shared Sub OnUiThread(work As Action)
         Dim ui As New Thread(Sub()
                                  Dim here As New Control, auto As Boolean = WindowsFormsSynchronizationContext.AutoInstall
                                  here.CreateControl()
                                  SynchronizationContext.SetSynchronizationContext(New ControlContext(here))
                                  WindowsFormsSynchronizationContext.AutoInstall = False
                                  Try
-                                     Call New ProductDataBaseUpdates(db).ShowDialog("BA", False, True, True)
+                                     work()
                                  Finally
                                      WindowsFormsSynchronizationContext.AutoInstall = auto
                                      here.Dispose()
@@ -91,8 +86,6 @@ Public Class ProductDownloadsTests
         ui.SetApartmentState(ApartmentState.STA)
         ui.Start()
         Assert.True(ui.Join(60000), "dialog did not finish")
-        Assert.Equal("<brands></brands>", File.ReadAllText(localScript))
-        Directory.Delete(root, True)
     End Sub
 
     ''' <summary>Posts to the thread of a control (the 024 tests use it too).</summary>
