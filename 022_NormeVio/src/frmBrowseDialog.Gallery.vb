@@ -132,7 +132,6 @@ Partial Public Class frmBrowseDialog
         itPnlThumbnails.HorizontalItemAlignment = DevComponents.DotNetBar.eHorizontalItemsAlignment.Center
         '######################################################################################################################
         If cloudClient.CurrentDataMode = ProductDataClient.dataModes.cloud Then
-            threadFillStructure.cloudBrandImages.Clear()
             Dim isDataEmtpy As Boolean = threadFillStructure.cloudBrandImages.Count = 0
             itPnlThumbnails.ItemSpacing = 50
             For Each nd As DevComponents.AdvTree.Node In ablNode.Nodes
@@ -155,7 +154,7 @@ Partial Public Class frmBrowseDialog
                 If TypeOf nd.Tag Is LocalBrandItem Then
                     Dim bItem As LocalBrandItem = CType(nd.Tag, LocalBrandItem)
                     Dim brandName As String = bItem.Name
-                    If bItem.isInstalled Then brandName = brandName + " [NOT INSTALLED]"
+                    If Not bItem.isInstalled Then brandName = brandName + " [NOT INSTALLED]"
                     If Not IsNothing(bItem.Image) Then
                         Dim galleryItem = CreateGalleryBrandItem(brandName, bItem.Image, nd)
                         itPnlThumbnails.Items.Add(galleryItem)
@@ -366,7 +365,7 @@ Partial Public Class frmBrowseDialog
 
 
         Catch ex As Exception
-
+            ErrorHandle("Cannot display the folder content. Please update your product data and try again.", ex, "", "", False, True, "", True)
         End Try
 
     End Sub
@@ -444,7 +443,7 @@ Partial Public Class frmBrowseDialog
                 End Try
             Catch ex As Exception
                 ProgressShow2(False, "")
-
+                ErrorHandle("Cannot open file or web address. Please update your product data and try again.", ex, "", "", False, True, "", True)
                 Exit Sub
             End Try
             ProgressShow2(False, "")
