@@ -46,6 +46,7 @@ Partial Public Class frmBrowseDialog
                 End Try
             Catch ex As Exception
                 ProgressShow2(False)
+                ErrorHandle("Cannot open file or web address. Please update your product data and try again.", ex, "File Link: " & url)
                 Exit Sub
             End Try
             ProgressShow2(False)
@@ -147,7 +148,8 @@ Partial Public Class frmBrowseDialog
                 btnOK.Enabled = True
                 Call btnOK_Click(Nothing, Nothing)
             End If
-        Catch
+        Catch ex As Exception
+            ErrorHandle("Cannot load the dropped files.", ex, "")
         End Try
 
 
@@ -217,6 +219,7 @@ Partial Public Class frmBrowseDialog
                 End With
 
                 If lastTempItemID > 0 AndAlso r.WebpageID <> lastTempItemID Then curITPIDX += 1
+                lastTempItemID = r.WebpageID
 
                 photometricItems.Add(pItem)
                 photometryCount += 1
