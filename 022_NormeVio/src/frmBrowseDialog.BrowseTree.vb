@@ -243,11 +243,11 @@ Partial Public Class frmBrowseDialog
 
                         Try
                             Dim dbLatest As Date = cDataBase.GetDBProperties(elemName).DateCreated
-                            ' CDate uses the current culture, unlike the en-US parse above. An
+                            ' This parse uses en-US rules, like the parse above. An
                             ' empty datemodified always counts as an update. Otherwise, an XML
                             ' date later than the database creation date means updates are
                             ' available.
-                            If String.IsNullOrEmpty(elemDateModified) OrElse CDate(elemDateModified) > dbLatest Then
+                            If String.IsNullOrEmpty(elemDateModified) OrElse Date.Parse(elemDateModified, strCulture) > dbLatest Then
                                 status = "Updates available"
                                 updatesAvailable = True
                                 updateAvailableCnt += 1
