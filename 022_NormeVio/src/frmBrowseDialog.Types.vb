@@ -151,7 +151,17 @@ Partial Public Class frmBrowseDialog
     UICaptionProgress(True)
 
 
-    Dim iwebpageList = Await GetSearchWebpagesAsync(search)
+    Dim searchTask = GetSearchWebpagesAsync(search)
+    Try
+      Await searchTask
+    Catch ex As Exception
+      UICaptionProgress(False)
+      UISetBrowseCaption("", "")
+      connManager.SetConnectionError("search results", "", ex)
+      txtCloudSearch.Enabled = True
+      Exit Sub
+    End Try
+    Dim iwebpageList = searchTask.Result
 
 
 
@@ -181,7 +191,7 @@ Partial Public Class frmBrowseDialog
 
       ' Images are fetched one at a time after the gallery is shown. Only items without an image
       ' and with a tag are filled.
-      For Each item In itPnlThumbnails.Items
+      For Each item In New System.Collections.ArrayList(itPnlThumbnails.Items)
         If IsNothing(item.Image) AndAlso Not IsNothing(item.tag) Then
           Dim webPage As IXRARIX.CloudServices.VisualPublicProdData.webPageItem = item.tag
           Try
