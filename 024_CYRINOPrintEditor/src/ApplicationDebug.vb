@@ -43,8 +43,8 @@ Public Class ApplicationDebug
                 If File.Exists(debugFile) Then
                     Try
                         ' debug.txt holds a folder name relative to Print Editor Projects, and its
-                        ' text is appended as read.
-                        ProjLoc = JalrotraLoc + File.ReadAllText(debugFile)
+                        ' text is appended with surrounding whitespace removed.
+                        ProjLoc = JalrotraLoc + File.ReadAllText(debugFile).Trim()
                     Catch ex As Exception
                         ErrorHandle("No project parameter found. " & ex.Message, Nothing, "", "", False, True)
                     End Try
