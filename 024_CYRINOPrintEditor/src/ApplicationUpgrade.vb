@@ -10,10 +10,10 @@ Public Class ApplicationUpgrade
         Dim path = CStr(fMain.UserDataDirectory)
         Dim old = path.Replace("Visual Lighting 2020", "Visual Lighting 2019")
         If Not Directory.Exists(old) Then
-            old = path.Replace("Visual Lighting 2019", "Visual Lighting 2017")
+            old = path.Replace("Visual Lighting 2020", "Visual Lighting 2017")
         End If
         If Not Directory.Exists(old) Then
-            old = path.Replace("Visual Lighting 2019", "Visual 2012")
+            old = path.Replace("Visual Lighting 2020", "Visual 2012")
         End If
         Dim doneFile = path + "upgrade2018.txt"
         ' old differs from path only if a rename matched. The marker file makes the copy run once
