@@ -231,8 +231,13 @@ Public Class clsBackStage_Print
             g.DrawImage(imgThumb, 0, 0)
             ' Shrinking by 2 keeps the 1 px border inside the bitmap.
             Dim r As New Rectangle(0, 0, imgThumb.Width - 2, imgThumb.Height - 2)
-            g.DrawRectangle(New Pen(Color.FromArgb(106, 106, 106), 1), r)
+            Using pn As New Pen(Color.FromArgb(106, 106, 106), 1)
+                g.DrawRectangle(pn, r)
+            End Using
             thisPage.DS.DrawDropShadow(g, r)
+            g.Dispose()
+            imgThumb.Dispose()
+            img.Dispose()
 
             im = Nothing
 
@@ -251,10 +256,10 @@ Public Class clsBackStage_Print
 
     Public Sub Print()
         ' Only rows with a checked state are counted.
-        intPages = -1
+        intPages = 0
         pageCount = 0
         For Each i As ListViewItem In fMain.listPrintPages.Items
-            If i.Checked Then intPages += 1
+            If i.Checked AndAlso TypeOf (i.Tag) Is frmLayout.Page Then intPages += 1
         Next
         ' Every copy reprints all checked pages, using the spinner's current value.
         intPages = intPages * fMain.numPrintCopies.Value
