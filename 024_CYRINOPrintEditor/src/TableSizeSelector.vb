@@ -106,6 +106,7 @@ Public Class TableSizeSelector
         End Get
         Set(ByVal Value As Drawing.Size)
             m_maxTableSize = Value
+            CalcMaxSize()
         End Set
     End Property
 
@@ -221,19 +222,19 @@ Public Class TableSizeSelector
         If (Not OverCancelRect(e.Y)) Then
 
             If DrawLeftToRight Then
-                ' CInt rounds to nearest. With spacing 4 and cell 16, X=30 gives 30/19 = 1.58, so
-                ' 2 columns.
-                tblSz.Width = CInt(e.X / (CellSpacing + DisplayCellSize - 1))
+                ' With spacing 4 and cell 16, X=30 gives 30\20 = 1, and the remainder 10 is past
+                ' the spacing, so 2 columns.
+                tblSz.Width = (e.X \ (CellSpacing + DisplayCellSize)) + CInt(IIf((((e.X Mod (CellSpacing + DisplayCellSize)) - CellSpacing) > 0), 1, 0))
             Else
                 ' This counts from the right edge. With width 165 and X=125, the distance is 40:
                 ' 40/20 = 2, and the remainder 0 is not past the spacing, so 2 columns.
-                tblSz.Width = CInt((Me.ClientRectangle.Width - e.X) / (CellSpacing + DisplayCellSize) + IIf((((Me.ClientRectangle.Width - e.X) Mod (CellSpacing + DisplayCellSize) - CellSpacing) > 0), 1, 0))
+                tblSz.Width = ((Me.ClientRectangle.Width - e.X) \ (CellSpacing + DisplayCellSize)) + CInt(IIf((((Me.ClientRectangle.Width - e.X) Mod (CellSpacing + DisplayCellSize) - CellSpacing) > 0), 1, 0))
             End If
 
             If DrawTopToBottom Then
-                tblSz.Height = CInt(e.Y / (CellSpacing + DisplayCellSize - 1))
+                tblSz.Height = (e.Y \ (CellSpacing + DisplayCellSize)) + CInt(IIf((((e.Y Mod (CellSpacing + DisplayCellSize)) - CellSpacing) > 0), 1, 0))
             Else
-                Dim cellNum As Integer = CInt((Me.ClientRectangle.Bottom - e.Y) / (CellSpacing + DisplayCellSize))
+                Dim cellNum As Integer = (Me.ClientRectangle.Bottom - e.Y) \ (CellSpacing + DisplayCellSize)
                 Dim remainder As Integer = CInt(IIf((((Me.ClientRectangle.Bottom - e.Y) Mod (CellSpacing + DisplayCellSize)) > 0), 1, 0))
                 tblSz.Height = cellNum + remainder
             End If
@@ -353,6 +354,7 @@ Public Class TableSizeSelector
         g.DrawImage(bmp, 0, 0)
 
         tmpG.Dispose()
+        format.Dispose()
         outlinePen.Dispose()
         selectedBrush.Dispose()
         textBrush.Dispose()
@@ -457,12 +459,12 @@ Public Class TableSizeSelector
         Dim currentScreen As Screen = Screen.FromPoint(New Point(ParentRectangle.X, ParentRectangle.Bottom))
         Dim parentRect As Drawing.Rectangle = RectangleToScreen(Me.ClientRectangle)
         ' Free space runs from the control's edge to the far screen edge in each growth direction.
-        Dim screenWidth As Integer = CInt(IIf(DrawLeftToRight, Math.Abs(currentScreen.WorkingArea.Width - parentRect.Left), Math.Abs(parentRect.Left + parentRect.Width - currentScreen.WorkingArea.X)))
-        Dim screenHeight As Integer = CInt(IIf(DrawTopToBottom, Math.Abs(currentScreen.WorkingArea.Height - parentRect.Top), Math.Abs(parentRect.Bottom - currentScreen.WorkingArea.Y)))
+        Dim screenWidth As Integer = CInt(IIf(DrawLeftToRight, Math.Abs(currentScreen.WorkingArea.Right - parentRect.Left), Math.Abs(parentRect.Left + parentRect.Width - currentScreen.WorkingArea.X)))
+        Dim screenHeight As Integer = CInt(IIf(DrawTopToBottom, Math.Abs(currentScreen.WorkingArea.Bottom - parentRect.Top), Math.Abs(parentRect.Bottom - currentScreen.WorkingArea.Y)))
 
-        ' With 1000 pixels free, spacing 4 and cell 16: (1000-4)/20 = 49.8, so 50 columns.
-        maxDisplaySize.Width = CInt((screenWidth - CellSpacing) / (DisplayCellSize + CellSpacing))
-        maxDisplaySize.Height = CInt((screenHeight - TextDisplayHeight) / (DisplayCellSize + CellSpacing))
+        ' With 1000 pixels free, spacing 4 and cell 16: (1000-4)/20 = 49.8, so 49 columns.
+        maxDisplaySize.Width = (screenWidth - CellSpacing) \ (DisplayCellSize + CellSpacing)
+        maxDisplaySize.Height = (screenHeight - TextDisplayHeight) \ (DisplayCellSize + CellSpacing)
 
         ' An empty MaxTableSize means no cap. Otherwise a zero in only one dimension caps that
         ' dimension at zero.
@@ -510,6 +512,7 @@ Public Class TableSizeSelector
             ' The direction flags are only ever cleared here and never set back to True in this
             ' class.
             DrawLeftToRight = False
+            StartLocation.X = ParentRectangle.Right - teldenoWidth
         End If
 
         If ((ParentRectangle.Bottom + teldenoHeight) <= screenBottom) Then
