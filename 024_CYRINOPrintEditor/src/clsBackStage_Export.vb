@@ -45,7 +45,7 @@ Public Class clsBackStage_Export
 
             Try
                 ' The layer list comes from the page selected at the first call. btnExportNow
-                ' writes checkbox states back into this same list by position.
+                ' writes checkbox states into the selected page's layer list by position.
                 clsCAD = fMain.SelectedPage.DS.Layers
                 Application.DoEvents()
                 Dim CADLayers = clsCAD.m_LayersList.ToArray
@@ -146,7 +146,7 @@ Public Class clsBackStage_Export
     Private Sub btnExportFileName_Click(sender As Object, e As EventArgs)
         Try
             Dim dialog = New SaveFileDialog
-            dialog.FilterIndex = fMain.cmbExportType.SelectedIndex
+            dialog.FilterIndex = fMain.cmbExportType.SelectedIndex + 1
             dialog.Title = "Export as..."
             dialog.InitialDirectory = fMain.Settings.Items.LastExportDir
             dialog.SupportMultiDottedExtensions = True
@@ -175,6 +175,7 @@ Public Class clsBackStage_Export
                         File.Delete(fName)
                     Catch ex As Exception
                         MsgBox("Cannot delete the existing file. Maybe locked or in-use." & vbNewLine & "Try export with a different file name.", MsgBoxStyle.Critical, "Export")
+                        isUpdating = False
                         Exit Sub
                     End Try
                 End If
@@ -197,7 +198,7 @@ Public Class clsBackStage_Export
     ''' </summary>
     Private Sub btnExportNow_Click(sender As Object, e As EventArgs)
         cmbExportType_SelectedIndexChanged(Nothing, Nothing)
-        Dim layersList = clsCAD.m_LayersList
+        Dim layersList = fMain.SelectedPage.DS.Layers.m_LayersList
         Dim i = 0
         For Each L As ListViewItem In fMain.itemPanelExportLayers.Items
             Try
@@ -272,7 +273,7 @@ Public Class clsBackStage_Export
     Private Sub ShowBuzy(ByVal b As Boolean)
         Dim mb = fMain
         mb.circleExport.Visible = b
-        mb.circleExport.IsRunning = True
+        mb.circleExport.IsRunning = b
         If Not b Then mb.lblExportStatus.Text = ""
         mb = Nothing
     End Sub
@@ -327,11 +328,18 @@ Public Class clsBackStage_Export
                 g.DrawImage(thumbnail, 0, 0)
                 'drowpshadow doesn't allow drawing inside the image, so we draw after.
                 Dim rec = New Rectangle(0, 0, thumbnail.Width - 2, thumbnail.Height - 2)
-                g.DrawRectangle(New Pen(Color.FromArgb(106, 106, 106), 1), rec)
+                Using borderPen As New Pen(Color.FromArgb(106, 106, 106), 1)
+                    g.DrawRectangle(borderPen, rec)
+                End Using
                 thisPage.DS.DrawDropShadow(g, rec)
+                g.Dispose()
+                thumbnail.Dispose()
+                img.Dispose()
                 imgUtil = Nothing
                 With fMain.pnlExportPreview
+                    Dim oldBackground = .Style.BackgroundImage
                     .Style.BackgroundImage = img2
+                    If oldBackground IsNot Nothing Then oldBackground.Dispose()
                     .Text = ""
                     .Visible = True
                 End With
