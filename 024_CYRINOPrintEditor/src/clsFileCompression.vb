@@ -60,33 +60,36 @@ Public Class clsFileCompression
 
         Dim OutStream As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(IO.File.Create(ZipFileName))
 
-        OutStream.SetLevel(9) ' 0-9, 9 being the highest level of compression
+        Try
+            OutStream.SetLevel(9) ' 0-9, 9 being the highest level of compression
 
-        ' Compress each file in the selected folder
-        Dim fi As String
-        For Each fi In fileNames
-            Dim FileStream As IO.FileStream = IO.File.OpenRead(fi)
+            ' Compress each file in the selected folder
+            Dim fi As String
+            For Each fi In fileNames
+                Dim FileStream As IO.FileStream = IO.File.OpenRead(fi)
 
-            ' Read the file to the end of the stream
-            Dim StreamContents(CType(FileStream.Length - 1, Integer)) As Byte
-            FileStream.Read(StreamContents, 0, StreamContents.Length)
+                ' Read the file to the end of the stream
+                Dim StreamContents(CType(FileStream.Length - 1, Integer)) As Byte
+                FileStream.Read(StreamContents, 0, StreamContents.Length)
 
-            ' The entry is named with the path exactly as GetFiles returned it, including the
-            ' directory part.
-            Dim entry As ICSharpCode.SharpZipLib.Zip.ZipEntry = New ICSharpCode.SharpZipLib.Zip.ZipEntry(fi)
-            entry.DateTime = DateTime.Now
-            ' Size is taken before the file stream is closed.
-            entry.Size = FileStream.Length
-            FileStream.Close()
+                ' The entry is named with the path exactly as GetFiles returned it, including the
+                ' directory part.
+                Dim entry As ICSharpCode.SharpZipLib.Zip.ZipEntry = New ICSharpCode.SharpZipLib.Zip.ZipEntry(fi)
+                entry.DateTime = DateTime.Now
+                ' Size is taken before the file stream is closed.
+                entry.Size = FileStream.Length
+                FileStream.Close()
 
-            ' Write the entry to the zip stream
-            OutStream.PutNextEntry(entry)
-            OutStream.Write(StreamContents, 0, StreamContents.Length)
-        Next
+                ' Write the entry to the zip stream
+                OutStream.PutNextEntry(entry)
+                OutStream.Write(StreamContents, 0, StreamContents.Length)
+            Next
 
-        ' Finish the zip operation and close the zip stream
-        OutStream.Finish()
-        OutStream.Close()
+            ' Finish the zip operation and close the zip stream
+            OutStream.Finish()
+        Finally
+            OutStream.Close()
+        End Try
 
         MessageBox.Show("Operation complete")
     End Sub
