@@ -72,6 +72,8 @@ Public Class clsFileOpen
                 If MessageBox.Show("The current document file is in an older format. Would you like to load the file anyway?", fMain.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1) = System.Windows.Forms.DialogResult.No Then
                     xu = Nothing
                     xml = Nothing
+                    fMain.LockUI(False)
+                    fMain.IsUpdating = False
                     Exit Function
                 End If
             End If
@@ -347,6 +349,7 @@ Public Class clsFileOpen
             fMain.Logging.LogEntry("CreatePageFromXML", "DS.Update")
 
         Catch ex As Exception
+            page.DS.EndUpdate()
             Throw New Exception("Cannot create page. " & ex.Message & "Source: " & lastStep)
         End Try
         page.DS.EndUpdate()
@@ -478,13 +481,18 @@ Public Class clsFileOpen
 
                         ' The folder name is the sanitised base name. If that folder is missing,
                         ' the raw base name with "_" turned into "." is tried instead, so
-                        ' "ABC_1_2.ixrarix" gives "ABC.1.2".
+                        ' "ABC_1_2.ixrarix" gives "ABC.1.2". If that is missing too, the folder
+                        ' takes the name that the pruning below keeps.
                         Dim DataFolder As String = fMain.PageForm.SelectedPage.DS.WorkingDirectory & "Products\" & PDB.RemoveInvalidURLChars(IO.Path.GetFileNameWithoutExtension(ProductFilename), True) & "\"
 
                         If Not IO.Directory.Exists(DataFolder) Then
                             Dim productName As String = IO.Path.GetFileNameWithoutExtension(ProductFilename)
                             productName = productName.Replace("_", ".")
-                            DataFolder = fMain.PageForm.SelectedPage.DS.WorkingDirectory & "Products\" & productName & "\"
+                            If IO.Directory.Exists(fMain.PageForm.SelectedPage.DS.WorkingDirectory & "Products\" & productName & "\") Then
+                                DataFolder = fMain.PageForm.SelectedPage.DS.WorkingDirectory & "Products\" & productName & "\"
+                            Else
+                                DataFolder = fMain.PageForm.SelectedPage.DS.WorkingDirectory & "Products\" & NormalizeTextForFileName(IO.Path.GetFileNameWithoutExtension(ProductFilename)) & "\"
+                            End If
                         End If
                         Dim polarFilename As String = DataFolder & "polarplot.png"
 
@@ -532,7 +540,7 @@ Public Class clsFileOpen
                             ' "Lum A(2).ixrarix" gives "Lum A" plus ".ixrarix", which is "Lum A.ixrarix".
                             Dim sp As Integer = validFilename.LastIndexOf("(")
                             Try
-                                validFilename = validFilename.Substring(0, sp)
+                                If sp >= 0 Then validFilename = validFilename.Substring(0, sp)
                                 validFilename = validFilename & IO.Path.GetExtension(ProductFilename)
 
                             Catch ex As Exception
