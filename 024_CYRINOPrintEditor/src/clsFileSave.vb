@@ -70,19 +70,24 @@ Public Class clsFileSave
                     ' Index is zero-based, so page index 0 of 3 shows as "page 1 of 3".
                     Progress.ProgressUpdate("Saving page " & (p.Index + 1) & " of " & fMain.PageForm.Pages.Count & "...")
                     lPages.AppendChild(CreateNodeFromPage(p, xd, x, CYRINO.GraphicObjects.Enums.XMLSaveModes.File))
-                    ' Change flags are cleared as each page is serialized, before the file itself
-                    ' is written at the end.
-                    For Each GO As CYRINO.GraphicObjects.GraphicObject In p.DS.Objects
-                        GO.HasChanges = False
-                    Next
                 Next
             End With
 
             'save out the file
             Dim xmlWriter As New XmlTextWriter(FileName, Nothing)
-            xmlWriter.Formatting = Xml.Formatting.Indented
-            xd.Save(xmlWriter)
-            xmlWriter.Close()
+            Try
+                xmlWriter.Formatting = Xml.Formatting.Indented
+                xd.Save(xmlWriter)
+            Finally
+                xmlWriter.Close()
+            End Try
+
+            ' Change flags are cleared only after the file itself has been written.
+            For Each p As frmLayout.Page In fMain.PageForm.Pages
+                For Each GO As CYRINO.GraphicObjects.GraphicObject In p.DS.Objects
+                    GO.HasChanges = False
+                Next
+            Next
 
             'clean up
             xd = Nothing
@@ -131,6 +136,7 @@ Public Class clsFileSave
         If Mode = CYRINO.GraphicObjects.Enums.XMLSaveModes.Painting Then
             Dim i As Image = page.DS.SaveAsUtility.ToThumbNailImage(page.DS, 120)
             xU.AddImageChildNode(xElement, "previewimage", i, False)
+            i.Dispose()
         End If
 
         Dim xChildNode As System.Xml.XmlNode
@@ -161,6 +167,7 @@ Public Class clsFileSave
 
         Dim i As Image = DS.SaveAsUtility.ToThumbNailImage(g, 120)
         xU.AddImageChildNode(CType(xN, Xml.XmlElement), "previewimage", i, False)
+        i.Dispose()
 
         Dim str As String = xN.InnerXml
 
