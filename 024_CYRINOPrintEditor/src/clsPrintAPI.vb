@@ -18,16 +18,16 @@ ByVal pDevModeInput As IntPtr, ByVal fMode As Integer) As Integer
 
     Private Declare Function OpenPrinter Lib "winspool.drv" Alias "OpenPrinterA" (
                     ByVal pPrinterName As String,
-                    ByVal phPrinter As Long,
+                    ByRef phPrinter As Long,
                     ByVal pDefault As PRINTER_DEFAULTS) As Long
     Private Declare Function ClosePrinter Lib "winspool.drv" (ByVal hPrinter As Long) As Long
     Private Declare Function PrinterProperties Lib "winspool.drv" (ByVal hwnd As Long, ByVal hPrinter As Long) As Long
     Private Declare Function GetPrinter Lib "winspool.drv" Alias "GetPrinterA" (
                     ByVal hPrinter As Long,
                     ByVal Level As Long,
-                    ByVal pPrinter As Byte,
+                    ByRef pPrinter As Byte,
                     ByVal cbBuf As Long,
-                    ByVal pcbNeeded As Long) As Long
+                    ByRef pcbNeeded As Long) As Long
 
 
     Private hPrinter As Long
@@ -95,6 +95,7 @@ ByVal pDevModeInput As IntPtr, ByVal fMode As Integer) As Integer
         ' OpenThePrinter closes any handle left open by an earlier call before opening a new one.
         hPrinter = OpenThePrinter(Settings.PrinterName.Normalize())
 
+        GlobalFree(hDevMode)
         hDevMode = Settings.GetHdevmode(Settings.DefaultPageSettings)
 
         'lock the DevMode handle and get pointer to DevMode 
@@ -151,7 +152,7 @@ ByVal pDevModeInput As IntPtr, ByVal fMode As Integer) As Integer
 
         ' OpenPrinterA takes the name as ANSI; the API returns zero on failure.
         rv = OpenPrinter(xs_DeviceName, hPrinter, MyPrinterDefaults)
-        Return rv
+        Return If(rv <> 0, hPrinter, 0L)
 
 SubError:
         OpenThePrinter = 0
