@@ -477,16 +477,18 @@ Partial Public Class clsRealDWGExport
             Try
                 ' The image is redrawn into a new bitmap of the same pixel size, so rotation
                 ' changes the copy and never the caller's image.
-                Dim bmp As Bitmap = New Bitmap(CInt(W), CInt(H))
-                Dim g As Graphics = Graphics.FromImage(bmp)
-                g.DrawImage(img, New Rectangle(0, 0, CInt(W), CInt(H)), 0.0F, 0.0F, W, H, GraphicsUnit.Pixel)
-                If preRotate > 0 Then
-                    Dim iu As New ImagingUtility(bmp)
-                    ' Only 270 is handled. Any other positive value saves the image unrotated.
-                    If preRotate = 270 Then : bmp.RotateFlip(RotateFlipType.Rotate270FlipNone) : End If
-                End If
+                Using bmp As Bitmap = New Bitmap(CInt(W), CInt(H))
+                    Using g As Graphics = Graphics.FromImage(bmp)
+                        g.DrawImage(img, New Rectangle(0, 0, CInt(W), CInt(H)), 0.0F, 0.0F, W, H, GraphicsUnit.Pixel)
+                    End Using
+                    If preRotate > 0 Then
+                        Dim iu As New ImagingUtility(bmp)
+                        ' Only 270 is handled. Any other positive value saves the image unrotated.
+                        If preRotate = 270 Then : bmp.RotateFlip(RotateFlipType.Rotate270FlipNone) : End If
+                    End If
 
-                bmp.Save(fullPath, ImageFormat.Bmp)
+                    bmp.Save(fullPath, ImageFormat.Bmp)
+                End Using
             Catch ex As Exception
                 BuildError("Image_To_CAD.CreateImage", ex, "File may be locked: '" & fullPath & "'.")
                 ' A failed save is recorded and the export goes on without this image.
@@ -618,7 +620,7 @@ Partial Public Class clsRealDWGExport
                         If Not .isCropped Then
                             Dim useTextString As String = .s_Text(i)
                             ' Only "ft²" is rewritten. Other uses of ² are kept.
-                            If useTextString.Contains("²") Then
+                            If useTextString IsNot Nothing AndAlso useTextString.Contains("²") Then
                                 useTextString = useTextString.Replace("ft²", "ft2").Replace("ft²", "ft2")
                             End If
                             Dim X1 As Single = .Points2D(i).X + .l_2DOffsetX
@@ -649,7 +651,7 @@ Partial Public Class clsRealDWGExport
                         End If
                     End If
                 Catch ex As Exception
-
+                    BuildError("GraphicObjectText_To_CADText", ex)
                 End Try
             End With
         Next
