@@ -135,15 +135,18 @@ Public Class clsToolBox
                                 ' out.
                                 If Not IO.File.Exists(specSheetThumb) Then
                                     Try
-                                        Dim PdfImage = Imaging.IronPdfHelper.PDFPageToImage(specSheet, 0, 96, True)
-                                        Dim bm As Bitmap = New Bitmap(PdfImage.Width + 2, PdfImage.Height + 2)
-                                        Dim g As Graphics = Graphics.FromImage(bm)
+                                        Using PdfImage = Imaging.IronPdfHelper.PDFPageToImage(specSheet, 0, 96, True)
+                                        Using bm As Bitmap = New Bitmap(PdfImage.Width + 2, PdfImage.Height + 2)
+                                        Using g As Graphics = Graphics.FromImage(bm)
                                         Dim bounds = New Rectangle(1, 1, bm.Width - 2, bm.Height - 2)
                                         g.DrawImageUnscaled(PdfImage, 0, 0)
 
                                         Dim iu As New Imaging.ImagingUtility(bm)
                                         specSheetThumbImage = iu.CreateThumbNail(ImageSize, ImageSize)
                                         iu.SaveImageAsPNG(specSheetThumb)
+                                        End Using
+                                        End Using
+                                        End Using
                                     Catch ex As Exception
 
                                     End Try
@@ -218,6 +221,8 @@ Public Class clsToolBox
                 fMain.btnProducts2.Enabled = False
                 .NotificationMarkText = ""
             Else
+                .Enabled = True
+                fMain.btnProducts2.Enabled = True
                 .NotificationMarkText = CStr(ProductCount)
             End If
         End With
@@ -943,15 +948,14 @@ Public Class clsToolBox
                         Dim btn2 As New ButtonItem
                         Dim name As String = Path.GetFileNameWithoutExtension(file)
                         imagesFound += 1
-                        Dim fs As New FileStream(file, FileMode.Open, FileAccess.ReadWrite)
-                        Dim bm As New Bitmap(fs)
-                        fs.Close()
-
-
                         Dim bm16 As Bitmap = New Bitmap(16, 16)
-                        Dim g As Graphics = Graphics.FromImage(bm)
-
-                        g.DrawImage(bm16, 0, 0, 150, 150)
+                        Using fs As New FileStream(file, FileMode.Open, FileAccess.ReadWrite)
+                            Using bm As New Bitmap(fs)
+                                Using g As Graphics = Graphics.FromImage(bm16)
+                                    g.DrawImage(bm, 0, 0, bm16.Width, bm16.Height)
+                                End Using
+                            End Using
+                        End Using
                         btn2.ButtonStyle = eButtonStyle.ImageAndText
                         btn2.Text = name
                         btn2.Tag = file
@@ -1215,9 +1219,9 @@ Public Class clsToolBox
                     img.Scale = "100"
                 Else
                     ' This fits a tall image to the page. For example, with a page height of 1100
-                    ' px and a top margin of 50, 1100*0.96 - 48 - 48 - 50 = 910. A 1820 px image
+                    ' px and top and bottom margins of 50, 1100*0.96 - 48 - 48 - 50 = 910. A 1820 px image
                     ' then gets scale 0.5, stored as "50".
-                    Dim scalePx As Single = CSng(pageHeightPx * 0.96 - fMain.SelectedPage.DS.SurfaceMargins.Top * 0.96 - fMain.SelectedPage.DS.SurfaceMargins.Top * 0.96 - 50) / img.Image.Height
+                    Dim scalePx As Single = CSng(pageHeightPx * 0.96 - fMain.SelectedPage.DS.SurfaceMargins.Top * 0.96 - fMain.SelectedPage.DS.SurfaceMargins.Bottom * 0.96 - 50) / img.Image.Height
                     img.Scale = CStr(CInt(scalePx * 100))
                 End If
                 img.InvalidateObject()
