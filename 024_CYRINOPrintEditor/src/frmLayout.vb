@@ -132,6 +132,12 @@ Public Class frmLayout
             ' While the surface or the main form is updating, only visibility and button state
             ' change. Handlers, units, toolbars, snap and undo UI are not refreshed.
             If .IsUpdating = False And fMain.IsUpdating = False Then
+                RemoveHandler .ObjectEditorChanged, AddressOf DS_ObjectEditorChanged
+                RemoveHandler .RequestEditor, AddressOf DS_RequestEditor
+                RemoveHandler .SelectionChanged, AddressOf DS_SelectionChanged
+                RemoveHandler .StatusTextChanged, AddressOf DS_StatusTextChanged
+                RemoveHandler .StatusTextChanged2, AddressOf DS_StatusTextChanged2
+                RemoveHandler .StatusUpdate, AddressOf DS_StatusUpdate
                 AddHandler .ObjectEditorChanged, AddressOf DS_ObjectEditorChanged
                 AddHandler .RequestEditor, AddressOf DS_RequestEditor
                 AddHandler .SelectionChanged, AddressOf DS_SelectionChanged
@@ -139,6 +145,7 @@ Public Class frmLayout
                 AddHandler .StatusTextChanged2, AddressOf DS_StatusTextChanged2
                 AddHandler .StatusUpdate, AddressOf DS_StatusUpdate
                 Dim myUndo As clsUndo = page.Undo
+                RemoveHandler myUndo.UndoStateChanged, AddressOf MyUndo_UndoStateChanged
                 AddHandler myUndo.UndoStateChanged, AddressOf MyUndo_UndoStateChanged
 
                 .AllowDebug = DBug
@@ -217,10 +224,12 @@ Public Class frmLayout
     ''' </summary>
     Public Sub Page_Rename()
         Try
-            With Me
+            Dim pg As Page = SelectedPage
+            With pg
                 Dim s As String = InputBox("Selected page name:", "Page Name", .Text)
                 If s.Trim.Length > 3 Then
-                    .Text = s
+                    pg.Text = s
+                    Pages(pg.Index) = pg
                 Else
                     MessageBox.Show("Page name length must be greater than three letters/numbers.", "Page Name", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 End If
@@ -266,6 +275,7 @@ Public Class frmLayout
         ' Drawing of the new surface's window is held until LockWindowUpdate(0) is called
         ' after selection. The Windows API allows only one locked window at a time.
         LockWindowUpdate(NewPage.DS.Handle)
+        Try
         NewPage.DS.BeginUpdate()
 
         If Not MakeCopyOfActive Then
@@ -405,6 +415,13 @@ Public Class frmLayout
         Threading.Thread.Sleep(100)
         NewPage.DS.ZoomToFit()
         fMain.UseWaitCursor = False
+        Catch ex As Exception
+            LockWindowUpdate(0)
+            Progress.ProgressEnd()
+            fMain.IsBuzyUI = False
+            fMain.UseWaitCursor = False
+            Throw
+        End Try
 
     End Sub
 
@@ -481,8 +498,11 @@ Public Class frmLayout
                 Dim bm As New Bitmap(bmp_rect.Width, bmp_rect.Height)
                 page.DS.DrawToBitmap(bm, bmp_rect)
                 Dim piImage As Image = New CYRINO.Imaging.ImagingUtility(bm).CreateThumbNail(tabWidth, tabWidth)
+                bm.Dispose()
 
+                Dim oldImage As Image = ThisItem.Image
                 ThisItem.Image = piImage
+                If oldImage IsNot Nothing AndAlso oldImage IsNot piImage Then oldImage.Dispose()
 
             Catch ex As Exception
             End Try
@@ -1448,6 +1468,8 @@ skipSet:
                 ' Only the message text is carried over; the original exception is not
                 ' attached as an inner exception.
                 Throw New Exception("Add Object Error. " & ex.Message & "(" & where & ")")
+            Finally
+                fMain.IsBuzyUI = False
             End Try
         End With
         Return True
@@ -1567,7 +1589,7 @@ skipSet:
             For ii As Integer = 0 To .Objects.Count - 1
                 If TypeOf .Objects.Item(ii) Is GraphicObjects.TableGraphic Then
                     With CType(.Objects.Item(ii), GraphicObjects.TableGraphic)
-                        If .DataSource = " then" Then
+                        If .DataSource = "" Then
                         Else
                             Progress.ProgressUpdate(Me.Text & " - Updating " & .Name & "...")
                             .LoadDataSet(False)
@@ -1791,9 +1813,11 @@ skipSet:
             frm.TemplateDirectory = fMain.UserPagesDir
             frm.TemplateName = pageFileName
             If frm.ShowDialog <> System.Windows.Forms.DialogResult.OK Then
+                frm.Dispose()
                 Exit Function
             End If
             pageFileName = fMain.UserPagesDir & frm.TemplateName & ".xml"
+            frm.Dispose()
         End If
 
         If pageFileName <> "" Then
@@ -1819,6 +1843,7 @@ skipSet:
             Catch ex As Exception
                 ErrorHandle("Error saving page as a template.", ex, "File: " & pageFileName, "", False, True)
             End Try
+            Progress.EndProgress()
 
         End If
     End Function
