@@ -182,7 +182,7 @@ Partial Public Class frmMain
             Bar.AutoHide = False
             Bar.AutoHideVisible = True
         End If
-        DotNetBarManager1.LeftDockSite.Width = Settings.Items.SideBarWidth
+        DotNetBarManager1.RightDockSite.Width = Settings.Items.SideBarWidth
         DotNetBarManager1.ToolbarLeftDockSite.RecalcLayout()
         DotNetBarManager1.BottomDockSite.GetDocumentUIManager().Dock(status)
         DotNetBarManager1.BottomDockSite.RecalcLayout()
@@ -267,6 +267,10 @@ Partial Public Class frmMain
                 IO.Directory.CreateDirectory(folder)
             End If
             folder = UserPagesDir
+            If Not IO.Directory.Exists(folder) Then
+                IO.Directory.CreateDirectory(folder)
+            End If
+            folder = UserTitleBlocksDir
             If Not IO.Directory.Exists(folder) Then
                 IO.Directory.CreateDirectory(folder)
             End If
