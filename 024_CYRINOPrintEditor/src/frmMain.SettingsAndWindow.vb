@@ -219,8 +219,8 @@ Partial Public Class frmMain
     End Sub
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
-        ' Any exception, including one from the base handler, is discarded so nothing escapes the
-        ' window procedure.
+        ' Any exception, including one from the base handler, is logged so nothing escapes the
+        ' window procedure. No dialog is shown here, as it would run more messages through it.
         Try
             Powers.CheckModal(Me)
             Select Case m.Msg
@@ -239,6 +239,7 @@ Partial Public Class frmMain
             ' Called after the Select, so display changes still reach the base handler.
             Call MyBase.WndProc(m)
         Catch ex As Exception
+            If Logging IsNot Nothing Then Logging.LogError("Error while processing a window message. " & ex.ToString)
         End Try
     End Sub
 
