@@ -242,6 +242,7 @@ Partial Public Class frmMain
 
                 CType(sender, ButtonItem).Checked = True
                 Dim colorScheme As Integer = CType([Enum].Parse(GetType(eOffice2007ColorScheme), DirectCast(commandSource.CommandParameter, String).ToString()), Integer)
+                RibbonPredefinedColorSchemes.ChangeOffice2007ColorTable(Me, CType(colorScheme, eOffice2007ColorScheme), Color.Empty)
 
                 ApplyColorChange()
 
@@ -593,6 +594,8 @@ Partial Public Class frmMain
 
                 fileSave.Save(mySFD.FileName)
 
+            Else
+                Exit Sub
             End If
 
         Else
