@@ -198,7 +198,6 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub bSnap_SelectedColorChanged(ByVal sender As Object, ByVal e As EventArgs)
-        ToolBars.ExecuteCommand("fillcolor", True, bBackColor.SelectedColor)
         Dim ic = DirectCast(sender, ButtonItem)
         btnSnapSelection.Text = ic.Text
 
@@ -643,6 +642,7 @@ Partial Public Class frmMain
         Dim tabcount As Integer = fMain.pagesList.Items.Count
 
         Dim newPos As Integer = PageForm.SelectedPageIndex
+        Dim oldPos As Integer = newPos
 
         'reorder pages
         For f As Integer = 0 To tabcount - 1
@@ -650,7 +650,7 @@ Partial Public Class frmMain
             Dim ccPage As frmLayout.Page = PageForm.Pages(fMain.pagesList.Items(f).Tag)
             ' Tracks where the selected page ended up. For example, with three pages where page 0
             ' is selected and dragged to the end, the Tags read 1, 2, 0, so newPos becomes 2.
-            If fMain.pagesList.Items(f).Tag = newPos Then
+            If fMain.pagesList.Items(f).Tag = oldPos Then
                 newPos = f
             End If
             ' Produces text such as "2 of 3".
@@ -723,7 +723,7 @@ Partial Public Class frmMain
                     ' file. The null or empty entries are skipped when the commands run.
                     Do While line IsNot Nothing
                         line = reader.ReadLine()
-                        commands.Add(line)
+                        If Not isLocked Then commands.Add(line)
                     Loop
                 End Using
 
@@ -736,8 +736,12 @@ Partial Public Class frmMain
 
                 For Each cmd As String In commands
                     If Not String.IsNullOrEmpty(cmd) Then
-                        ExecuteExternalCommand(cmd)
-                        AddDebugMessage(cmd)
+                        Try
+                            ExecuteExternalCommand(cmd)
+                            AddDebugMessage(cmd)
+                        Catch cmdEx As Exception
+                            ErrorHandle("Cannot execute external command: " & cmd, cmdEx, "", "", False, True)
+                        End Try
                     End If
                 Next
 
