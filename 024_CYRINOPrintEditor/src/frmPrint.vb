@@ -275,9 +275,16 @@ Partial Public Class frmPrint
             grx.DrawImage(newimage, 0, 0)
             ' Two pixels less than the thumbnail keeps the 1-pixel border inside it.
             Dim bounds As New Rectangle(0, 0, newimage.Width - 2, newimage.Height - 2)
-            grx.DrawRectangle(New Pen(Color.FromArgb(106, 106, 106), 1), bounds)
+            Using borderPen As New Pen(Color.FromArgb(106, 106, 106), 1)
+                grx.DrawRectangle(borderPen, bounds)
+            End Using
             thisPage.DS.DrawDropShadow(grx, bounds)
+            grx.Dispose()
+            newimage.Dispose()
+            img.Dispose()
+            Dim oldImage As Image = PictureBox1.Image
             PictureBox1.Image = bM
+            If oldImage IsNot Nothing Then oldImage.Dispose()
             IMG_UTIL = Nothing
         Catch ex As Exception
         End Try
@@ -437,7 +444,7 @@ Partial Public Class frmPrint
                 Catch ex As Exception
                     ErrorHandle("Cannot open print preview dialog.", ex, "", "", False, True)
                 End Try
-                ppd = Nothing
+                ppd.Dispose()
 
             End If
 
