@@ -187,7 +187,7 @@ Public Class DataClass
                 If Not String.IsNullOrEmpty(mIntensityUnits) Then
                     mIrradianceUnits = "µW/cm²"
                     If mIntensityUnits.ToLower.Contains("mol") Then
-                        mIrradianceUnits = "µMol/m²/s"
+                        mIrradianceUnits = "µMol/s/m²"
                     End If
                 End If
             End If
@@ -273,9 +273,9 @@ Public Class DataClass
                                  New uvcIrradItem("Mol/s/m²", "Mol/s/sr", 1.0),
                                  New uvcIrradItem("Mol/s/m²", "mMol/s/sr", 0.001),
                                  New uvcIrradItem("Mol/s/m²", "µMol/s/sr", 0.000001),
-                                 New uvcIrradItem("µMol/s/m²", "W/sr", 1000000.0),
-                                 New uvcIrradItem("µMol/s/m²", "W/sr", 1000),
-                                 New uvcIrradItem("µMol/s/m²", "W/sr", 1)})
+                                 New uvcIrradItem("µMol/s/m²", "Mol/s/sr", 1000000.0),
+                                 New uvcIrradItem("µMol/s/m²", "mMol/s/sr", 1000),
+                                 New uvcIrradItem("µMol/s/m²", "µMol/s/sr", 1)})
                          Where x.Irrad = mIrradianceUnits AndAlso x.Intens = IntensityUnits).Select(Function(x) x.Mult)
                 ' No Multiplication necessary for "µMol/s/m²", "µMol/s/sr", 1
                 Dim intfirst = q.FirstOrDefault
