@@ -227,7 +227,7 @@ Public Class OWLPhotometry
         ' edge of the rings already summed, so no zone is counted twice.
         If C.Verticals(0) = 0 Then
             ' * Sum the data between 0-deg. and half of the first vertical step.
-            xf_TotalLumens = (xf_HzAverage(0) - xf_HzAverage(1)) / 4! + xf_HzAverage(0) * 2 * Math.PI * (Math.Cos(C.Verticals(0) * Math.PI / 180) - Math.Cos(C.Verticals(1) / 2! * Math.PI / 180))
+            xf_TotalLumens = ((xf_HzAverage(0) - xf_HzAverage(1)) / 4! + xf_HzAverage(0)) * 2 * Math.PI * (Math.Cos(C.Verticals(0) * Math.PI / 180) - Math.Cos(C.Verticals(1) / 2! * Math.PI / 180))
             voffset = 1.0!
         ElseIf (C.Verticals(0) < 10) Then
             'Handle a vertical range without symmetry where the 0 to X-deg. has no data
