@@ -242,7 +242,9 @@ Public Class clsBackStage_Print
             im = Nothing
 
             With fMain.pnlPrintPreview
+                Dim oldBackground = .Style.BackgroundImage
                 .Style.BackgroundImage = bm
+                If oldBackground IsNot Nothing Then oldBackground.Dispose()
                 .Text = ""
             End With
 
