@@ -80,6 +80,19 @@ Public Class OutputTests
     End Sub
 
     <Fact>
+    Public Sub PrintCountsTheCheckedPagesWithoutSelectAll()
+        Dim work As String = Nothing, main = StartOnShippedData(work)
+        Member(main, "ButtonFile").Expanded = True
+        Dim doc As PrintDocument = main.PrintBackStageClass.PrintDoc
+        doc.PrinterSettings.PrintToFile = True
+        doc.PrinterSettings.PrintFileName = Path.Combine(work, "page1.ps")
+        Click(Member(main, "btnPrintNow")) ' page 1 is checked, Select All is not
+        Assert.Equal("Printing 1 of 1", main.ProgressBarX1.Text)
+        Assert.Equal(2, main.ProgressBarX1.Maximum)
+        main.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub ExportWritesThePageAsImagesCadAndTheTableAsXls()
         Environment.SetEnvironmentVariable("REALDWG_CONVERTER", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RealDWGConverter.exe"))
         Dim work As String = Nothing, main = StartOnShippedData(work)
