@@ -174,6 +174,15 @@ Public Class InsertAndFilesTests
     End Sub
 
     <Fact>
+    Public Sub TableSizeGridCountsTheCellUnderThePointer()
+        Dim t As New TableSizeSelector
+        ' Cells are 16 px with 4 px spacing, so the second cell runs from 24 to 40.
+        GetType(Control).GetMethod("OnMouseMove", Flags).Invoke(t, {New MouseEventArgs(MouseButtons.None, 0, 25, 25, 0)})
+        Assert.Equal(New Drawing.Size(2, 2), t.TableSize)
+        t.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub SaveReopenCloseAndTemplates()
         Dim work As String = Nothing, main = StartOnShippedData(work), user As New User
         Dim project As String = Path.Combine(work, "scratch", "PrintEditor"), templates As String = Path.Combine(work, "user", "Print Editor", "Templates")
