@@ -27,7 +27,7 @@ Public Class InsertAndFilesTests
     ''' <summary>What the user does in each modal dialog the program opens. A timer on the test's thread finds the dialog;
     ''' the answer runs from the message loop, so a dialog the answer opens is answered in its turn.</summary>
     Private Class User
-        Public FileName As String = "", TemplateName As String = "", PdfPage As Integer = 1
+        Public FileName As String = "", TemplateName As String = "", PdfPage As Integer = 1, Reply As String = "Yes"
         Public ReadOnly Seen As New List(Of String)
         Private ReadOnly answered As New HashSet(Of Form), firstSeen As New Dictionary(Of Form, Date)
         Private ReadOnly timer As New Timer With {.Interval = 200}
@@ -65,8 +65,8 @@ Public Class InsertAndFilesTests
                     Case "frmTemplateManager"
                         Seen.Add(f.Text & ": " & String.Join(",", CType(Member(f, "lvTemplates"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.Text).OrderBy(Function(t) t)))
                         answer = AddressOf f.Close
-                    Case Else ' a message box: Yes
-                        answer = AddressOf Descendants(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "Yes").PerformClick
+                    Case Else ' a message box: Reply
+                        answer = AddressOf Descendants(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = Reply).PerformClick
                 End Select
                 answered.Add(f)
                 f.BeginInvoke(answer)
@@ -180,6 +180,18 @@ Public Class InsertAndFilesTests
         GetType(Control).GetMethod("OnMouseMove", Flags).Invoke(t, {New MouseEventArgs(MouseButtons.None, 0, 25, 25, 0)})
         Assert.Equal(New Drawing.Size(2, 2), t.TableSize)
         t.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub DecliningAnOlderProjectLeavesTheEditorUsable()
+        Dim work As String = Nothing, main = StartOnShippedData(work), user As New User With {.Reply = "No"}
+        Dim older As String = Path.Combine(work, "older.xml")
+        File.WriteAllText(older, File.ReadAllText(Path.Combine(main.ProjectDirectory, "Project.xml")).Replace("comp=""1""", "comp=""0"""))
+        main.ProjectOpen(older)
+        Assert.True(CType(Member(main, "ribbonControl1"), Control).Enabled)
+        Assert.False(main.IsUpdating)
+        user.Stop()
+        main.Dispose()
     End Sub
 
     <Fact>
