@@ -11,7 +11,7 @@ Friend Class COU
     Private DC As DataClass
     ''' <summary>
     ''' COMPUTE_CUs uses this as the floor cavity reflectance, the role p3 plays in
-    ''' COMPUTE_CU_BY_RCR. It also labels the third wall column of three HTML blocks.
+    ''' COMPUTE_CU_BY_RCR. It does not label the wall columns of the HTML blocks.
     ''' </summary>
     Private Const cref As Single = 0.2F
     ''' <summary>
@@ -282,7 +282,7 @@ Friend Class COU
             Next k
         Next limit
 
-        EndLimit = (MHBehind + 1) * 10
+        EndLimit = MHBehind * 10
         For limit = 1 To EndLimit
             HalfAngle = 90 - Math.Atan(10 / (limit - 0.5)) * Radian
             Cand = Math.Atan(limit / 10) - Math.Atan((limit - 1) / 10)
@@ -434,8 +434,8 @@ Friend Class COU
                                       ByVal P2 As Single, _
                                       ByVal p3 As Single, _
                                       ByVal this_cu As Single, _
-                                      ByVal this_lccc As Single, _
-                                      ByVal this_lcw As Single) As Single
+                                      ByRef this_lccc As Single, _
+                                      ByRef this_lcw As Single) As Single
 
         '      P1 = Rw
         '      P2 = Rcc
@@ -751,7 +751,7 @@ Friend Class COU
             CCR(I + 14) = 0.1
         Next
         CCR(3) = 0.8
-        CCR(4) = 0.7
+        CCR(7) = 0.7
         CCR(17) = 0
         For I = 0 To 4
             WR(I) = 0.7
