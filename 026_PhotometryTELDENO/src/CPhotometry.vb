@@ -473,6 +473,7 @@ Public Class CPhotometry
             DC.LampLUTotal = DC.LampRatedLU
         End If
         DC.OutDoor = New Outdoor(DC)
+        Return True
     End Function
 
     Private Sub CalculateLumenZones()
@@ -865,9 +866,9 @@ Public Class CPhotometry
                 c = 180
             Else
                 ' Full-circle data: the gap from the last angle round to 360 plus the first angle
-                ' is split between column 0 and the last column. Angles 0 to 350 in steps of 10
-                ' give 5 here.
-                h = (360 - Horizontals(HorizontalCount - 1) + Horizontals(0)) / 2
+                ' is split between column 0 and the last column, each also taking half of its
+                ' inner interval. Angles 0 to 350 in steps of 10 give 10 here.
+                h = (360 - Horizontals(HorizontalCount - 1) + Horizontals(1)) / 2
                 temp = Candelas(i, 0) * h
                 h = (360 + Horizontals(0) - Horizontals(HorizontalCount - 2)) / 2
                 temp = temp + (Candelas(i, HorizontalCount - 1)) * h
