@@ -33,7 +33,7 @@ Public Class ChartScales
                     End If
                 ElseIf val < 1 Then
                     val = Math.Round(val, 1)
-                    onestep = Math.Round(val / numOfSteps, 1)
+                    onestep = val / numOfSteps
                 End If
             End If
         End If
