@@ -2,8 +2,9 @@ Imports System.IO
 Imports System.Net
 Public Class HelperMethods
     Function DownloadFileFromUrl(url As String, localFile As String) As Boolean
-        If Not Directory.Exists(localFile) Then
-            Directory.CreateDirectory(Path.GetDirectoryName(localFile))
+        Dim parentDir As String = Path.GetDirectoryName(localFile)
+        If Not String.IsNullOrEmpty(parentDir) AndAlso Not Directory.Exists(parentDir) Then
+            Directory.CreateDirectory(parentDir)
         End If
         Using client As New WebClient()
             Dim credential As System.Net.NetworkCredential = CredentialCache.DefaultNetworkCredentials
