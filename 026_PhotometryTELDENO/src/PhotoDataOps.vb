@@ -296,7 +296,7 @@ Public Class PhotoDataOps
 
                     mudt_LumPolygons.udt_Polygon(1) = EllipseToPolygon(0.125#, 0.125#, GCS, Assign3D(0.0#, 0.0#, 0.0#), f_Angle)
 
-                    mudt_LumPolygons.udt_Polygon(2) = EllipseToPolygon(0.125#, 0.125#, GCS, Assign3D(0.0#, 0.0#, 0.0#), f_Angle)
+                    mudt_LumPolygons.udt_Polygon(2) = EllipseToPolygon(0.125#, 0.125#, UnitCS, Assign3D(0.0#, 0.0#, 0.0#), f_Angle)
 
                 ElseIf DC.LuminousHeight < 0.0# Then
 
@@ -1158,7 +1158,7 @@ Public Class PhotoDataOps
 
     End Function
 
-    Public Function VectorNormalize(xu_Vector As type_3D, Optional xb_ErrorFlag As Boolean = False) As type_3D
+    Public Function VectorNormalize(xu_Vector As type_3D, Optional ByRef xb_ErrorFlag As Boolean = False) As type_3D
 
         '   ********************************************************************************************************************************************************************
         '   **  >>> VectorNormalize <<<
