@@ -59,7 +59,7 @@ Public Class PagesAndEditTests
             Assert.Equal(5, lay.Pages.Count)
             Assert.Equal(3, lay.SelectedPage.DS.Objects.Count)
             Answering(Sub() main.ExecuteCommand("pagerename", False), "Lighting Plan|OK")
-            Assert.Equal("Lighting Plan", lay.Text)
+            Assert.Equal("Lighting Plan", lay.SelectedPage.Text)
             main.ExecuteCommand("pageclear", False)
             Assert.Empty(lay.SelectedPage.DS.Objects)
             main.ExecuteCommand("undo", False)
