@@ -144,6 +144,15 @@ Public Class OutputTests
                    End Sub
         Dim bSave As Object = Member(main, "bSave")
 
+        ' While the host's lock file is there, no line of the command file runs and the file stays.
+        File.WriteAllText(Path.Combine(folder, "visual.lck"), "")
+        File.WriteAllText(Path.Combine(folder, "cmdfromvisual.txt"), "notbusy" & vbCrLf & "projectchanged" & vbCrLf)
+        WaitFor(Function() False, 3)
+        Assert.False(main.WarningBox1.Visible)
+        Assert.True(File.Exists(Path.Combine(folder, "cmdfromvisual.txt")))
+        File.Delete(Path.Combine(folder, "visual.lck"))
+        WaitFor(Function() Not File.Exists(Path.Combine(folder, "cmdfromvisual.txt")), 20)
+        Assert.True(main.WarningBox1.Visible)
         host("projectchanged")
         Assert.True(main.WarningBox1.Visible)
         main.ExecuteCommand("refreshgeo", False) ' "Update Project": asks the host to update
