@@ -122,13 +122,21 @@ Friend Class clsILLConePlot
             Dim PlotBrush As New LinearGradientBrush(gPlotrect, ss.gc_TopGradWin, ss.gc_BottomGradWin, LinearGradientMode.BackwardDiagonal)
             g.FillRectangle(lg, rBody)
             g.FillRectangle(PlotBrush, gPlotrect)
+            lg.Dispose()
+            PlotBrush.Dispose()
         End If
-        g.DrawRectangle(New Pen(ss.Color_Border), rBody)
+        Using borderPen As New Pen(ss.Color_Border)
+            g.DrawRectangle(borderPen, rBody)
+        End Using
 
-        g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
+        Using gridPen As New Pen(ss.gc_GridLine)
+            g.DrawRectangle(gridPen, gPlotrect)
+        End Using
 
         bf.Alignment = StringAlignment.Center
-        g.DrawString(MyTitle, gdTitleFont, New SolidBrush(ss.Color_TextTitle), rTitle, bf)
+        Using titleBrush As New SolidBrush(ss.Color_TextTitle)
+            g.DrawString(MyTitle, gdTitleFont, titleBrush, rTitle, bf)
+        End Using
 
         Dim PlotPen As New Pen(ss.gc_GridLine, 1)
         Dim R As Integer = 1
@@ -207,6 +215,7 @@ Friend Class clsILLConePlot
             WriteERRORMsg("Plotting Uplight" & vbNewLine & "Test angles rotated 180 degrees.", _
             gPlotrect.Top + 8)
         End If
+        PlotPen.Dispose()
         g.Dispose()
         Return b
 
@@ -286,27 +295,28 @@ Friend Class clsILLConePlot
         ' This is the pixels per base distance unit, used to turn a cone width into a triangle
         ' half-width in pixels.
         Dim PlotScale As Single = CSng(((gPlotrect.Height / (scale.Max / DistMult))))
+        Dim lastRow As Integer = scale.Increments - 1
 
-        ' The triangle width comes from the fifth distance (index 4).
-        angleSpacing = pWidthHor(4) / 2
+        ' The triangle width comes from the last distance, at the bottom of the plot.
+        angleSpacing = pWidthHor(lastRow) / 2
         angleSpacing *= PlotScale
         ' The wider triangle is drawn first so the narrower one stays visible on top of it.
-        If (pWidthVert(4) > pWidthHor(4)) Then 'bam angle wide, largest first
-            angleSpacing = pWidthVert(4) / 2
+        If (pWidthVert(lastRow) > pWidthHor(lastRow)) Then 'bam angle wide, largest first
+            angleSpacing = pWidthVert(lastRow) / 2
             angleSpacing *= PlotScale
             MakeVertTriangle(angleSpacing)
             If gShowHorizontal Then
-                angleSpacing = pWidthHor(4) / 2
+                angleSpacing = pWidthHor(lastRow) / 2
                 angleSpacing *= PlotScale
                 MakeHorTriangle(angleSpacing)
             End If
         Else 'av angle wide, largest first
             If gShowHorizontal Then
-                angleSpacing = pWidthHor(4) / 2
+                angleSpacing = pWidthHor(lastRow) / 2
                 angleSpacing *= PlotScale
                 MakeHorTriangle(angleSpacing)
             End If
-            angleSpacing = pWidthVert(4) / 2
+            angleSpacing = pWidthVert(lastRow) / 2
             angleSpacing *= PlotScale
             MakeVertTriangle(angleSpacing)
         End If
