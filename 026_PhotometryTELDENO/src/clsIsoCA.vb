@@ -304,6 +304,7 @@ Class clsIsoCA
             End If
         End If
 
+        g.Dispose()
         Return plotImage
 
     End Function
@@ -461,6 +462,10 @@ Class clsIsoCA
                     End If
                 Next i
 
+                If yRatio = -1 AndAlso DC.B.Horizontals(DC.B.HorizontalCount - 1) = sweepAngleH1 Then
+                    xLow = DC.B.HorizontalCount - 1
+                    yRatio = 1
+                End If
 
                 If yRatio <> -1 And xRatio <> -1 Then
 
@@ -527,8 +532,8 @@ Class clsIsoCA
         ' perform horizontals
         '-----------------------
 
-        For x = 0 To gdScale - 1
-            For y = 0 To gdScale - 2
+        For x = 0 To gdScale
+            For y = 0 To gdScale - 1
                 '--------------------
                 ' Get the test set
                 '--------------------
@@ -553,7 +558,7 @@ Class clsIsoCA
             ' Now do the verticals
             '-------------------------
 
-            For y = 0 To gdScale - 2
+            For y = 0 To gdScale - 1
                 '--------------------
                 ' Get the test set
                 '--------------------
