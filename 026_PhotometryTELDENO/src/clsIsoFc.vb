@@ -120,6 +120,7 @@ Friend Class clsIsoFC
         gdScale = 260
         _bColor = ShadeColorINT
         _PlotHalfCdLine = PlotHalfCdLine
+        gdIsCdTrace = False
 
         ' Symmetry decides which rows and columns are computed. Load_C_Data mirrors the rest.
         If DC.Symmetry = Enums.Symmetry.QuadSymmetrical Then
@@ -565,6 +566,9 @@ Friend Class clsIsoFC
         Dim lyo As Single = lxo
         Dim lxt As Single = lyo
         gMaxFc = 0
+        gMaxCD = 0
+        gMaxCDH = 0
+        gMaxCDV = 0
         ' R is the distance per cell, since the grid spans twice gdGridWidthINT mounting heights
         ' over gdScale cells. With grid 6 and gdMH 20, R = 6 * 20 * 2 / 260, about 0.92.
         R = gdGridWidthINT * gdMH * 2 / gdScale
@@ -804,9 +808,10 @@ Friend Class clsIsoFC
             Err.Raise(100, , "Too many desired footcandle values available, 9 allowed.")
         End If
 
+        Array.Clear(PlotVal, 0, PlotVal.Length)
         For counter = 0 To PlotCount - 1
             ' A leading "." gets a 0, and USEnglish makes "." the decimal separator. An entry that
-            ' fails to parse leaves its slot unchanged.
+            ' fails to parse leaves its slot at 0.
             If Vals(counter).StartsWith(".") Then Vals(counter) = "0" & Vals(counter)
             Dim val As Single
 
@@ -895,7 +900,7 @@ Friend Class clsIsoFC
                 ' The second pass swaps the indices to check along the other axis.
                 cDV2 = cDataTable(x, y + 1)
 
-                For xx = 0 To PlotCount
+                For xx = 0 To PlotCount - 1
                     If (PlotVal(xx) < cDV And PlotVal(xx) > cDV2) Or (PlotVal(xx) > cDV And PlotVal(xx) < cDV2) Then
                         MakePlot(y + 0.5, x, PlotColor(xx))
                         Exit For
