@@ -506,7 +506,7 @@ Friend Class clsPolarPlot
         ' -91 marks a user slot as not drawn, and the legend lists only slots still 0 or more.
         ' When the first two user angles match, one red curve is drawn for slot 0 and slots 1 and
         ' 2 are dropped.
-        If (gdCdsUser(0) = gdCdsUser(1)) And gdCdsUser(0) <> -91 And gdCdsUser(0) <> -1 Then
+        If (gdCdsUser(0) = gdCdsUser(1)) And gdCdsUser(0) >= 0 Then
             gdCdColor(0) = gc_Red
             gdCdsUser(1) = -91
             gdCdsUser(2) = -91
@@ -780,8 +780,8 @@ Friend Class clsPolarPlot
                 g.DrawString(lStr, gdLegFont, ss.Brush_Legend, llx + 13, YPos + yoffset - 2)
                 yoffset = yoffset + 12
             End If
-            lBrush = Nothing
         End If
+        lBrush.Dispose()
 
     End Function
 
