@@ -242,7 +242,7 @@ Friend Class clsPolarPlotHalf
             ' degrees per radian.
             NewDeg = (CSng(Math.Sqrt(Math.Pow(CSng((gPlotrect.Height / 2) / Math.Cos(angle1)), 2) - Math.Pow(gPlotrect.Height / 2, 2))))
             Dim gradicalCalc As Single = i3 * 10
-            Dim Pt As Point = PointFromCenter2(gradicalCalc, x, New Point(CInt(gCenterX), CInt(gCenterY)))
+            Dim Pt As Point = PointFromCenter2(gradicalCalc, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
 
             If i3 <> 0 Then g.DrawLine(CircPen, Pt.X, Pt.Y, gCenterX + NewDeg, gPlotrect.Bottom)
             If mShowTicks = True AndAlso i3 > 0 Then
@@ -258,7 +258,7 @@ Friend Class clsPolarPlotHalf
             angle1 = (90 - (10 * (i3))) / 57.3
             NewDeg = (CSng(Math.Sqrt(Math.Pow(CSng((gPlotrect.Height / 2) / Math.Cos(angle1)), 2) - Math.Pow(gPlotrect.Height / 2, 2))))
             Dim gradicalCalc As Single = i3 * 10
-            Dim Pt As Point = PointFromCenter2(gradicalCalc, x, New Point(CInt(gCenterX), CInt(gCenterY)))
+            Dim Pt As Point = PointFromCenter2(gradicalCalc, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
 
             If i3 <> 9 Then g.DrawLine(CircPen, Pt.X, Pt.Y, gPlotrect.Right, gCenterY + NewDeg)
             If mShowTicks = True Then
@@ -274,7 +274,7 @@ Friend Class clsPolarPlotHalf
             angle1 = (90 - (10 * (i3))) / 57.3
             NewDeg = (CSng(Math.Sqrt(Math.Pow(CSng((gPlotrect.Height / 2) / Math.Cos(angle1)), 2) - Math.Pow(gPlotrect.Height / 2, 2))))
             Dim gradicalCalc As Single = i3 * 10
-            Dim Pt As Point = PointFromCenter2(gradicalCalc, x, New Point(CInt(gCenterX), CInt(gCenterY)))
+            Dim Pt As Point = PointFromCenter2(gradicalCalc, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
 
             g.DrawLine(CircPen, Pt.X, Pt.Y, gPlotrect.Right, (gCenterY - NewDeg))
 
@@ -291,7 +291,7 @@ Friend Class clsPolarPlotHalf
             ' that of 180° minus the angle.
             NewDeg = (CSng(Math.Sqrt(Math.Pow(CSng((gPlotrect.Height / 2) / Math.Cos(angle1)), 2) - Math.Pow(gPlotrect.Height / 2, 2))))
             Dim gradicalCalc As Single = i3 * 10
-            Dim Pt As Point = PointFromCenter2(gradicalCalc, x, New Point(CInt(gCenterX), CInt(gCenterY)))
+            Dim Pt As Point = PointFromCenter2(gradicalCalc, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
             If i3 <> 18 Then g.DrawLine(CircPen, Pt.X, Pt.Y, gCenterX + NewDeg, gPlotrect.Top)
             If mShowTicks = True AndAlso i3 <> 18 Then
                 If i3 = 17 Then
@@ -311,6 +311,7 @@ Friend Class clsPolarPlotHalf
         g.SmoothingMode = SmoothingMode.HighSpeed
 
         If mShowLegend = True Then LegHt = DrawLegend()
+        CircPen.Dispose()
         g.Dispose()
 
         Return CanvasIsHalf
