@@ -195,6 +195,7 @@ Friend Class clsSimpleLCSPlot
                 g.FillPie(lgfb, r, ang, ang2)
                 g.DrawPie(MyLinePen, r, ang, ang2)
             End If
+            lgfb.Dispose()
 
         End If
     End Sub
