@@ -120,6 +120,8 @@ Friend Class clsSimplePolarPlot
         bmp = New Bitmap(mWidth, m_Height)
         ' g is the class field that MakeData, cCoord, cCoord2, MakeHorAxis and MakeLegend draw on,
         ' so it must point at bmp before any of them run.
+        g.Dispose()
+        tmpImage.Dispose()
         g = Graphics.FromImage(bmp)
 
         'smoothing and Draw Quality settings for the graphics object
@@ -337,7 +339,8 @@ Friend Class clsSimplePolarPlot
                 For i = 0 To DC.C.VerticalCount - 1
                     cCoord(DC.C.Verticals.Value(i), DC.C.Horizontals.Value(iHor), DC.C.Candelas.Value(i, iHor))
                 Next
-                IsPlotLine(4) = True
+                ' cCoord draws no plane above 190 degrees, so such a max plane is not listed.
+                IsPlotLine(4) = (DC.C.Horizontals.Value(iHor) <= 190)
                 ' Holds the index of the max plane, not its angle.
                 CurrentHor = CSng(iHor)
             End If
@@ -677,6 +680,7 @@ Friend Class clsSimplePolarPlot
             End If
         End If
 
+        Brush.Dispose()
 
     End Function
 
