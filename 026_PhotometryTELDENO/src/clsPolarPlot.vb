@@ -343,6 +343,8 @@ Friend Class clsPolarPlot
         If mShowLegend Then
             DrawLegend()
         End If
+        GridPen.Dispose()
+        g.Dispose()
 
         Return plot
     End Function
