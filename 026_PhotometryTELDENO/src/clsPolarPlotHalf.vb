@@ -596,6 +596,7 @@ Friend Class clsPolarPlotHalf
             End If
 
         End If
+        b.Dispose()
 
     End Function
 
