@@ -85,6 +85,33 @@ Public Class BrowseDialogTests
     End Sub
 
     <Fact>
+    Public Sub BrandGalleryMarksOnlyMissingBrandsAndReadsTheXmlDatesMonthFirst()
+        Dim data = SampleDataCopy(), culture = Threading.Thread.CurrentThread.CurrentCulture
+        ' Northlight's database was made 2024-01-10, the XML's 01/10/2024 (month first); Southbeam has no database.
+        Dim logo As New IO.MemoryStream
+        Using bmp As New Drawing.Bitmap(8, 8)
+            bmp.Save(logo, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        Dim img = "<image>" & Convert.ToBase64String(logo.ToArray()) & "</image>"
+        File.WriteAllText(Path.Combine(data, "ProductData", "Brightwave Fixtures.xml"), "<brands><brand name=""Northlight"" acronym=""NL"" datemodified=""01/10/2024"" url="""">" & img &
+                          "</brand><brand name=""Southbeam"" acronym=""SB"" datemodified=""01/10/2024"" url="""">" & img & "</brand></brands>")
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Using dlg As New TelsaTra.frmBrowseDialog With {.AppDataPath = data, .cDataBase = New CYRINO.ProductSelection.ProductDataBase(data), .cLogging = New TelsaTra.clsLog(data),
+                .cloudClient = New IXRARIX.CloudServices.ProductDataClient(IXRARIX.CloudServices.ProductDataClient.dataModes.local) With {.CurrentDataMode = IXRARIX.CloudServices.ProductDataClient.dataModes.local},
+                .ReportWriter = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(TelsaTra.HTMLReportWriter)), TelsaTra.HTMLReportWriter)}
+                dlg.cRecent = New TelsaTra.clsRecentFiles(dlg.BrowseList, Path.Combine(data, "recent") & "/")
+                dlg.SetUmbrellaContent()
+                Assert.DoesNotContain("available", dlg.lnkShowUpdateSettings.Text)
+                dlg.ShowABLNode(dlg.AdvTree1.Nodes(0))
+                Assert.Equal({"Northlight", "Southbeam [NOT INSTALLED]"}, dlg.itPnlThumbnails.Items.Cast(Of DevComponents.DotNetBar.BaseItem).Select(Function(i) i.Tooltip))
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SavingADatabaseProductKeepsTheFileBytes()
         Dim data = SampleDataCopy(), proj = Path.Combine(data, "proj")
         Dim blob = Text.Encoding.GetEncoding("iso-8859-1").GetBytes("IXRARIX:LM-63-2002" & vbLf & "[LUMINAIRE] Encastr" & ChrW(233) & vbLf)
