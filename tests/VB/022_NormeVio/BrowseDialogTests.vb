@@ -112,6 +112,19 @@ Public Class BrowseDialogTests
     End Sub
 
     <Fact>
+    Public Sub AFailedCloudSearchGivesTheSearchBoxBack()
+        ' The product data service's default address (.example) never resolves, so the search request fails.
+        Using dlg As New TelsaTra.frmBrowseDialog With {.cloudClient = New IXRARIX.CloudServices.ProductDataClient(IXRARIX.CloudServices.ProductDataClient.dataModes.cloud)}
+            dlg.SearchProducts_Cloud("downlight")
+            For i = 1 To 400
+                If dlg.txtCloudSearch.Enabled Then Exit For
+                Application.DoEvents() : Threading.Thread.Sleep(50)
+            Next
+            Assert.True(dlg.txtCloudSearch.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SavingADatabaseProductKeepsTheFileBytes()
         Dim data = SampleDataCopy(), proj = Path.Combine(data, "proj")
         Dim blob = Text.Encoding.GetEncoding("iso-8859-1").GetBytes("IXRARIX:LM-63-2002" & vbLf & "[LUMINAIRE] Encastr" & ChrW(233) & vbLf)
