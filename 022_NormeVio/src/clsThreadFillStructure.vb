@@ -39,8 +39,9 @@ Public Class clsThreadFillStructure
                     mainForm.Label3.Text = "Initializiing first time product use..."
                     mainForm.UpdateStatusMessage("Initializiing first time product use...")
 
-                    Dim oSqlEngine As SqlCeEngine = New SqlCeEngine(conStr)
-                    oSqlEngine.Upgrade()
+                    Using oSqlEngine As SqlCeEngine = New SqlCeEngine(conStr)
+                        oSqlEngine.Upgrade()
+                    End Using
                     Application.DoEvents()
                     m_Conn = New SqlCeConnection(conStr)
                     m_Conn.Open()
@@ -99,6 +100,7 @@ Public Class clsThreadFillStructure
         Dim famID As Integer = 0
         Dim subTypeExists As Boolean = False
 
+        Try
         While reader.Read()
             productType = reader("ProductType").ToString().Trim()
             cat = reader("Category").ToString.Trim
@@ -228,8 +230,10 @@ Public Class clsThreadFillStructure
         ParentNode.Nodes.RemoveAt(0)
         ParentNode.Expand()
 
+        Finally
         reader.Close()
         con.Close()
+        End Try
         con = Nothing
         db = Nothing
 
