@@ -68,6 +68,7 @@ Public Class clsThreadFillStructure
         Dim famNode As Node = Nothing
         Dim prodTypeNode As Node = Nothing
 
+        Try
         Do While oReader.Read
             ProdType = oReader("ProductType").ToString.Trim
             Cat = oReader("Category").ToString.Trim
@@ -178,8 +179,10 @@ Public Class clsThreadFillStructure
         ' that was first before the call. ParentNode must already have a child, or this throws.
         ParentNode.Nodes.RemoveAt(0)
         ParentNode.Expand()
+        Finally
         oReader.Close()
         Conn.Close()
+        End Try
         Conn = Nothing
         pdb = Nothing
         ' This is Nothing when no family name exactly matches lastFamName, compared
