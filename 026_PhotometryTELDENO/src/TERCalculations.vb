@@ -201,8 +201,8 @@ Public Class TERCalculations
                     response = "InputWatts cannot equal LampWatts for TER calculations."
             End Select
         ElseIf TER > 105 Then
-            TER = -1
             response = "High TER Value of " & TER & ", cannot publish if over 105."
+            TER = -1
         ElseIf DC.BallastFactor <> 1 Then
             TER = -1
             response = "Ballast Factor is NOT = 1, TER cannot calculate."
@@ -267,12 +267,12 @@ Public Class TERCalculations
 
         ' Step 2: BEGIN X LOOP
         Dim xstart As Double = xmh1 + xstep / 2
-        Dim xend As Double = xmh2 - xstep / 2
+        Dim xend As Double = xmh2 - xstep / 4
         For x = xstart To xend Step xstep
 
             'STEP 3: Y LOOP > LUMEN TOTALS
             Dim ystart As Double = ymh1 + ystep / 2
-            Dim yend As Double = ymh2 - ystep / 2
+            Dim yend As Double = ymh2 - ystep / 4
             For y = ystart To yend Step ystep
 
                 ' STEP 4: SET DELTAS
@@ -411,6 +411,7 @@ Public Class TERCalculations
 
         If xerror > 0 Then MsgBox("2D Search (x array) found a problem ... see printer.")
         If yerror > 0 Then MsgBox("2D Search (y array) found a problem ... see printer.")
+        If xerror > 0 Or yerror > 0 Then zz = 0 : Exit Sub
 
 
         ' COMPUTE TOTAL
