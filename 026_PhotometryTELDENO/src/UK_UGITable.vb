@@ -573,8 +573,6 @@ Partial Public Class UK_UGITable
         Dim f_CatTotal As Single
         f_LumAveCandle = DC.LampLUTotal
         f_CatTotal = DC.C.LumenZoneTotal
-        f_LumAveCandle = DC.C.LumenZoneTotal
-        f_CatTotal = DC.LampLUTotal
         Dim UpwardIlluminanceCoefficient() As Single
         ReDim UpwardIlluminanceCoefficient(ml_NumRoomSets - 1)
         Dim UpwardZonalCoefficient() As Single
