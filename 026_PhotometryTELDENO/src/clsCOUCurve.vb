@@ -220,13 +220,13 @@ Friend Class clsCOUCurve
         If DC.C.Quadrants(0) And DC.C.Quadrants(1) Then
             cCoord(0.0, 0.0, modGlobal.gc_Blue, g)
             For i = 1 To 50
-                cCoord(CSng(i / 10.0), CritPoint(i), modGlobal.gc_Blue, g)
+                cCoord(CSng(i / 10.0), NCritPoint(i), modGlobal.gc_Blue, g)
             Next i
             gIsFirstPlot = True
 
             cCoord(0.0, 0.0, modGlobal.gc_Red, g)
             For i = 1 To 50
-                cCoord(CSng(i / 10.0), NCritPoint(i), modGlobal.gc_Red, g)
+                cCoord(CSng(i / 10.0), CritPoint(i), modGlobal.gc_Red, g)
             Next i
         ElseIf DC.C.Quadrants(0) And Not DC.C.Quadrants(1) Then 'House Side only
             cCoord(0.0, 0.0, modGlobal.gc_Blue, g)
