@@ -475,6 +475,7 @@ Friend Class clsCartesion
             End If
 
         End If
+        SolidBrush.Dispose()
 
     End Function
 
