@@ -396,8 +396,8 @@ Friend Class clsChromacityPlot
         Dim CIE_xyz As COORDS
         Dim xs As Long
         Dim ys As Long
-        Dim new_sum As Long
-        Dim z As Long
+        Dim new_sum As Single
+        Dim z As Single
 
         ' Reloads the match table and the primaries on every call.
         load_CIE_COORDS()
@@ -445,7 +445,9 @@ Friend Class clsChromacityPlot
                 ' Only pixels inside the outline are coloured. All others are skipped.
                 If my_region.IsVisible(xs, ys) Then
                     c = xyz_to_rgb2(CIE_xyz)
-                    g.DrawRectangle(New Pen(c, 1), rct)
+                    Using pn As New Pen(c, 1)
+                        g.DrawRectangle(pn, rct)
+                    End Using
                 End If
 
                 x_xyz = x_xyz + 0.005
