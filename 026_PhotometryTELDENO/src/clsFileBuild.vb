@@ -600,9 +600,9 @@ Friend Class clsFileBuild
         '----------------------------------------------------------------------------
         Dim FindVal As Single
         ' With uneven spacing, the stored angles are written first. The list is then continued
-        ' past the last angle by adding it to each angle from the second onward, and only results
-        ' up to 360 are kept. For example, 0, 90, 180 adds 270 and 360. Any exception in an
-        ' iteration is discarded, and that angle is skipped.
+        ' to NumOfCs angles past the last angle by adding it, then its multiples, to each angle
+        ' from the second onward, and only results up to 360 are kept. For example, one quadrant
+        ' of 0, 30, 90 adds 120, 180, 210, 270 and 300.
         If HorzScatterAngle = 0 Then
             For i As Integer = 0 To dc.C.HorizontalCount - 1
                 sbLuminaireData.AppendLine(cString(dc.C.Horizontals(i)))
@@ -612,9 +612,9 @@ Friend Class clsFileBuild
             Dim AdjCount As Integer = NumOfCs - dc.C.HorizontalCount
             Dim LastVal As Single = dc.C.Horizontals(dc.C.HorizontalCount - 1)
 
-            For i As Integer = 0 To AdjCount
+            For i As Integer = 0 To AdjCount - 1
                 Try
-                    FindVal = dc.C.Horizontals(i + 1) + LastVal
+                    FindVal = dc.C.Horizontals((i Mod (dc.C.HorizontalCount - 1)) + 1) + LastVal * ((i \ (dc.C.HorizontalCount - 1)) + 1)
                     If FindVal <= 360 Then
                         sbLuminaireData.AppendLine(cString(FindVal))
                     End If
