@@ -14,30 +14,25 @@ Class clsFileOWL
 
    Public Function Openfile(ByVal MyFileName As String, Optional ByVal ParseComplete As Boolean = True, Optional SearchText As String = "") As String
       Dim myErrorMSG As String
-      ' i is a Short, so a file of more than 32,767 lines raises an OverflowException.
-      Dim i As Short
+      ' i counts the lines read in the first pass.
+      Dim i As Integer
       ' The file is read twice: once to count lines and size List, once to fill it. Lines go into
       ' List(1) onward, so List(0) and the last slot stay Nothing.
-      Dim myReader As IO.StreamReader = IO.File.OpenText(MyFileName)
-
-      Do While myReader.Peek >= 0
-         i += 1
-         myReader.ReadLine()
-      Loop
+      Using myReader As IO.StreamReader = IO.File.OpenText(MyFileName)
+         Do While myReader.Peek >= 0
+            i += 1
+            myReader.ReadLine()
+         Loop
+      End Using
       ReDim List(i + 1)
-      myReader.Close()
 
-      Dim myReader2 As IO.StreamReader = IO.File.OpenText(MyFileName)
-
-      rows = 0
-      Do While myReader2.Peek >= 0
-         rows += 1
-         List(rows) = myReader2.ReadLine()
-      Loop
-      myReader.Close()
-      myReader = Nothing
-      myReader2.Close()
-      myReader2 = Nothing
+      Using myReader2 As IO.StreamReader = IO.File.OpenText(MyFileName)
+         rows = 0
+         Do While myReader2.Peek >= 0
+            rows += 1
+            List(rows) = myReader2.ReadLine()
+         Loop
+      End Using
 
       DC.Filename = MyFileName
       myErrorMSG = ParseText(ParseComplete, SearchText)
