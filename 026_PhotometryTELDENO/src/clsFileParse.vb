@@ -46,7 +46,7 @@ Friend Class clsFileParse
         If MyFileName.ToUpper.EndsWith(".IXRARIX") OrElse MyFileName.ToUpper.EndsWith(".SEN") OrElse MyFileName.ToUpper.EndsWith(".SKY") Then
 
             ''First Pass - Count number of lines
-            Dim sLine As Int16
+            Dim sLine As Integer
             ' The first pass only counts lines to size List.
             Dim iReader As StreamReader = System.IO.File.OpenText(MyFileName)
             ' Read file one line at a time and count lines.
@@ -194,7 +194,7 @@ Friend Class clsFileParse
         'break the original tokens into sub tokens
         'This procedure executes until the TILT value appears
         'After the TILT value appears, the manner in which the text is parsed changes
-        Dim i As Short
+        Dim i As Integer
         For i = 0 To rows
             cRow = i
 
@@ -641,8 +641,8 @@ Friend Class clsFileParse
                 IncNext += 1
 
             Case -1
-                If IncNext <> DC.TiltAngNum - 1 Then cSlot -= 1
                 If IncNext = DC.TiltAngNum Then IncNext = 0
+                If IncNext <> DC.TiltAngNum - 1 Then cSlot -= 1
                 DC.TiltMultFactors(IncNext) = sValue
                 IncNext += 1
 
