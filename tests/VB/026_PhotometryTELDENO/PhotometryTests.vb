@@ -262,6 +262,137 @@ Public Class PhotometryTests
         Assert.Equal(19 + 7, System.Text.RegularExpressions.Regex.Matches(glare, "<TR>").Count)
         Assert.DoesNotContain(">NaN<", glare)
     End Sub
+
+    <Fact>
+    Public Sub MillimolePhotonDataGetsItsIntensityMultiplier()
+        Dim dc As New DataClass With {.IsRadiometricData = True, .IntensityUnits = "mMol/s/sr"}
+        Assert.NotEmpty(dc.IrradianceUnits) ' inferred from the intensity unit
+        Assert.Equal(1000 * 10.76391, dc.RadioMetricScaleFactor, 2)
+    End Sub
+
+    <Fact>
+    Public Sub AverageIntensityOfAUniformFullCircleIsThatIntensity()
+        Dim c As New CPhotometry(New DataClass) With {.VerticalCount = 1, .Verticals = {0.0F}, .HorizontalCount = 36,
+            .Horizontals = Enumerable.Range(0, 36).Select(Function(i) CSng(i * 10)).ToArray(), .Candelas = New Single(0, 35) {}}
+        For h = 0 To 35
+            c.Candelas(0, h) = 100
+        Next
+        c.CalcAverageIntensity()
+        Assert.Equal(100.0F, c.md_AverageIntensity(0), 2)
+    End Sub
+
+    <Fact>
+    Public Sub CusAtRoomCavityRatio0AreEqualAcrossThe70CeilingBlock()
+        Dim cou As New COU(Loaded().DataClass)
+        cou.COMPUTE_CUs()
+        Assert.Equal(cou.cuArray(0, 4), cou.cuArray(0, 7), 4)
+    End Sub
+
+    <Fact>
+    Public Sub PointSourceShowsTheSameAreaFromBelowAndAbove()
+        Dim ops As New PhotoDataOps(New DataClass)
+        Assert.True(ops.CalcApparentArea(0, 0) > 0)
+        Assert.Equal(ops.CalcApparentArea(0, 0), ops.CalcApparentArea(0, 180), 6)
+    End Sub
+
+    Private Function NarrowBeam() As PhotomTeldeno
+        Dim sb As New System.Text.StringBuilder
+        sb.AppendLine("IXRARIX:LM-63-2002").AppendLine("[TEST] NB").AppendLine("TILT=NONE").AppendLine("1 1000 1 19 3 1 1 1 1 0").AppendLine("1 1 20")
+        sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) i * 10))).AppendLine("0 45 90")
+        For h = 0 To 2
+            sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) If(i < 9, Math.Round(1000 * Math.Cos(i * Math.PI / 18) ^ 20, 1), 0))))
+        Next
+        Dim p As New PhotomTeldeno
+        Assert.Equal("", p.ParseFile(Write("narrow.ixrarix", sb.ToString), True, True))
+        Return p
+    End Function
+
+    <Fact>
+    Public Sub IlluminanceConeOpensAtTheFieldAngle()
+        Dim p = NarrowBeam()
+        ' 600 px wide: the plot spans y 29 to 325 in six rows; y 93 and 240 lie above each row's text.
+        Using img = CType(p.MakeIllConePlotToImage(Width:=600), Bitmap)
+            Dim span = Function(y As Integer) As Integer
+                           Dim xs = Enumerable.Range(1, img.Width - 2).Where(Function(x) img.GetPixel(x, y).A > 0 AndAlso
+                               CInt(img.GetPixel(x, y).B) - img.GetPixel(x, y).R > 30).ToList()
+                           Return xs.Max() - xs.Min()
+                       End Function
+            Dim slope = (span(240) - span(93)) / 2 / (240 - 93)
+            Dim tangent = Math.Tan(p.DataClass.B.FieldSpreadVert / 2 * Math.PI / 180)
+            Assert.InRange(slope, tangent * 0.95, tangent * 1.05)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub IsocandelaContourReachesTheRightEdgeOfThePlot()
+        Dim p = Loaded()
+        Assert.True(p.DataClass.B.VerticalCount > 0)
+        ' Within 40 degrees either side the 75% line leaves the plot at its left and right edges.
+        Using img = CType(p.MakeISOCAChartToImage(PlotLinesAsPercent:="75", MaxAngle:=40), Bitmap)
+            Dim gray = Function(c As Color) c.A > 100 AndAlso c.R > 150 AndAlso c.R < 240 AndAlso Math.Abs(CInt(c.R) - c.B) < 10
+            Dim right = Enumerable.Range(0, img.Width - 1).Last(Function(x) Enumerable.Range(0, img.Height).Count(Function(y) gray(img.GetPixel(x, y))) > 100)
+            Assert.Contains(Enumerable.Range(0, img.Height), Function(y) CInt(img.GetPixel(right, y).R) - img.GetPixel(right, y).G > 100)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HalfPolarPlotDrawsItsAngleRaysInsideThePlot()
+        Dim p = Loaded()
+        Using img = CType(p.MakePolarPlotToImage("", False, False, False, ShowOnlyRightSide:=True), Bitmap)
+            Dim gray = Function(x As Integer, y As Integer) img.GetPixel(x, y).A > 100 AndAlso img.GetPixel(x, y).R > 150 AndAlso
+                                                           Math.Abs(CInt(img.GetPixel(x, y).R) - img.GetPixel(x, y).B) < 10
+            ' The plot's top, centre and bottom lines are its longest grid rows. 20 px below the
+            ' centre the rings and the rays cross, as runs of grid pixels: 7 with the rings alone.
+            Dim lengths = Enumerable.Range(0, img.Height).Select(Function(y) Enumerable.Range(0, img.Width).Count(Function(x) gray(x, y))).ToList()
+            Dim longest = Enumerable.Range(0, img.Height).Where(Function(y) lengths(y) >= lengths.Max() - 2).ToList()
+            Dim centre = (longest.Min() + longest.Max()) \ 2
+            Dim runs = Enumerable.Range(1, img.Width - 1).Count(Function(x) gray(x, centre + 20) AndAlso Not gray(x - 1, centre + 20))
+            Assert.InRange(runs, 10, 16)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LumensOfASquareEqualThoseOfItsTwoHalves()
+        Dim ter As New TERCalculations(Loaded().DataClass)
+        Dim whole = ter.COMPUTE_LUMENS_IN_AN_AREA(0, 1, 0.1, 0, 1, 0.1)
+        Dim halves = ter.COMPUTE_LUMENS_IN_AN_AREA(0, 1, 0.1, 0, 0.5, 0.1) + ter.COMPUTE_LUMENS_IN_AN_AREA(0, 1, 0.1, 0.5, 1, 0.1)
+        Assert.InRange(halves, whole * 0.999, whole * 1.001)
+    End Sub
+
+    <Fact>
+    Public Sub GlareTableDoesNotChangeWithTheRatedLampLumensAlone()
+        Dim p As New PhotomTeldeno
+        Assert.Equal("", p.ParseFile(Write("lamp2000.ixrarix", File.ReadAllText(KeywordFile()).Replace("1 1000 1 19 3", "1 2000 1 19 3")), True, True))
+        Assert.Equal(Loaded().WriteGlareTable(), p.WriteGlareTable())
+    End Sub
+
+    <Fact>
+    Public Sub UnevenQuadrantAsEulumdatListsTheCPlanesItsHeaderCounts()
+        Dim p As New PhotomTeldeno
+        Assert.Equal("", p.ParseFile(Write("uneven.ixrarix", File.ReadAllText(KeywordFile()).Replace(vbLf & "0 45 90", vbLf & "0 30 90")), True, True))
+        Dim ldt = p.SaveFileAsEulumdatString().Split({vbCrLf, vbLf}, StringSplitOptions.None)
+        Dim mc = CInt(ldt(3)), ng = CInt(ldt(5))
+        ' 42 header lines for one lamp set, then mc C angles, then the ng gamma angles
+        Assert.Equal(p.DataClass.C.Verticals.Take(ng).Select(Function(v) CStr(v)), ldt.Skip(42 + mc).Take(ng))
+    End Sub
+
+    <Fact>
+    Public Sub IncludedTiltOfOneAngleKeepsThePhotometry()
+        Dim p As New PhotomTeldeno
+        Dim tilt = "TILT=INCLUDE" & vbLf & "1" & vbLf & "1" & vbLf & "0" & vbLf & "1"
+        Assert.Equal("", p.ParseFile(Write("tilt1.ixrarix", File.ReadAllText(KeywordFile()).Replace("TILT=NONE", tilt)), True))
+        Assert.Equal(Cd(30, 45), p.DataClass.C.Candelas(3, 1))
+    End Sub
+
+    <Fact>
+    Public Sub FilesOfMoreThan32767LinesOpen()
+        Dim p As New PhotomTeldeno
+        Dim padding = String.Concat(Enumerable.Repeat(vbLf, 33000))
+        Assert.Equal("", p.ParseFile(Write("long.ixrarix", File.ReadAllText(KeywordFile()) & padding), True))
+        Assert.Equal(Cd(30, 45), p.DataClass.C.Candelas(3, 1))
+        Assert.Equal("", p.ParseFile(Write("long.pho", File.ReadAllText(OwlFile()) & padding), True))
+        Assert.Equal(500.0F, p.DataClass.C.MaxCdValue)
+    End Sub
 End Class
 
 ' A wrong key clears the shared licence flag, so this runs alone, with no other test in parallel.
