@@ -17,15 +17,15 @@ namespace CYRINO.Imaging
             // Whatever extension outputFile has, the result path is forced to ".pdf" in the same
             // directory.
             var fi = new FileInfo(outputFile);
-            var resultDir = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".pdf";
-            return GSTask(String.Format(" -sDEVICE=pdfwrite -dNOPAUSE -dBATCH -dSAFER -dFirstPage={0} -dLastPage={1} -sOutputFile=\"{2}\" \"{3}\"", start, end, resultDir, sourceFile), resultDir);
+            var resultPath = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".pdf";
+            return GSTask(String.Format(" -sDEVICE=pdfwrite -dNOPAUSE -dBATCH -dSAFER -dFirstPage={0} -dLastPage={1} -sOutputFile=\"{2}\" \"{3}\"", start, end, resultPath, sourceFile), resultPath);
         }
         public static Task ExtractAllPagesFromPDFAsync(string sourceFile, string outputDir)
         {
             // Ghostscript expands "%03d" into a three-digit page number, writing one file per
             // page.
-            var resultDir = Path.Combine(outputDir, Path.GetFileNameWithoutExtension(sourceFile)) + "-%03d.pdf";
-            return GSTask(String.Format(" -sDEVICE=pdfwrite -dNOPAUSE -dBATCH -dSAFER -sOutputFile=\"{0}\" \"{1}\"", resultDir, sourceFile), resultDir);
+            var resultPath = Path.Combine(outputDir, Path.GetFileNameWithoutExtension(sourceFile)) + "-%03d.pdf";
+            return GSTask(String.Format(" -sDEVICE=pdfwrite -dNOPAUSE -dBATCH -dSAFER -sOutputFile=\"{0}\" \"{1}\"", resultPath, sourceFile), resultPath);
         }
 
         /// <summary>
@@ -36,25 +36,25 @@ namespace CYRINO.Imaging
         public static Task PDFPageToPNGAsync(int dpi, int page, string sourceFile, string outputFile, int downscaleFactor = 3)
         {
             var fi = new FileInfo(outputFile);
-            var resultDir = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".png";
+            var resultPath = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".png";
             // page is one-based for Ghostscript and is used as both first and last page to select
             // a single page.
             return GSTask(String.Format("  -dSAFER  -dNOPAUSE -dBATCH -sDEVICE=png16m -dGraphicsAlphaBits=4 -dTextAlphaBits=4 -r{0} -dDownScaleFactor={4} -dFirstPage={3} -dLastPage={3} -sOutputFile=\"{1}\" \"{2}\"",
-                            dpi * downscaleFactor, resultDir, sourceFile, page, downscaleFactor), resultDir);
+                            dpi * downscaleFactor, resultPath, sourceFile, page, downscaleFactor), resultPath);
         }
 
         public static Task PDFPagesToPNGAsync(int dpi, string sourceFile, string outputDir)
         {
-            var resultDir = Path.Combine(outputDir, Path.GetFileNameWithoutExtension(sourceFile)) + "-%03d.png";
+            var resultPath = Path.Combine(outputDir, Path.GetFileNameWithoutExtension(sourceFile)) + "-%03d.png";
             return GSTask(String.Format("  -dSAFER  -dNOPAUSE -dBATCH -sDEVICE=png16m -dGraphicsAlphaBits=4 -dTextAlphaBits=4 -r{0}  -sOutputFile=\"{1}\" \"{2}\"",
-                            dpi, resultDir, sourceFile), resultDir);
+                            dpi, resultPath, sourceFile), resultPath);
         }
         public static Task PDFPageToJPGAsync(int dpi, int page, string sourceFile, string outputFile)
         {
             var fi = new FileInfo(outputFile);
-            var resultDir = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".jpg";
+            var resultPath = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".jpg";
             return GSTask(String.Format("  -dSAFER  -dNOPAUSE -dBATCH -sDEVICE=jpeg -r{0} -dFirstPage={3} -dLastPage={3} -sOutputFile=\"{1}\" \"{2}\"",
-                            dpi, resultDir, sourceFile, page), resultDir);
+                            dpi, resultPath, sourceFile, page), resultPath);
         }
         /// <summary>
         /// The returned task only completes once the process raises Exited; because WaitForExit
@@ -102,27 +102,27 @@ namespace CYRINO.Imaging
         public static string PDFPageToPNG(int dpi, int page, string sourceFile, string outputFile, int downscaleFactor = 3)
         {
             var fi = new FileInfo(outputFile);
-            var resultDir = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".png";
+            var resultPath = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".png";
             GS(String.Format("  -dSAFER  -dNOPAUSE -dBATCH -sDEVICE=png16m -dGraphicsAlphaBits=4 -dTextAlphaBits=4 -r{0} -dDownScaleFactor={4} -dFirstPage={3} -dLastPage={3} -sOutputFile=\"{1}\" \"{2}\"",
-                            dpi * downscaleFactor, resultDir, sourceFile, page, downscaleFactor), resultDir);
-            return resultDir;
+                            dpi * downscaleFactor, resultPath, sourceFile, page, downscaleFactor), resultPath);
+            return resultPath;
         }
 
         public static string PDFPageToJPG(int dpi, int page, string sourceFile, string outputFile)
         {
             var fi = new FileInfo(outputFile);
-            var resultDir = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".jpg";
+            var resultPath = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".jpg";
             GS(String.Format("  -dSAFER  -dNOPAUSE -dBATCH -sDEVICE=jpeg -r{0} -dFirstPage={3} -dLastPage={3} -sOutputFile=\"{1}\" \"{2}\"",
-                            dpi, resultDir, sourceFile, page), resultDir);
-            return resultDir;
+                            dpi, resultPath, sourceFile, page), resultPath);
+            return resultPath;
         }
 
         public static string ExtractPageRangeFromPDF(int start, int end, string sourceFile, string outputFile)
         {
             var fi = new FileInfo(outputFile);
-            var resultDir = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".pdf";
-            GS(String.Format(" -sDEVICE=pdfwrite -dNOPAUSE -dBATCH -dSAFER -dFirstPage={0} -dLastPage={1} -sOutputFile=\"{2}\" \"{3}\"", start, end, resultDir, sourceFile), resultDir);
-            return resultDir;
+            var resultPath = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".pdf";
+            GS(String.Format(" -sDEVICE=pdfwrite -dNOPAUSE -dBATCH -dSAFER -dFirstPage={0} -dLastPage={1} -sOutputFile=\"{2}\" \"{3}\"", start, end, resultPath, sourceFile), resultPath);
+            return resultPath;
         }
 
         public static string PDFPagesToPNG(int dpi, string sourceFile, string outputDir)
@@ -138,9 +138,9 @@ namespace CYRINO.Imaging
         public static string PDFDownsaveTo1_4(string sourceFile, string outputFile)
         {
             var fi = new FileInfo(outputFile);
-            var resultDir = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".pdf";
-            GS(String.Format(" -sDEVICE=pdfwrite -dNOPAUSE -dBATCH -dSAFER -dCompatibilityLevel=1.4 -sOutputFile=\"{0}\" \"{1}\"", resultDir, sourceFile), outputFile);
-            return resultDir;
+            var resultPath = Path.Combine(fi.DirectoryName, Path.GetFileNameWithoutExtension(fi.Name)) + ".pdf";
+            GS(String.Format(" -sDEVICE=pdfwrite -dNOPAUSE -dBATCH -dSAFER -dCompatibilityLevel=1.4 -sOutputFile=\"{0}\" \"{1}\"", resultPath, sourceFile), outputFile);
+            return resultPath;
         }
 
         /// <summary>
