@@ -71,7 +71,7 @@ namespace CYRINO.Imaging
         private int oCropY;
         private int rotateAngle;
         private Pen cropPen;
-        private Pen croppen2;
+        private Pen cropPen2;
         private Color cropPenColor = Color.Black;
         private Color cropPenColor2 = Color.Wheat;
 
@@ -184,7 +184,7 @@ namespace CYRINO.Imaging
             {
                 IDataObject iData = Clipboard.GetDataObject();
 
-                bool _btnPasteEnabled = iData.GetDataPresent(typeof (Bitmap));
+                bool pasteEnabled = iData.GetDataPresent(typeof (Bitmap));
 
                 if (Clipboard.ContainsFileDropList())
                 {
@@ -198,7 +198,7 @@ namespace CYRINO.Imaging
                         // matches through "*.tiff".
                         if (!string.IsNullOrEmpty(extension) && "*.pdf, *.png, *.gif, *.jpg, *.bmp, *.tiff, *.wmf, *.emf".Contains(extension.ToLower()))
                         {
-                            _btnPasteEnabled = true;
+                            pasteEnabled = true;
                             break;
                         }
 
@@ -207,7 +207,7 @@ namespace CYRINO.Imaging
 
                 String clipText = (string)iData.GetData(typeof (String));
 
-                btnPaste.Enabled = _btnPasteEnabled;
+                btnPaste.Enabled = pasteEnabled;
             }
             catch (Exception)
             {
@@ -332,30 +332,30 @@ namespace CYRINO.Imaging
         private bool OpenFromDialog_Internal(IWin32Window owner, string InitialDirectory, string FileTypeString)
         {
             IronPdfHelper.SetLicense();
-            using (OpenFileDialog openFiledialog1 = new OpenFileDialog())
+            using (OpenFileDialog openFileDialog = new OpenFileDialog())
             {
                 // An empty directory falls back to the user's Documents folder.
                 if (InitialDirectory == "") InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
 
-                openFiledialog1.Multiselect = false;
-                openFiledialog1.InitialDirectory = InitialDirectory;
-                openFiledialog1.AddExtension = true;
+                openFileDialog.Multiselect = false;
+                openFileDialog.InitialDirectory = InitialDirectory;
+                openFileDialog.AddExtension = true;
 
                 switch (FileTypeString.ToLower())
                 {
                     case "image":
-                        openFiledialog1.Filter = "Image Files (*.png, *.gif, *.jpg, *.bmp, *.tiff, *.tif, *.wmf, *.emf)|*.png;*.gif;*.jpg;*.bmp;*.tiff;*.tif;*.wmf;*.emf";
-                        openFiledialog1.Title = "Select Image File...";
+                        openFileDialog.Filter = "Image Files (*.png, *.gif, *.jpg, *.bmp, *.tiff, *.tif, *.wmf, *.emf)|*.png;*.gif;*.jpg;*.bmp;*.tiff;*.tif;*.wmf;*.emf";
+                        openFileDialog.Title = "Select Image File...";
 
                         break;
                     case "pdf":
-                        openFiledialog1.Filter = "Image Files (*.pdf)|*.pdf";
-                        openFiledialog1.Title = "Select PDF File...";
+                        openFileDialog.Filter = "Image Files (*.pdf)|*.pdf";
+                        openFileDialog.Title = "Select PDF File...";
 
                         break;
                     default:
-                        openFiledialog1.Filter = "Image Files (*.pdf, *.png, *.gif, *.jpg, *.bmp, *.tiff, *.tif, *.wmf, *.emf)|*.pdf;*.png;*.gif;*.jpg;*.bmp;*.tiff;*.tif;*.wmf;*.emf";
-                        openFiledialog1.Title = "Select Image or PDF File...";
+                        openFileDialog.Filter = "Image Files (*.pdf, *.png, *.gif, *.jpg, *.bmp, *.tiff, *.tif, *.wmf, *.emf)|*.pdf;*.png;*.gif;*.jpg;*.bmp;*.tiff;*.tif;*.wmf;*.emf";
+                        openFileDialog.Title = "Select Image or PDF File...";
 
                         break;
                 }
@@ -363,11 +363,11 @@ namespace CYRINO.Imaging
                 // A hidden TopMost owner keeps the file dialog above other windows, even when this
                 // form is not yet shown or has no owner.
                 var form = new System.Windows.Forms.Form { TopMost = true };
-                if (openFiledialog1.ShowDialog(form) == DialogResult.OK)
+                if (openFileDialog.ShowDialog(form) == DialogResult.OK)
                 {
                     // Only the file name is recorded. The caller or the Activated handler loads
                     // it.
-                    initialFileName = openFiledialog1.FileName;
+                    initialFileName = openFileDialog.FileName;
                     return true;
                 }
                 return false;
@@ -651,17 +651,17 @@ namespace CYRINO.Imaging
 
         private FileStream OpenASAP(string path, int maxTries = 3)
         {
-            FileStream fpFs = null;
+            FileStream fileStream = null;
 
             bool isOpening;
             int tries = 0;
-            while ((isOpening = !TryOpen(path, out fpFs)) && tries < maxTries )
+            while ((isOpening = !TryOpen(path, out fileStream)) && tries < maxTries )
             {
                 Thread.Sleep(100);
                 tries++;
             }
 
-            return fpFs;
+            return fileStream;
         }
 
         /// <summary>
@@ -1001,28 +1001,28 @@ namespace CYRINO.Imaging
         /// </summary>
         private ButtonItem MakeButton(string lbl, int scale, string tool_tip = "")
         {
-            var impBtn = new ButtonItem();
-            impBtn.CommandParameter = scale;
-            impBtn.Text = lbl;
-            impBtn.Click += Btn_Click;
+            var presetButton = new ButtonItem();
+            presetButton.CommandParameter = scale;
+            presetButton.Text = lbl;
+            presetButton.Click += Btn_Click;
 
             if (scaleFactor == scale)
             {
-                btnScale.Text = impBtn.Text;
-                impBtn.Checked = true;
+                btnScale.Text = presetButton.Text;
+                presetButton.Checked = true;
                 foundScale = true;
             }
 
             if (tool_tip != "")
             {
-                impBtn.Tooltip = tool_tip;
+                presetButton.Tooltip = tool_tip;
             }
             else
             {
-                impBtn.Tooltip = lbl;
+                presetButton.Tooltip = lbl;
             }
 
-            return impBtn;
+            return presetButton;
         }
 
         private bool foundScale = false;
@@ -1276,10 +1276,10 @@ namespace CYRINO.Imaging
                 cropPen.DashStyle = DashStyle.Dash;
                 cropPen.DashPattern = dashValues;
 
-                croppen2 = new Pen(cropPenColor2, cropPenSize);
-                croppen2.DashStyle = DashStyle.Dash;
-                croppen2.DashPattern = dashValues;
-                croppen2.DashOffset = 4;
+                cropPen2 = new Pen(cropPenColor2, cropPenSize);
+                cropPen2.DashStyle = DashStyle.Dash;
+                cropPen2.DashPattern = dashValues;
+                cropPen2.DashOffset = 4;
             }
             // Repaints the box to clear any previous selection outline.
             PictureBox1.Refresh();
@@ -1339,7 +1339,7 @@ namespace CYRINO.Imaging
                         // fill the gaps of the first. The outline alternates black and wheat and
                         // stays visible on both light and dark images.
                         PictureBox1.CreateGraphics().DrawRectangle(cropPen, cropX, cropY, cropWidth, cropHeight);
-                        PictureBox1.CreateGraphics().DrawRectangle(croppen2, cropX, cropY, cropWidth, cropHeight);
+                        PictureBox1.CreateGraphics().DrawRectangle(cropPen2, cropX, cropY, cropWidth, cropHeight);
                         #endregion
                     }
                 }
