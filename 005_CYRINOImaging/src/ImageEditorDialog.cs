@@ -74,7 +74,7 @@ namespace CYRINO.Imaging
         public int resolution = 96;
         public Pen cropPen;
         public Color cropPenColor2 = Color.Wheat;
-        public Pen croppen2;
+        public Pen cropPen2;
         public DashStyle cropDashStyle;
 
         #endregion Declarations
@@ -684,10 +684,10 @@ namespace CYRINO.Imaging
                     cropPen.DashStyle = DashStyle.Dash;
                     cropPen.DashPattern = spacing;
 
-                    croppen2 = new Pen(this.cropPenColor2, this.cropPenSize);
-                    croppen2.DashStyle = DashStyle.Dash;
-                    croppen2.DashPattern = spacing;
-                    croppen2.DashOffset = 4;
+                    cropPen2 = new Pen(this.cropPenColor2, this.cropPenSize);
+                    cropPen2.DashStyle = DashStyle.Dash;
+                    cropPen2.DashPattern = spacing;
+                    cropPen2.DashOffset = 4;
                 }
 
                 PictureBox1.Refresh();
@@ -759,7 +759,7 @@ namespace CYRINO.Imaging
                             // dash pattern, and the second is offset by 4, so their dashes
                             // alternate in two colours.
                             PictureBox1.CreateGraphics().DrawRectangle(cropPen, cropX, cropY, cropWidth, cropHeight);
-                            PictureBox1.CreateGraphics().DrawRectangle(croppen2, cropX, cropY, cropWidth, cropHeight);
+                            PictureBox1.CreateGraphics().DrawRectangle(cropPen2, cropX, cropY, cropWidth, cropHeight);
 
                         }
                     }
