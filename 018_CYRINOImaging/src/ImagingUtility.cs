@@ -591,14 +591,14 @@ namespace CYRINO.Imaging
             g.InterpolationMode = InterpolationMode.HighQualityBicubic;
             Rectangle rect = new Rectangle(0, inputImage.Size.Height + _ReflectionOffset, inputImage.Size.Width, inputImage.Size.Height);
             // Source strip height: the bottom Reflectivity/255 of the original image.
-            int _RectHeight = Convert.ToInt32((Convert.ToInt32(inputImage.Height * _Reflectivity)) / 255);
+            int _RectHeight = inputImage.Height * _Reflectivity / 255;
             Image ReflectImg = new Bitmap(inputImage.Width, _RectHeight);
             Graphics.FromImage(ReflectImg).DrawImage(inputImage, new Rectangle(0, 0, ReflectImg.Width, ReflectImg.Height), 0,
                    (inputImage.Height - ReflectImg.Height) + _ReflectionOffset, ReflectImg.Width, ReflectImg.Height, GraphicsUnit.Pixel);
             // Rotate180 plus FlipX is a vertical flip, so the strip shows upside down and not
             // reversed left to right.
             ReflectImg.RotateFlip(RotateFlipType.Rotate180FlipX);
-            Rectangle mirrorRect = new Rectangle(rect.X, rect.Y, rect.Width, Convert.ToInt32((rect.Height * _Reflectivity)) / 255);
+            Rectangle mirrorRect = new Rectangle(rect.X, rect.Y, rect.Width, rect.Height * _Reflectivity / 255);
             g.DrawImage(ReflectImg, mirrorRect);
             // The gradient runs down at 90° from partly to fully opaque background, so the mirror
             // fades out toward the bottom.
@@ -655,8 +655,8 @@ namespace CYRINO.Imaging
 
             // The textures are shifted so each tile lines up with the edge it shades instead of
             // the graphics origin.
-            Down.TranslateTransform(0, (float)(bounds.Y + bounds.Height - shadowWidth));
-            Right.TranslateTransform((float)(bounds.X + bounds.Width - shadowWidth), 0);
+            Down.TranslateTransform(0, bounds.Y + bounds.Height - shadowWidth);
+            Right.TranslateTransform(bounds.X + bounds.Width - shadowWidth, 0);
 
             Rectangle bottom = new Rectangle(bounds.X + shadowWidth + shadowOffset, bounds.Y + bounds.Height, bounds.Width - (shadowWidth + shadowOffset), shadowWidth);
             Rectangle right = new Rectangle(bounds.X + bounds.Width, bounds.Y + shadowWidth + shadowOffset, shadowWidth, bounds.Height - (shadowWidth + shadowOffset));
