@@ -422,7 +422,6 @@ namespace CYRINO.Imaging
                 NewHeight = ThumbHeight;
                 if (img.Height > ThumbHeight)
                 {
-                    float h = NewHeight / (float)img.Height;
                     NewWidth = Convert.ToInt32(img.Width * (((float)NewHeight) / ((float)img.Height)));
                 }
                 else if (img.Height >= ThumbHeight)
