@@ -209,19 +209,19 @@ Namespace DesignSurface.Drawing
 
                         'Calc points (points in polygons)
 
-                        Dim sdx As String = ""
-                        ' Each step updates sdx, so the rethrown error names the point collection
+                        Dim s_ReadStep As String = ""
+                        ' Each step updates s_ReadStep, so the rethrown error names the point collection
                         ' and count being read when it failed. Only the original message is kept,
                         ' not its exception type or stack.
                         Try
                             ' The value read here is used as the number of point collections in
                             ' this zone.
-                            Dim l_BreakPointLayerID As Integer = br.ReadInt32
-                            For k As Integer = 0 To l_BreakPointLayerID - 1
+                            Dim l_PointCollectionCount As Integer = br.ReadInt32
+                            For k As Integer = 0 To l_PointCollectionCount - 1
                                 ' Each point takes at least 16 bytes: three singles plus the
                                 ' 4-byte length of its label.
                                 Dim l_BreakPointCount As Integer = ReadCount(br, 16)
-                                sdx = "Stack Start - Zone:" & l_CalcZoneCount & " NumPointCol:" & l_BreakPointLayerID & ", NumPoints:" & l_BreakPointCount
+                                s_ReadStep = "Stack Start - Zone:" & l_CalcZoneCount & " NumPointCol:" & l_PointCollectionCount & ", NumPoints:" & l_BreakPointCount
 
                                 ' A collection with no points has no header in the file, so the
                                 ' header fields below are read only when the count is positive.
@@ -268,7 +268,7 @@ Namespace DesignSurface.Drawing
 
                                     l_fnt = New Font(l_LabelName, l_LabelSize, FontStyle.Regular, GraphicsUnit.Pixel)
 
-                                    sdx = "BreakPoint1 - NumPointCol:" & l_BreakPointLayerID & ", NumPoints:" & l_BreakPointCount
+                                    s_ReadStep = "BreakPoint1 - NumPointCol:" & l_PointCollectionCount & ", NumPoints:" & l_BreakPointCount
                                     dd.CollectionPoint.CreateNewPointCollection(l_BreakPointCount, l_Col, l_LineDistance, l_LineType, 1, l_Type, l_LayerID, DrawData.EntityTypes.PolyLine, DrawData.LayerTypes.Zones)
                                     dd.CollectionText.CreateNewTextCollection(l_BreakPointCount, l_fnt, l_LabelFore, lTextAlignment, lVerticalTextAlignment, 0, l_Type, l_LayerID, DrawData.EntityTypes.PolyLineLabel, False, DrawData.LayerTypes.CalcPoints)
                                     Dim m As Integer
@@ -281,20 +281,20 @@ Namespace DesignSurface.Drawing
 
                                         l_LabelName = GetStringFromBytes(br)
 
-                                        sdx = "BreakPoint2 - NumPointCol:" & l_BreakPointLayerID & ", NumPoints:" & l_BreakPointCount
+                                        s_ReadStep = "BreakPoint2 - NumPointCol:" & l_PointCollectionCount & ", NumPoints:" & l_BreakPointCount
                                         ' The point colour is reused as the line colour. Each
                                         ' point's polyline body follows its label in the stream.
                                         dd.CollectionPolyline.AddSingleFromStream(br, l_PointColor, 1, 0, l_Type, l_LayerID, DrawData.EntityTypes.PolyLine, DrawData.LayerTypes.Zones)
-                                        sdx = "BreakPoint3 - NumPointCol:" & l_BreakPointLayerID & ", NumPoints:" & l_BreakPointCount
+                                        s_ReadStep = "BreakPoint3 - NumPointCol:" & l_PointCollectionCount & ", NumPoints:" & l_BreakPointCount
                                         dd.CollectionPoint.AddSingle(m, udt_dBDistance)
-                                        sdx = "BreakPoint4 - NumPointCol:" & l_BreakPointLayerID & ", NumPoints:" & l_BreakPointCount
+                                        s_ReadStep = "BreakPoint4 - NumPointCol:" & l_PointCollectionCount & ", NumPoints:" & l_BreakPointCount
                                         dd.CollectionText.AddText(m, l_LabelName, udt_dBDistance, l_TextOffsetX, l_TextOffsetY, TextAlignments.Middle, VerticalAlignments.Middle)
                                         l_CalcSurface += 1
                                     Next m
                                 End If
                             Next k
                         Catch ex As Exception
-                            Throw New Exception(sdx & ", " & "Error: " & ex.Message)
+                            Throw New Exception(s_ReadStep & ", " & "Error: " & ex.Message)
                         End Try
 
                         'get surfaces measured from zone
@@ -334,16 +334,16 @@ Namespace DesignSurface.Drawing
                             Dim n As Integer = br.ReadInt32
 
                             Dim m As Integer
-                            Dim l_objID As Integer
+                            Dim l_LabelPositionCount As Integer
                             For m = 0 To n - 1
                                 dd.CollectionPolyline.AddSingleFromStream(br, l_Pointer, 2, 0, l_Type, l_LayerID, DrawData.EntityTypes.GridElevation, DrawData.LayerTypes.Events)
                                 ' Each label position takes at least 12 bytes: three singles.
-                                l_objID = ReadCount(br, 12)
+                                l_LabelPositionCount = ReadCount(br, 12)
                                 ' Uses whatever font l_fnt holds at this point, which is the one
                                 ' last assigned by a calc point collection or axis label.
-                                dd.CollectionText.CreateNewTextCollection(l_objID, l_fnt, l_Color, TextAlignments.Left, VerticalAlignments.Bottom, 0, l_Type, l_LayerID, DrawData.EntityTypes.GridElevation, False, DrawData.LayerTypes.Events)
+                                dd.CollectionText.CreateNewTextCollection(l_LabelPositionCount, l_fnt, l_Color, TextAlignments.Left, VerticalAlignments.Bottom, 0, l_Type, l_LayerID, DrawData.EntityTypes.GridElevation, False, DrawData.LayerTypes.Events)
                                 Dim d As Integer
-                                For d = 0 To l_objID - 1
+                                For d = 0 To l_LabelPositionCount - 1
                                     udt_dBDistance.X = br.ReadSingle
                                     udt_dBDistance.Y = br.ReadSingle
                                     udt_dBDistance.Z = br.ReadSingle
@@ -524,9 +524,9 @@ Namespace DesignSurface.Drawing
                         s_FileLabel = GetStringFromBytes(br)
                         l_LayerID = br.ReadInt32
                         l_Transparent = br.ReadSingle
-                        Dim s_String As String = ""
+                        Dim s_ImagePath As String = ""
                         Try
-                            s_String = geoShort & s_FileLabel
+                            s_ImagePath = geoShort & s_FileLabel
                             ' An empty name takes the first file found in the BGImages folder two
                             ' levels above the geometry folder. If that folder has no files, the
                             ' path stays as the geometry folder.
@@ -534,22 +534,22 @@ Namespace DesignSurface.Drawing
                                 Dim dir As String = FileIO.GoUpOneDirectory(FileIO.GoUpOneDirectory(geoShort))
                                 Dim files As String() = System.IO.Directory.GetFiles(dir & "BGImages\")
                                 For Each p As String In files
-                                    s_String = p
+                                    s_ImagePath = p
                                     Exit For
                                 Next
                             End If
-                            If Not IO.File.Exists(s_String) Then
+                            If Not IO.File.Exists(s_ImagePath) Then
                                 'when the file does not match what is in geo file- look in BG images for a match
                                 Dim newDir As String = FileIO.GoUpOneDirectory(geoShort)
                                 newDir = FileIO.GoUpOneDirectory(newDir)
                                 newDir += "BGImages\"
 
-                                s_String = newDir & s_FileLabel
-                                If Not IO.File.Exists(s_String) Then
+                                s_ImagePath = newDir & s_FileLabel
+                                If Not IO.File.Exists(s_ImagePath) Then
                                     Dim files As String() = System.IO.Directory.GetFiles(newDir, "*.bmp")
                                     For Each f In files
                                         If String.Equals(System.IO.Path.GetFileName(f), System.IO.Path.GetFileName(s_FileLabel), StringComparison.OrdinalIgnoreCase) Then
-                                            s_String = f
+                                            s_ImagePath = f
                                             Exit For
                                         End If
                                     Next
@@ -561,8 +561,8 @@ Namespace DesignSurface.Drawing
                             If bln_FirstPass = True Then
                                 ' Only the first pass requires the file on disk. This message is
                                 ' wrapped again by the Catch below.
-                                If Not IO.File.Exists(s_String) Then Throw New Exception("Background image missing from: " & s_String)
-                                BgImage = New Bitmap(s_String)
+                                If Not IO.File.Exists(s_ImagePath) Then Throw New Exception("Background image missing from: " & s_ImagePath)
+                                BgImage = New Bitmap(s_ImagePath)
                                 ' Opacity becomes 1 − stored value, so 0.25 gives 0.75. Exactly
                                 ' 1.0 leaves the bitmap unchanged.
                                 If l_Transparent <> 1.0 Then
@@ -570,19 +570,19 @@ Namespace DesignSurface.Drawing
                                 End If
 
                                 'Add to project resources
-                                ProjectResources.bgImageFilesNames.Add(s_String)
+                                ProjectResources.bgImageFilesNames.Add(s_ImagePath)
                                 ProjectResources.bgImages.Add(BgImage)
 
                             Else
                                 'we have already added the ProjectResources - skip on load and get reference to image for object
-                                Dim sndx As Integer = 0
+                                Dim imageIndex As Integer = 0
                                 ' Paths are compared exactly, and the last match wins. With no
                                 ' match, BgImage stays Nothing when passed to AddImageFromStream.
                                 For Each e In ProjectResources.bgImageFilesNames
-                                    If e = s_String Then
-                                        BgImage = ProjectResources.bgImages.Item(sndx)
+                                    If e = s_ImagePath Then
+                                        BgImage = ProjectResources.bgImages.Item(imageIndex)
                                     End If
-                                    sndx += 1
+                                    imageIndex += 1
                                 Next
                             End If
 
@@ -590,7 +590,7 @@ Namespace DesignSurface.Drawing
                             ' AddImageFromStream.
                             dd.CollectionImage.AddImageFromStream(BgImage, l_LayerID, br)
                         Catch ex As Exception
-                            Throw New Exception("Cannot open image from geometry file '" & s_String & "' " & ex.Message)
+                            Throw New Exception("Cannot open image from geometry file '" & s_ImagePath & "' " & ex.Message)
                         End Try
                     Next j
 
