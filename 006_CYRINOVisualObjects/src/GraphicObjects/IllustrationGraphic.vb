@@ -1262,10 +1262,10 @@ Namespace GraphicObjects
                 If m_MaxExtents > maxInternalScale Then
                     defInternalScale = 20
                 Else
-                    Dim sr As Boolean = False
-                    If defInternalScale = 20 Then sr = True
+                    Dim wasInternalScale20 As Boolean = False
+                    If defInternalScale = 20 Then wasInternalScale20 = True
                     defInternalScale = 200
-                    If sr Then internalScale = defInternalScale
+                    If wasInternalScale20 Then internalScale = defInternalScale
                 End If
 
                 If ScaleMode = ScaleModes.fromSize Then
@@ -1413,19 +1413,19 @@ Namespace GraphicObjects
                 ' using the millimetre value. Imperial values above 1 are rounded to whole
                 ' numbers.
                 If Me.m_HasScale Then
-                    Dim Seperator As String = Chr(34)
+                    Dim Separator As String = Chr(34)
                     Dim ShownScale As Single = Me.m_ScaleToNoZoom
                     Dim UOM As String = "ft"
                     If ShownScale > 1 Then
                         ShownScale = Math.Round(ShownScale, 0)
                     End If
                     If Me.DesignSurface.Surface.UnitOfMeasure = Enums.UOMs.Metric Then
-                        Seperator = ""
+                        Separator = ""
                         UOM = ""
                         ShownScale = CSng(m_ScaleToNoZoom * 25.4)
-                        m_ScaleText = String.Format("Scale - {0}" & Seperator & " : {1}" & UOM, m_ScaleFromText, ShownScale)
+                        m_ScaleText = String.Format("Scale - {0}" & Separator & " : {1}" & UOM, m_ScaleFromText, ShownScale)
                     Else
-                        m_ScaleText = String.Format("Scale - {0}" & Seperator & " = {1}" & UOM, m_ScaleFromText, ShownScale)
+                        m_ScaleText = String.Format("Scale - {0}" & Separator & " = {1}" & UOM, m_ScaleFromText, ShownScale)
                     End If
 
                 Else
@@ -1660,7 +1660,7 @@ Namespace GraphicObjects
         ''' set m_View first.
         ''' </summary>
         Private Sub SetNamedView(ByVal MyView As IllustrationViews)
-            Dim horizonatlangle As Integer
+            Dim horizontalAngle As Integer
             Dim verticalAngle As Integer
             Dim CustomView As Boolean = False
             m_HasScale = False
@@ -1668,44 +1668,44 @@ Namespace GraphicObjects
                 Case IllustrationViews.Plan
                     m_Title = "Plan View"
                     m_HasScale = True
-                    horizonatlangle = 0
+                    horizontalAngle = 0
                     verticalAngle = 0
                 Case IllustrationViews.North
                     m_Title = "North View"
                     m_HasScale = True
-                    horizonatlangle = 180
+                    horizontalAngle = 180
                     verticalAngle = 90
                 Case IllustrationViews.South
                     m_Title = "South View"
                     m_HasScale = True
-                    horizonatlangle = 0
+                    horizontalAngle = 0
                     verticalAngle = 90
                 Case IllustrationViews.East
                     m_Title = "East View"
                     m_HasScale = True
-                    horizonatlangle = -90
+                    horizontalAngle = -90
                     verticalAngle = 90
                 Case IllustrationViews.West
                     m_Title = "West View"
 
                     m_HasScale = True
-                    horizonatlangle = 90
+                    horizontalAngle = 90
                     verticalAngle = 90
                 Case IllustrationViews.NE
                     m_Title = "North East View"
-                    horizonatlangle = -120
+                    horizontalAngle = -120
                     verticalAngle = 60
                 Case IllustrationViews.SE
                     m_Title = "South East View"
-                    horizonatlangle = -30
+                    horizontalAngle = -30
                     verticalAngle = 60
                 Case IllustrationViews.NW
                     m_Title = "North West View"
-                    horizonatlangle = 120
+                    horizontalAngle = 120
                     verticalAngle = 60
                 Case IllustrationViews.SW
                     m_Title = "South West View"
-                    horizonatlangle = 30
+                    horizontalAngle = 30
                     verticalAngle = 60
                 ' Custom keeps the current angles, which AngleHorizontal, AngleVertical or
                 ' FromXMLNode have set.
@@ -1720,7 +1720,7 @@ Namespace GraphicObjects
             End If
 
             If Not CustomView Then
-                DrawData.ViewSystem3D.HorizontalAngle = horizonatlangle
+                DrawData.ViewSystem3D.HorizontalAngle = horizontalAngle
                 DrawData.ViewSystem3D.VerticalAngle = verticalAngle
             End If
             ' Failures while hiding calc zones or refreshing layers are ignored, so the view still
@@ -2580,7 +2580,7 @@ Namespace GraphicObjects
             layerTreeView.CheckBoxes = True
 
             Dim IsExpanded As Boolean = False
-            Dim kount As Integer = 0
+            Dim topLevelCount As Integer = 0
             Dim parent As TreeNode = Nothing
             For I As Integer = 0 To Me.m_Layers.Length - 1
                 Dim lyr As Layer = Me.m_Layers(I)
@@ -2600,8 +2600,8 @@ Namespace GraphicObjects
 
                     ' The first top-level layer always expands its children. Once any parent is
                     ' expanded, IsExpanded stays set for the rest of the list.
-                    If kount = 0 Then IsExpanded = True
-                    kount += 1
+                    If topLevelCount = 0 Then IsExpanded = True
+                    topLevelCount += 1
                 Else
 
                     ' A parent whose layer has ParentVisible False shows unchecked. Children under
@@ -3145,8 +3145,8 @@ Namespace GraphicObjects
 
             ' Bitmap mode is switched to vector drawing for printing and restored afterwards; the
             ' zoom update in between doesn't raise the done event.
-            Dim rendInit As Boolean = Me.RenderModeNoAction = RenderModes.RenderToBitmap
-            If rendInit Then
+            Dim wasBitmapMode As Boolean = Me.RenderModeNoAction = RenderModes.RenderToBitmap
+            If wasBitmapMode Then
                 Me.RenderModeNoAction = RenderModes.DrawToScreen
                 UpdateViewSystem(False, ScaleModes.fromZoom, False)
             End If
@@ -3169,7 +3169,7 @@ Namespace GraphicObjects
             Loop
             DrawCropSections(g)
 
-            If rendInit Then
+            If wasBitmapMode Then
                 Me.RenderModeNoAction = RenderModes.RenderToBitmap
             End If
         End Sub
@@ -3268,9 +3268,9 @@ Namespace GraphicObjects
                         Dim iview As New Rectangle(0, 0, Me.m_Image.Width, Me.m_Image.Height)
                     End If
 
-                    Dim BoundsAdustment As Integer = 6
-                    Dim x As Integer = (DesignSurface.SurfaceBounds.X * DesignSurface.Zoom * 0.96) + ((Me.X - BoundsAdustment) * Me.DesignSurface.Zoom)
-                    Dim y As Integer = (DesignSurface.SurfaceBounds.Y * DesignSurface.Zoom * 0.96) + ((Me.Y - BoundsAdustment) * Me.DesignSurface.Zoom)
+                    Dim BoundsAdjustment As Integer = 6
+                    Dim x As Integer = (DesignSurface.SurfaceBounds.X * DesignSurface.Zoom * 0.96) + ((Me.X - BoundsAdjustment) * Me.DesignSurface.Zoom)
+                    Dim y As Integer = (DesignSurface.SurfaceBounds.Y * DesignSurface.Zoom * 0.96) + ((Me.Y - BoundsAdjustment) * Me.DesignSurface.Zoom)
                     Dim w As Integer = CInt(Me.Width * Me.DesignSurface.Zoom)
                     Dim h As Integer = CInt(Me.Height * Me.DesignSurface.Zoom)
 
