@@ -2172,13 +2172,13 @@ Namespace GraphicObjects
         ''' clone and leaves a marker for it here.
         ''' </summary>
         Public Sub CreateCroppedIllustration(Rect As Rectangle, mouseX As Integer, _
-                                              mouseY As Integer, CropToNewIllustaraion As Boolean)
+                                              mouseY As Integer, CropToNewIllustration As Boolean)
             Dim newCropData As New Common.cropData
 
             newCropData.isCropped = True
             newCropData.rect = Rect
             newCropData.InitialWidth = Me.Width
-            If CropToNewIllustaraion Then
+            If CropToNewIllustration Then
                 Dim newIllust As New IllustrationGraphic
                 newIllust = Me.Clone
                 newIllust.Locked = False

@@ -28,7 +28,7 @@ Namespace GraphicObjects.Editors
     ''' False replaces the current snapshot with the crop. True makes a new snapshot and leaves the
     ''' current one as it is.
     ''' </summary>
-    Protected CropToNewIllustaraion As Boolean = False
+    Protected CropToNewIllustration As Boolean = False
 
     Public cropPen As Pen
     Public croppen2 As Pen
@@ -69,13 +69,13 @@ Namespace GraphicObjects.Editors
           ' the crop tag in the ribbon has been selected. The designer is going to select a new area of the illustration to replace the current snap shot.
           'based on the new selected area.
           EditMode = EditModes.Crop
-          CropToNewIllustaraion = False
+          CropToNewIllustration = False
           statusMessage = "Click and select an area create a new snap shot."
         Case "crop2"
           ' the crop on new tag in the ribbon has been selected. The designer is going to select a new area of the illumstration to produce a new snap shot based
           'on the new selected area. The current shot will not be changed. 
           EditMode = EditModes.Crop
-          CropToNewIllustaraion = True
+          CropToNewIllustration = True
           statusMessage = "Click and select an area create a new snap shot."
         Case "removecrop"
           ' This is the delete button in the ribbon crop tab. It resets the image to its original size
@@ -316,7 +316,7 @@ Namespace GraphicObjects.Editors
           ' message.
           If w > 15 Then
             If h > 15 Then
-              .CreateCroppedIllustration(r, e.X, e.Y, CropToNewIllustaraion)
+              .CreateCroppedIllustration(r, e.X, e.Y, CropToNewIllustration)
             End If
           End If
         End With
