@@ -113,14 +113,14 @@ Namespace GraphicObjects
 
 				Dim col_counter As Integer = 0
 				Dim row_counter As Integer = 0
-				Dim col2_counter As Integer = 0
-				col2_counter = 0
+				Dim fixtureRowSpan As Integer = 0
+				fixtureRowSpan = 0
 				Dim imageRef As String
 
 				col_counter = 0
 
 				For Each fixture In fixtures.ChildNodes
-					col2_counter = 0
+					fixtureRowSpan = 0
 					col_counter += 1
 
 					Dim fixt As New FixtureType
@@ -161,7 +161,7 @@ Namespace GraphicObjects
 						Me.Rows.Add(row)
 
 						'get all components
-						Dim AlComps As Xml.XmlNode = fromXMLUtil.GetNodeFromName("components", fixture, -1)
+						Dim componentsNode As Xml.XmlNode = fromXMLUtil.GetNodeFromName("components", fixture, -1)
 						Dim compRow As TableRow
 						row_counter = 0
 						Dim row2 As TableRow
@@ -169,17 +169,17 @@ Namespace GraphicObjects
 						' later ones add a "component" row, and every one is followed by a
 						' "component2" description row. Three components therefore produce six
 						' rows: the fixture row, its description, then two more pairs.
-						For Each ainlcomp As Xml.XmlNode In AlComps.ChildNodes
+						For Each componentNode As Xml.XmlNode In componentsNode.ChildNodes
 							row_counter += 1
-							col2_counter += 2
+							fixtureRowSpan += 2
 
 							' The span is reset on every pass, so after the loop these four
 							' fixture cells span 2 × component count rows, covering every
 							' component and description row.
-							row.Cells(Me.GetColumnIndex("symbol")).RowSpan = col2_counter
-							row.Cells(Me.GetColumnIndex("type")).RowSpan = col2_counter
-							row.Cells(Me.GetColumnIndex("quantity")).RowSpan = col2_counter
-							row.Cells(Me.GetColumnIndex("packageimage")).RowSpan = col2_counter
+							row.Cells(Me.GetColumnIndex("symbol")).RowSpan = fixtureRowSpan
+							row.Cells(Me.GetColumnIndex("type")).RowSpan = fixtureRowSpan
+							row.Cells(Me.GetColumnIndex("quantity")).RowSpan = fixtureRowSpan
+							row.Cells(Me.GetColumnIndex("packageimage")).RowSpan = fixtureRowSpan
 
 							If row_counter = 1 Then
 								compRow = row
@@ -188,13 +188,13 @@ Namespace GraphicObjects
 								Me.Rows.Add(compRow)
 							End If
 
-							Dim s As String = ainlcomp.InnerXml
+							Dim s As String = componentNode.InnerXml
 
 							' For the first component this writes into the fixture row itself, so
 							' a component element named like a fixture column replaces that cell's
 							' text. Columns with no matching element keep the template text.
 							For j As Integer = 0 To Me.Columns.Count - 1
-								Dim propvalue As Xml.XmlNode = fromXMLUtil.GetNodeFromName(Me.Columns(j).ColumnKey, ainlcomp, -1)
+								Dim propvalue As Xml.XmlNode = fromXMLUtil.GetNodeFromName(Me.Columns(j).ColumnKey, componentNode, -1)
 								If Not IsNothing(propvalue) Then
 									compRow.Cells(j).Text = propvalue.InnerText
 								End If
@@ -204,14 +204,14 @@ Namespace GraphicObjects
 							' description row.
 							compRow.Cells(Me.GetColumnIndex("image")).RowSpan = 2
 							compRow.Cells(Me.GetColumnIndex("quantity")).RowSpan = 2
-							imageRef = fromXMLUtil.GetAttributeValueFromName("imageref", fromXMLUtil.GetNodeFromName("image", ainlcomp, -1))
+							imageRef = fromXMLUtil.GetAttributeValueFromName("imageref", fromXMLUtil.GetNodeFromName("image", componentNode, -1))
 							If imageRef <> "" Then
 								compRow.Cells(Me.GetColumnIndex("image")).Image = fromXMLUtil.GetImagefromRefString(imageRef, Me.DesignSurface.WorkingDirectory)
 							End If
 
 							row2 = GetRowTemplate("component2").Clone
 							' Every component needs a description element.
-							Dim desc As String = fromXMLUtil.GetNodeFromName("description", ainlcomp, -1).InnerText
+							Dim desc As String = fromXMLUtil.GetNodeFromName("description", componentNode, -1).InnerText
 							row2.Cells(Me.GetColumnIndex("catalog")).Text = desc
 							Me.Rows.Add(row2)
 						Next
