@@ -132,18 +132,18 @@ namespace CYRINO.Imaging.PDFRasterizer
                 {
                     // from selected input image -> output to ImageFileName file input
                     Bitmap OutBit = new Bitmap(Dialog.MyImage);
-                    MemoryStream Stream1 = new MemoryStream();
+                    MemoryStream bmpStream = new MemoryStream();
 
                     // FileMode.Create truncates any existing file at ImageFileName.
                     FileStream oFileStream = new FileStream(ImageFileName, FileMode.Create, FileAccess.ReadWrite);
-                    OutBit.Save(Stream1, ImageFormat.Bmp);
+                    OutBit.Save(bmpStream, ImageFormat.Bmp);
 
-                    byte[] bytes = Stream1.ToArray();
+                    byte[] bytes = bmpStream.ToArray();
                     oFileStream.Write(bytes, 0, bytes.Length);
                     oFileStream.Flush();
                     oFileStream.Dispose();
 
-                    Stream1 = null;
+                    bmpStream = null;
 
                     OutBit.Dispose();
                     OutBit = null;
@@ -253,17 +253,17 @@ namespace CYRINO.Imaging.PDFRasterizer
                 try
                 {
                     // from selected input image -> output to ImageFileName file input
-                    MemoryStream Stream1 = new MemoryStream();
+                    MemoryStream bmpStream = new MemoryStream();
 
                     FileStream oFileStream = new FileStream(OutPutBMP, FileMode.Create, FileAccess.ReadWrite);
-                    bmp.Save(Stream1, ImageFormat.Bmp);
+                    bmp.Save(bmpStream, ImageFormat.Bmp);
 
-                    byte[] bytes = Stream1.ToArray();
+                    byte[] bytes = bmpStream.ToArray();
                     oFileStream.Write(bytes, 0, bytes.Length);
                     oFileStream.Flush();
                     oFileStream.Dispose();
 
-                    Stream1 = null;
+                    bmpStream = null;
                 }
                 catch (Exception)
                 {
