@@ -2249,7 +2249,7 @@ Namespace GraphicObjects
             Dim HighestValue As Integer = Integer.MaxValue
 
             Dim aLine As Integer
-            Dim k_Align As Enums.TextAlignments
+            Dim h_Align As Enums.TextAlignments
             Dim v_Align As Enums.VerticalAlignments
             Dim LumSize As System.Drawing.SizeF
             Dim Color As System.Drawing.Color
@@ -2267,7 +2267,7 @@ Namespace GraphicObjects
                             Points3D.X = LowestValue
                             Points3D.Y = HighestValue
                             Points3D.Z = HighestValue
-                            k_Align = .TextAlign
+                            h_Align = .TextAlign
                             v_Align = .TextvAlign
                             Color = .TextColor
                             blnReset = False
@@ -2390,14 +2390,14 @@ Namespace GraphicObjects
 
                                             maxX = basePoint.X
                                             maxY = basePoint.Y
-                                            k_Align = Enums.TextAlignments.taCenter
+                                            h_Align = Enums.TextAlignments.taCenter
                                             v_Align = Enums.VerticalAlignments.vtMiddle
                                         End With
                                     End If
                                 End If
-                                If k_Align <> Enums.TextAlignments.taCenter OrElse _
+                                If h_Align <> Enums.TextAlignments.taCenter OrElse _
                                  v_Align <> Enums.VerticalAlignments.vtMiddle Then
-                                    If k_Align = Enums.TextAlignments.taLeft Then
+                                    If h_Align = Enums.TextAlignments.taLeft Then
                                         ' Left-aligned text is measured with "xx" appended, which
                                         ' widens the gap.
                                         LumSize = Me._labelGraphics.MeasureString(Str & "xx", Font)
@@ -2409,9 +2409,9 @@ Namespace GraphicObjects
                                 ' Examples with a symbol from x 10 to 20, scl 2 and a text width
                                 ' of 6: centre gives 21, left gives 5, and any other alignment
                                 ' gives 12.
-                                If k_Align = Enums.TextAlignments.taCenter Then
+                                If h_Align = Enums.TextAlignments.taCenter Then
                                     mn_x = maxX + (scl / 2)
-                                ElseIf k_Align = Enums.TextAlignments.taLeft Then
+                                ElseIf h_Align = Enums.TextAlignments.taLeft Then
                                     Dim wid As Single = CSng(LumSize.Width / Me.DrawData.ViewSystem3D.ScaleFactor)
                                     mn_x = minX - wid + scl / 2
                                 Else
