@@ -17,7 +17,7 @@ namespace LightLossFactorForm {
 
             InitializeComponent();
 
-            string[][] subitems1 = 
+            string[][] categoryRows = 
             {
                 new string[] { "I", "None", "None" },
                 new string[] { "II", "None or >15% uplight", "None / louvers / baffles" },
@@ -27,7 +27,7 @@ namespace LightLossFactorForm {
                 new string[] { "VI", "None or enclosure with no aperture", "No apertures" },
             };
 
-            string[][] subitems2 =
+            string[][] dirtRows =
             {
                 new string[] { "Medium","Noticeable but not heavy", "Some ", "Poorer than average", "Enough to be visible" },
                 new string[] { "Dirty", "Accumulates rapidly", "Large amount ", "Only fans or blowers, if any", "High: oil/humidity/static"},
@@ -44,7 +44,7 @@ namespace LightLossFactorForm {
                     new ColumnHeader { Text="Bottom Enclosure", Width=300 } } );
 
 
-            foreach( string[] categoryRow in subitems1 ) {
+            foreach( string[] categoryRow in categoryRows ) {
                 var item = new ListViewItem( categoryRow );                
                 listCategory.Items.Add( item );                    
 
@@ -60,18 +60,18 @@ namespace LightLossFactorForm {
                     new ColumnHeader { Text="Adhesion", Width=300 } } );
 
 
-            foreach( string[] dirtRow in subitems2 ) {                
+            foreach( string[] dirtRow in dirtRows ) {                
                 var item = new ListViewItem( dirtRow );
                 listDirt.Items.Add( item );
                     
             }
 
-            foreach (int wsitem  in cleanMonth ) {
-                var item = ( wsitem == 1 ) ? 
+            foreach (int months  in cleanMonth ) {
+                var item = ( months == 1 ) ? 
                         new ListViewItem( "Every Month" ) 
-                        : new ListViewItem( string.Format( "{0} Months", wsitem ) );
+                        : new ListViewItem( string.Format( "{0} Months", months ) );
                 // CalcLDD reads the month count from the Tag rather than parsing the display text.
-                item.Tag = wsitem;
+                item.Tag = months;
                 listCleaning.Items.Add( item );
             }
 
@@ -114,7 +114,7 @@ namespace LightLossFactorForm {
         /// turned into years.
         /// </summary>
         void CalcLDD() {
-            int[] selIndx = new int[3];
+            int[] selected = new int[3];
             DevComponents.DotNetBar.Controls.ListViewEx[] lists = {
                 listCategory, listDirt, listCleaning
             };
@@ -125,10 +125,10 @@ namespace LightLossFactorForm {
                 // checked item per list.
                 foreach( var item in lists[l].CheckedItems ) {
                     if (l == 2) {
-                        selIndx[l] = int.Parse(((ListViewItem)item).Tag.ToString());
+                        selected[l] = int.Parse(((ListViewItem)item).Tag.ToString());
                         count++;
                     } else {
-                        selIndx[l] = ((ListViewItem)item).Index;
+                        selected[l] = ((ListViewItem)item).Index;
                         count++;
                     }
                     break;
@@ -138,7 +138,7 @@ namespace LightLossFactorForm {
             // If any list has no checked item, nothing is reported and the previous value stays
             // with the host. The result is rounded to a whole percent.
             if( count == 3) 
-                FactorSelected( (int) Math.Round( LDD( GetFactors( selIndx[0], selIndx[1]), selIndx[2] / 12.0 ) * 100, 0 ) );
+                FactorSelected( (int) Math.Round( LDD( GetFactors( selected[0], selected[1]), selected[2] / 12.0 ) * 100, 0 ) );
         }
 
         /// <summary>
