@@ -93,13 +93,13 @@ namespace LightLossFactorForm
         {
             List<ListViewItem> items = new List<ListViewItem>();
 
-            var x = from lamp in LampLumenDepreciation
+            var lampTypes = from lamp in LampLumenDepreciation
                     group lamp by lamp.Type into g
                     select g;
 
-            foreach (var i in x)
+            foreach (var lampType in lampTypes)
             {
-                items.Add(new ListViewItem(i.Key));
+                items.Add(new ListViewItem(lampType.Key));
             }
 
             listLamps.Items.Clear();
@@ -139,11 +139,11 @@ namespace LightLossFactorForm
         {
             List<ListViewItem> items = new List<ListViewItem>();
 
-            var x = from lamp in LampLumenDepreciation
+            var details = from lamp in LampLumenDepreciation
                     where lamp.Type == Lamp
                     select lamp;
 
-            foreach (var item in x)
+            foreach (var item in details)
             {
                 ListViewItem i = new ListViewItem(item.Description);
                 i.Tag = item.Factor;
