@@ -81,8 +81,7 @@ namespace LightLossFactorForm {
             var images = new ImageList();
             images.ImageSize = new Size( 16, 16 );
             images.Images.Add( Properties.Resources._unchecked );
-            Image image = Properties.Resources._checked;
-            images.Images.Add( image );
+            images.Images.Add( Properties.Resources._checked );
 
             listCategory.StateImageList = images;
             listDirt.StateImageList = images;
