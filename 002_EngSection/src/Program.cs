@@ -248,40 +248,40 @@ namespace Eng_Section
             {
                 // take one unvisited spot
                 List<ClipXYZ> vertexList = new List<ClipXYZ>();
-                int startIndex = intersectVertexArray.FindIndex(v => !v.visited && v.inside);
-                ClipXYZ smartPointer = intersectVertexArray[startIndex];
+                int currentIndex = intersectVertexArray.FindIndex(v => !v.visited && v.inside);
+                ClipXYZ loopStart = intersectVertexArray[currentIndex];
                 do
                 {                   
-                    intersectVertexArray[startIndex].visited = true;
+                    intersectVertexArray[currentIndex].visited = true;
 
-                    if (intersectVertexArray[startIndex].inside)
+                    if (intersectVertexArray[currentIndex].inside)
                     {
-                        vertexList.Add(intersectVertexArray[startIndex]);
-                        if (intersectVertexArray[startIndex].linkIndex != -1)
+                        vertexList.Add(intersectVertexArray[currentIndex]);
+                        if (intersectVertexArray[currentIndex].linkIndex != -1)
                         {
                             // An entry crossing whose next vertex is outside is where the walk
                             // leaves the polygon, so it jumps across the cut to the linked
                             // crossing.
-                            int lookahead = (startIndex + 1) % intersectVertexArray.Count();
+                            int lookahead = (currentIndex + 1) % intersectVertexArray.Count();
                             if (!intersectVertexArray[lookahead].inside)
                             {
-                                startIndex = intersectVertexArray[startIndex].linkIndex;
+                                currentIndex = intersectVertexArray[currentIndex].linkIndex;
                                 // Reaching the start point again closes the loop.
-                                if (intersectVertexArray[startIndex].DistanceTo(smartPointer) < tolerance)
+                                if (intersectVertexArray[currentIndex].DistanceTo(loopStart) < tolerance)
                                 {
                                     break;
                                 }
-                                if (!intersectVertexArray[startIndex].visited)
+                                if (!intersectVertexArray[currentIndex].visited)
                                 {
-                                    intersectVertexArray[startIndex].visited = true;
-                                    vertexList.Add(intersectVertexArray[startIndex]);
+                                    intersectVertexArray[currentIndex].visited = true;
+                                    vertexList.Add(intersectVertexArray[currentIndex]);
                                 }
                             }
                         }
                     }
-                    startIndex = (1 + startIndex) % intersectVertexArray.Count();
+                    currentIndex = (1 + currentIndex) % intersectVertexArray.Count();
                 }
-                while (smartPointer.DistanceTo(intersectVertexArray[startIndex]) > tolerance);
+                while (loopStart.DistanceTo(intersectVertexArray[currentIndex]) > tolerance);
 
                 // Loops with fewer than 3 vertices after cleanup are degenerate and dropped; they
                 // produce no output piece.
@@ -340,7 +340,7 @@ namespace Eng_Section
         #endregion
 
         #region Function
-        private static void ReadBinaryFile(string inputFilePath, List<SolidStruct> solidLists, List<Plane> sectionLists)
+        private static void ReadBinaryFile(string inputFilePath, List<SolidStruct> solidList, List<Plane> planeList)
         {
             using (FileStream inputFile = new FileStream(inputFilePath, FileMode.Open))
             {
@@ -348,14 +348,14 @@ namespace Eng_Section
                 {
                     // File layout: plane count, then for each plane nx, ny, nz, d as floats, then
                     // the solids.
-                    int sec = binaryInput.ReadInt32();
-                    for (int i = 0; i < sec; i++)
+                    int planeCount = binaryInput.ReadInt32();
+                    for (int i = 0; i < planeCount; i++)
                     {
                         float nX = binaryInput.ReadSingle();
                         float nY = binaryInput.ReadSingle();
                         float nZ = binaryInput.ReadSingle();
-                        float dD = binaryInput.ReadSingle();
-                        sectionLists.Add(new Plane(new XYZ(nX, nY, nZ), dD));
+                        float d = binaryInput.ReadSingle();
+                        planeList.Add(new Plane(new XYZ(nX, nY, nZ), d));
                     }
                     int numSolids = binaryInput.ReadInt32();
                     for (int solidId = 0; solidId < numSolids; solidId++)
@@ -416,13 +416,13 @@ namespace Eng_Section
                             } // end for each face data, with matching ID
                             solid.group_faces.Add(facesList);
                         } // end for collection group size is counted
-                        solidLists.Add(solid);
+                        solidList.Add(solid);
                     } // end for all solid has been read
                 } // end using binaryInput
             } // end using inputFile
         }
 
-        private static void WriteBinaryFile(string outputFilePath, ConcurrentBag<SolidStruct> kDopOutput)
+        private static void WriteBinaryFile(string outputFilePath, ConcurrentBag<SolidStruct> sectionOutput)
         {
             using (FileStream outputFile = new FileStream(outputFilePath, FileMode.Create))
             {
@@ -431,9 +431,9 @@ namespace Eng_Section
                     // Writes a plane count of 0 so the output follows the input layout without any
                     // planes.
                     binaryOutput.WriteInteger(0);
-                    binaryOutput.Write(kDopOutput.Count()); // number of solids
+                    binaryOutput.Write(sectionOutput.Count()); // number of solids
 
-                    foreach (SolidStruct solid in kDopOutput)
+                    foreach (SolidStruct solid in sectionOutput)
                     {
                         binaryOutput.WriteInteger16((short)solid.statusFlag); // cull flag
                         binaryOutput.WriteInteger16((short)solid.kDopType); // kDOP type
