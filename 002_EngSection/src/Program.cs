@@ -122,8 +122,7 @@ namespace Eng_Section
 
             foreach (Polygon polygon in polygonList)
             {
-                List<Polygon> clipPolygon = ClipPolygonByPlane(polygon, plane, ref intersectionVector);
-                result.AddRange(clipPolygon);
+                result.AddRange(ClipPolygonByPlane(polygon, plane, ref intersectionVector));
             }
 
             return result;
@@ -222,8 +221,7 @@ namespace Eng_Section
                     XYZ currentVector = origin - v;
                     double direction = currentVector.DotProduct(originVector);
                     int sign = direction > 0 ? 1 : -1;
-                    double distance = sign * v.DistanceTo(origin);
-                    v.distanceFromPoint = distance;
+                    v.distanceFromPoint = sign * v.DistanceTo(origin);
                 }
 
                 // After sorting along the line, consecutive pairs (0,1), (2,3), ... bound the
@@ -406,8 +404,7 @@ namespace Eng_Section
                                     float x = binaryInput.ReadSingle();
                                     float y = binaryInput.ReadSingle();
                                     float z = binaryInput.ReadSingle();
-                                    XYZ xyz = new XYZ(x, y, z);
-                                    polygon.vertexArray[vertexId] = xyz;
+                                    polygon.vertexArray[vertexId] = new XYZ(x, y, z);
                                 }
                                 // The stored normal is not read from the file; it is recomputed
                                 // here from the vertex winding.
