@@ -193,16 +193,16 @@ namespace Eng_Section
             double x = 0;
             double y = 0;
             double z = 0;
-            int index = this.vertexArray.Length;
+            int vertexCount = this.vertexArray.Length;
 
-            for (int i =0; i < index; i++)
+            for (int i =0; i < vertexCount; i++)
             {
                 // Newell's method: each term sums a projected edge, so the result stays sound for
                 // non-convex polygons. For a unit square in the xy plane, counter-clockwise from
                 // above, z adds up to 2 and x and y to 0, so normalizing gives (0,0,1).
-                x += (this.vertexArray[i].Z + this.vertexArray[(1+i)% index].Z) * (this.vertexArray[i].Y - this.vertexArray[(1+i) % index].Y);
-                y += (this.vertexArray[i].X + this.vertexArray[(1+i) % index].X) * (this.vertexArray[i].Z - this.vertexArray[(1 + i) % index].Z);
-                z += (this.vertexArray[i].Y + this.vertexArray[(1+i) % index].Y) * (this.vertexArray[i].X - this.vertexArray[(1+i) % index].X);
+                x += (this.vertexArray[i].Z + this.vertexArray[(1+i)% vertexCount].Z) * (this.vertexArray[i].Y - this.vertexArray[(1+i) % vertexCount].Y);
+                y += (this.vertexArray[i].X + this.vertexArray[(1+i) % vertexCount].X) * (this.vertexArray[i].Z - this.vertexArray[(1 + i) % vertexCount].Z);
+                z += (this.vertexArray[i].Y + this.vertexArray[(1+i) % vertexCount].Y) * (this.vertexArray[i].X - this.vertexArray[(1+i) % vertexCount].X);
             }
             XYZ resultVector = new XYZ(x, y, z);
             return resultVector.Normalize();
@@ -244,21 +244,21 @@ namespace Eng_Section
 
         public void Flip()
         {
-            int index = this.vertexArray.Count();
-            XYZ[] newPolygonVertices = new XYZ[index];
-            for (int i = 0; i < index; i++)
+            int vertexCount = this.vertexArray.Count();
+            XYZ[] newPolygonVertices = new XYZ[vertexCount];
+            for (int i = 0; i < vertexCount; i++)
             {
-                // Index works out to index-1-i, which reverses the winding. The normal field is
+                // Index works out to vertexCount-1-i, which reverses the winding. The normal field is
                 // left as it was.
-                newPolygonVertices[i] = this.vertexArray[index + 1 - i - 2];
+                newPolygonVertices[i] = this.vertexArray[vertexCount + 1 - i - 2];
             }
             this.vertexArray = newPolygonVertices;
         }
 
         public double Area()
         {
-            int index = this.vertexArray.Count();
-            if (index < 3)
+            int vertexCount = this.vertexArray.Count();
+            if (vertexCount < 3)
             {
                 return 0.0;
             }
@@ -290,7 +290,7 @@ namespace Eng_Section
             }
 
             // Note this only work on a planar polygon
-            for (int i = 1, j = 2, k = 0; i <= index; i++, j++, k++)
+            for (int i = 1, j = 2, k = 0; i <= vertexCount; i++, j++, k++)
             {
                 switch (coord)
                 {
