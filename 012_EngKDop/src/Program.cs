@@ -131,8 +131,8 @@ namespace Eng_KDop
                 TransformSolid(solid.transformToOrigin, solid);
 
                 #region Create Key
-                var start = new KDop(solid.group_faces.SelectMany(g => g).ToList(), splitLevel);
-                XYZ center = (start.GetCenter());
+                var wholeSolidKDop = new KDop(solid.group_faces.SelectMany(g => g).ToList(), splitLevel);
+                XYZ center = (wholeSolidKDop.GetCenter());
                 double key = 0;
 
                 // Group structure
@@ -163,25 +163,25 @@ namespace Eng_KDop
                 // end up with the same keyID. When they do, the second solid takes the first
                 // solid's simplified faces.
                 int keyID = key.GetHashCode();
-                SolidStruct dicSolid;
+                SolidStruct cachedSolid;
 
                 // Results are reused only for solids that have a real origin transform, more than
                 // one group, and are not already marked Section_Clipped. The reused faces are then
                 // placed by this solid's own transformToOrigin.
                 if (solid.transformToOrigin.IsIdentity == false && solid.group_faces.Count > 1
-                    && solid.statusFlag != StatusField.Section_Clipped && dictionary.TryGetValue(keyID, out dicSolid)) //table has this key
+                    && solid.statusFlag != StatusField.Section_Clipped && dictionary.TryGetValue(keyID, out cachedSolid)) //table has this key
                 {
                     var newSolid = new SolidStruct(solid);
                     newSolid.id = solid.id;
                     // Only bit 0x0100 is copied from the cached solid, so the reused copy carries
                     // the same clipped marker as the solid it was taken from.
-                    newSolid.statusFlag = (StatusField)((short)solid.statusFlag | ((short)dicSolid.statusFlag & 0x0100));
+                    newSolid.statusFlag = (StatusField)((short)solid.statusFlag | ((short)cachedSolid.statusFlag & 0x0100));
 
 
                     newSolid.transformToOrigin = solid.transformToOrigin;
                     // The cached face lists are shared by reference, not copied. Any later change
                     // to group_faces on either solid also shows up on the other.
-                    newSolid.group_faces = dicSolid.group_faces;
+                    newSolid.group_faces = cachedSolid.group_faces;
 
                     //copy entry
                     kDopOutput.Add(newSolid);
@@ -192,19 +192,19 @@ namespace Eng_KDop
                     List<KDop> allKDopResult = new List<KDop>();
 
                     // Do KDOP for every group polygon.
-                    foreach (var face in solid.group_faces)
+                    foreach (var faceGroup in solid.group_faces)
                     {
                         List<List<Polygon>> kDopResultPolys = new List<List<Polygon>>();
 
                         // Groups with fewer than minLevel (10) polygons are passed through
                         // unchanged, since a hull is unlikely to beat their polygon count.
-                        if (face.Count() < minLevel)
+                        if (faceGroup.Count() < minLevel)
                         {
-                            newSolid.group_faces.Add(face);
+                            newSolid.group_faces.Add(faceGroup);
                             continue;
                         }
                         //Perform Transformation, reference: https://math.stackexchange.com/questions/1168239/computing-the-rotation-that-a-homogeneous-matrix-represents-in-3d
-                        var polygonList = face;
+                        var polygonList = faceGroup;
                         var ogColorList = new List<int>(polygonList.Select(s => s.color)
                             .GroupBy(s => s, s => s)
                             .OrderByDescending(s => s.Count()).Select(s => s.Key));
@@ -259,12 +259,12 @@ namespace Eng_KDop
                         // Over half of the polygons being smaller than 0.5 in area marks a finely
                         // tessellated group. Only such groups, or bounding-volume solids, are
                         // simplified; other groups are copied unchanged.
-                        bool increasingObj = ((double)polyAreaList.Count(a => a < 0.5) / (double)polyAreaList.Count()) > 0.5;
+                        bool finelyTessellated = ((double)polyAreaList.Count(a => a < 0.5) / (double)polyAreaList.Count()) > 0.5;
                         bool boundingVolume = solid.kDopType == KDopType.Type_BoundingVolume;
 
-                        if (!(increasingObj || boundingVolume))
+                        if (!(finelyTessellated || boundingVolume))
                         {
-                            newSolid.group_faces.Add(face);
+                            newSolid.group_faces.Add(faceGroup);
                             continue;
                         }
 
@@ -384,18 +384,18 @@ namespace Eng_KDop
 
                             if (isolatedHoleList.Count() > 0)
                             {
-                                var grouped = new List<IGrouping<double, Polygon>>(glassPaneResult.GroupBy(p => Math.Round(p.GetD(), 4)));
+                                var glassPaneGroups = new List<IGrouping<double, Polygon>>(glassPaneResult.GroupBy(p => Math.Round(p.GetD(), 4)));
 
-                                foreach (var down in new List<IGrouping<double, Polygon>>(isolatedHoleList.GroupBy(p => Math.Round(p.GetD(), 4))))
+                                foreach (var holeGroup in new List<IGrouping<double, Polygon>>(isolatedHoleList.GroupBy(p => Math.Round(p.GetD(), 4))))
                                 {
-                                    double ogD = down.Key;
+                                    double ogD = holeGroup.Key;
                                     // A leftover hole is restored only if no moved glass copy lies
                                     // on the same plane, rounded to 4 decimals. Holes are never
                                     // restored for glazed bounding volumes.
-                                    if (!grouped.Exists(createdGroup => createdGroup.Key == ogD)
+                                    if (!glassPaneGroups.Exists(createdGroup => createdGroup.Key == ogD)
                                         && !glassTrans)
                                     {
-                                        List<Polygon> addGroup = down.ToList();
+                                        List<Polygon> addGroup = holeGroup.ToList();
                                         clippedPolygonListResult.Add(addGroup);
                                     }
                                 }
@@ -437,10 +437,10 @@ namespace Eng_KDop
                         }
                         // An empty result, whether from no acceptable level or from being
                         // discarded above, falls back to the untouched group.
-                        if (kDopResultPolys.Count() == 0 && face.Count() > 0)
+                        if (kDopResultPolys.Count() == 0 && faceGroup.Count() > 0)
                         {
                             kDopResultPolys = new List<List<Polygon>>();
-                            kDopResultPolys.Add(face);
+                            kDopResultPolys.Add(faceGroup);
                         }
 
                         newSolid.group_faces.AddRange(kDopResultPolys);
@@ -522,32 +522,32 @@ namespace Eng_KDop
 
         public static SolidStruct TransformSolidNoRef(Matrix3D rotationalTransform, SolidStruct solid)
         {
-            SolidStruct temp = new SolidStruct(solid);
-            foreach (var vList in solid.group_faces)
+            SolidStruct transformedSolid = new SolidStruct(solid);
+            foreach (var faceGroup in solid.group_faces)
             {
-                List<Polygon> transformedPolyList = TransformSolidNoRef(rotationalTransform, vList);
-                temp.group_faces.Add(transformedPolyList);
+                List<Polygon> transformedPolyList = TransformSolidNoRef(rotationalTransform, faceGroup);
+                transformedSolid.group_faces.Add(transformedPolyList);
             }
 
-            return temp;
+            return transformedSolid;
         }
 
         public static List<Polygon> TransformSolidNoRef(Matrix3D rotationalTransform, List<Polygon> polyList)
         {
-            List<Polygon> rawPolyDataNoTran = new List<Polygon>();
+            List<Polygon> transformedPolygons = new List<Polygon>();
             foreach (var p in polyList)
             {
-                XYZ[] v3 = new XYZ[p.vertexArray.Length];
+                XYZ[] vertices = new XYZ[p.vertexArray.Length];
                 for (int i = 0; i < p.vertexArray.Length; i++)
                 {
                     var oriVer = p.vertexArray[i];
-                    v3[i] = new XYZ(rotationalTransform.Transform(new Point3D(oriVer.Point.X, oriVer.Point.Y, oriVer.Point.Z)));
+                    vertices[i] = new XYZ(rotationalTransform.Transform(new Point3D(oriVer.Point.X, oriVer.Point.Y, oriVer.Point.Z)));
                 }
-                Polygon polyTemp = new Polygon(p, v3);
-                rawPolyDataNoTran.Add(polyTemp);
+                Polygon polyTemp = new Polygon(p, vertices);
+                transformedPolygons.Add(polyTemp);
             }
 
-            return rawPolyDataNoTran;
+            return transformedPolygons;
         }
 
         private static void ReadBinaryFile(string inputFilePath, List<SolidStruct> solidLists, List<PlaneOld> sectionLists)
@@ -569,8 +569,8 @@ namespace Eng_KDop
                     }
 
                     // Read solids
-                    int loadedSolidIndexListCount = reader.ReadInt32();
-                    for (int i = 0; i < loadedSolidIndexListCount; i++)
+                    int solidCount = reader.ReadInt32();
+                    for (int i = 0; i < solidCount; i++)
                     {
                         SolidStruct s = new SolidStruct();
                         
@@ -738,7 +738,7 @@ namespace Eng_KDop
             FixedSizedQueue<MyTransformResult> tempQ = new FixedSizedQueue<MyTransformResult>();
             tempQ.Limit = 5;
 
-            double v = double.MaxValue;
+            double smallestVolume = double.MaxValue;
             // Tries angles from -45 to 45 degrees in steps of 2.5, 37 in all, and keeps the one
             // whose k-DOP has the smallest volume.
             for (double degreeToFind = -45; degreeToFind <= 45; degreeToFind += 2.5)
@@ -751,10 +751,10 @@ namespace Eng_KDop
                 var tempKDop = new KDop(transformedPolyList, 6);
                 double volume = tempKDop.GetVolume();
 
-                if (volume < v)
+                if (volume < smallestVolume)
                 {
-                    v = volume;
-                    result = new MyTransformResult { volume = v, transform = tempMatrix, transformPolygon = transformedPolyList };
+                    smallestVolume = volume;
+                    result = new MyTransformResult { volume = smallestVolume, transform = tempMatrix, transformPolygon = transformedPolyList };
                 }
             }
 
