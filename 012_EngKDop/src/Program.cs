@@ -525,8 +525,7 @@ namespace Eng_KDop
             SolidStruct transformedSolid = new SolidStruct(solid);
             foreach (var faceGroup in solid.group_faces)
             {
-                List<Polygon> transformedPolyList = TransformSolidNoRef(rotationalTransform, faceGroup);
-                transformedSolid.group_faces.Add(transformedPolyList);
+                transformedSolid.group_faces.Add(TransformSolidNoRef(rotationalTransform, faceGroup));
             }
 
             return transformedSolid;
@@ -543,8 +542,7 @@ namespace Eng_KDop
                     var oriVer = p.vertexArray[i];
                     vertices[i] = new XYZ(rotationalTransform.Transform(new Point3D(oriVer.Point.X, oriVer.Point.Y, oriVer.Point.Z)));
                 }
-                Polygon polyTemp = new Polygon(p, vertices);
-                transformedPolygons.Add(polyTemp);
+                transformedPolygons.Add(new Polygon(p, vertices));
             }
 
             return transformedPolygons;
@@ -628,9 +626,7 @@ namespace Eng_KDop
                                     float x = reader.ReadSingle();
                                     float y = reader.ReadSingle();
                                     float z = reader.ReadSingle();
-                                    XYZ xyz = new XYZ(x, y, z);
-
-                                    polygon.vertexArray[l] = xyz;
+                                    polygon.vertexArray[l] = new XYZ(x, y, z);
                                 }
 
                                 polygon.normal = polygon.findNormal();
