@@ -34,11 +34,11 @@ namespace Eng_KDop
             // tiny dotDir.
             if (Math.Round(dotDir, 4) != 0)
             {
-                double ddd = GetDFromVertArray(vertexArray, normal);
+                double planeD = GetDFromVertArray(vertexArray, normal);
 
                 // Solves origin + t*direction on the plane n·p + D = 0, so t = -(n·origin + D) /
                 // (n·direction).
-                double t = -(origin.DotProduct(normal) + ddd) / dotDir;
+                double t = -(origin.DotProduct(normal) + planeD) / dotDir;
                 if (t > 0)
                 {
                     XYZ hitPoint = origin + t * direction;
