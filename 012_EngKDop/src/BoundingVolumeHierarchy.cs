@@ -36,25 +36,25 @@ namespace Eng_KDop
         {
             // Polygons with area 0.5 or less are ignored, so tiny faces never add split candidates
             // or widen the parent bound computed below.
-            List<Polygon> temp = binaryTreePoly.Root.Value.Where(p => p.Area() > 0.5).ToList();
+            List<Polygon> largePolygons = binaryTreePoly.Root.Value.Where(p => p.Area() > 0.5).ToList();
 
-            if (temp.Count == 0)
+            if (largePolygons.Count == 0)
             {
                 return;
             }
             //X 
-            x_splitPoint.AddRange(temp.Where(p => p.findNormal().IsAlmostEqualTo(XYZ.BasisX)).Select(p => p.vertexArray.Select(pt => pt.X).Average()));
-            x_splitPoint.AddRange(temp.Where(p => {
+            x_splitPoint.AddRange(largePolygons.Where(p => p.findNormal().IsAlmostEqualTo(XYZ.BasisX)).Select(p => p.vertexArray.Select(pt => pt.X).Average()));
+            x_splitPoint.AddRange(largePolygons.Where(p => {
                 return p.findNormal().IsAlmostEqualTo(-XYZ.BasisX);
             }).Select(p => p.vertexArray.Select(pt => pt.X).Average()));
 
             //Y
-            y_splitPoint.AddRange(temp.Where(p => p.findNormal().IsAlmostEqualTo(XYZ.BasisY)).Select(p => p.vertexArray.Select(pt => pt.Y).Average()));
-            y_splitPoint.AddRange(temp.Where(p => p.findNormal().IsAlmostEqualTo(-XYZ.BasisY)).Select(p => p.vertexArray.Select(pt => pt.Y).Average()));
+            y_splitPoint.AddRange(largePolygons.Where(p => p.findNormal().IsAlmostEqualTo(XYZ.BasisY)).Select(p => p.vertexArray.Select(pt => pt.Y).Average()));
+            y_splitPoint.AddRange(largePolygons.Where(p => p.findNormal().IsAlmostEqualTo(-XYZ.BasisY)).Select(p => p.vertexArray.Select(pt => pt.Y).Average()));
 
             //Z 
-            z_splitPoint.AddRange(temp.Where(p => p.findNormal().IsAlmostEqualTo(XYZ.BasisZ)).Select(p => p.vertexArray.Select(pt => pt.Z).Average()));
-            z_splitPoint.AddRange(temp.Where(p => p.findNormal().IsAlmostEqualTo(-XYZ.BasisZ)).Select(p => p.vertexArray.Select(pt => pt.Z).Average()));
+            z_splitPoint.AddRange(largePolygons.Where(p => p.findNormal().IsAlmostEqualTo(XYZ.BasisZ)).Select(p => p.vertexArray.Select(pt => pt.Z).Average()));
+            z_splitPoint.AddRange(largePolygons.Where(p => p.findNormal().IsAlmostEqualTo(-XYZ.BasisZ)).Select(p => p.vertexArray.Select(pt => pt.Z).Average()));
 
             // Candidates that match after rounding to two decimals are collapsed to the first one
             // seen, then sorted. For example 2.001 and 1.998 both round to 2.00 and only 2.001 is
@@ -65,7 +65,7 @@ namespace Eng_KDop
 
             // Distances is read as min X, Y, Z at 0..2 and max X, Y, Z at 3..5, which matches the
             // filtering in CalculateSplit.
-            KDop currentBound = new KDop(temp, 6);
+            KDop currentBound = new KDop(largePolygons, 6);
             this.parentRangeX = currentBound.getDeltaX6();
             this.parentRangeY = currentBound.getDeltaY6();
             this.parentRangeZ = currentBound.getDeltaZ6();
@@ -97,12 +97,12 @@ namespace Eng_KDop
                 }
                 // This is the plane constant d in ax+by+cz+d=0 through the split point. For axis
                 // (1,0,0) and point (3,0,0), d is -3.
-                double dPlanter = -((axis.X * point.X) + (axis.Y * point.Y) + (axis.Z * point.Z));
-                Plane splittingPlane = new Plane(axis, dPlanter);
+                double planeD = -((axis.X * point.X) + (axis.Y * point.Y) + (axis.Z * point.Z));
+                Plane splittingPlane = new Plane(axis, planeD);
                 // The inverse plane keeps the other half-space, so each child gets the polygons
                 // clipped to its own side. Polygons that cross the plane are cut and appear in
                 // both children.
-                Plane splittingPlaneInv = new Plane(-axis, -dPlanter);
+                Plane splittingPlaneInv = new Plane(-axis, -planeD);
 
 
                 List<Polygon> leftPolygonList = Sectioning.ClipPolygonsByPlane(Node.Value, splittingPlane).ToList();
@@ -242,8 +242,8 @@ namespace Eng_KDop
 
                     // The merged bound is rebuilt from the corner faces of both parts, so it
                     // encloses both of them.
-                    KDop tempCombinedDOP = new KDop(tempL.Select(p => p.vertexArray).ToList(), K);
-                    tempCombineDOP.Add(tempCombinedDOP);
+                    KDop mergedKDop = new KDop(tempL.Select(p => p.vertexArray).ToList(), K);
+                    tempCombineDOP.Add(mergedKDop);
                 }
                 return tempCombineDOP;
             }
