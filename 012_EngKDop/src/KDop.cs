@@ -26,19 +26,19 @@ namespace Eng_KDop
         public KDop(List<Polygon> polygonList, int k = 6)
         {
             K = k;
-            XYZ minX = new XYZ();
+            XYZ firstVertex = new XYZ();
             // With an empty list, or a first polygon that has no vertices, the bounds start from
             // the default XYZ and that point stays inside the box.
             if (polygonList.Count > 0 && polygonList[0].vertexArray.Length > 0)
             {
-                minX = polygonList[0].vertexArray[0];
+                firstVertex = polygonList[0].vertexArray[0];
             }
-            double minimumX = minX.X, minimumZ;
-            double maximumX = minX.X, maximumZ;
-            double minimumY = minX.Y;
-            double maximumY = minX.Y;
-            minimumZ = minX.Z;
-            maximumZ = minX.Z;
+            double minimumX = firstVertex.X, minimumZ;
+            double maximumX = firstVertex.X, maximumZ;
+            double minimumY = firstVertex.Y;
+            double maximumY = firstVertex.Y;
+            minimumZ = firstVertex.Z;
+            maximumZ = firstVertex.Z;
 
             foreach (var pl in polygonList)
             {
@@ -76,7 +76,7 @@ namespace Eng_KDop
                 double d3 = 0, d4 = 0;
                 // The diagonal extremes are seeded from the first vertex, or from a zero vertex
                 // when the list is empty, before every vertex is scanned.
-                getDistance10(minX, out Distances[3], out Distances[4]);
+                getDistance10(firstVertex, out Distances[3], out Distances[4]);
                 Distances[8] = Distances[3];
                 Distances[9] = Distances[4];
                 // The diagonal normals are not unit length, so the diagonal "distances" are the
@@ -111,18 +111,18 @@ namespace Eng_KDop
         public KDop(List<XYZ> allVertexList, int k = 6)
         {
             K = k;
-            XYZ minX = new XYZ();
+            XYZ firstVertex = new XYZ();
             // With an empty list, every bound comes from the default XYZ.
             if (allVertexList.Count > 0)
             {
-                minX = allVertexList.First();
+                firstVertex = allVertexList.First();
             }
-            double minimumX = minX.X, minimumZ;
-            double maximumX = minX.X, maximumZ;
-            double minimumY = minX.Y;
-            double maximumY = minX.Y;
-            minimumZ = minX.Z;
-            maximumZ = minX.Z;
+            double minimumX = firstVertex.X, minimumZ;
+            double maximumX = firstVertex.X, maximumZ;
+            double minimumY = firstVertex.Y;
+            double maximumY = firstVertex.Y;
+            minimumZ = firstVertex.Z;
+            maximumZ = firstVertex.Z;
 
             foreach (var vertex in allVertexList)
             {
@@ -155,7 +155,7 @@ namespace Eng_KDop
             if (K == 10)
             {
                 double d3 = 0, d4 = 0;
-                getDistance10(minX, out Distances[3], out Distances[4]);
+                getDistance10(firstVertex, out Distances[3], out Distances[4]);
                 Distances[8] = Distances[3];
                 Distances[9] = Distances[4];
                 Normals[3] = new XYZ(-1, -1, 0);
