@@ -97,18 +97,18 @@ namespace Eng_KDop
         }
         public XYZ CenterXYZ()
         {
-            List<double> gooXs = new List<double>();
-            List<double> gooYs = new List<double>();
-            List<double> gooZs = new List<double>();
+            List<double> xValues = new List<double>();
+            List<double> yValues = new List<double>();
+            List<double> zValues = new List<double>();
             for (int i = 0; i < vertexArray.Count(); i++)
             {
-                gooXs.Add(vertexArray[i].X);
-                gooYs.Add(vertexArray[i].Y);
-                gooZs.Add(vertexArray[i].Z);
+                xValues.Add(vertexArray[i].X);
+                yValues.Add(vertexArray[i].Y);
+                zValues.Add(vertexArray[i].Z);
             }
             // This is the centre of the axis-aligned bounding box, not the vertex average. For
             // example, (0,0,0), (2,0,0), (0,4,0) gives (1,2,0).
-            return new XYZ((gooXs.Max() + gooXs.Min()) / 2, (gooYs.Max() + gooYs.Min()) / 2, (gooZs.Max() + gooZs.Min()) / 2);
+            return new XYZ((xValues.Max() + xValues.Min()) / 2, (yValues.Max() + yValues.Min()) / 2, (zValues.Max() + zValues.Min()) / 2);
         }
         public bool Contains(XYZ pt)
         {
