@@ -17,45 +17,45 @@ namespace Eng_KDop
         {
             Parallel.ForEach(solidInput, solid =>
             {
-                SolidStruct solid2 = new SolidStruct(solid);
+                SolidStruct clippedSolid = new SolidStruct(solid);
 
-                solid2.faces = solid.faces.SelectMany(poly => ClipPolygonsByPlanes(poly, planeInput)).ToList();
+                clippedSolid.faces = solid.faces.SelectMany(poly => ClipPolygonsByPlanes(poly, planeInput)).ToList();
 
                 // A solid with no faces to begin with counts as unchanged. One whose faces were
                 // all clipped away counts as discarded.
-                if (solid2.faces.Count() == 0)
+                if (clippedSolid.faces.Count() == 0)
                 {
                     if (solid.faces.Count() == 0)
                     {
-                        solid2.statusFlag = StatusField.Section_NoChange;
+                        clippedSolid.statusFlag = StatusField.Section_NoChange;
                     }
                     else
                     {
-                        solid2.statusFlag = StatusField.Section_Discarded;
+                        clippedSolid.statusFlag = StatusField.Section_Discarded;
                     }
                 }
 
                 // All() is true for an empty list, so the flag set just above is replaced by
                 // Discarded even for a solid that had no faces.
-                if (solid2.faces.All(f => f.statusFlag == StatusField.Section_Discarded))
+                if (clippedSolid.faces.All(f => f.statusFlag == StatusField.Section_Discarded))
                 {
-                    solid2.statusFlag = StatusField.Section_Discarded;
-                    solid2.faces.Clear();
+                    clippedSolid.statusFlag = StatusField.Section_Discarded;
+                    clippedSolid.faces.Clear();
                 }
-                else if (solid2.faces.Count(f => f.statusFlag == StatusField.Section_Discarded) > 0)
+                else if (clippedSolid.faces.Count(f => f.statusFlag == StatusField.Section_Discarded) > 0)
                 {
-                    solid2.statusFlag = StatusField.Section_Clipped;
+                    clippedSolid.statusFlag = StatusField.Section_Clipped;
                 }
-                else if (solid2.faces.Count(f => f.statusFlag == StatusField.Section_Clipped) > 0)
+                else if (clippedSolid.faces.Count(f => f.statusFlag == StatusField.Section_Clipped) > 0)
                 {
-                    solid2.statusFlag = StatusField.Section_Clipped;
+                    clippedSolid.statusFlag = StatusField.Section_Clipped;
                 }
                 else
                 {
-                    solid2.statusFlag = StatusField.Section_NoChange;
+                    clippedSolid.statusFlag = StatusField.Section_NoChange;
                 }
 
-                clippedOutput.Add(solid2);
+                clippedOutput.Add(clippedSolid);
             });
         }
 
