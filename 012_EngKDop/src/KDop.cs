@@ -665,18 +665,18 @@ namespace Eng_KDop
             {
                 tempTransform = new Matrix3D();
                 tempTransform.Rotate(new Quaternion(axis, deg));
-                List<XYZ[]> list1 = triList.Select(tri => new XYZ[] { new XYZ(tempTransform.Transform(new System.Windows.Media.Media3D.Point3D(tri[0].X, tri[0].Y, tri[0].Z))),
+                List<XYZ[]> rotatedTriList = triList.Select(tri => new XYZ[] { new XYZ(tempTransform.Transform(new System.Windows.Media.Media3D.Point3D(tri[0].X, tri[0].Y, tri[0].Z))),
                                                                       new XYZ(tempTransform.Transform(new System.Windows.Media.Media3D.Point3D(tri[1].X, tri[1].Y, tri[1].Z))),
                                                                       new XYZ(tempTransform.Transform(new System.Windows.Media.Media3D.Point3D(tri[2].X, tri[2].Y, tri[2].Z)))}).ToList();
-                KDop temp = new KDop(list1);
-                double tempVolume = temp.GetVolume();
+                KDop rotatedKDop = new KDop(rotatedTriList);
+                double tempVolume = rotatedKDop.GetVolume();
                 // Only a strictly smaller volume is accepted, so on a tie the earlier angle wins,
                 // and no turn is kept unless it improves on the unturned volume.
                 if (tempVolume < currentVolume)
                 {
                     currentVolume = tempVolume;
                     minDeg = deg;
-                    modifiedTriList = list1;
+                    modifiedTriList = rotatedTriList;
                 }
             }
 
