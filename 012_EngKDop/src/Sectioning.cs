@@ -87,8 +87,7 @@ namespace Eng_KDop
             List<Vector> intersectionVector = new List<Vector>();
             foreach (Polygon polygon in polygonList)
             {
-                List<Polygon> clippedPolygons = ClipPolygonByPlane(polygon, plane, ref intersectionVector);
-                resultPolygons.AddRange(clippedPolygons);
+                resultPolygons.AddRange(ClipPolygonByPlane(polygon, plane, ref intersectionVector));
             }
 
             return resultPolygons;
