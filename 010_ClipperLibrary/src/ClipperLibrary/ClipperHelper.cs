@@ -140,8 +140,8 @@ namespace ClipperLibrary
             }
 
             // This is the extent of the bounding box, max minus min, not its midpoint.
-            var center = max - min;
-            transformToCenter = Matrix4.CreateTranslation(-center);
+            var extent = max - min;
+            transformToCenter = Matrix4.CreateTranslation(-extent);
             TransformPaths(ref pathList, transformToCenter);
         }
 
