@@ -138,7 +138,7 @@ namespace Eng_Section
 
             List<Polygon> result = new List<Polygon>();
             List<ClipXYZ> vertexArray = polygon.vertexArray.Select(v => new ClipXYZ(v)).ToList();
-            int side = vertexArray.Count();
+            int vertexCount = vertexArray.Count();
 
             foreach (ClipXYZ vertex in vertexArray)
             {
@@ -177,11 +177,11 @@ namespace Eng_Section
             #region refine first
             List<ClipXYZ> intersectVertexArray = new List<ClipXYZ>();
             
-            for (int i = 0; i < side; i++)
+            for (int i = 0; i < vertexCount; i++)
             {
                 // Compute the vector from the current vertex to the next one.
                 ClipXYZ vertex1 = vertexArray[i];
-                ClipXYZ vertex2 = vertexArray[(i + 1) % side];
+                ClipXYZ vertex2 = vertexArray[(i + 1) % vertexCount];
 
                 intersectVertexArray.Add(vertex1);
                 
