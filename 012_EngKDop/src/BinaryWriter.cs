@@ -63,9 +63,9 @@ namespace Eng_KDop
                 WriteInteger(0);
         }
 
-        public void WriteShort(short statusFlag)
+        public void WriteShort(short value)
         {
-            Write(statusFlag);
+            Write(value);
         }
     }
 }
