@@ -97,8 +97,7 @@ namespace DrareVo
             {
                 // COM hands the window as a plain int; it is wrapped as IWin32Window so ShowDialog
                 // can take it as the parent.
-                WindowWrapper ww = new WindowWrapper(new IntPtr(_ownerHwnd));
-                res = dlg.ShowDialog(ww);
+                res = dlg.ShowDialog(new WindowWrapper(new IntPtr(_ownerHwnd)));
             }
             else
                 res = dlg.ShowDialog();
