@@ -168,12 +168,12 @@ namespace Eng_KDop
 
             int ct;
 
-            XYZ crossProduct = FindNormalFromVertices(vertexArray);
-            if (double.IsNaN(crossProduct.X) || double.IsNaN(crossProduct.Y) || double.IsNaN(crossProduct.Z)) return 0.0;
+            XYZ normal = FindNormalFromVertices(vertexArray);
+            if (double.IsNaN(normal.X) || double.IsNaN(normal.Y) || double.IsNaN(normal.Z)) return 0.0;
 
-            Xx = (crossProduct.X > 0.0) ? crossProduct.X : -crossProduct.X;
-            Yy = (crossProduct.Y > 0.0) ? crossProduct.Y : -crossProduct.Y;
-            Zz = (crossProduct.Z > 0.0) ? crossProduct.Z : -crossProduct.Z;
+            Xx = (normal.X > 0.0) ? normal.X : -normal.X;
+            Yy = (normal.Y > 0.0) ? normal.Y : -normal.Y;
+            Zz = (normal.Z > 0.0) ? normal.Z : -normal.Z;
 
             ct = 3;
             // ct picks the dominant axis: 1 is X, 2 is Y, 3 is Z. Ties fall to the later axis.
