@@ -284,17 +284,17 @@ namespace Eng_Section
             SolidStruct newSolid = new SolidStruct(solid);
             foreach (Polygon face in solid.faces)
             {
-              Triangle face_T = new Triangle(face.vertexArray);
-              // planeInput is non-empty here, so clipVals is never null.
-              List<Triangle> clipVals = ClipTriangleByPlanes(face_T, planeInput);
+              Triangle faceTriangle = new Triangle(face.vertexArray);
+              // planeInput is non-empty here, so clippedTriangles is never null.
+              List<Triangle> clippedTriangles = ClipTriangleByPlanes(faceTriangle, planeInput);
               List<Polygon> newPolygon = new List<Polygon>();
-              foreach (var val in clipVals)
+              foreach (var clippedTriangle in clippedTriangles)
               {
-                Polygon polyVal = new Polygon(face);
-                polyVal.vertexArray = val.Vertices;
-                polyVal.statusFlag = val.StatusFlag;
-                polyVal.normal = polyVal.findNormal();
-                newPolygon.Add(polyVal);
+                Polygon clippedPolygon = new Polygon(face);
+                clippedPolygon.vertexArray = clippedTriangle.Vertices;
+                clippedPolygon.statusFlag = clippedTriangle.StatusFlag;
+                clippedPolygon.normal = clippedPolygon.findNormal();
+                newPolygon.Add(clippedPolygon);
               }
               newSolid.faces.AddRange(newPolygon);
             }
