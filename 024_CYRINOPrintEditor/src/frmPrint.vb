@@ -250,13 +250,13 @@ Partial Public Class frmPrint
             pAPI.IsConnected(thisPage.PageProps.PrinterName)
         Catch exc As Exception
         End Try
-        Dim h As Single = pageProps.GetDistanceFromPixels(pageProps.PageWidth / 100.0F)
-        Dim w As Single = pageProps.GetDistanceFromPixels(pageProps.PageHeight / 100.0F)
+        Dim paperWidth As Single = pageProps.GetDistanceFromPixels(pageProps.PageWidth / 100.0F)
+        Dim paperHeight As Single = pageProps.GetDistanceFromPixels(pageProps.PageHeight / 100.0F)
 
         Dim info As String = ""
         If myPrintType = printTypes.Print Then
             info = thisPage.Text & vbNewLine & "Printer: " & pageProps.PrinterName & s & vbNewLine & "Paper: " & pageProps.PaperName & vbNewLine & _
-                "Paper Size: " & CStr(h) & " X " & CStr(w)
+                "Paper Size: " & CStr(paperWidth) & " X " & CStr(paperHeight)
         End If
         lblInfo.Text = info
         pageProps = Nothing
@@ -358,13 +358,13 @@ Partial Public Class frmPrint
             ' One job per copy. Each pass starts the job at the first checked item, and Exit For
             ' leaves the remaining pages to PrintPage.
             For cpys As Integer = 0 To CInt(txtCopies.Value - 1)
-                Dim CurrenPageIndex As Integer = 0
+                Dim currentPageIndex As Integer = 0
                 pageCount = 0
                 For Each item As ListViewItem In ListViewEx1.Items
                     If item.Checked Then
                         item.Selected = True
                         Me.page = item.Tag
-                        intPageListIndex = CurrenPageIndex
+                        intPageListIndex = currentPageIndex
 
                         With PrintDoc
                             Try
@@ -417,7 +417,7 @@ Partial Public Class frmPrint
                         pageCount += 1
                         Exit For
                     End If
-                    CurrenPageIndex += 1
+                    currentPageIndex += 1
                 Next
             Next ' copies
 
