@@ -47,21 +47,21 @@ Partial Public Class frmMain
                 'Save printer name
 
                 'now check bounds of pagesize
-                Dim maxVar As Integer = 120
-                Dim minBound As Integer = 3048
+                Dim maxImperialSize As Integer = 120
+                Dim maxMetricSize As Integer = 3048
                 ' Clamps sizes to 4 to 120 for imperial units and 100 to 3048 otherwise. The text
                 ' is converted to a number for the comparison, so non-numeric text throws and is
                 ' reported by the Catch.
                 If fMain.ProjectProps.UnitOfMesaure = CYRINO.VisualObjects.eUnitOfMeasure.Imperial Then
-                    If txtPrintWidth.Text > maxVar Then
-                        txtPrintWidth.Text = maxVar
+                    If txtPrintWidth.Text > maxImperialSize Then
+                        txtPrintWidth.Text = maxImperialSize
                     End If
-                    If txtPrintHeight.Text > maxVar Then txtPrintHeight.Text = maxVar
+                    If txtPrintHeight.Text > maxImperialSize Then txtPrintHeight.Text = maxImperialSize
                     If txtPrintWidth.Text < 4 Then txtPrintWidth.Text = 4
                     If txtPrintHeight.Text < 4 Then txtPrintHeight.Text = 4
                 Else
-                    If txtPrintWidth.Text > minBound Then txtPrintWidth.Text = minBound
-                    If txtPrintHeight.Text > minBound Then txtPrintHeight.Text = minBound
+                    If txtPrintWidth.Text > maxMetricSize Then txtPrintWidth.Text = maxMetricSize
+                    If txtPrintHeight.Text > maxMetricSize Then txtPrintHeight.Text = maxMetricSize
                     If txtPrintWidth.Text < 100 Then txtPrintWidth.Text = 100
                     If txtPrintHeight.Text < 100 Then txtPrintHeight.Text = 100
                 End If
