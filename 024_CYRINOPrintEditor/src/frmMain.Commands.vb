@@ -237,13 +237,13 @@ Partial Public Class frmMain
                 Dim h As Single = .PageHeight
                 Dim X As Integer
                 For X = 0 To pd.DefaultPageSettings.PrinterSettings.PaperSizes.Count - 1
-                    Dim sInputType As String = pd.DefaultPageSettings.PrinterSettings.PaperSizes(X).PaperName
-                    Dim hh As Single = pd.DefaultPageSettings.PrinterSettings.PaperSizes(X).Height
-                    Dim ww As Single = pd.DefaultPageSettings.PrinterSettings.PaperSizes(X).Width
+                    Dim paperSizeName As String = pd.DefaultPageSettings.PrinterSettings.PaperSizes(X).PaperName
+                    Dim paperHeight As Single = pd.DefaultPageSettings.PrinterSettings.PaperSizes(X).Height
+                    Dim paperWidth As Single = pd.DefaultPageSettings.PrinterSettings.PaperSizes(X).Width
                     ' The first paper whose width and height both equal the page's, or whose name
                     ' matches ignoring case, wins. If none matches, the printer's default paper
                     ' stays.
-                    If (ww = w AndAlso hh = h) Or PaperName.ToLower = sInputType.ToLower Then
+                    If (paperWidth = w AndAlso paperHeight = h) Or PaperName.ToLower = paperSizeName.ToLower Then
                         pd.DefaultPageSettings.PrinterSettings.DefaultPageSettings.PaperSize = pd.DefaultPageSettings.PrinterSettings.PaperSizes(X)
                         Exit For
                     End If
@@ -380,23 +380,23 @@ Partial Public Class frmMain
     End Sub
 
     Public Sub UpdatePageSetupEnabled()
-        ' custom is the inverse of the check box: True means custom paper is not checked.
-        Dim custom As Boolean = Not chkCustomPaper.Checked
-        Me.btnPaperSelect.Visible = custom
-        If custom = False Then
+        ' standardPaper is the inverse of the check box: True means custom paper is not checked.
+        Dim standardPaper As Boolean = Not chkCustomPaper.Checked
+        Me.btnPaperSelect.Visible = standardPaper
+        If standardPaper = False Then
             ' Puts the size list over the name box, 5 px higher and as wide as the printer list.
             Me.cPaperSizes.Location = New Point(txtPaperName.Location.X, txtPaperName.Location.Y - 5)
             Me.cPaperSizes.Width = Me.cmbPrintersSelect.Width
         End If
         ' An empty paper name defaults to "Letter".
         If String.IsNullOrEmpty(Me.txtPaperName.Text) Then Me.txtPaperName.Text = "Letter"
-        Me.txtPaperName.Visible = custom
-        Me.cPaperSizes.Visible = Not custom
-        Me.txtPrintWidth.Enabled = Not custom
-        Me.txtPrintHeight.Enabled = Not custom
-        Me.lblHeight.Enabled = Not custom
-        Me.MarginPanel.Enabled = Not custom
-        Me.OreintPanel.Enabled = Not custom
+        Me.txtPaperName.Visible = standardPaper
+        Me.cPaperSizes.Visible = Not standardPaper
+        Me.txtPrintWidth.Enabled = Not standardPaper
+        Me.txtPrintHeight.Enabled = Not standardPaper
+        Me.lblHeight.Enabled = Not standardPaper
+        Me.MarginPanel.Enabled = Not standardPaper
+        Me.OreintPanel.Enabled = Not standardPaper
 
         ' Called with Nothing sender and args, so that handler must not use them.
         cPaperSizes_SelectedIndexChanged(Nothing, Nothing)
