@@ -147,17 +147,17 @@ Partial Public Class frmMain
 
     Public Sub EnableMenu(ByVal b As Boolean)
         On Error Resume Next
-        ' With On Error Resume Next, a missing page or surface skips the failing lines. bbb then
+        ' With On Error Resume Next, a missing page or surface skips the failing lines. hasSelection then
         ' keeps its default False, so copy, cut and delete end up disabled.
         Dim no = IsNothing(Me.SelectedPage.DS.SelectedObject)
-        Dim bbb = b And Me.SelectedPage.DS.SelectedItems.Count > 0
-        bCopy2.Enabled = bbb
-        bCopy3.Enabled = bbb
+        Dim hasSelection = b And Me.SelectedPage.DS.SelectedItems.Count > 0
+        bCopy2.Enabled = hasSelection
+        bCopy3.Enabled = hasSelection
 
-        bCut2.Enabled = bbb
-        bCut3.Enabled = bbb
+        bCut2.Enabled = hasSelection
+        bCut3.Enabled = hasSelection
 
-        tDelete.Enabled = bbb
+        tDelete.Enabled = hasSelection
 
         ' The properties control is only ever disabled here. Enabling it is left to other code.
         If b = False Then
