@@ -257,14 +257,14 @@ Partial Public Class frmMain
     End Sub
     Private Function isOnScreen(form As Form) As Boolean
         Dim screens() As Screen = Screen.AllScreens
-        Dim formRectangle As Point = New Point(form.Left, form.Top)
+        Dim formCorner As Point = New Point(form.Left, form.Top)
         For Each screen As Screen In screens
             ' The tested rectangle is shifted 10 pixels up and left but keeps its size, so only
             ' the window's top-left corner is checked. For a 1920x1040 working area at 0,0 the
             ' range is -10..1909 by -10..1029, so a corner at -8,-8 counts as on screen and one at
             ' 1915,0 does not.
             Dim screenRectangle As Rectangle = New Rectangle(screen.WorkingArea.Left - 10, screen.WorkingArea.Top - 10, screen.WorkingArea.Width, screen.WorkingArea.Height)
-            If screenRectangle.Contains(formRectangle) Then Return True
+            If screenRectangle.Contains(formCorner) Then Return True
         Next
 
         Return False
