@@ -478,12 +478,12 @@ Module modMain
         ' The entry is logged before the dialog, so it is recorded even if the program then ends.
         fMain.Logging.LogEntry(m)
 
-        Dim MsgBoxResult As DialogResult = eForm.ShowDialog
+        Dim reportResult As DialogResult = eForm.ShowDialog
         eForm.Dispose()
         Try
             fMain.Cursor = Cursors.Default
             ' Abort from the report, or ForceClose, closes the main form.
-            If MsgBoxResult = Windows.Forms.DialogResult.Abort Or ForceClose Then
+            If reportResult = Windows.Forms.DialogResult.Abort Or ForceClose Then
                 fMain.Close()
             End If
         Catch ex3 As Exception
