@@ -940,14 +940,14 @@ Public Class frmLayout
             fMain.btnZoomWindow2.Checked = (e.Amount = 1)
         End If
 
-        ' cnt2 makes only the first StartUpFinished after each StartUpBegin trigger a refresh.
+        ' startUpRefreshCount makes only the first StartUpFinished after each StartUpBegin trigger a refresh.
         If e.Type = StatusUpdateType.StartUpBegin Then
-            cnt2 = 0
+            startUpRefreshCount = 0
         End If
         If e.Type = StatusUpdateType.StartUpFinished Then
-            If cnt2 = 0 Then
+            If startUpRefreshCount = 0 Then
                 RefreshFromThread("")
-                cnt2 += 1
+                startUpRefreshCount += 1
                 Exit Sub
             End If
             Exit Sub
@@ -1029,7 +1029,7 @@ Public Class frmLayout
 
         fMain.Logging.LogEntry(e.Type.ToString & " - StatusUpdate", e.Message)
     End Sub
-    Private cnt2 As Integer = 0
+    Private startUpRefreshCount As Integer = 0
     Private cnt As Integer = 0
     ''' <summary>
     ''' Can be called from any thread. From another thread it queues itself with BeginInvoke and
@@ -1056,9 +1056,9 @@ Public Class frmLayout
         If fMain.IsUpdating Then Exit Sub
 
         Dim pg As Page = Me.SelectedPage
-        Dim ishow As Boolean = False
+        Dim hasSelection As Boolean = False
         Try
-            ishow = Not IsNothing(pg.DS.SelectedObject)
+            hasSelection = Not IsNothing(pg.DS.SelectedObject)
         Catch ex As Exception
 
         End Try
@@ -1066,7 +1066,7 @@ Public Class frmLayout
         fMain.EnableMenu(True)
         fMain.PropertiesTELDENO.SetObject(pg.DS)
 
-        If ishow = False Then
+        If hasSelection = False Then
             fMain.ShowRibbonTab(frmMain.ToolPanels.home)
             fMain.ToolBars.statusMessage = ""
             fMain.Panel1("")
@@ -1093,7 +1093,7 @@ Public Class frmLayout
         End If
         Dim where As String = "100"
 
-        Dim NewYdsURI As String = ""
+        Dim schemaPath As String = ""
         fMain.IsBuzyUI = True
         fMain.Panel1("Creating new item from template...")
         With SelectedPage
@@ -1164,7 +1164,7 @@ Public Class frmLayout
 
                     ' Tables not loaded from a template take their schema from TableDir, under
                     ' the object name. ObjectSaveAsFactory writes to that same path.
-                    NewYdsURI = fMain.TableDir & newon.Name & ".xml"
+                    schemaPath = fMain.TableDir & newon.Name & ".xml"
                     If isAlternativeTable Then
                         newon.DataSource = alternative & ".xml"
 
@@ -1172,8 +1172,8 @@ Public Class frmLayout
                             .TitleText = alternative.Replace("_", " ")
 
                             If Not String.IsNullOrEmpty(sData) Then
-                                NewYdsURI = fMain.TableDir & sData
-                                .SchemaFile = NewYdsURI
+                                schemaPath = fMain.TableDir & sData
+                                .SchemaFile = schemaPath
                             End If
                         End With
                     End If
@@ -1182,7 +1182,7 @@ skipSet:
 
                 If TypeOf newon Is CYRINO.GraphicObjects.TableGraphic And Not loadedFromUserTemplate Then
                     With CType(newon, CYRINO.GraphicObjects.TableGraphic)
-                        .SchemaFile = NewYdsURI
+                        .SchemaFile = schemaPath
                         'make sure you get the object first.
                         Try
 
@@ -1615,7 +1615,7 @@ skipSet:
         If Not IsNothing(objects) And objects.Count <> 0 Then
             Try
 
-                Dim temppName As String = "User Template"
+                Dim templateTypeName As String = "User Template"
                 Dim path As String = fMain.UserObjectsDir
                 Dim titlen As String
 
@@ -1624,11 +1624,11 @@ skipSet:
                     If TypeOf (objects.Item(0)) Is CYRINO.VisualObjects.GraphicObjects.TitleBlockGraphic Then
                         titlen = "Title Block"
                         path = fMain.UserTitleBlocksDir
-                        temppName = "Titleblock"
+                        templateTypeName = "Titleblock"
                     ElseIf TypeOf (objects.Item(0)) Is NoteGraphic Then
                         titlen = "Note"
                         path = fMain.UserNotesDir
-                        temppName = "Note"
+                        templateTypeName = "Note"
                     End If
                 Else
                     titlen = "User Template_(" & objects.Count & ") Objects"
@@ -1640,7 +1640,7 @@ skipSet:
                 Dim allowSave As Boolean = isDefault
                 If Not allowSave Then
                     Dim frm As New frmTemplateSave
-                    frm.TemplateTypeName = temppName
+                    frm.TemplateTypeName = templateTypeName
                     frm.TemplateDirectory = path
                     frm.TemplateName = titlen
 
