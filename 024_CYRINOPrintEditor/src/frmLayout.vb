@@ -310,8 +310,7 @@ Public Class frmLayout
             ' PageFull mode serializes the whole current page. The element is placed into a
             ' throwaway document and rebuilt into NewPage through CreatePageFromNode, which
             ' also refreshes title blocks and tables.
-            Dim root2 As System.Xml.XmlElement = SavePage.CreateNodeFromPage(SelectedPage, SaveDoc, SaveUtility, CYRINO.GraphicObjects.Enums.XMLSaveModes.PageFull)
-            root = root2
+            root = SavePage.CreateNodeFromPage(SelectedPage, SaveDoc, SaveUtility, CYRINO.GraphicObjects.Enums.XMLSaveModes.PageFull)
             SaveDoc.AppendChild(root)
             CreatePageFromNode(root, NewPage)
             HasTemplate = True
@@ -1828,8 +1827,7 @@ skipSet:
             Dim SavePage As New clsFileSave
             Dim root As System.Xml.XmlElement
             ' PageOnly mode is used for templates; copying a page uses PageFull.
-            Dim root2 As System.Xml.XmlElement = SavePage.CreateNodeFromPage(SelectedPage, SaveDoc, SaveUtility, CYRINO.GraphicObjects.Enums.XMLSaveModes.PageOnly)
-            root = root2
+            root = SavePage.CreateNodeFromPage(SelectedPage, SaveDoc, SaveUtility, CYRINO.GraphicObjects.Enums.XMLSaveModes.PageOnly)
             SaveDoc.AppendChild(root)
             SaveUtility = Nothing
             Try
