@@ -40,7 +40,7 @@ Public Class clsToolBox
         Dim itemsInRow As Integer = 0
         Dim ImageSize = 100
         Dim scale = 1.1
-        Dim indvidualProductCtn As New ItemContainer With {.LayoutOrientation = eOrientation.Horizontal}
+        Dim individualProductCtn As New ItemContainer With {.LayoutOrientation = eOrientation.Horizontal}
         Dim specSheetContainer As New ItemContainer With {.LayoutOrientation = eOrientation.Horizontal}
         Dim productsDir As New List(Of String)
         Dim frmLs = New CYRINO.GraphicObjects.Utility.FromXMLUtility
@@ -55,7 +55,7 @@ Public Class clsToolBox
             .Tooltip = "Product Images and Specification Sheets"
             .SubItems.Clear()
 
-            .SubItems.Add(indvidualProductCtn)
+            .SubItems.Add(individualProductCtn)
 
             Dim catalogNumbers As New List(Of String)
 
@@ -182,9 +182,9 @@ Public Class clsToolBox
                                 ' products give rows of 3, 3 and 1.
                                 If itemsInRow = 3 Then
                                     itemsInRow = 0
-                                    indvidualProductCtn = New ItemContainer With {.LayoutOrientation = eOrientation.Horizontal}
+                                    individualProductCtn = New ItemContainer With {.LayoutOrientation = eOrientation.Horizontal}
                                     specSheetContainer = New ItemContainer With {.LayoutOrientation = eOrientation.Horizontal}
-                                    .SubItems.Add(indvidualProductCtn)
+                                    .SubItems.Add(individualProductCtn)
                                 End If
 
                                 Dim cont3 = New DevComponents.DotNetBar.ItemContainer() With {.LayoutOrientation = DevComponents.DotNetBar.eOrientation.Vertical, .MinimumSize = New System.Drawing.Size(210, 50)}
@@ -200,7 +200,7 @@ Public Class clsToolBox
                                 End With
 
 
-                                indvidualProductCtn.SubItems.Add(cont3)
+                                individualProductCtn.SubItems.Add(cont3)
                                 specSheetContainer.SubItems.Add(cont4)
                                 ProductCount += 1
                                 itemsInRow += 1
@@ -775,7 +775,7 @@ Public Class clsToolBox
 
             With fMain.btnStats
                 Dim folders As New List(Of foldItem)
-                Dim seperator = "_"
+                Dim separator = "_"
                 For Each file In Directory.GetFiles(fMain.ProjectDirectory)
                     Dim name As String = Path.GetFileNameWithoutExtension(file)
                     ' Report files are picked by name, case-insensitively. A name must contain
@@ -783,12 +783,12 @@ Public Class clsToolBox
                     ' density".
                     If Not name.ToLower.Contains("power density") Then
                         If name.ToLower.Contains("statistics") OrElse name.ToLower.Contains("effectiveness") OrElse name.ToLower.Contains("safety") OrElse name.ToLower.Contains("threshold") Then
-                            If name.Contains(seperator) Then
+                            If name.Contains(separator) Then
                                 Dim createFolder = True
                                 ' Only the first two parts are used. "Area_Statistics" goes to
                                 ' group "Area" as item "Statistics", and "A_B_C" shows as "B"
                                 ' while the full name is kept as its path.
-                                Dim nameParts = name.Split(seperator)
+                                Dim nameParts = name.Split(separator)
                                 ' foldItem is a structure, so this copies it. The copy still
                                 ' shares the same fileList reference, so files added through
                                 ' thisFolder reach the entry stored in folders.
@@ -1138,7 +1138,7 @@ Public Class clsToolBox
             ' The extension comes from the name passed in, before any dialog runs, and is ".png"
             ' when that name is empty. A file picked in the dialog does not change it.
             Dim extension As String = ".png"
-            Dim IsPdfCame As Boolean = False
+            Dim isFromPdf As Boolean = False
             If Filename <> "" Then
                 extension = Path.GetExtension(Filename)
             End If
@@ -1158,7 +1158,7 @@ Public Class clsToolBox
                         Dim isPDF = form.IsPDF
                         pageNumber = form.SelectedPage
                         If Filename.ToLower.EndsWith(".pdf") Then
-                            IsPdfCame = True
+                            isFromPdf = True
                         End If
                         If isPDF Then
                             ' The dialog's page index is zero-based, but the suffix is one-based.
@@ -1202,7 +1202,7 @@ Public Class clsToolBox
                         ' Images already under \Products\ are not rewritten unless a PDF was
                         ' chosen. IsNew is set before Save, so a failed save falls back to copying
                         ' the source file over the target.
-                        If Not newFullName.Contains("\Products\") Or IsPdfCame Then
+                        If Not newFullName.Contains("\Products\") Or isFromPdf Then
                             IsNew = True
                             CYRINO.Imaging.ImagingUtility.SaveImageAsPNG(newFullName, img.Image)
                         End If
