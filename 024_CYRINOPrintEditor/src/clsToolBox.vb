@@ -83,7 +83,7 @@ Public Class clsToolBox
                         Dim catalogPath = productsPath & altName
 
                         ' The folder is recorded in productsDir as soon as it exists, even if no
-                        ' button is built for it. Otherwise the cleanup at 196 would delete it.
+                        ' button is built for it. Otherwise the cleanup below would delete it.
                         If Directory.Exists(catalogPath) Then
                             productsDir.Add(catalogPath)
                             Dim ProductAdded As Integer = 0
@@ -131,7 +131,7 @@ Public Class clsToolBox
 
                                 ' When there is no cached thumbnail, page 0 is rendered at 96 dpi
                                 ' and saved to Specsheet_Thumbnail.png, so later runs take the
-                                ' branch at 131. If rendering fails, the spec sheet button is left
+                                ' Else branch below. If rendering fails, the spec sheet button is left
                                 ' out.
                                 If Not IO.File.Exists(specSheetThumb) Then
                                     Try
@@ -227,7 +227,7 @@ Public Class clsToolBox
             End If
         End With
         ' Every subfolder of Products that no schedule row mapped to is deleted with all its
-        ' contents. The match at 200 works only because catalogPath and GetDirectories both build
+        ' contents. The match below works only because catalogPath and GetDirectories both build
         ' paths from the same productsPath prefix, and Option Compare Text makes the comparison
         ' case-insensitive.
         If IO.Directory.Exists(productsPath) Then
@@ -428,7 +428,7 @@ Public Class clsToolBox
 
 
         ' Unlike the other builders, this one sets no Command, and Param is not used. Callers
-        ' attach a Click handler instead, as at 773.
+        ' attach a Click handler instead, as BuildIllustrationViews does.
         Dim it As New ButtonItem
         it.Tooltip = Text
         it.Tag = IIf(tag <> "", tag, LCase(obj.TypeName))
@@ -668,7 +668,7 @@ Public Class clsToolBox
                         Dim viewsXML2 As XmlNode = viewsXML.SelectSingleNode("/views")
                         For Each viewNode As XmlNode In viewsXML2.ChildNodes
                             ' The filename and title attributes are required. If one is missing,
-                            ' the exception reaches the catch at 607, which stops parsing but
+                            ' the exception reaches the catch below, which stops parsing but
                             ' keeps the views read so far.
                             Dim viewItem = New viewItem With {.fileName = viewNode.Attributes("filename").InnerText,
                                                               .title = viewNode.Attributes("title").InnerText}
@@ -1143,7 +1143,7 @@ Public Class clsToolBox
                 extension = Path.GetExtension(Filename)
             End If
             ' A name given without a request for the dialog skips it. The image is then loaded
-            ' from the file at 1066.
+            ' from the file further down.
             If Filename <> "" And Not AutoShowEditDialog Then
                 ok = True
             Else
