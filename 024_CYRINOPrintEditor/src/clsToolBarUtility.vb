@@ -469,10 +469,10 @@ Public Class clsToolBarUtility
                         .groupIllustration.Refresh()
                     ElseIf TypeOf obj Is IconGraphicObject Then
                         Dim igo As IconGraphicObject = obj
-                        .btnModifyImage.Enabled = Not IsNothing(CType(igo, ImageGraphic).Image)
-                        .btnClearImage.Enabled = Not IsNothing(CType(igo, ImageGraphic).Image)
+                        .btnModifyImage.Enabled = Not IsNothing(igo.Image)
+                        .btnClearImage.Enabled = Not IsNothing(igo.Image)
                         .btnProductImages.Enabled = True
-                        .btnAddImage.Visible = Not CType(igo, ImageGraphic).ImageIsReadonly
+                        .btnAddImage.Visible = Not igo.ImageIsReadonly
                         .groupText.Visible = False
                     ElseIf TypeOf obj Is ImageGraphic Then
                         Dim ig As ImageGraphic = obj
