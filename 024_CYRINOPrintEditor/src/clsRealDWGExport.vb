@@ -24,7 +24,7 @@ Partial Public Class clsRealDWGExport
     Private intErrorCount As Integer = 0
     Private strError As String = ""
     Private sExportFile As String
-    Private illTustrationTextScale As Single = 1
+    Private illustrationTextScale As Single = 1
 
 
     Private ds As DesignSurface.DesignSurface
@@ -36,7 +36,7 @@ Partial Public Class clsRealDWGExport
     ''' the file exists. Every other path returns False after showing a message, except a writer
     ''' failure, which returns False silently.
     ''' </summary>
-    Public Function ExportDesignSurface(ByVal DS As DesignSurface.DesignSurface, ByVal FileName As String, ByVal fileFromatEnum As Integer) As Boolean
+    Public Function ExportDesignSurface(ByVal DS As DesignSurface.DesignSurface, ByVal FileName As String, ByVal fileFormatEnum As Integer) As Boolean
 
         Me.ds = DS
 
@@ -83,7 +83,7 @@ Partial Public Class clsRealDWGExport
         Else
             rdwg.MaxExtents = New System.Drawing.Size(fMain.SelectedPage.PageProps.PageHeight / 100, fMain.SelectedPage.PageProps.PageWidth / 100)
         End If
-        If rdwg.RealDWGExportFile(FileName, tFolder, entMng, Nothing, fMain.VisualVersion, fileFromatEnum) Then
+        If rdwg.RealDWGExportFile(FileName, tFolder, entMng, Nothing, fMain.VisualVersion, fileFormatEnum) Then
             If intErrorCount = 0 Then
                 If File.Exists(FileName) Then
                     Return True
@@ -165,7 +165,7 @@ Partial Public Class clsRealDWGExport
         Dim textCollectionCount As Integer
         Dim normH As Single = ds.SurfaceBounds.Height
         Dim polyLineHolder As Integer
-        Dim critter As String
+        Dim progressStatus As String
         Dim isVisOff As Boolean = False
         Dim isIllustrationObj As Boolean = True
         Dim IS_ILLUSTRATIONGRAPHIC As Boolean = False
@@ -199,7 +199,7 @@ Partial Public Class clsRealDWGExport
             ' a metric surface gives 1 / 1000 / 0.96, about 0.00104.
             UnitScale /= 0.96
         End If
-        critter = ""
+        progressStatus = ""
         Try
             'get the entity manager layer that matches the frame's layer
             ds.Layers.SetCurrentLayer(obj.Name)
@@ -211,8 +211,8 @@ Partial Public Class clsRealDWGExport
             Dim imgCollections As DesignSurface.Drawing.UDT_ImageCollection = drw.CollectionImage
             Dim imgCollectionCount = imgCollections.NumberImageCollections
 
-            critter = $"Exporting {obj.Name} with {imgCollections.ItemCount} Images..."
-            Progress.ExportProgressUpdate(critter)
+            progressStatus = $"Exporting {obj.Name} with {imgCollections.ItemCount} Images..."
+            Progress.ExportProgressUpdate(progressStatus)
 
             'process images on this PDTolm
             If IS_ILLUSTRATIONGRAPHIC Then
@@ -265,8 +265,8 @@ Partial Public Class clsRealDWGExport
             'polygons
             polygonCollectionCount = drw.CollectionPolygon.NumberPolygonCollections
 
-            critter = $"Exporting {obj.Name} with {drw.CollectionPolygon.ItemCount} Polygons..."
-            Progress.ExportProgressUpdate(critter)
+            progressStatus = $"Exporting {obj.Name} with {drw.CollectionPolygon.ItemCount} Polygons..."
+            Progress.ExportProgressUpdate(progressStatus)
             For i = 0 To polygonCollectionCount - 1
                 With drw.CollectionPolygon.PolygonCollection(i)
 
@@ -314,7 +314,7 @@ Partial Public Class clsRealDWGExport
                         ' the polyline, point and text loops keep counting from its current value.
                         polyLineHolder += 1
                         If polyLineHolder = 300 Then
-                            Progress.ExportProgressUpdate($"{critter}{vbCrLf}So far: {i}")
+                            Progress.ExportProgressUpdate($"{progressStatus}{vbCrLf}So far: {i}")
                             polyLineHolder = 0
                         End If
                     End If
@@ -324,8 +324,8 @@ Partial Public Class clsRealDWGExport
             'polylines
             polylineCollectionCount = drw.CollectionPolyline.NumberPolylineCollections
 
-            critter = $"Exporting {obj.Name} with {drw.CollectionPolyline.ItemCount} Polylines..."
-            Progress.ExportProgressUpdate(critter)
+            progressStatus = $"Exporting {obj.Name} with {drw.CollectionPolyline.ItemCount} Polylines..."
+            Progress.ExportProgressUpdate(progressStatus)
             For i = 0 To polylineCollectionCount - 1
                 With drw.CollectionPolyline.PolylineCollection(i)
                     ' The current layer is switched before the visibility check, so a hidden
@@ -360,7 +360,7 @@ Partial Public Class clsRealDWGExport
 
                         polyLineHolder += 1
                         If polyLineHolder = 300 Then
-                            Progress.ExportProgressUpdate($"{critter}{vbCrLf}So far: {i}")
+                            Progress.ExportProgressUpdate($"{progressStatus}{vbCrLf}So far: {i}")
                             polyLineHolder = 0
                         End If
                     End If
@@ -371,8 +371,8 @@ Partial Public Class clsRealDWGExport
             'handle "points"
             pointCollectionCount = drw.CollectionPoint.NumberPointCollections
 
-            critter = $"Exporting {obj.Name} with {drw.CollectionPoint.ItemCount} Points..."
-            Progress.ExportProgressUpdate(critter)
+            progressStatus = $"Exporting {obj.Name} with {drw.CollectionPoint.ItemCount} Points..."
+            Progress.ExportProgressUpdate(progressStatus)
             For i = 0 To pointCollectionCount - 1
                 isVisOff = False
                 With drw.CollectionPoint.PointCollection(i)
@@ -407,7 +407,7 @@ Partial Public Class clsRealDWGExport
                 ' far" value is the collection index.
                 polyLineHolder += 1
                 If polyLineHolder = 300 Then
-                    Progress.ExportProgressUpdate($"{critter}{vbCrLf}So far: {i}")
+                    Progress.ExportProgressUpdate($"{progressStatus}{vbCrLf}So far: {i}")
                     polyLineHolder = 0
                 End If
             Next    'element
@@ -417,8 +417,8 @@ Partial Public Class clsRealDWGExport
             'text
             textCollectionCount = drwTextCollection.NumberTextCollections
 
-            critter = $"Exporting {obj.Name} with {drwTextCollection.ItemCount} Text..."
-            Progress.ExportProgressUpdate(critter)
+            progressStatus = $"Exporting {obj.Name} with {drwTextCollection.ItemCount} Text..."
+            Progress.ExportProgressUpdate(progressStatus)
             For i = 0 To textCollectionCount - 1
                 With drwTextCollection.TextCollection(i)
                     If .Visible Then
@@ -439,7 +439,7 @@ Partial Public Class clsRealDWGExport
                 End With
                 polyLineHolder += 1
                 If polyLineHolder = 300 Then
-                    Progress.ExportProgressUpdate($"{critter}{vbCrLf}So far: {i}")
+                    Progress.ExportProgressUpdate($"{progressStatus}{vbCrLf}So far: {i}")
                     polyLineHolder = 0
                 End If
             Next
@@ -447,8 +447,8 @@ Partial Public Class clsRealDWGExport
 
         Catch ex As Exception
             ' Only the message of the caught exception is kept, together with the last status text
-            ' in critter.
-            Throw New Exception($"GraphicObject-To_CAD failed. {ex.Message}, Last status: {critter}")
+            ' in progressStatus.
+            Throw New Exception($"GraphicObject-To_CAD failed. {ex.Message}, Last status: {progressStatus}")
         End Try
         ' This restores the surface changed by SetSurfaceToCADRender. It is reached only when the
         ' Try completes, because the Catch rethrows.
