@@ -56,9 +56,9 @@ Partial Public Class clsRealDWGExport
         For Each L As VSLLayers.Layer In DS.Layers.m_LayersList
             Dim lmode As Layer.Modes
             If L.Visible Then
-                lmode = 0 'visible
+                lmode = Layer.Modes.Editable 'visible
             Else
-                lmode = 2 'invisible 
+                lmode = Layer.Modes.Hidden 'invisible 
             End If
             ' Every page layer is added by the same name, which is what lets GetEntMngLayerID
             ' match page layers to CAD layers. Mode 0 is visible and 2 is invisible.
