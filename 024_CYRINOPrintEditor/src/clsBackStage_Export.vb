@@ -50,9 +50,9 @@ Public Class clsBackStage_Export
                 Application.DoEvents()
                 Dim CADLayers = clsCAD.m_LayersList.ToArray
                 For Each L In CADLayers
-                    Dim lvt = New ListViewItem(L.Name, 0)
-                    lvt.Checked = L.Visible
-                    fMain.itemPanelExportLayers.Items.Add(lvt)
+                    Dim layerItem = New ListViewItem(L.Name, 0)
+                    layerItem.Checked = L.Visible
+                    fMain.itemPanelExportLayers.Items.Add(layerItem)
                 Next
             Catch ex As Exception
                 ' If the layer list cannot be read, the export controls are disabled, but the
@@ -61,8 +61,8 @@ Public Class clsBackStage_Export
                 EnableUI(False)
             End Try
 
-            Dim clsE = New clsExport
-            Dim ft = clsE.GetFileTypes.ToArray
+            Dim exporter = New clsExport
+            Dim ft = exporter.GetFileTypes.ToArray
             For Each fty In ft
                 'allows us to show the user the default extension ex: .png just for fun
                 Dim filterFriendlyName = String.Format("{0} ({1})", fty.Name, fty.Extension.ToUpper)
@@ -101,8 +101,8 @@ Public Class clsBackStage_Export
 
             'special handler for image export, use appropriate extension with the filter index user selects 
             Dim ext = ".png"
-            Dim clsE = New clsExport
-            Dim ft = clsE.GetFileTypes
+            Dim exporter = New clsExport
+            Dim ft = exporter.GetFileTypes
 
             ' If no file type matches, the extension stays ".png".
             For Each fty In ft
@@ -219,9 +219,9 @@ Public Class clsBackStage_Export
         ' Lets the disabled controls and the busy indicator paint before the export blocks the UI
         ' thread.
         Application.DoEvents()
-        Dim clsExper = New clsExport
+        Dim exporter = New clsExport
         ' The completion note and the file open happen only when ExportNow returns True.
-        If clsExper.ExportNow(fMain.SelectedPage.DS, mb.txtExportFileName.Text, filterIndex) Then
+        If exporter.ExportNow(fMain.SelectedPage.DS, mb.txtExportFileName.Text, filterIndex) Then
             If fMain.chkOpenExportFile.Checked Then
                 Try
                     Try
