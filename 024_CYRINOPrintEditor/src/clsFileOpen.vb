@@ -19,7 +19,7 @@ Public Class clsFileOpen
     ''' It returns 0 when the file is missing or has no pages node. A missing file is treated as a
     ''' new project that gets one blank page.
     ''' </summary>
-    Public Function OpenProject(FileName As String, Optional ShowPromt As Boolean = False) As Integer
+    Public Function OpenProject(FileName As String, Optional ShowPrompt As Boolean = False) As Integer
         fMain.IsUpdating = True
         fMain.isStartingUp = True
         fMain.PageForm.MdiParent = fMain
@@ -717,8 +717,8 @@ Public Class clsFileOpen
         Dim result As String = text.Trim.Replace("/", "_").Replace(" · ", "-").Replace("·", "-").Replace(" • ", "-").Replace("•", "-").Replace("\", "_").Replace(" ", "_").Replace("""", "").Replace("'", "").Replace("*", "+").Replace(vbTab, "") _
             .Replace(":", "-").Replace("?", "_").Replace("|", "-").Replace(">", ")").Replace("<", "(").Replace(vbNewLine, "").Replace(vbTab, "").Replace(ChrW(&H2122) & " ", "").Replace(" " & ChrW(&H2122), "").Replace(ChrW(&H2122), "").Replace("ō", "o")
 
-        Dim comma As Char = Char.ConvertFromUtf32(34)
-        result = result.Replace(Convert.ToString(comma), "''").Replace(Convert.ToString(comma), "in")
+        Dim doubleQuote As Char = Char.ConvertFromUtf32(34)
+        result = result.Replace(Convert.ToString(doubleQuote), "''").Replace(Convert.ToString(doubleQuote), "in")
         Return result
     End Function
     ''' <summary>
