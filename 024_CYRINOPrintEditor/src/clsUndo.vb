@@ -59,12 +59,12 @@ Public Class clsUndo
 		' Saves the outermost object, walking up at most two container levels, so a grouped child
 		' is stored together with its group.
 		For Each o As GraphicObject In Container.DS.SelectedItems
-			Dim oo As GraphicObject = o
+			Dim outerObject As GraphicObject = o
 			If Not o.ContainerObject Is Nothing Then
-				oo = o.ContainerObject
-				If Not oo.ContainerObject Is Nothing Then oo = oo.ContainerObject
+				outerObject = o.ContainerObject
+				If Not outerObject.ContainerObject Is Nothing Then outerObject = outerObject.ContainerObject
 			End If
-			xn.AppendChild(oo.ToXMLNode(xd, xu, XMLSaveModes.UNDO))
+			xn.AppendChild(outerObject.ToXMLNode(xd, xu, XMLSaveModes.UNDO))
 		Next
 		up.ObjectsXMLNode = xn
 
