@@ -622,9 +622,9 @@ Partial Public Class frmBrowseDialog
     ''' acronym, or Nothing.
     ''' </summary>
     Private Function GetProductImage(ByVal seriesID As Integer, ByVal acronym As String) As Drawing.Image
-        For Each Ja As LocalImageItem In imageCache
-            If Ja.SeriesID = seriesID AndAlso Ja.brandAcronym = acronym Then
-                Return Ja.Image
+        For Each cachedImage As LocalImageItem In imageCache
+            If cachedImage.SeriesID = seriesID AndAlso cachedImage.brandAcronym = acronym Then
+                Return cachedImage.Image
             End If
         Next
 
