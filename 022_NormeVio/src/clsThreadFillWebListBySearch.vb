@@ -95,12 +95,12 @@ Public Class clsThreadFillWebListBySearch
             Dim LastBrand As String = ""
             ' Families are appended brand by brand, so consecutive items share a brand and each
             ' brand gets one header.
-            For Each fat As LocalFamilyItem In famAll
-                If fat.brand <> LastBrand Then
-                    mainForm.itPnlThumbnails.Items.Add(modMain.fMain.CreateHeaderItem(fat.brand))
+            For Each family As LocalFamilyItem In famAll
+                If family.brand <> LastBrand Then
+                    mainForm.itPnlThumbnails.Items.Add(modMain.fMain.CreateHeaderItem(family.brand))
                 End If
-                mainForm.itPnlThumbnails.Items.Add(modMain.fMain.CreateGalleryItem(fat.name, fat.FamImage, fat))
-                LastBrand = fat.brand
+                mainForm.itPnlThumbnails.Items.Add(modMain.fMain.CreateGalleryItem(family.name, family.FamImage, family))
+                LastBrand = family.brand
             Next
             mainForm.itPnlThumbnails.EndUpdate()
 
@@ -172,21 +172,21 @@ Public Class clsThreadFillWebListBySearch
             sqlComm.Parameters.AddWithValue("@search", "%" & SearchText & "%")
             readerFam = sqlComm.ExecuteReader()
             While readerFam.Read()
-                Dim fatem As New LocalFamilyItem
-                fatem.name = readerFam("Family").ToString()
-                fatem.ID = CInt(readerFam("FamilyID").ToString())
-                fatem.BrandAcronym = readerFam("BrandAcronym").ToString()
-                fatem.Brand = readerFam("Name").ToString()
+                Dim familyItem As New LocalFamilyItem
+                familyItem.name = readerFam("Family").ToString()
+                familyItem.ID = CInt(readerFam("FamilyID").ToString())
+                familyItem.BrandAcronym = readerFam("BrandAcronym").ToString()
+                familyItem.Brand = readerFam("Name").ToString()
                 Dim bytes As Byte() = readerFam.Item("FileBlob")
                 Dim stream As New MemoryStream(bytes, 0, bytes.Length)
                 stream.Write(bytes, 0, bytes.Length)
                 stream.Position = 0
                 Dim img As Image = Image.FromStream(stream, True)
                 If img IsNot Nothing Then
-                    fatem.FamImage = img
+                    familyItem.FamImage = img
                 End If
                 ' Add family to list that will be returned in published structure
-                ret.fams.Add(fatem)
+                ret.fams.Add(familyItem)
                 realfiles += 1
                 If realfiles > 50 Then
                     Exit While
