@@ -158,15 +158,15 @@ Partial Public Class frmBrowseDialog
     Public Async Sub ShowPhotometryListing_Cloud(brandAcronym As String, FamName As String, FamID As Integer, searchText As String, OTs As List(Of optionValue), Optional path As String = "")
         Cursor.Current = Cursors.WaitCursor
         ClearConnError()
-        Dim curITPIDX As Integer = 0
+        Dim webpageIndex As Integer = 0
         Dim lastTempItemID As Integer = 0
-        Dim tempSearchCapbiltyOn As Boolean = False
+        Dim isSearch As Boolean = False
         Dim photometryCount As Integer = 0
         If justSorting Then
             UpdateStatusMessage("Sorting...")
         Else
             If Not String.IsNullOrEmpty(searchText) Then
-                tempSearchCapbiltyOn = True
+                isSearch = True
                 FamName = "Searching"
                 lastSearch = searchText
             Else
@@ -193,7 +193,7 @@ Partial Public Class frmBrowseDialog
             For Each r As photometryListItem In results
                 Dim pItem As New PhotometricItem
 
-                If photometryCount = 0 AndAlso tempSearchCapbiltyOn Then
+                If photometryCount = 0 AndAlso isSearch Then
                     brandAcronym = r.BrandAcronym
                     FamName = r.Webpage
                     'make sure the screen shows the right brand ang family info 
@@ -218,7 +218,7 @@ Partial Public Class frmBrowseDialog
                     If r.WebSiteURL.ToLower.StartsWith("services\") Then .File = r.WebSiteURL
                 End With
 
-                If lastTempItemID > 0 AndAlso r.WebpageID <> lastTempItemID Then curITPIDX += 1
+                If lastTempItemID > 0 AndAlso r.WebpageID <> lastTempItemID Then webpageIndex += 1
                 lastTempItemID = r.WebpageID
 
                 photometricItems.Add(pItem)
@@ -240,7 +240,7 @@ Partial Public Class frmBrowseDialog
                 If BrowseList.SelectedItems.Count > 0 Then
                     BrowseList.EnsureVisible(BrowseList.SelectedItems(0).Index)
                 End If
-                If Not tempSearchCapbiltyOn Then
+                If Not isSearch Then
                     BrowseListID = FamID
                     lstBrandAcronym = brandAcronym
                     lstFamily = FamName
@@ -260,7 +260,7 @@ Partial Public Class frmBrowseDialog
                     End If
                 End If
                 'errors occure when the user selects the size slider and hovers over ither pages results faster than the cloud doc can download
-                If curITPIDX = 0 AndAlso FamName <> lastCloudFamName Then
+                If webpageIndex = 0 AndAlso FamName <> lastCloudFamName Then
                     Try
                         cloudClient.StartOptionValueLookup(brandAcronym, FamName)
                         'generate cloud preview 
