@@ -166,7 +166,7 @@ Partial Public Class frmBrowseDialog
             Dim updatedCheckedCnt As Integer = 0
             Dim installedCnt As Integer = 0
             Dim elemName As String
-            Dim latestIsahub As Boolean
+            Dim isUpdateNagDue As Boolean
             Dim status As String
             Const strXMLFileName As String = "Brightwave Fixtures.xml"
             Dim strCulture As System.Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
@@ -287,17 +287,17 @@ Partial Public Class frmBrowseDialog
                     lnkShowUpdateSettings.Text = lnkShowUpdateSettings.Text.Replace("brands", "brand")
                 End If
 
-                latestIsahub = False
+                isUpdateNagDue = False
                 If Not String.IsNullOrEmpty(Settings.Items.LastUpdateNagDate) Then
                     Dim lastUpdate As Date
                     If Date.TryParse(Settings.Items.LastUpdateNagDate, lastUpdate) Then
                         Dim span = Date.Now - lastUpdate
                         If span.Days >= Settings.Items.ChkProductUpdatesIncrement Then
-                            latestIsahub = True
+                            isUpdateNagDue = True
                         End If
                     End If
                 End If
-                latestIsahub = True
+                isUpdateNagDue = True
             End If
 
         End If
