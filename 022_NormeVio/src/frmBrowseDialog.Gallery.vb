@@ -132,18 +132,18 @@ Partial Public Class frmBrowseDialog
         itPnlThumbnails.HorizontalItemAlignment = DevComponents.DotNetBar.eHorizontalItemsAlignment.Center
         '######################################################################################################################
         If cloudClient.CurrentDataMode = ProductDataClient.dataModes.cloud Then
-            Dim isDataEmtpy As Boolean = threadFillStructure.cloudBrandImages.Count = 0
+            Dim isDataEmpty As Boolean = threadFillStructure.cloudBrandImages.Count = 0
             itPnlThumbnails.ItemSpacing = 50
             For Each nd As DevComponents.AdvTree.Node In ablNode.Nodes
                 If TypeOf nd.Tag Is VisualPublicProdData.brandItem Then
                     Dim bItem As VisualPublicProdData.brandItem = CType(nd.Tag, VisualPublicProdData.brandItem)
-                    If isDataEmtpy Then UISetBrowseCaption(String.Format("Loading resources {0}...", bItem.BrandName), "")
+                    If isDataEmpty Then UISetBrowseCaption(String.Format("Loading resources {0}...", bItem.BrandName), "")
                     Dim img As Image = threadFillStructure.GetBrandLogosFromCloud(bItem.BrandName, bItem.Acronym, bItem.LogoURL, cDataBase.DBDirectory)
                     If Not IsNothing(img) Then
                         Dim galleryItem = CreateGalleryBrandItem(bItem.BrandName, img, nd)
                         itPnlThumbnails.Items.Add(galleryItem)
                     End If
-                    If isDataEmtpy Then RefreshGallery()
+                    If isDataEmpty Then RefreshGallery()
                 End If
             Next
             UISetBrowseCaption(ablNode.Text, "")
