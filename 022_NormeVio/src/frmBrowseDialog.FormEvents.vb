@@ -122,7 +122,7 @@ Partial Public Class frmBrowseDialog
         ' This is a rough count of visible rows, at 12 pixels per row. For example, a list 360
         ' pixels high gives 30. The "/" does floating division, and the result is rounded when
         ' stored in the Integer.
-        Dim appCol As Integer = (lstView.Height / 12)
+        Dim visibleRowCount As Integer = (lstView.Height / 12)
         Dim AllowAdd As Boolean = True
         Dim lstViewItem As ListViewItem = Nothing
         Dim lastBrand As String = ""
@@ -162,10 +162,10 @@ Partial Public Class frmBrowseDialog
             itemsList.Add(it)
 
             ' The first screenful is pushed to the list on its own, and EndUpdate/BeginUpdate
-            ' repaints it before the rest is added. With appCol 30, that first flush happens at
+            ' repaints it before the rest is added. With visibleRowCount 30, that first flush happens at
             ' the 32nd item, because i starts at 0 and is raised after this check. AllowAdd stops
             ' any later flush, so every remaining item is added in one batch after the loop.
-            If i > appCol Then
+            If i > visibleRowCount Then
                 If AllowAdd = True Then
                     For Each lvi As ListViewItem In itemsList
                         lstView.Items.Add(lvi)
@@ -426,9 +426,9 @@ Partial Public Class frmBrowseDialog
         ' The window is always centred on the primary working area, so the saved DialogTop and
         ' DialogLeft are not applied here. For example, (1920 - 1536) / 2 gives a left edge of
         ' 192.
-        Dim center1 As Boolean = True
+        Dim centerOnScreen As Boolean = True
 
-        If center1 = True Then
+        If centerOnScreen = True Then
             Me.Location = New System.Drawing.Point(CInt((System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width - Me.Width) / 2), _
                                                       CInt((System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Height - Me.Height) / 2))
         End If
