@@ -7,7 +7,7 @@ Imports System.IO
 ''' </summary>
 Public Class clsThreadFileSearch
 
-    Protected WithEvents TestWorker As BackgroundWorker
+    Protected WithEvents threadWorker As BackgroundWorker
 
     Protected intProgressValue, intFilesFoundCount, intFilesSearched As Integer
     Protected mainForm As frmBrowseDialog
@@ -29,9 +29,9 @@ Public Class clsThreadFileSearch
         intProgressValue = 0 : intFilesFoundCount = 0 : intFilesSearched = 0
 
         cc = New PhotometryTELDENO.PhotomTeldeno
-        TestWorker = New BackgroundWorker
-        TestWorker.WorkerReportsProgress = True
-        TestWorker.WorkerSupportsCancellation = True
+        threadWorker = New BackgroundWorker
+        threadWorker.WorkerReportsProgress = True
+        threadWorker.WorkerSupportsCancellation = True
 
         'Configure the search
         Dim Search As New structSearch
@@ -44,13 +44,13 @@ Public Class clsThreadFileSearch
         mainForm.BrowseList.Items.Clear()
         mainForm.ProgressShow(True, "Searching...")
         EnableUI(False)
-        TestWorker.RunWorkerAsync(Search)
+        threadWorker.RunWorkerAsync(Search)
     End Sub
 
     Private Sub EnableUI(ByVal isEnable As Boolean)
     End Sub
 
-    Private Sub TestWorker_DoWork(sender As Object, e As DoWorkEventArgs) Handles TestWorker.DoWork
+    Private Sub threadWorker_DoWork(sender As Object, e As DoWorkEventArgs) Handles threadWorker.DoWork
 
         'Configure the search
         Dim Search As structSearch = CType(e.Argument, structSearch)
@@ -60,7 +60,7 @@ Public Class clsThreadFileSearch
 
     End Sub
 
-    Private Sub TestWorker_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles TestWorker.ProgressChanged
+    Private Sub threadWorker_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles threadWorker.ProgressChanged
         Try
             ' File.Exists tells a found path from a status caption. If adding a result fails, the
             ' catch shows the path as a caption instead.
@@ -82,7 +82,7 @@ Public Class clsThreadFileSearch
 
     End Sub
 
-    Private Sub TestWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles TestWorker.RunWorkerCompleted
+    Private Sub threadWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles threadWorker.RunWorkerCompleted
         EnableUI(True)
 
         Dim msg As String = "Copy is complete."
@@ -95,7 +95,7 @@ Public Class clsThreadFileSearch
 
         ' Cancellation is checked only on entering a folder, so the current folder's files still
         ' finish.
-        If TestWorker.CancellationPending = True Then Exit Sub
+        If threadWorker.CancellationPending = True Then Exit Sub
 
         Dim Files() As String
         ' Unreadable or vanished folders are skipped together with their subfolders.
@@ -122,7 +122,7 @@ Public Class clsThreadFileSearch
         If IsNothing(files) = False Then
             If files.Length > 0 Then
                 'Point the progress bar to the current location
-                TestWorker.ReportProgress(0, "Searching " & intFilesSearched & " photometrics files...")
+                threadWorker.ReportProgress(0, "Searching " & intFilesSearched & " photometrics files...")
                 For Each strFile As String In files
                     ' Only .IXRARIX, .LDT and .SEN files count, in any letter case.
                     If strFile.ToUpper.EndsWith(".IXRARIX") Or strFile.ToUpper.EndsWith(".LDT") Or strFile.ToUpper.EndsWith(".SEN") Then
@@ -135,7 +135,7 @@ Public Class clsThreadFileSearch
                         If intPos > 0 Then
                             'It was found in the name
                             intFilesFoundCount += 1
-                            TestWorker.ReportProgress(0, strFile)
+                            threadWorker.ReportProgress(0, strFile)
 
                         Else
 
@@ -146,7 +146,7 @@ Public Class clsThreadFileSearch
                                 Dim result As String = cc.SearchFile(strFile, Search.SearchText)
                                 If result <> "" Then
                                     intFilesFoundCount += 1
-                                    TestWorker.ReportProgress(0, strFile)
+                                    threadWorker.ReportProgress(0, strFile)
                                 End If
                             Catch ex As Exception
                                 'A corrupt file is skipped and the search goes on
@@ -170,7 +170,7 @@ Public Class clsThreadFileSearch
     ''' </summary>
     Public Sub StopThread()
         Try
-            TestWorker.CancelAsync()
+            threadWorker.CancelAsync()
         Catch ex As Exception
 
         End Try
