@@ -296,9 +296,9 @@ Public Class HTMLReportWriter
             Try
                 imageFile = tempDir & guid & "_img1.png"
 
-                Dim fstIMG = cc.MakeSimplePolarPlotToImage(LegendStyle.Vertical, Color.White, True, True, True, 145, True, True, 290, True)
-                If Not (fstIMG Is Nothing) Then
-                    cc.ImageToFile(fstIMG, imageFile)
+                Dim polarPlotImage = cc.MakeSimplePolarPlotToImage(LegendStyle.Vertical, Color.White, True, True, True, 145, True, True, 290, True)
+                If Not (polarPlotImage Is Nothing) Then
+                    cc.ImageToFile(polarPlotImage, imageFile)
                     info.AppendLine("<td><img src='" & System.Net.WebUtility.HtmlEncode(imageFile) & "'></td>")
                 End If
             Catch ex As Exception
@@ -308,9 +308,9 @@ Public Class HTMLReportWriter
 
             Try
                 imageFile = tempDir & guid & "_img2.png"
-                Dim sndIMG = cc.MakeSimpleLCSGraphToImage("", True, False, 150, True)
-                If Not (sndIMG Is Nothing) Then
-                    cc.ImageToFile(sndIMG, imageFile)
+                Dim lcsGraphImage = cc.MakeSimpleLCSGraphToImage("", True, False, 150, True)
+                If Not (lcsGraphImage Is Nothing) Then
+                    cc.ImageToFile(lcsGraphImage, imageFile)
                     info.AppendLine("<td><img src='" & System.Net.WebUtility.HtmlEncode(imageFile) & "'></td>")
                 End If
             Catch ex As Exception
