@@ -385,13 +385,13 @@ Partial Public Class frmBrowseDialog
         Dim g As Graphics = lst.CreateGraphics()
         Dim f As Font = lst.Font
         Dim wid As Integer
-        Dim valu As String = ""
+        Dim cellText As String = ""
         Dim maxCount As Integer = 40
         Dim count As Integer = 0
 
         For Each li As ListViewItem In lst.Items
-            valu = li.SubItems(colIndex).Text
-            wid = g.MeasureString(valu, f).Width
+            cellText = li.SubItems(colIndex).Text
+            wid = g.MeasureString(cellText, f).Width
             If hdrWid < wid Then
                 hdrWid = wid
             End If
