@@ -127,7 +127,7 @@ namespace IXRARIX.CloudServices
             {
                 // This method returns at its first awaited send, so the end call below is issued
                 // while the remaining entries may still be sending.
-                PushLogEntriesAsyc(true);
+                PushLogEntriesAsync(true);
                 webService.EndApplicationSession(sessionID, appKey);
                 // installFile is launched only after the end call returns. An exception before
                 // this point skips both the launch and the reset of sessionID.
@@ -212,9 +212,9 @@ namespace IXRARIX.CloudServices
                 projBody.Luminaires.Add(lum);
                 prodCount++;
             }
-            foreach (controlItem teldeno in controls)
+            foreach (controlItem control in controls)
             {
-                projBody.Controls.Add(teldeno);
+                projBody.Controls.Add(control);
                 prodCount++;
             }
             // Nothing is sent when both lists are empty. The body carries the field sessionID,
@@ -258,7 +258,7 @@ namespace IXRARIX.CloudServices
         /// Same rule as PushLogEntries, but each entry is awaited in turn. ConfigureAwait(true)
         /// resumes on the captured context where there is one.
         /// </summary>
-        private async void PushLogEntriesAsyc(bool appEnding)
+        private async void PushLogEntriesAsync(bool appEnding)
         {
             List<logBody> pending;
             lock (logCache) pending = logCache.ToList();
@@ -315,7 +315,7 @@ namespace IXRARIX.CloudServices
         {
             // The 150000 ms interval restarts from this tick once the flush has been started.
             timer.Stop();
-            PushLogEntriesAsyc(false);
+            PushLogEntriesAsync(false);
             timer.Start();
         }
         #endregion
