@@ -41,12 +41,12 @@ namespace IXRARIX.CloudServices
             try
             {
                 ManagementObjectSearcher Search = new ManagementObjectSearcher("SELECT TotalPhysicalMemory FROM Win32_ComputerSystem");
-                foreach (ManagementObject WniPART in Search.Get())
+                foreach (ManagementObject computerSystem in Search.Get())
                 {
                     // TotalPhysicalMemory is read as bytes and converted to kilobytes. For example, 16777216 KB gives 16384 MB
                     // and 16 GB, with integer division dropping remainders. One line is written
                     // per computer system returned.
-                    UInt64 sizeInKilobytes = Convert.ToUInt64(WniPART.Properties["TotalPhysicalMemory"].Value) / 1024;
+                    UInt64 sizeInKilobytes = Convert.ToUInt64(computerSystem.Properties["TotalPhysicalMemory"].Value) / 1024;
                     UInt64 sizeInMB = sizeInKilobytes / 1024;
                     UInt64 sizeInGB = sizeInMB/1024;
                     Console.WriteLine(
