@@ -20,7 +20,7 @@ namespace IXRARIX.CloudServices.Common
         /// <returns>The scaled image</returns>
         public static Image CreateThumbNail(Image inputImage, int width)
         {
-            int nHeigth = 0;
+            int nHeight = 0;
             int nWidth = 0;
             double nRatio = 0;
 
@@ -32,9 +32,9 @@ namespace IXRARIX.CloudServices.Common
             nWidth = width;
 
             // At least 1 pixel, since a 1000x1 image at width 100 truncates to 0.
-            nHeigth = Math.Max(1, (int)(width * nRatio));
+            nHeight = Math.Max(1, (int)(width * nRatio));
 
-            return inputImage.GetThumbnailImage(nWidth, nHeigth, null, IntPtr.Zero);
+            return inputImage.GetThumbnailImage(nWidth, nHeight, null, IntPtr.Zero);
         }
 
         /// <summary>
