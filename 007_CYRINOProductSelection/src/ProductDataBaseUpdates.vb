@@ -56,7 +56,7 @@ Public Class ProductDataBaseUpdates
     ''' False is returned. Called with the brand alone, it waits for a Manual dialog with no
     ''' reminder choice (ReminderInDays -1 hides it).
     ''' </summary>
-    Public Function ShowDialog(ByVal brandAcronm As String, Optional ByVal StartDownloads As Boolean = False, Optional ByVal Silent As Boolean = False, Optional ByVal WaitForComplete As Boolean = True, Optional ByRef ReminderInDays As Integer = -1, Optional ByRef Title As String = "", Optional ByRef UseCloudData As Boolean = False) As Boolean
+    Public Function ShowDialog(ByVal brandAcronym As String, Optional ByVal StartDownloads As Boolean = False, Optional ByVal Silent As Boolean = False, Optional ByVal WaitForComplete As Boolean = True, Optional ByRef ReminderInDays As Integer = -1, Optional ByRef Title As String = "", Optional ByRef UseCloudData As Boolean = False) As Boolean
         Dim frm As New frmProductDownloads
         If StartDownloads Then
             frm.UpdateMode = frmProductDownloads.UpdateModes.Auto
@@ -70,7 +70,7 @@ Public Class ProductDataBaseUpdates
             frm.UpdateMode = frmProductDownloads.UpdateModes.Silent
         End If
         frm.ReminderInDays = ReminderInDays
-        frm.SelectedBrand = brandAcronm
+        frm.SelectedBrand = brandAcronym
         frm.UseCloudData = UseCloudData
         frm.cDataBase = Me.cDataBase
         If Not Title = "" Then
