@@ -539,14 +539,14 @@ Public Class ProductDataBase
             ' Only the file-name part of the URL is the cache key, so URLs in one family with the
             ' same file name share a cache entry.
             Dim oURL As String = System.IO.Path.GetFileName(fileReader("URL").ToString)
-            Dim attempDownld As Boolean = True
+            Dim attemptDownload As Boolean = True
             ' While a cache file exists, it is used instead of the blob, even if the blob in the
             ' database has changed.
             If System.IO.File.Exists(cacheDir & oURL) Then
                 System.IO.File.Copy(cacheDir & oURL, retFileFullName, True)
-                attempDownld = False
+                attemptDownload = False
             End If
-            If attempDownld Then
+            If attemptDownload Then
                 Try
                     Dim image As Byte() = fileReader("FileBlob")
                     Dim memStream As New System.IO.FileStream(retFileFullName, IO.FileMode.Create)
