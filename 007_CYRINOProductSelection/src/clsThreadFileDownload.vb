@@ -23,7 +23,7 @@ Public Class clsThreadFileDownload
     Protected FileCaption As String
     Protected isDownloading As Boolean = False
     Protected isCancelled As Boolean = False
-    Protected m_isUpdateSCript As Boolean
+    Protected m_isUpdateScript As Boolean
     Private m_file As clsThreadFileDownload.structDownloads
 
 
@@ -31,8 +31,8 @@ Public Class clsThreadFileDownload
     ''' The caller must have a form from New; the structure is kept here so RunWorkerCompleted can
     ''' check the saved file and URL.
     ''' </summary>
-    Public Sub StartWorker(ByVal file As structDownloads, ByVal caption As String, ByVal isUpdateSCript As Boolean)
-        m_isUpdateSCript = isUpdateSCript
+    Public Sub StartWorker(ByVal file As structDownloads, ByVal caption As String, ByVal isUpdateScript As Boolean)
+        m_isUpdateScript = isUpdateScript
         m_file = file
         FileCaption = caption
 
@@ -66,7 +66,7 @@ Public Class clsThreadFileDownload
     ''' <summary>
     ''' Runs on a pool thread. Only ReportProgress and e.Result carry state back to the UI.
     ''' </summary>
-    Private Sub TestWorker_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles threadWorker.DoWork
+    Private Sub threadWorker_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles threadWorker.DoWork
 
         Dim progressInterval As Integer = 0
         Dim progressIntervalSetting As Integer = 40
@@ -209,7 +209,7 @@ Public Class clsThreadFileDownload
         End If
     End Sub
 
-    Private Sub TestWorker_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles threadWorker.ProgressChanged
+    Private Sub threadWorker_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles threadWorker.ProgressChanged
         Dim myParentForm As frmProductDownloads = mainForm
 
         myParentForm.SetStatus("Downloading: " & FileCaption & vbCrLf & e.UserState.ToString)
@@ -218,7 +218,7 @@ Public Class clsThreadFileDownload
 
     End Sub
 
-    Private Sub TestWorker_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles threadWorker.RunWorkerCompleted
+    Private Sub threadWorker_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles threadWorker.RunWorkerCompleted
         ' If DoWork set e.Cancel, reading e.Result throws. The empty Catch then ends the handler
         ' with no status change.
         Try
@@ -231,7 +231,7 @@ Public Class clsThreadFileDownload
 
                     myParentForm.SetStatus("Download(s) complete")
 
-                    If m_isUpdateSCript Then
+                    If m_isUpdateScript Then
                         myParentForm.UpdateScriptReady()
                     Else
                         myParentForm.DownloadComplete()
