@@ -38,7 +38,7 @@ Public Class clsThreadFileDownload
         threadWorker.RunWorkerAsync(files)
 
     End Sub
-    Private Sub TestWorker_DoWork(sender As Object, e As DoWorkEventArgs) Handles threadWorker.DoWork
+    Private Sub threadWorker_DoWork(sender As Object, e As DoWorkEventArgs) Handles threadWorker.DoWork
         ' This local counter is separate from the field of the same name.
         Dim intProgressValue As Integer
         Dim strCaption As String = "Downloading product"
@@ -85,14 +85,14 @@ Public Class clsThreadFileDownload
     ''' BackgroundWorker raises this on the thread that started it, so the form can be updated
     ''' directly.
     ''' </summary>
-    Private Sub TestWorker_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles threadWorker.ProgressChanged
+    Private Sub threadWorker_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles threadWorker.ProgressChanged
         With mainForm
             .ProgressShow(True, e.UserState.ToString)
         End With
 
     End Sub
 
-    Private Sub TestWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles threadWorker.RunWorkerCompleted
+    Private Sub threadWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles threadWorker.RunWorkerCompleted
         With mainForm
             .ProgressShow(False, "")
             If .IsReadyToClose = True Then

@@ -84,7 +84,7 @@ Public Class clsThreadFillFamilyImages
         End If
     End Sub
 
-    Private Sub TestWorker_DoWork(sender As Object, e As DoWorkEventArgs) Handles threadWorker.DoWork
+    Private Sub threadWorker_DoWork(sender As Object, e As DoWorkEventArgs) Handles threadWorker.DoWork
         ' The thread will start at this routine.
         Try
             Dim DB As New CYRINO.ProductSelection.ProductDataBase(sDataDirectory)
@@ -144,7 +144,7 @@ Public Class clsThreadFillFamilyImages
         End Try
     End Sub
 
-    Private Sub TestWorker_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles threadWorker.ProgressChanged
+    Private Sub threadWorker_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles threadWorker.ProgressChanged
         ' Update the UI. This routine is called using reportprogress and is running on the MAIN thread
         Dim inf As ImageItem = e.UserState
         ' Any failure adding the image falls back to the blank error image under the same id key.
@@ -179,7 +179,7 @@ Public Class clsThreadFillFamilyImages
     ''' Runs whether the loop finished, was cancelled, or ended in the swallowed exception, so the
     ''' progress display is always hidden.
     ''' </summary>
-    Private Sub TestWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles threadWorker.RunWorkerCompleted
+    Private Sub threadWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles threadWorker.RunWorkerCompleted
         ' This is called when routine is completed, one way of handling or not needed.
         mainForm.ProgressShow(False, "")
     End Sub

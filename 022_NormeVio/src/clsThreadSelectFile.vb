@@ -29,7 +29,7 @@ Public Class clsThreadSelectFile
         threadWorker.RunWorkerAsync(arg)
     End Sub
 
-    Private Sub TestWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles threadWorker.RunWorkerCompleted
+    Private Sub threadWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles threadWorker.RunWorkerCompleted
         With mainForm
             ' An empty or Nothing result shows a fixed message instead.
             If Not String.IsNullOrEmpty(e.Result) Then
