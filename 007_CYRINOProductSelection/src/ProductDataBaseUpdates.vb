@@ -11,45 +11,45 @@ Public Class ProductDataBaseUpdates
     ''' reports due.
     ''' </summary>
     Private Sub DefaultRegistry()
-        Dim regNOW As New clsINIFile(ProductDataBase.AppDataINIFile)
-        Dim pRegSection As String = "productselection"
+        Dim iniFile As New clsINIFile(ProductDataBase.AppDataINIFile)
+        Dim iniSection As String = "productselection"
         Try
-            regNOW.WriteString(pRegSection, "ChkProductUpdatesLast", "")
-            regNOW.WriteString(pRegSection, "ChkProductUpdatesIncrement", "7")
+            iniFile.WriteString(iniSection, "ChkProductUpdatesLast", "")
+            iniFile.WriteString(iniSection, "ChkProductUpdatesIncrement", "7")
         Catch ex As Exception
         End Try
     End Sub
     Private Sub SetNextCheckDate(ByVal dt As Date)
         Try
-            Dim regNOW As New clsINIFile(ProductDataBase.AppDataINIFile)
-            Dim pRegSection As String = "productselection"
+            Dim iniFile As New clsINIFile(ProductDataBase.AppDataINIFile)
+            Dim iniSection As String = "productselection"
             ' Written in the current culture's short date format. A culture change before it is
             ' read back can misparse or throw, and a throw resets the schedule and reports due.
-            regNOW.WriteString(pRegSection, "ChkProductUpdatesLast", dt.ToShortDateString)
+            iniFile.WriteString(iniSection, "ChkProductUpdatesLast", dt.ToShortDateString)
         Catch ex As Exception
             MsgBox("Cannot update ini file. SRC: CYRINO.ProductUpdates")
         End Try
     End Sub
     Public Function IsUpdateScheduled() As Boolean
-        Dim dboReg As Boolean = True
-        Dim regNOW As New clsINIFile(ProductDataBase.AppDataINIFile)
-        Dim pRegSection As String = "productselection"
+        Dim isDue As Boolean = True
+        Dim iniFile As New clsINIFile(ProductDataBase.AppDataINIFile)
+        Dim iniSection As String = "productselection"
 
         Try
-            Dim lastChk As Date = regNOW.GetString(pRegSection, "ChkProductUpdatesLast", "")
-            Dim incr As Integer = regNOW.GetString(pRegSection, "ChkProductUpdatesIncrement", "7")
+            Dim lastChk As Date = iniFile.GetString(iniSection, "ChkProductUpdatesLast", "")
+            Dim incr As Integer = iniFile.GetString(iniSection, "ChkProductUpdatesIncrement", "7")
             ' For example, a last check on 1 March with an increment of 7 gives 7 March, so the
             ' check is due from then on.
             Dim nextChkDate As Date = lastChk.AddDays(incr - 1)
             If nextChkDate > Now Then
-                dboReg = False
+                isDue = False
             End If
-            regNOW = Nothing
+            iniFile = Nothing
         Catch ex As Exception
             DefaultRegistry()
-            dboReg = True
+            isDue = True
         End Try
-        Return dboReg
+        Return isDue
     End Function
     ''' <summary>
     ''' Without WaitForComplete, the form is shown modeless, the ByRef values are not updated, and
