@@ -383,9 +383,9 @@ Public Class InterOpManager
 
 
         Dim Done As Boolean = False
-        Dim IEF As ImageEditorDialog = New ImageEditorDialog
-        IEF.outputResolution = OutputResolution
-        If IEF.SetFileByFileName(InputImageOrPDF, PDFPageNumber) AndAlso Not IsNothing(IEF.MyImage) Then
+        Dim imageEditor As ImageEditorDialog = New ImageEditorDialog
+        imageEditor.outputResolution = OutputResolution
+        If imageEditor.SetFileByFileName(InputImageOrPDF, PDFPageNumber) AndAlso Not IsNothing(imageEditor.MyImage) Then
             Dim newDir As String = IO.Path.GetDirectoryName(OutPutBMP)
             If Not String.IsNullOrEmpty(newDir) AndAlso Not IO.Directory.Exists(newDir) Then IO.Directory.CreateDirectory(newDir)
             Try
@@ -394,7 +394,7 @@ Public Class InterOpManager
 
             End Try
 
-            Dim imgBitmap As Bitmap = New Bitmap(IEF.MyImage)
+            Dim imgBitmap As Bitmap = New Bitmap(imageEditor.MyImage)
             System.Threading.Thread.Sleep(100)
 
 
@@ -417,8 +417,8 @@ Public Class InterOpManager
             imgBitmap = Nothing
             Done = True
         End If
-        IEF.Dispose()
-        IEF = Nothing
+        imageEditor.Dispose()
+        imageEditor = Nothing
 
 
         GC.Collect()
@@ -607,18 +607,18 @@ Public Class InterOpManager
             Dim imageAspectRatio As Single = CSng(image.Width / image.Height)
             ' Height follows the source aspect ratio. An 800x600 source with pixelWidth 200 gives
             ' an aspect of 1.333 and a 200x150 thumbnail.
-            Dim tlb = New Bitmap(pixelWidth, CInt(pixelWidth / imageAspectRatio))
+            Dim thumbnail = New Bitmap(pixelWidth, CInt(pixelWidth / imageAspectRatio))
 
             ' Resize.
-            Using g = Graphics.FromImage(tlb)
+            Using g = Graphics.FromImage(thumbnail)
                 g.SmoothingMode = SmoothingMode.HighQuality
                 g.CompositingQuality = CompositingQuality.HighQuality
                 g.InterpolationMode = InterpolationMode.High
-                g.DrawImage(image, New Rectangle(0, 0, tlb.Width - 1, tlb.Height - 1))
+                g.DrawImage(image, New Rectangle(0, 0, thumbnail.Width - 1, thumbnail.Height - 1))
             End Using
             image = Nothing
             _strm.Close()
-            Return tlb
+            Return thumbnail
         Catch ex As Exception
             Throw New Exception("Cannot save thumbnail image. " & ex.Message)
         End Try
@@ -635,17 +635,17 @@ Public Class InterOpManager
 
             ' Thumbnail size.
 
-            Dim tlb = New Bitmap(pixelWidth, pixelHeight)
+            Dim thumbnail = New Bitmap(pixelWidth, pixelHeight)
 
             ' Resize.
-            Using g = Graphics.FromImage(tlb)
+            Using g = Graphics.FromImage(thumbnail)
                 g.SmoothingMode = SmoothingMode.HighQuality
                 g.CompositingQuality = CompositingQuality.HighQuality
                 g.InterpolationMode = InterpolationMode.High
-                g.DrawImage(image, New Rectangle(0, 0, tlb.Width - 1, tlb.Height - 1))
+                g.DrawImage(image, New Rectangle(0, 0, thumbnail.Width - 1, thumbnail.Height - 1))
             End Using
 
-            Dim OutbitMap As Bitmap = New Bitmap(tlb)
+            Dim OutbitMap As Bitmap = New Bitmap(thumbnail)
             System.Threading.Thread.Sleep(100)
 
 
@@ -682,19 +682,19 @@ Public Class InterOpManager
             Dim imageAspectRatio As Single = (image.Width / image.Height)
             ' VB "/" divides as floating point even on integers, so the ratio is not truncated. An
             ' 800x600 source with pixelHeight 150 gives a 200x150 thumbnail.
-            Dim tlb = New Bitmap(CInt(pixelHeight * imageAspectRatio), pixelHeight)
+            Dim thumbnail = New Bitmap(CInt(pixelHeight * imageAspectRatio), pixelHeight)
 
             ' Resize.
-            Using g = Graphics.FromImage(tlb)
+            Using g = Graphics.FromImage(thumbnail)
                 g.SmoothingMode = SmoothingMode.HighQuality
                 g.CompositingQuality = CompositingQuality.HighQuality
                 g.InterpolationMode = InterpolationMode.High
-                g.DrawImage(image, New Rectangle(0, 0, tlb.Width - 1, tlb.Height - 1))
+                g.DrawImage(image, New Rectangle(0, 0, thumbnail.Width - 1, thumbnail.Height - 1))
             End Using
 
             ' Save thumbnail directly to file.
-            tlb.Save(newJPGThumbnailImageFile, ImageFormat.Png)
-            tlb = Nothing
+            thumbnail.Save(newJPGThumbnailImageFile, ImageFormat.Png)
+            thumbnail = Nothing
             image = Nothing
             _strm.Close()
             Return True
@@ -712,18 +712,18 @@ Public Class InterOpManager
 
             ' Compute thumbnail size.
             Dim imageAspectRatio As Single = CSng(image.Width / image.Height)
-            Dim tlb = New Bitmap(pixelWidth, CInt(pixelWidth / imageAspectRatio))
+            Dim thumbnail = New Bitmap(pixelWidth, CInt(pixelWidth / imageAspectRatio))
 
             ' Resize.
-            Using g = Graphics.FromImage(tlb)
+            Using g = Graphics.FromImage(thumbnail)
                 g.SmoothingMode = SmoothingMode.HighQuality
                 g.CompositingQuality = CompositingQuality.HighQuality
                 g.InterpolationMode = InterpolationMode.High
-                g.DrawImage(image, New Rectangle(0, 0, tlb.Width - 1, tlb.Height - 1))
+                g.DrawImage(image, New Rectangle(0, 0, thumbnail.Width - 1, thumbnail.Height - 1))
             End Using
 
             ' Save thumbnail directly to file.
-            tlb.Save(jpgImageFileName, ImageFormat.Jpeg)
+            thumbnail.Save(jpgImageFileName, ImageFormat.Jpeg)
             image = Nothing
 
             Return True
@@ -784,10 +784,10 @@ Public Class InterOpManager
         Try
             ' Load image.
             Dim _strm As New FileStream(OriginalFile, FileMode.Open)
-            Dim tlb As New Bitmap(_strm)
+            Dim thumbnail As New Bitmap(_strm)
 
-            tlb.Save(NewFile, ImageFormat.Jpeg)
-            tlb = Nothing
+            thumbnail.Save(NewFile, ImageFormat.Jpeg)
+            thumbnail = Nothing
 
             _strm.Close()
             Return True
@@ -799,11 +799,11 @@ Public Class InterOpManager
         Try
             ' Load image.
             Dim _strm As New FileStream(OriginalFile, FileMode.Open)
-            Dim tlb As New Bitmap(_strm)
+            Dim thumbnail As New Bitmap(_strm)
 
 
-            tlb.Save(NewFile, ImageFormat.Png)
-            tlb = Nothing
+            thumbnail.Save(NewFile, ImageFormat.Png)
+            thumbnail = Nothing
 
             _strm.Close()
             Return True
@@ -826,22 +826,22 @@ Public Class InterOpManager
             Dim imageAspectRatio As Single = (image.Width / image.Height)
             ' The width is derived from pixelHeight the same way as in CreateThumbnailImage. A
             ' missing thumbnail.jpg, or any other failure, returns "".
-            Dim tlb = New Bitmap(CInt(pixelHeight * imageAspectRatio), pixelHeight)
+            Dim thumbnail = New Bitmap(CInt(pixelHeight * imageAspectRatio), pixelHeight)
 
 
             ' Resize.
-            Using g = Graphics.FromImage(tlb)
+            Using g = Graphics.FromImage(thumbnail)
                 g.SmoothingMode = SmoothingMode.HighQuality
                 g.CompositingQuality = CompositingQuality.HighQuality
                 g.InterpolationMode = InterpolationMode.High
-                g.DrawImage(image, New Rectangle(0, 0, tlb.Width - 1, tlb.Height - 1))
+                g.DrawImage(image, New Rectangle(0, 0, thumbnail.Width - 1, thumbnail.Height - 1))
             End Using
 
             ' The PNG is written next to the source jpg with the same base name, giving
             ' "...\thumbnail.png".
             Dim NewPNGFile As String = AddBackSlash(IO.Path.GetDirectoryName(newFile)) & IO.Path.GetFileNameWithoutExtension(newFile) & ".png"
-            tlb.Save(NewPNGFile, ImageFormat.Png)
-            tlb = Nothing
+            thumbnail.Save(NewPNGFile, ImageFormat.Png)
+            thumbnail = Nothing
             image = Nothing
             _strm.Close()
             Return NewPNGFile
