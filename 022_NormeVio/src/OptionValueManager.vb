@@ -156,12 +156,12 @@ Public Class OptionValueManager
                                 RemoveSavedOTByValue(CStr(ot))
                             Next
                         Else
-                            Dim ovEX As New IXRARIX.CloudServices.VisualPublicProdData.optionValue()
-                            ovEX.Value = myCombo.SelectedItem.ToString
-                            list.Add(ovEX)
+                            Dim selectedValue As New IXRARIX.CloudServices.VisualPublicProdData.optionValue()
+                            selectedValue.Value = myCombo.SelectedItem.ToString
+                            list.Add(selectedValue)
                             ' The pair is kept so GetSavedOTString can persist it; the clear entry
                             ' is added once at position 0.
-                            AddSavedOT(myCombo.WatermarkText, ovEX.Value)
+                            AddSavedOT(myCombo.WatermarkText, selectedValue.Value)
                             If myCombo.Items.Count > 0 AndAlso myCombo.Items(0).ToString <> clearText Then myCombo.Items.Insert(0, clearText)
                         End If
                     End If
@@ -313,10 +313,10 @@ Public Class OptionValueManager
         Dim a As String() = s.Split(CChar(","))
         For Each ot As String In a
             Dim b = ot.Split(CChar("="))
-            Dim OTEX As New SavedOT
-            OTEX.name = b(0).Trim
-            OTEX.value = b(1).Trim
-            savedOTs.Add(OTEX)
+            Dim savedPair As New SavedOT
+            savedPair.name = b(0).Trim
+            savedPair.value = b(1).Trim
+            savedOTs.Add(savedPair)
         Next
     End Sub
 End Class
