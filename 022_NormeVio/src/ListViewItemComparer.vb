@@ -228,7 +228,7 @@ Friend Class ListViewItemComparer
                         If sX.Length > sY.Length Then minLen = sY.Length Else minLen = sX.Length
                         Dim start1 As Integer = 0
                         Dim start2 As Integer = 0
-                        Dim isSameNu As Boolean = False
+                        Dim foundDigits As Boolean = False
                         s2X = ""
                         s2Y = ""
                         ' Only the first minLen characters are scanned, and the scan stops where
@@ -237,7 +237,7 @@ Friend Class ListViewItemComparer
                             Dim s1 As String = sX.Chars(i)
                             Dim s2 As String = sY.Chars(i)
                             If IsNumeric(s1) AndAlso IsNumeric(s2) Then
-                                isSameNu = True
+                                foundDigits = True
                                 If s2X = "" Then start1 = i
                                 s2X = s2X & s1
                                 s2Y = s2Y & s2
