@@ -213,7 +213,7 @@ Public Class clsThreadFillWebListBySearch
                     pm.LumCat = readerFam("LumCat").ToString()
                     pm.Luminaire = readerFam("Luminaire").ToString()
                     pm.Lamp = readerFam("LampCat").ToString()
-                    pm.LampLumens = CSng(CStr(readerFam("LampLumens").ToString()))
+                    pm.LampLumens = CSng(readerFam("LampLumens").ToString())
                     pm.Distribution = readerFam("Distribution").ToString()
                     ' Ties these records to the search text that produced them.
                     pm.BrowseListID = "dbsearch_" & SearchText
