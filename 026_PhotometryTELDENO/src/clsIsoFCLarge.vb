@@ -119,21 +119,21 @@ Friend Class clsIsoFCLarge
         Dim gr As New Rectangle(0, 0, gImgWidth - 1, gImgHeight - 1)
         Dim TR1 As New RectangleF(0, 1, gImgWidth - 1, 16)
         gTextFormat.Alignment = StringAlignment.Near
-        Dim dfdf As Int32
-        LegendWidth = g.MeasureString(gdScaleWidth & DistTag & "-", gdTextFont, dfdf, gTextFormat).Width + 1
+        Dim plotSize As Int32
+        LegendWidth = g.MeasureString(gdScaleWidth & DistTag & "-", gdTextFont, plotSize, gTextFormat).Width + 1
         LegendWidth = 22
         ' The plot area is fixed at 300 by 300 pixels, while the table has 301 cells per side.
-        dfdf = 300
-        gPlotrect = New Rectangle(LegendWidth, TR1.Bottom + 9, dfdf, dfdf)
+        plotSize = 300
+        gPlotrect = New Rectangle(LegendWidth, TR1.Bottom + 9, plotSize, plotSize)
         gCenterX = CSng(gPlotrect.Width / 2) + gPlotrect.Left
         gCenterY = CSng(gPlotrect.Height / 2) + gPlotrect.Top
 
-        Dim rrrectangular As New System.Drawing.Drawing2D.LinearGradientBrush(gr, ss.gc_TopGrad, ss.gc_BottomGrad, System.Drawing.Drawing2D.LinearGradientMode.BackwardDiagonal)
-        Dim rrlin As New System.Drawing.Drawing2D.LinearGradientBrush(gPlotrect, ss.gc_TopGradWin, ss.gc_BottomGradWin, System.Drawing.Drawing2D.LinearGradientMode.BackwardDiagonal)
+        Dim ImageBrush As New System.Drawing.Drawing2D.LinearGradientBrush(gr, ss.gc_TopGrad, ss.gc_BottomGrad, System.Drawing.Drawing2D.LinearGradientMode.BackwardDiagonal)
+        Dim PlotBrush As New System.Drawing.Drawing2D.LinearGradientBrush(gPlotrect, ss.gc_TopGradWin, ss.gc_BottomGradWin, System.Drawing.Drawing2D.LinearGradientMode.BackwardDiagonal)
 
-        g.FillRectangle(rrrectangular, gr)
+        g.FillRectangle(ImageBrush, gr)
         g.DrawRectangle(New Pen(ss.Color_Border), gr)
-        g.FillRectangle(rrlin, gPlotrect)
+        g.FillRectangle(PlotBrush, gPlotrect)
         g.DrawRectangle(New Pen(ss.gc_GridLine), gPlotrect)
         TitleFormat.Alignment = StringAlignment.Center
         g.DrawString(MyTitle, gdTitleFont, New SolidBrush(ss.Color_TextTitle), TR1, TitleFormat)
@@ -205,8 +205,8 @@ Friend Class clsIsoFCLarge
         ' The tilt box is drawn even when no contours were computed.
         If _Tilt <> 0 Then MakeSideBox(gPlotrect.Top + 12, gPlotrect.Right + 4, _Tilt, "Tilt Angle: " & _Tilt & "°")
 
-        rrrectangular.Dispose()
-        rrlin.Dispose()
+        ImageBrush.Dispose()
+        PlotBrush.Dispose()
         aPen.Dispose()
         g.Dispose()
 
@@ -549,7 +549,7 @@ Friend Class clsIsoFCLarge
         Dim sLabel As String
         Dim i As Int32
         Dim jHalfWidth As Single
-        Dim jBUF As Single
+        Dim legendX As Single
         YB = gPlotrect.Bottom + 7
         XB = (gPlotrect.Left - 16)
         ' Three rows of up to three columns, 65 pixels apart. Slots 0 to 2 go in the first
@@ -557,21 +557,21 @@ Friend Class clsIsoFCLarge
         ' entry.
         For i = 0 To 2
             If PlotVal(i) > 0 Then
-                jBUF = XB
-                g.FillRectangle(New SolidBrush(PlotColor(i)), jBUF, YB, 9, 9)
-                g.DrawString(PlotVal(i) & " " & DC.Report.IllumTag, gdLegFont, ss.Brush_Legend, jBUF + 11, YB - 2)
+                legendX = XB
+                g.FillRectangle(New SolidBrush(PlotColor(i)), legendX, YB, 9, 9)
+                g.DrawString(PlotVal(i) & " " & DC.Report.IllumTag, gdLegFont, ss.Brush_Legend, legendX + 11, YB - 2)
             End If
 
             If PlotVal(i + 3) > 0 Then
-                jBUF += 65
-                g.FillRectangle(New SolidBrush(PlotColor(i + 3)), jBUF, YB, 9, 9)
-                g.DrawString(PlotVal(i + 3) & " " & DC.Report.IllumTag, gdLegFont, ss.Brush_Legend, jBUF + 11, YB - 2)
+                legendX += 65
+                g.FillRectangle(New SolidBrush(PlotColor(i + 3)), legendX, YB, 9, 9)
+                g.DrawString(PlotVal(i + 3) & " " & DC.Report.IllumTag, gdLegFont, ss.Brush_Legend, legendX + 11, YB - 2)
             End If
 
             If PlotVal(i + 6) > 0 Then
-                jBUF += 65
-                g.FillRectangle(New SolidBrush(PlotColor(i + 6)), jBUF, YB, 9, 9)
-                g.DrawString(PlotVal(i + 6) & " " & DC.Report.IllumTag, gdLegFont, ss.Brush_Legend, jBUF + 11, YB - 2)
+                legendX += 65
+                g.FillRectangle(New SolidBrush(PlotColor(i + 6)), legendX, YB, 9, 9)
+                g.DrawString(PlotVal(i + 6) & " " & DC.Report.IllumTag, gdLegFont, ss.Brush_Legend, legendX + 11, YB - 2)
             End If
 
             YB += 12
@@ -647,7 +647,7 @@ Friend Class clsIsoFCLarge
         Dim sLabel As String
         Dim i As Int32
         Dim jHalfWidth As Single
-        Dim jBUF As Single
+        Dim legendX As Single
         Dim WallFormat As New StringFormat
 
         YB = gPlotrect.Bottom + 7
@@ -712,13 +712,13 @@ Friend Class clsIsoFCLarge
         HalfX = CSng(R2.Width / 2) + R2.Left
         HalfY = CSng(R2.Height / 2) + R2.Top
 
-        Dim rrlin As New System.Drawing.Drawing2D.LinearGradientBrush(R2, ss.gc_TopGradWin, ss.gc_BottomGradWin, System.Drawing.Drawing2D.LinearGradientMode.BackwardDiagonal)
+        Dim BoxBrush As New System.Drawing.Drawing2D.LinearGradientBrush(R2, ss.gc_TopGradWin, ss.gc_BottomGradWin, System.Drawing.Drawing2D.LinearGradientMode.BackwardDiagonal)
 
         'Set up title and text fonts and brushes
         gTitleFormat.Alignment = StringAlignment.Center
         g.DrawString(Title, gdLegFont, New SolidBrush(ss.Color_TextLegend), TR1, gTitleFormat)
 
-        g.FillRectangle(rrlin, R2)
+        g.FillRectangle(BoxBrush, R2)
         g.DrawRectangle(New Pen(ss.gc_GridLine), R2)
 
         Dim aPen As New Pen(ss.gc_GridLine, 1)
@@ -746,7 +746,7 @@ Friend Class clsIsoFCLarge
         Dim myRect As Rectangle = New Rectangle(l, t, Dia, Dia)
 
 
-        Dim rrrrlin As New System.Drawing.Drawing2D.LinearGradientBrush(myRect, Color.LightGray, Color.SlateGray, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
+        Dim LuminaireBrush As New System.Drawing.Drawing2D.LinearGradientBrush(myRect, Color.LightGray, Color.SlateGray, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
         Dim LuminWidth As Single
         ' Offset of the aim line at the bottom of the 45-pixel box. Example: 30 degrees gives
         ' 45 * 0.577 = 26 pixels, which stays inside the 45-pixel half width.
@@ -778,7 +778,7 @@ Friend Class clsIsoFCLarge
 
         g.Transform = m
 
-        g.FillRectangle(rrrrlin, HalfX - (Dia / 2), R2.Top - (Dia / 2), Dia, Dia)
+        g.FillRectangle(LuminaireBrush, HalfX - (Dia / 2), R2.Top - (Dia / 2), Dia, Dia)
         g.DrawRectangle(New Pen(Color.SlateGray), HalfX - (Dia / 2), R2.Top - (Dia / 2), Dia, Dia)
 
         ' Resets the transform so later drawing on g is not rotated.
@@ -799,9 +799,9 @@ Friend Class clsIsoFCLarge
         X = CSng(gPlotrect.Left + (gPlotrect.Width / 2) - (Dia / 2))
 
         Dim myRect As Rectangle = New Rectangle(X, Y, Dia, Dia)
-        Dim rrrrlin As New System.Drawing.Drawing2D.LinearGradientBrush(myRect, Color.LightGray, Color.SlateGray, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
+        Dim LuminaireBrush As New System.Drawing.Drawing2D.LinearGradientBrush(myRect, Color.LightGray, Color.SlateGray, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
 
-        g.FillRectangle(rrrrlin, X, Y, Dia, Dia)
+        g.FillRectangle(LuminaireBrush, X, Y, Dia, Dia)
         g.DrawRectangle(New Pen(Color.SlateGray), X, Y, Dia, Dia)
     End Sub
     Private Sub MakeTraceLine(MyX As Single, MyY As Single, MyColor As Color)
