@@ -131,11 +131,11 @@ Class clsRoomGraphic
         plotLft = pLeft 'in pixels
         ' 289 - (60 + 90) = 139 px is the side length for both views.
         plotWdth = rOuter.Width() - (pLeft + pRight) 'in pixels
-        Dim pnler As New LinearGradientBrush(rOuter,
+        Dim backgroundBrush As New LinearGradientBrush(rOuter,
                                              ss.gc_TopGrad, ss.gc_BottomGrad,
                                              LinearGradientMode.BackwardDiagonal)
 
-        g.FillRectangle(pnler, rOuter)
+        g.FillRectangle(backgroundBrush, rOuter)
         Using borderPen As New Pen(ss.Color_Border)
             g.DrawRectangle(borderPen, rOuter)
         End Using
@@ -160,7 +160,7 @@ Class clsRoomGraphic
             ' Re-raises the save failure as error 808 and keeps the original description.
             Err.Raise(808, "RoadwayPlot", "Error saving output(" & Err.Description & ")")
         Finally
-            pnler.Dispose()
+            backgroundBrush.Dispose()
             TitleFormat.Dispose()
             g.Dispose()
             n.Dispose()
@@ -188,10 +188,10 @@ Class clsRoomGraphic
         ' Uses the plan view's pixel width so both views line up horizontally.
         RoomWidth = mWidth
         rTmp = New Rectangle(Left, toadd + Top, RoomWidth, Width)
-        Dim pnler As New LinearGradientBrush(rTmp,
+        Dim roomBrush As New LinearGradientBrush(rTmp,
                                              ss.gc_TopGradWin, ss.gc_BottomGradWin,
                                              LinearGradientMode.BackwardDiagonal)
-        g.FillRectangle(pnler, rTmp)
+        g.FillRectangle(roomBrush, rTmp)
         g.DrawRectangle(New Pen(ObjectLine), rTmp)
 
         'DRAW HORIZONTAL MARKERS Mount Height and Work Plane
@@ -281,10 +281,10 @@ Class clsRoomGraphic
         mWidth = RoomLength
 
         rTmp = New Rectangle(Left, toadd + Top, Room.RoomX * TP, Room.RoomY * TP)
-        Dim pnler As New LinearGradientBrush(rTmp,
+        Dim roomBrush As New LinearGradientBrush(rTmp,
                                              ss.gc_TopGradWin, ss.gc_BottomGradWin,
                                              LinearGradientMode.BackwardDiagonal)
-        g.FillRectangle(pnler, rTmp)
+        g.FillRectangle(roomBrush, rTmp)
         g.DrawRectangle(New Pen(ObjectLine), rTmp)
 
         Dim lc As CustomLineCap
