@@ -183,7 +183,7 @@ Friend Class clsSimpleLCSPlot
             Dim sColor As Color = Color.WhiteSmoke
             sColor = Color.FromArgb(255, sColor.R, sColor.G, sColor.B)
             bColor = Color.FromArgb(255, bColor.R, bColor.G, bColor.B)
-            Dim lgfb As New Drawing2D.LinearGradientBrush(gPlotrect, sColor, bColor, Drawing2D.LinearGradientMode.Vertical)
+            Dim pieBrush As New Drawing2D.LinearGradientBrush(gPlotrect, sColor, bColor, Drawing2D.LinearGradientMode.Vertical)
 
             Dim r As New Rectangle(gPlotrect.X + ((gPlotrect.Width / 2) - (gPlotrect.Width * percent / 2)),
                                    gPlotrect.Y + ((gPlotrect.Height / 2) - (gPlotrect.Height * percent / 2)),
@@ -192,10 +192,10 @@ Friend Class clsSimpleLCSPlot
 
             ' Small shares can round to a zero-pixel rectangle; no wedge is drawn for them.
             If r.Width > 0 And r.Height > 0 Then
-                g.FillPie(lgfb, r, ang, ang2)
+                g.FillPie(pieBrush, r, ang, ang2)
                 g.DrawPie(MyLinePen, r, ang, ang2)
             End If
-            lgfb.Dispose()
+            pieBrush.Dispose()
 
         End If
     End Sub
