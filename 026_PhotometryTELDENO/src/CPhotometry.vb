@@ -719,7 +719,7 @@ Public Class CPhotometry
         'This function is used to calculate Average Luminance and RP-1 type
         Dim i As Integer
         Dim j As Integer
-        Dim DblARRAry As Single
+        Dim ProjectedArea As Single
         Dim m_Width As Single
         Dim m_Length As Single
         Dim m_Height As Single
@@ -766,25 +766,25 @@ Public Class CPhotometry
                         w = m_Width * Math.Abs(Math.Cos(Horizontals(i) * DTR)) + b_Length * Math.Abs(Math.Sin(Horizontals(i) * DTR))
                         ' Projected area = flat area × cos V + height × width × sin V. A 0.6 × 0.6
                         ' opening 0.1 high at H 0°, V 60° gives 0.18 + 0.052 ≈ 0.232.
-                        DblARRAry = m_Width * b_Length * Math.Cos(Verticals(j) * DTR) + c_Height * w * Math.Sin(Verticals(j) * DTR)
+                        ProjectedArea = m_Width * b_Length * Math.Cos(Verticals(j) * DTR) + c_Height * w * Math.Sin(Verticals(j) * DTR)
                     Case Enums.LuminousOpeningTypes.Circular
-                        DblARRAry = (CSng(Math.PI * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * DTR)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * DTR))
+                        ProjectedArea = (CSng(Math.PI * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * DTR)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * DTR))
                     Case Enums.LuminousOpeningTypes.Ellipse, Enums.LuminousOpeningTypes.Ellipse0_180
                         w = m_Width + (b_Length - m_Width) * Math.Abs(Math.Sin(Horizontals(i) * DTR))
-                        DblARRAry = (CSng(Math.PI * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * DTR)) + c_Height * w * Math.Sin(Verticals(j) * DTR)
+                        ProjectedArea = (CSng(Math.PI * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * DTR)) + c_Height * w * Math.Sin(Verticals(j) * DTR)
                     Case Enums.LuminousOpeningTypes.Ellipse90_270
                         l = b_Length + (m_Width - b_Length) * Math.Abs(Math.Cos(Horizontals(i) * DTR))
-                        DblARRAry = (CSng(Math.PI * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * DTR)) + c_Height * l * Math.Sin(Verticals(j) * DTR)
+                        ProjectedArea = (CSng(Math.PI * m_Width * b_Length / 4) * Math.Cos(Verticals(j) * DTR)) + c_Height * l * Math.Sin(Verticals(j) * DTR)
                     Case Enums.LuminousOpeningTypes.Sphere
-                        DblARRAry = Math.PI * (m_Width / 2) ^ 2
+                        ProjectedArea = Math.PI * (m_Width / 2) ^ 2
                     Case Enums.LuminousOpeningTypes.VerticalCylinder
-                        DblARRAry = (CSng(Math.PI * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * DTR)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * DTR))
+                        ProjectedArea = (CSng(Math.PI * (m_Width / 2) ^ 2) * Math.Cos(Verticals(j) * DTR)) + Math.Abs(c_Height * m_Width * Math.Sin(Verticals(j) * DTR))
                     Case Else
                         m_RP1String = "N/A"
                         Exit Function
                 End Select
-                If DblARRAry > 0 Then
-                    m_AveLumValues(j, i) = Candelas(j, i) / DblARRAry * tempDouble
+                If ProjectedArea > 0 Then
+                    m_AveLumValues(j, i) = Candelas(j, i) / ProjectedArea * tempDouble
                 Else
                     m_AveLumValues(j, i) = 0
                 End If
