@@ -37,8 +37,8 @@ Friend Class clsCartesion
     ''' </summary>
     Friend Function DrawPlot(ByVal GraphicsContext As Graphics, ByVal ShowMaxCA As Boolean, ByVal MyTitle As String) As Graphics
 
-        Dim XPlotStart As Integer, CANumbWidth As Single, DegAbevWidth As Single
-        Dim PrityStringIn As String, PrityString As String
+        Dim XPlotStart As Integer, CANumbWidth As Single, AngleOffset As Single
+        Dim CdLabel As String, AngleLabel As String
         Dim i As Single, NumTicks As Single, Increment As Single, StartAng As Single, DegAngWidth As Single 'X axis plot value
         Dim ia As Integer
         Dim sfL As New StringFormat
@@ -175,9 +175,9 @@ Friend Class clsCartesion
         ' starts 6 px above its grid line.
         For ia = 0 To NumTicks  'draw the labels and ticks
             i = Increment * ia + gPlotrect.Top
-            PrityStringIn = ToPrettyNumber(CSng(m_ScaleMax - (lVinc * ia)), DigitsBehind)
-            If PrityStringIn = "0" Then PrityStringIn = DC.Report.CandelaAbbrev & ": " & PrityStringIn
-            g.DrawString(PrityStringIn, gdTextFont, ss.Brush_Text, New RectangleF(0, i - 6, CANumbWidth, 15), sfR)
+            CdLabel = ToPrettyNumber(CSng(m_ScaleMax - (lVinc * ia)), DigitsBehind)
+            If CdLabel = "0" Then CdLabel = DC.Report.CandelaAbbrev & ": " & CdLabel
+            g.DrawString(CdLabel, gdTextFont, ss.Brush_Text, New RectangleF(0, i - 6, CANumbWidth, 15), sfR)
         Next ia
 
 
@@ -186,22 +186,22 @@ Friend Class clsCartesion
             ' Type B spans -90° to +90°, 20° per division. MakeData adds 90 to every angle to
             ' map this onto 0 to 180.
             StartAng = 20
-            DegAbevWidth = -90
+            AngleOffset = -90
             gVertAngMax = 180  '&HB4&
         Else
             ' Type C spans 0 to the last vertical angle. For example, 180 / 9 = 20° per
             ' division. The result is not rounded, so uneven spans give long labels.
             gVertAngMax = DC.C.Verticals(DC.C.VerticalCount - 1)
             StartAng = gVertAngMax / NumTicks
-            DegAbevWidth = 0
+            AngleOffset = 0
         End If
 
         sfR.Alignment = StringAlignment.Center
         ' Starts at 1, so the left edge (0° or -90°) carries no angle label.
         For ia = 1 To NumTicks
             lVinc = gPlotrect.Left + (Increment * ia)
-            PrityString = (DegAbevWidth + (ia * StartAng)) & DegSymb
-            g.DrawString(PrityString, gdTextFont, ss.Brush_Text, New RectangleF(lVinc - 9, gPlotrect.Bottom + 2, 26, 10), sfR)
+            AngleLabel = (AngleOffset + (ia * StartAng)) & DegSymb
+            g.DrawString(AngleLabel, gdTextFont, ss.Brush_Text, New RectangleF(lVinc - 9, gPlotrect.Bottom + 2, 26, 10), sfR)
         Next ia
 
         ' Anti-aliasing only for the curves. The legend is drawn at high speed.
