@@ -23,19 +23,19 @@ Friend Class clsFileBuild
         Dim LumSpacing As String = " "
         ' Wrapping threshold for the angle and candela rows. LumSpacing separates every value.
         Dim MaxCharLength As Integer = 76
-        Dim LuminouesOpeningsCartiesanCode As Integer
+        Dim PhotometricTypeCode As Integer
 
 
         ' LM-63 photometric type code: 1 for Type C, 2 for Type B.
         If CoordType = clsFileBuild.CoordSystem.TypeC Then
-            LuminouesOpeningsCartiesanCode = 1
+            PhotometricTypeCode = 1
         Else
-            LuminouesOpeningsCartiesanCode = 2
+            PhotometricTypeCode = 2
         End If
 
-        Dim LuminouseLength As Single = dc.LuminousLength
-        Dim LuminouseWidth As Single = dc.LuminousWidth
-        Dim LuminouseHeight As Single = dc.LuminousHeight
+        Dim LuminousLength As Single = dc.LuminousLength
+        Dim LuminousWidth As Single = dc.LuminousWidth
+        Dim LuminousHeight As Single = dc.LuminousHeight
 
         Dim sb As New System.Text.StringBuilder
         Dim WorkString As String
@@ -137,7 +137,7 @@ Friend Class clsFileBuild
             nHorz = dc.B.HorizontalCount
         End If
 
-        Dim Verticals, Horizontals, CandelaVlaue As Single
+        Dim Verticals, Horizontals, CandelaValue As Single
         Dim LumenPerLampRating As Single
 
         LumenPerLampRating = dc.LampRatedLU
@@ -151,11 +151,11 @@ Friend Class clsFileBuild
               cString(dc.CandelaMult) & LumSpacing &
               CStr(nVert) & LumSpacing &
               CStr(nHorz) & LumSpacing &
-              CStr(LuminouesOpeningsCartiesanCode) & LumSpacing &
+              CStr(PhotometricTypeCode) & LumSpacing &
               cString(UOMType) & LumSpacing &
-              cString(LuminouseWidth) & LumSpacing &
-              cString(LuminouseLength) & LumSpacing &
-              cString(LuminouseHeight))
+              cString(LuminousWidth) & LumSpacing &
+              cString(LuminousLength) & LumSpacing &
+              cString(LuminousHeight))
 
         'load ballast factors and lamp wattage
         sb.AppendLine(cString(dc.BallastFactor) & LumSpacing & "1" & LumSpacing & cString(dc.InputWattage))
@@ -204,16 +204,16 @@ Friend Class clsFileBuild
             WorkString = ""
             For X As Integer = 0 To dc.C.HorizontalCount - 1
                 For Z As Integer = 0 To dc.C.VerticalCount - 1
-                    CandelaVlaue = dc.C.Candelas(Z, X)
+                    CandelaValue = dc.C.Candelas(Z, X)
                     ' The header line above writes CandelaMult, and readers multiply it back in.
                     ' For example, 1200 cd with a multiplier of 2 is written as 600. A zero
                     ' multiplier gives Infinity or NaN here rather than an exception, because this
                     ' is Single division.
-                    CandelaVlaue = (CandelaVlaue / dc.CandelaMult)
+                    CandelaValue = (CandelaValue / dc.CandelaMult)
                     'round to 2 points
-                    CandelaVlaue = Math.Round(CandelaVlaue, 2)
+                    CandelaValue = Math.Round(CandelaValue, 2)
 
-                    WorkString &= CandelaVlaue & LumSpacing
+                    WorkString &= CandelaValue & LumSpacing
                     If WorkString.Length >= MaxCharLength Then
                         'Trim off extra characters and write to file
                         'Replace commas with decimals
@@ -280,15 +280,15 @@ Friend Class clsFileBuild
                 For Z As Integer = 0 To dc.B.VerticalCount - 1
 
                     If dc.B.Verticals(0) < 0 Then
-                        CandelaVlaue = dc.B.Candelas(Z, X)
+                        CandelaValue = dc.B.Candelas(Z, X)
                     Else
-                        CandelaVlaue = dc.B.Candelas(dc.B.VerticalCount - 1 - Z, X)
+                        CandelaValue = dc.B.Candelas(dc.B.VerticalCount - 1 - Z, X)
                     End If
-                    CandelaVlaue = (CandelaVlaue / dc.CandelaMult)
+                    CandelaValue = (CandelaValue / dc.CandelaMult)
                     'round to 2 points
-                    CandelaVlaue = Math.Round(CandelaVlaue, 2)
+                    CandelaValue = Math.Round(CandelaValue, 2)
 
-                    WorkString &= CandelaVlaue & LumSpacing
+                    WorkString &= CandelaValue & LumSpacing
                     If WorkString.Length >= MaxCharLength Then
                         'Trim off extra characters and write to file
                         'Replace commas with decimals
@@ -355,12 +355,12 @@ Friend Class clsFileBuild
         'Luminaire DimenstsionData
         Dim LuminaireLength As Single = Math.Abs(dc.LuminousLength)
         Dim LuminaireWidth As Single = Math.Abs(dc.LuminousWidth)
-        Dim LuminairHeight As Single = Math.Abs(dc.LuminousHeight)
+        Dim LuminaireHeight As Single = Math.Abs(dc.LuminousHeight)
         ' Converts feet to millimetres. For example, 2 ft / 3.28084 * 1000 gives 609.6. Math.Abs
         ' above turns negative inputs into positive sizes.
         LuminaireLength = Math.Round(((LuminaireLength / 3.28084) * 1000), 2)
         LuminaireWidth = Math.Round(((LuminaireWidth / 3.28084) * 1000), 2)
-        LuminairHeight = Math.Round(((LuminairHeight / 3.28084) * 1000), 2)
+        LuminaireHeight = Math.Round(((LuminaireHeight / 3.28084) * 1000), 2)
 
         Dim EUL_U_Width As Single
         Dim EUL_U_Length As Single
@@ -376,17 +376,17 @@ Friend Class clsFileBuild
             'invalue value has been entered in photometric info
             EUL_U_Width = Math.Abs(LuminaireWidth)
             EUL_U_Length = 0
-            EUL_U_Height1 = LuminairHeight
-            EUL_U_Height2 = LuminairHeight
-            EUL_U_Height3 = LuminairHeight
-            EUL_U_Height4 = LuminairHeight
+            EUL_U_Height1 = LuminaireHeight
+            EUL_U_Height2 = LuminaireHeight
+            EUL_U_Height3 = LuminaireHeight
+            EUL_U_Height4 = LuminaireHeight
         Else
             EUL_U_Width = LuminaireLength
             EUL_U_Length = LuminaireWidth
-            EUL_U_Height1 = LuminairHeight
-            EUL_U_Height2 = LuminairHeight
-            EUL_U_Height3 = LuminairHeight
-            EUL_U_Height4 = LuminairHeight
+            EUL_U_Height1 = LuminaireHeight
+            EUL_U_Height2 = LuminaireHeight
+            EUL_U_Height3 = LuminaireHeight
+            EUL_U_Height4 = LuminaireHeight
         End If
 
         Dim PhyWidth As Single
@@ -415,7 +415,7 @@ Friend Class clsFileBuild
         If dc.PhysicalLength = 0 And dc.PhysicalWidth = 0 And dc.PhysicalHeight = 0 Then
             PhyLength = LuminaireLength
             PhyWidth = LuminaireWidth
-            PhyHeight = LuminairHeight
+            PhyHeight = LuminaireHeight
         End If
 
         'check for negative values
