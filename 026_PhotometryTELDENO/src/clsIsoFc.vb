@@ -192,10 +192,10 @@ Friend Class clsIsoFC
         gTextFormat.Alignment = StringAlignment.Near
 
         'Plot area rect
-        Dim left As Integer, top As Integer, width_ As Integer, heigth_ As Integer
+        Dim plotSide As Integer, top As Integer, width_ As Integer, heigth_ As Integer
         Dim sideMargin As Single                                'left and right margin between plot and edge of graph 
         sideMargin = 13
-        Dim marginMaybe As Single = 2
+        Dim extraMargin As Single = 2
         top = 26
 
         ' Without ticks the plot fills the full width with no margins. It moves down 15 px only
@@ -203,19 +203,19 @@ Friend Class clsIsoFC
         If mShowTicks = False Then
             top = 0
             sideMargin = 0
-            marginMaybe = 0
-            left = mWidth - 1
+            extraMargin = 0
+            plotSide = mWidth - 1
             If MyTitle <> "" Then top = 15
         Else
-            left = r2.Width - (sideMargin + marginMaybe)
+            plotSide = r2.Width - (sideMargin + extraMargin)
         End If
 
         Dim showTk As Boolean = mShowTicks
         Dim showLg As Boolean = mShowLegend
 
         'Actual plot calc
-        gPlotrect = New Rectangle(sideMargin, top, left, left)
-        ' gPlotrect is square with side left. At mWidth 290 with ticks, left = 289 - 15 = 274, so
+        gPlotrect = New Rectangle(sideMargin, top, plotSide, plotSide)
+        ' gPlotrect is square with side plotSide. At mWidth 290 with ticks, plotSide = 289 - 15 = 274, so
         ' the plot is 274 px at (13, 26).
         gCenterX = gPlotrect.Width / 2 + gPlotrect.Left
         gCenterY = gPlotrect.Height / 2 + gPlotrect.Top
