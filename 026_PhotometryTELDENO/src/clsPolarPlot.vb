@@ -88,7 +88,7 @@ Friend Class clsPolarPlot
         'calculate areas
         Dim FontFormat As New StringFormat()
         Dim fullrect As New Rectangle(0, 0, mWidth - 1, m_Height - 1)
-        Dim TitleErea As New RectangleF(0, 1, mWidth - 1, plotTop)
+        Dim TitleArea As New RectangleF(0, 1, mWidth - 1, plotTop)
 
         Dim FLFormat As New StringFormat()
         ' Right-to-left with Near alignment right-aligns labels against the plot's left edge.
@@ -165,7 +165,7 @@ Friend Class clsPolarPlot
         If Title <> "" Then
             FontFormat.Alignment = StringAlignment.Center
             Using titleBrush As New SolidBrush(ss.Color_TextTitle)
-                g.DrawString(Title, gdTitleFont, titleBrush, TitleErea, FontFormat)
+                g.DrawString(Title, gdTitleFont, titleBrush, TitleArea, FontFormat)
             End Using
         End If
 
@@ -214,12 +214,12 @@ Friend Class clsPolarPlot
         'the quarter point on the left is 6 and the right is 0
         'on the bottom is 12
 
-        Dim rndd As Integer = 0
+        Dim labelDecimals As Integer = 0
         ' Scales of 5 or less show one decimal so small labels do not all round to whole numbers.
         If m_ScaleMax <= 5 Then
-            rndd = 1
+            labelDecimals = 1
         Else
-            rndd = 0
+            labelDecimals = 0
         End If
 
         Dim xw As Integer
@@ -228,14 +228,14 @@ Friend Class clsPolarPlot
         For xw = 0 To ssmall
             CrossLineY = (difY * xw) + gPlotrect.Top
             If xw < (ssmall / 2 + 1) Then
-                lStr = ToPrettyNumber(m_ScaleMax - (rv * xw * 2), rndd)
+                lStr = ToPrettyNumber(m_ScaleMax - (rv * xw * 2), labelDecimals)
 
                 ' The centre label carries the candela unit.
                 If lStr = "0" Then
                     lStr = DC.Report.CandelaAbbrev & ": " & lStr
                 End If
             Else
-                lStr = ToPrettyNumber(rv * (xw - 6) * 2, rndd)
+                lStr = ToPrettyNumber(rv * (xw - 6) * 2, labelDecimals)
             End If
 
             ' The 15 px label box starts 6 px above the row line so the text sits centred on it.
