@@ -228,7 +228,7 @@ Friend Class clsILLConePlot
         Dim recLeft As Single = gPlotrect.Left
         Dim g1AngText As String
         Dim rText As StringFormat
-        Dim rightTime As RectangleF
+        Dim labelRect As RectangleF
         Dim recWidth As Integer = 100
 
         Dim fntFC3 As New Font("Tahoma", 11, FontStyle.Bold, GraphicsUnit.Pixel)
@@ -240,11 +240,11 @@ Friend Class clsILLConePlot
         rText = New StringFormat
         rText.Alignment = StringAlignment.Far
 
-        rightTime = New RectangleF(gPlotrect.Left, recTop, recWidth, 13)
+        labelRect = New RectangleF(gPlotrect.Left, recTop, recWidth, 13)
         Dim MyRight As String = "Center Beam " & DC.Report.IllumTag
-        g.DrawString(MyRight, gdLegFont, New SolidBrush(ss.Color_TextData), rightTime, rText)
+        g.DrawString(MyRight, gdLegFont, New SolidBrush(ss.Color_TextData), labelRect, rText)
 
-        rightTime = New RectangleF(gCenterX, recTop, ((gPlotrect.Width / 2) - 35), 13)
+        labelRect = New RectangleF(gCenterX, recTop, ((gPlotrect.Width / 2) - 35), 13)
 
         If gdAngle = Enums.FloodAngleTypes.Field Then
             g1AngText = "Field Width"
@@ -252,14 +252,14 @@ Friend Class clsILLConePlot
             g1AngText = "Beam Width"
         End If
 
-        g.DrawString(g1AngText, gdLegFont, New SolidBrush(ss.Color_TextData), rightTime, rText)
+        g.DrawString(g1AngText, gdLegFont, New SolidBrush(ss.Color_TextData), labelRect, rText)
 
         Dim leftStep As Single
         leftStep = CSng(gPlotrect.Height / scale.Increments)
         rText.Alignment = StringAlignment.Far
 
         For i = 0 To scale.Increments - 1
-            rightTime = New RectangleF(gPlotrect.Left, (gPlotrect.Top + (leftStep * (i + 1))) - 13, recWidth, 13)
+            labelRect = New RectangleF(gPlotrect.Left, (gPlotrect.Top + (leftStep * (i + 1))) - 13, recWidth, 13)
             Dim fcValue As Single = pFCCenter(i) * DC.Report.IllumMult
             Dim worder As Single = 0
             ' Decimal places shrink as the value grows: below 10 gives 2 places (7.456 →
@@ -271,16 +271,16 @@ Friend Class clsILLConePlot
             End If
             fcValue = ToPrettyNumber(fcValue, worder)
             g.DrawString(fcValue & " " & DC.Report.IllumTag, fntFC3, _
-                   New SolidBrush(Color.DarkBlue), rightTime, rText)
+                   New SolidBrush(Color.DarkBlue), labelRect, rText)
 
             If pWidthVert(i) > 0 And gShowVertical Then
-                rightTime = New RectangleF(gCenterX - 57, (gPlotrect.Top + (leftStep * (i + 1))) - 13, (gPlotrect.Width / 2), 13)
-                g.DrawString(ToPrettyNumber(pWidthVert(i) * DistMult, roundTo) + " " + DistTag, fntFC3, New SolidBrush(gc_Blue), rightTime, rText)
+                labelRect = New RectangleF(gCenterX - 57, (gPlotrect.Top + (leftStep * (i + 1))) - 13, (gPlotrect.Width / 2), 13)
+                g.DrawString(ToPrettyNumber(pWidthVert(i) * DistMult, roundTo) + " " + DistTag, fntFC3, New SolidBrush(gc_Blue), labelRect, rText)
 
             End If
             If pWidthHor(i) > 0 And gShowHorizontal Then
-                rightTime = New RectangleF(gCenterX - 2, (gPlotrect.Top + (leftStep * (i + 1))) - 13, (gPlotrect.Width / 2), 13)
-                g.DrawString(ToPrettyNumber(pWidthHor(i) * DistMult, roundTo) + " " + DistTag, fntFC3, New SolidBrush(gc_Red), rightTime, rText)
+                labelRect = New RectangleF(gCenterX - 2, (gPlotrect.Top + (leftStep * (i + 1))) - 13, (gPlotrect.Width / 2), 13)
+                g.DrawString(ToPrettyNumber(pWidthHor(i) * DistMult, roundTo) + " " + DistTag, fntFC3, New SolidBrush(gc_Red), labelRect, rText)
 
             End If
         Next
