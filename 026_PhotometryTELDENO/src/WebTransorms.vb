@@ -650,16 +650,16 @@ Public Class WebTransorms
 
         Dim ll_Zns As Integer
         Dim ll_Ang As Integer
-        Dim lSinge_OldCandela(,) As Single
+        Dim lSingle_OldCandela(,) As Single
 
         ' This snapshot holds the pre-tilt table. DC.lData is overwritten cell by cell below,
         ' while every lookup must still see the original values.
-        ReDim lSinge_OldCandela(DC.lVertNum - 1, DC.lHorNum - 1)
+        ReDim lSingle_OldCandela(DC.lVertNum - 1, DC.lHorNum - 1)
 
         'Copy OD array into local array to preserve OD array.
         For ll_Ang = 0 To DC.lHorNum - 1
             For ll_Zns = 0 To DC.lVertNum - 1
-                lSinge_OldCandela(ll_Zns, ll_Ang) = DC.lData(ll_Zns, ll_Ang)
+                lSingle_OldCandela(ll_Zns, ll_Ang) = DC.lData(ll_Zns, ll_Ang)
             Next
         Next
 
@@ -683,10 +683,10 @@ Public Class WebTransorms
                 xudt_Location.Dimension2.d_Min = DC.lVertA(xudt_OriginalLocation.Dimension2.l_Min)
 
                 'OK, set the datapattern found around area of interest.
-                xd2a_Data(1, 1) = lSinge_OldCandela(xudt_OriginalLocation.Dimension2.l_Min, xudt_OriginalLocation.Dimension1.l_Min)
-                xd2a_Data(1, 2) = lSinge_OldCandela(xudt_OriginalLocation.Dimension2.l_Min, xudt_OriginalLocation.Dimension1.l_Max)
-                xd2a_Data(2, 1) = lSinge_OldCandela(xudt_OriginalLocation.Dimension2.l_Max, xudt_OriginalLocation.Dimension1.l_Min)
-                xd2a_Data(2, 2) = lSinge_OldCandela(xudt_OriginalLocation.Dimension2.l_Max, xudt_OriginalLocation.Dimension1.l_Max)
+                xd2a_Data(1, 1) = lSingle_OldCandela(xudt_OriginalLocation.Dimension2.l_Min, xudt_OriginalLocation.Dimension1.l_Min)
+                xd2a_Data(1, 2) = lSingle_OldCandela(xudt_OriginalLocation.Dimension2.l_Min, xudt_OriginalLocation.Dimension1.l_Max)
+                xd2a_Data(2, 1) = lSingle_OldCandela(xudt_OriginalLocation.Dimension2.l_Max, xudt_OriginalLocation.Dimension1.l_Min)
+                xd2a_Data(2, 2) = lSingle_OldCandela(xudt_OriginalLocation.Dimension2.l_Max, xudt_OriginalLocation.Dimension1.l_Max)
 
                 Dim dd_InterpolatedData As Double
                 Interpolation2D(xf_NewHzAngle(ll_Zns, ll_Ang), xf_NewVtAngle(ll_Zns, ll_Ang), xudt_Location, xd2a_Data, dd_InterpolatedData)
@@ -810,7 +810,7 @@ Public Class WebTransorms
         Dim lVertA() As Single = DC.lVertA
         Dim lhorA() As Single = DC.lhorA
 
-        Dim lSinge_OldCandela(lVertNum, lHorNum) As Single
+        Dim lSingle_OldCandela(lVertNum, lHorNum) As Single
         Dim xf2a_NewCandela(lVertNum, lHorNum) As Single
         Dim xf_Y2(lHorNum + 2) As Single
 
