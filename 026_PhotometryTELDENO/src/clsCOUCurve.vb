@@ -33,12 +33,12 @@ Friend Class clsCOUCurve
         gCenterY = gPlotrect.Top + gPlotrect.Height / 2.0#
 
         Const myLegendHeight As Integer = 22
-        Dim myMyLegendHeight As Integer = myLegendHeight
-        If Not mShowLegend Then myMyLegendHeight = 0
+        Dim legendHeight As Integer = myLegendHeight
+        If Not mShowLegend Then legendHeight = 0
 
         ' Bitmap height follows from the plot height, which follows from the width: title,
         ' optional legend, plot, then 12 + 12 for axis labels and padding.
-        m_Height = plotTop + myMyLegendHeight + gPlotrect.Height + 12 + 12
+        m_Height = plotTop + legendHeight + gPlotrect.Height + 12 + 12
 
         myClientRect = New Rectangle(0, 0, mWidth - 1, m_Height - 1)
 
