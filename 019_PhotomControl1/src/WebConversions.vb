@@ -52,7 +52,7 @@ Public Class WebConversions
 
         ' Half-degree or finer B data selects the half-degree C grids and a 2° horizontal step.
         ' Uplight decides between 0-90 and 0-180.
-        incr = GetMinVertIncement_TypeB()
+        incr = GetMinVertIncrement_TypeB()
         If DC.B.HasUplightOnTypeB Then
             If incr <= 0.5 Then
                 MakeVerticalAnglesForC(CAngleTypes.Zeroto180atHalfDegree)
@@ -206,13 +206,13 @@ Public Class WebConversions
     ''' Smallest absolute step between neighbouring B verticals. With fewer than two verticals it
     ''' returns Single.MaxValue, and the caller then picks the standard (not half-degree) C grids.
     ''' </summary>
-    Private Function GetMinVertIncement_TypeB() As Single
+    Private Function GetMinVertIncrement_TypeB() As Single
 
         Dim vertIndex As Integer
         Dim Incr As Single
         Dim x, y As Single
 
-        GetMinVertIncement_TypeB = Single.MaxValue
+        GetMinVertIncrement_TypeB = Single.MaxValue
         For vertIndex = 0 To DC.B.VerticalCount - 2
             y = DC.B.Verticals(vertIndex)
             x = DC.B.Verticals(vertIndex + 1)
@@ -222,8 +222,8 @@ Public Class WebConversions
             Else
                 Incr = x - y
             End If
-            If Incr < GetMinVertIncement_TypeB Then
-                GetMinVertIncement_TypeB = Incr
+            If Incr < GetMinVertIncrement_TypeB Then
+                GetMinVertIncrement_TypeB = Incr
             End If
         Next
     End Function

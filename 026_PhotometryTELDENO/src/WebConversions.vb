@@ -45,7 +45,7 @@ Public Class WebConversions
 		' The smallest B vertical step picks the C grid. A step of 0.5 or less selects half-degree
 		' verticals and 2-degree horizontals. Otherwise the table verticals and 5-degree
 		' horizontals are used.
-		zMinV_Inc_Bangle = GetMinVertIncement_TypeB() 'Get the mim inc in VAngles for B
+		zMinV_Inc_Bangle = GetMinVertIncrement_TypeB() 'Get the mim inc in VAngles for B
 		'Create the C vertical angles based on the B anlges
 		If DC.B.HasUplightOnTypeB = True Then
 			If zMinV_Inc_Bangle <= 0.5 Then
@@ -180,8 +180,8 @@ Public Class WebConversions
 	''' does not matter. With fewer than two verticals it returns Single.MaxValue, which selects the
 	''' coarse grids.
 	''' </summary>
-	Private Function GetMinVertIncement_TypeB() As Single
-		GetMinVertIncement_TypeB = Single.MaxValue
+	Private Function GetMinVertIncrement_TypeB() As Single
+		GetMinVertIncrement_TypeB = Single.MaxValue
 		Dim Inc As Single
 		Dim I As Integer
 		Dim V1 As Single
@@ -197,8 +197,8 @@ Public Class WebConversions
 			Else
 				Inc = V2 - V1
 			End If
-			If Inc < GetMinVertIncement_TypeB Then
-				GetMinVertIncement_TypeB = Inc
+			If Inc < GetMinVertIncrement_TypeB Then
+				GetMinVertIncrement_TypeB = Inc
 			End If
 		Next I
 	End Function
