@@ -298,7 +298,7 @@ Friend Class clsCOUCurve
         g.FillRectangle(New SolidBrush(gc_Blue), myX1, myY1, 9, 9)
         g.DrawString(" - House Side", gdLegFont, ss.Brush_Legend, myX1 + 10, myY1 - 2)
         myY1 = myBaseY + 12
-        myX1 = CSng(myX2)
+        myX1 = myX2
         g.FillRectangle(New SolidBrush(gc_Red), myX1, myY1, 9, 9)
         g.DrawString(" - Street Side", gdLegFont, ss.Brush_Legend, myX1 + 10, myY1 - 2)
 

@@ -751,7 +751,7 @@ Friend Class clsChromacityPlot
             If comma_index = 0 Or comma_index = -1 Or count_2 > bound1 Then Exit Do
             Dim num As Single
             num = Single.Parse(s.Substring(last_comma_index, comma_index - last_comma_index), System.Globalization.CultureInfo.InvariantCulture)
-            values(CLng(count_2), CLng(count)) = num
+            values(count_2, count) = num
             last_comma_index = comma_index + 1
             count += 1
             ' After bound2 + 1 values, moves to the next row.

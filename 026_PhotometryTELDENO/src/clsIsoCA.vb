@@ -505,7 +505,7 @@ Class clsIsoCA
 
                     ' Rows follow the vertical angle and columns the horizontal angle.
                     ' MakePlotLines reads the table with this order.
-                    cDataTable(CInt(y), x) = CSng(linvh)
+                    cDataTable(CInt(y), x) = linvh
 
                 End If
 

@@ -608,7 +608,7 @@ Friend Class clsPolarPlot
         Dim Al As Single
         Dim By As Single
         xPos = (CA * lDiv)
-        Al = (CSng(Va) / 57.3) 'convert degrees to Radium
+        Al = (Va / 57.3) 'convert degrees to Radium
         By = (xPos * Math.Cos(Al))
         ' yPos is r*|sin Va| found by Pythagoras, the sideways distance. By is r*cos Va, positive
         ' downward, so 0° lies below the centre and 180° above. Example: CA 500, lDiv 0.1, Va 60
@@ -646,7 +646,7 @@ Friend Class clsPolarPlot
         Dim Al As Single
         Dim By As Single
         xPos = (CA * lDiv)
-        Al = (CSng(Va) / 57.3) 'convert degrees to Radium
+        Al = (Va / 57.3) 'convert degrees to Radium
         By = (xPos * Math.Cos(Al))
         yPos = Math.Sqrt(xPos ^ 2 - By ^ 2)
 

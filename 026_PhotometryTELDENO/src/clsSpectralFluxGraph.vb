@@ -267,7 +267,7 @@ Class clsSpectralFluxGraph
         g.DrawString(Label, gdLegFont, ss.Brush_Legend, sw + 13, tYheight - 2)
 
         tYheight = CSng(gPlotrect.Bottom) + 25
-        sw = CSng(gCenterX) - 40
+        sw = gCenterX - 40
 
         Label = "Wavelength (nm)"
         g.DrawString(Label, gdTextFont, ss.Brush_Text, sw + 13, tYheight - 2)
