@@ -648,7 +648,7 @@ Friend Class clsIsoFC
                     Ang1 = 0
                 ElseIf Ang < DC.C.Horizontals(0) Or Ang > DC.C.Horizontals(DC.C.HorizontalCount - 1) Then
                     If Ang > 270 Then
-                        If DC.Symmetry <> 0 Then
+                        If DC.Symmetry <> Enums.Symmetry.Asymmetrical Then
                             If DC.C.Quadrants(2) Then
                                 Ang = 360 - Ang + 180
                             ElseIf DC.C.Quadrants(0) Then
