@@ -341,8 +341,7 @@ Public Class PhotomTeldeno
             End If
         End Set
         Get
-            Dim o As DistanceTypes = DistType
-            Return o
+            Return DistType
         End Get
     End Property
 
