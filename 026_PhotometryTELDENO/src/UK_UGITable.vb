@@ -595,12 +595,12 @@ Partial Public Class UK_UGITable
             For l_ReflSetCtr = 0 To NumRefl - 1
                 Dim f_fback As Single
                 Dim f_falong As Single
-                Dim f_facrosss As Single
+                Dim f_facross As Single
                 ' Percentages become fractions here. f_fback receives xf_TF_F_W, f_falong receives
-                ' xf_TF_W_W, and f_facrosss receives xf_TF_C_W.
-                Call UKUGITable.TransferFactors_Wall(f_RI(l_RoomSetCtr), FloorRefl(l_ReflSetCtr) / 100, CeilingRefl(l_ReflSetCtr) / 100, WallRefl(l_ReflSetCtr) / 100, f_fback, f_falong, f_facrosss)
+                ' xf_TF_W_W, and f_facross receives xf_TF_C_W.
+                Call UKUGITable.TransferFactors_Wall(f_RI(l_RoomSetCtr), FloorRefl(l_ReflSetCtr) / 100, CeilingRefl(l_ReflSetCtr) / 100, WallRefl(l_ReflSetCtr) / 100, f_fback, f_falong, f_facross)
                 Dim f_IllumCoeff As Single
-                f_IllumCoeff = UpwardIlluminanceCoefficient(l_RoomSetCtr) * f_fback + UpwardZonalCoefficient(l_RoomSetCtr) * (f_falong - 1) + DownwardIlluminanceCoefficient(l_RoomSetCtr) * f_facrosss
+                f_IllumCoeff = UpwardIlluminanceCoefficient(l_RoomSetCtr) * f_fback + UpwardZonalCoefficient(l_RoomSetCtr) * (f_falong - 1) + DownwardIlluminanceCoefficient(l_RoomSetCtr) * f_facross
                 mf_Illum(l_RoomSetCtr, l_ReflSetCtr) = f_IllumCoeff * f_CalcConstant
             Next
         Next
