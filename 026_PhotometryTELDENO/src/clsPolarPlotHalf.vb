@@ -241,8 +241,8 @@ Friend Class clsPolarPlotHalf
             ' edge. For example, with h/2 = 150 at 30° it is about 86.6 px. 57.3 approximates
             ' degrees per radian.
             NewDeg = (CSng(Math.Sqrt(Math.Pow(CSng((gPlotrect.Height / 2) / Math.Cos(angle1)), 2) - Math.Pow(gPlotrect.Height / 2, 2))))
-            Dim gradicalCalc As Single = i3 * 10
-            Dim Pt As Point = PointFromCenter2(gradicalCalc, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
+            Dim rayAngle As Single = i3 * 10
+            Dim Pt As Point = PointFromCenter2(rayAngle, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
 
             If i3 <> 0 Then g.DrawLine(CircPen, Pt.X, Pt.Y, gCenterX + NewDeg, gPlotrect.Bottom)
             If mShowTicks = True AndAlso i3 > 0 Then
@@ -257,8 +257,8 @@ Friend Class clsPolarPlotHalf
         For i3 = 5 To 9
             angle1 = (90 - (10 * (i3))) / 57.3
             NewDeg = (CSng(Math.Sqrt(Math.Pow(CSng((gPlotrect.Height / 2) / Math.Cos(angle1)), 2) - Math.Pow(gPlotrect.Height / 2, 2))))
-            Dim gradicalCalc As Single = i3 * 10
-            Dim Pt As Point = PointFromCenter2(gradicalCalc, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
+            Dim rayAngle As Single = i3 * 10
+            Dim Pt As Point = PointFromCenter2(rayAngle, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
 
             If i3 <> 9 Then g.DrawLine(CircPen, Pt.X, Pt.Y, gPlotrect.Right, gCenterY + NewDeg)
             If mShowTicks = True Then
@@ -273,8 +273,8 @@ Friend Class clsPolarPlotHalf
         For i3 = 10 To 13
             angle1 = (90 - (10 * (i3))) / 57.3
             NewDeg = (CSng(Math.Sqrt(Math.Pow(CSng((gPlotrect.Height / 2) / Math.Cos(angle1)), 2) - Math.Pow(gPlotrect.Height / 2, 2))))
-            Dim gradicalCalc As Single = i3 * 10
-            Dim Pt As Point = PointFromCenter2(gradicalCalc, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
+            Dim rayAngle As Single = i3 * 10
+            Dim Pt As Point = PointFromCenter2(rayAngle, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
 
             g.DrawLine(CircPen, Pt.X, Pt.Y, gPlotrect.Right, (gCenterY - NewDeg))
 
@@ -290,8 +290,8 @@ Friend Class clsPolarPlotHalf
             ' The square inside the root drops the sign of cos for 140–180°, so the offset equals
             ' that of 180° minus the angle.
             NewDeg = (CSng(Math.Sqrt(Math.Pow(CSng((gPlotrect.Height / 2) / Math.Cos(angle1)), 2) - Math.Pow(gPlotrect.Height / 2, 2))))
-            Dim gradicalCalc As Single = i3 * 10
-            Dim Pt As Point = PointFromCenter2(gradicalCalc, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
+            Dim rayAngle As Single = i3 * 10
+            Dim Pt As Point = PointFromCenter2(rayAngle, lPxlSizeV, New Point(CInt(gCenterX), CInt(gCenterY)))
             If i3 <> 18 Then g.DrawLine(CircPen, Pt.X, Pt.Y, gCenterX + NewDeg, gPlotrect.Top)
             If mShowTicks = True AndAlso i3 <> 18 Then
                 If i3 = 17 Then
