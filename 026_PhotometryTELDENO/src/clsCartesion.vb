@@ -366,7 +366,7 @@ Friend Class clsCartesion
     Private Function MakeLegend() As Single
         Dim LegX As Single
         Dim LegY As Single
-        Dim LegentText As String
+        Dim LegendText As String
         Dim posY As Single
         Dim posX As Single
         posY = gPlotrect.Bottom + 14
@@ -382,51 +382,51 @@ Friend Class clsCartesion
             If IsPlotLine(0) Then
                 LegY = posY
                 LegX = posX
-                LegentText = "- 0° H"
+                LegendText = "- 0° H"
                 g.FillRectangle(SolidBrush, LegX, LegY, 9.0!, 9.0!)
-                g.DrawString(LegentText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
+                g.DrawString(LegendText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
             End If
 
             If IsPlotLine(1) Then
                 LegY = posY + 12
                 LegX = posX
-                LegentText = "- 90° H"
+                LegendText = "- 90° H"
                 SolidBrush.Color = gc_Red
                 g.FillRectangle(SolidBrush, LegX, LegY, 9.0!, 9.0!)
-                g.DrawString(LegentText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
+                g.DrawString(LegendText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
             End If
 
 
             If IsPlotLine(2) Then
                 LegY = posY
                 LegX = posX + 60
-                LegentText = "- 180° H"
+                LegendText = "- 180° H"
                 PlotPen.Color = gc_Blue
                 PlotPen.DashStyle = Drawing2D.DashStyle.Custom
                 PlotPen.DashPattern = dashValues
                 g.DrawRectangle(PlotPen, LegX, LegY, 9.0!, 9.0!)
-                g.DrawString(LegentText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
+                g.DrawString(LegendText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
             End If
 
             If IsPlotLine(3) Then
                 LegY = posY + 12
                 LegX = posX + 60
-                LegentText = "- 270° H"
+                LegendText = "- 270° H"
                 PlotPen.Color = gc_Red
                 PlotPen.DashStyle = Drawing2D.DashStyle.Custom
                 PlotPen.DashPattern = dashValues
                 g.DrawRectangle(PlotPen, LegX, LegY, 9.0!, 9.0!)
-                g.DrawString(LegentText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
+                g.DrawString(LegendText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
             End If
 
             If gShowMaxCA And IsPlotLine(4) Then
                 LegY = posY + 12
                 ' The maximum entry sits in the second row, right of the grid centre.
                 LegX = gCenterX + 9
-                LegentText = "- Max " & DC.Report.CandelaAbbrev & ": " & DC.C.Horizontals(DC.C.MaxCdHorIndex) & DegSymb & " H"
+                LegendText = "- Max " & DC.Report.CandelaAbbrev & ": " & DC.C.Horizontals(DC.C.MaxCdHorIndex) & DegSymb & " H"
                 SolidBrush.Color = gc_Purple
                 g.FillRectangle(SolidBrush, LegX, LegY, 9.0!, 9.0!)
-                g.DrawString(LegentText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
+                g.DrawString(LegendText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
 
             End If
 
@@ -436,42 +436,42 @@ Friend Class clsCartesion
             If IsPlotLine(0) Then
                 LegY = posY
                 LegX = posX
-                LegentText = "- Vertical Axis"
+                LegendText = "- Vertical Axis"
                 SolidBrush.Color = gc_Blue
                 g.FillRectangle(SolidBrush, LegX, LegY, 9.0!, 9.0!)
-                g.DrawString(LegentText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
+                g.DrawString(LegendText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
             End If
 
             If IsPlotLine(1) Then
                 LegY = posY + 12
                 LegX = posX
-                LegentText = "- Horizontal Axis"
+                LegendText = "- Horizontal Axis"
                 SolidBrush.Color = gc_Red
                 g.FillRectangle(SolidBrush, LegX, LegY, 9.0!, 9.0!)
-                g.DrawString(LegentText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
+                g.DrawString(LegendText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
             End If
 
 
             If gShowMaxCA And IsPlotLine(2) Then
                 LegY = posY
                 LegX = gCenterX - 9
-                LegentText = "- Max " & DC.Report.CandelaAbbrev & ": " & DC.B.Horizontals(DC.B.MaxCdHorIndex) & DegSymb & " V"
+                LegendText = "- Max " & DC.Report.CandelaAbbrev & ": " & DC.B.Horizontals(DC.B.MaxCdHorIndex) & DegSymb & " V"
                 PlotPen.Color = gc_Blue
                 PlotPen.DashStyle = Drawing2D.DashStyle.Custom
                 PlotPen.DashPattern = dashValues
                 g.DrawRectangle(PlotPen, LegX, LegY, 9.0!, 9.0!)
-                g.DrawString(LegentText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
+                g.DrawString(LegendText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
             End If
 
             If gShowMaxCA And IsPlotLine(3) Then
                 LegY = posY + 12
                 LegX = gCenterX - 9
-                LegentText = "- Max " & DC.Report.CandelaAbbrev & ": " & DC.B.Verticals(DC.B.MaxCdVertIndex) & DegSymb & " H"
+                LegendText = "- Max " & DC.Report.CandelaAbbrev & ": " & DC.B.Verticals(DC.B.MaxCdVertIndex) & DegSymb & " H"
                 PlotPen.Color = gc_Red
                 PlotPen.DashStyle = Drawing2D.DashStyle.Custom
                 PlotPen.DashPattern = dashValues
                 g.DrawRectangle(PlotPen, LegX, LegY, 9.0!, 9.0!)
-                g.DrawString(LegentText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
+                g.DrawString(LegendText, gdLegFont, ss.Brush_Legend, LegX + 13L, LegY - 2L)
             End If
 
         End If
