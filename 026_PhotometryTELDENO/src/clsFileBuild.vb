@@ -647,17 +647,17 @@ Friend Class clsFileBuild
         ''create candelas that must be put in by horizontlas first then down verticals
         '------------------------------------------------------------------------------
         Lumens = 0.0
-        Dim CandelaMultipler As Single = dc.CandelaMult
+        Dim CandelaMultiplier As Single = dc.CandelaMult
         If dc.FileFormatType <> Enums.FileFormatTypes.Eulumdat Then
             ' Non-Eulumdat input is scaled to candela per 1000 lamp lumens. For example, 2000 cd
             ' with 4000 lamp lumens is written as 500. Zero lamp lumens gives Infinity or NaN.
-            CandelaMultipler = dc.LampLUTotal / 1000
+            CandelaMultiplier = dc.LampLUTotal / 1000
         End If
         For HorzCount As Integer = 0 To dc.C.HorizontalCount - 1
             For VerCount As Integer = 0 To dc.C.VerticalCount - 1
                 ' The horizontal plane is the outer loop and the vertical angle is the inner loop,
                 ' so all values of one C plane are written together.
-                Lumens = dc.C.Candelas(VerCount, HorzCount) / CandelaMultipler
+                Lumens = dc.C.Candelas(VerCount, HorzCount) / CandelaMultiplier
                 Lumens = Math.Round(Lumens, 2)
                 sbLuminaireData.AppendLine(cString(Lumens))
             Next
