@@ -94,13 +94,13 @@ Public Class Outdoor
                     If DC.C.Verticals(V90) < 80 Then Exit For
                 Next
                 If V90 = -1 Then Return "Noncutoff" 'There are no other verticals below 80 degrees, so don't check it
-                Dim dum As Single
+                Dim candela As Single
                 'Now look for the max lumens below the 80 degree angle
                 For HPoints = 0 To DC.C.HorizontalCount - 1
-                    dum = DC.C.Candelas(V90, HPoints)
-                    If temp < dum Then
-                        temp = dum
-                        dum = DC.C.Candelas(V90 + 1, HPoints)
+                    candela = DC.C.Candelas(V90, HPoints)
+                    If temp < candela Then
+                        temp = candela
+                        candela = DC.C.Candelas(V90 + 1, HPoints)
                     End If
                 Next
                 Return answer 'as "n/a"
@@ -729,15 +729,15 @@ dtimeexit:
         Get
             'Calculate Road Type if it hasn't already been calculated
             If mRoadAlong = "" And mRoadAcross = "" Then CalculateRoadwayTypes()
-            Dim dum As String
+            Dim roadClass As String
             ' The check matches both "TYPE V" and "Type VS". For those, only the lateral type
             ' is shown, because no along class applies.
             If mRoadAcross.ToLower.Contains("type v") Then
-                dum = mRoadAcross
+                roadClass = mRoadAcross
             Else
-                dum = mRoadAcross & ", " & mRoadAlong
+                roadClass = mRoadAcross & ", " & mRoadAlong
             End If
-            Return dum
+            Return roadClass
         End Get
     End Property
 
@@ -1220,30 +1220,30 @@ dtimeexit:
                         ' becomes 160°, which then becomes 20°.
                         If tm > 180 Then tm = 360 - tm
                         If tm > 90 Then tm = 180 - tm
-                        Dim dum As Single = DC.C.GetCAFromC(VerticalAngle, tm)
-                        ZoneT = (dum) * VSurface
+                        Dim candela As Single = DC.C.GetCAFromC(VerticalAngle, tm)
+                        ZoneT = (candela) * VSurface
                     Case Is = Enums.HorTypes.BI_180
                         Dim tm As Single = HorizontalAngle
                         ' Folds 180–360° onto 0–180°. Example: 270° maps to 90°.
                         If tm > 180 Then tm = 360 - tm
-                        Dim dum As Single = DC.C.GetCAFromC(VerticalAngle, tm)
+                        Dim candela As Single = DC.C.GetCAFromC(VerticalAngle, tm)
                         If VerticalAngle > 90 Then
-                            DC.ThrowDebugMessage("V:" & VerticalAngle, dum, tm)
+                            DC.ThrowDebugMessage("V:" & VerticalAngle, candela, tm)
                         End If
-                        ZoneT = (dum) * VSurface
+                        ZoneT = (candela) * VSurface
                     Case Is = Enums.HorTypes.BI_270
                         Dim tm As Single = HorizontalAngle
                         ' Maps into the measured 90–270° range. Example: 45° maps to 135°, and
                         ' 300° maps to −120° and then to 240° on the next line.
                         If tm > 270 Or tm < 90 Then tm = 180 - tm
                         If tm < 0 Then tm = 360 + tm
-                        Dim dum As Single = DC.C.GetCAFromC(VerticalAngle, tm)
-                        ZoneT = (dum) * VSurface
+                        Dim candela As Single = DC.C.GetCAFromC(VerticalAngle, tm)
+                        ZoneT = (candela) * VSurface
                     Case Is = Enums.HorTypes.ASYM_360
                         Dim tm As Single = HorizontalAngle
                         If tm < 0 Then tm = 360 + tm
-                        Dim dum As Single = DC.C.GetCAFromC(VerticalAngle, tm)
-                        ZoneT = (dum) * VSurface
+                        Dim candela As Single = DC.C.GetCAFromC(VerticalAngle, tm)
+                        ZoneT = (candela) * VSurface
                 End Select
 
                 ' Vertical bands are 0–30, 30–60, 60–80, 80–90, 90–100 and 100–180°. Forward
