@@ -48,18 +48,18 @@ Public Class CoordHelper
         Dim p0_x1 As Point = New Point(p1.X - p0.X, p1.Y - p0.Y)
         Dim p2_x3 As Point = New Point(p3.X - p2.X, p3.Y - p2.Y)
 
-        Dim s1_x = CSng(p1.X - p0.X)
-        Dim s1_y = CSng(p1.Y - p0.Y)
-        Dim s2_x = CSng(p3.X - p2.X)
-        Dim s2_y = CSng(p3.Y - p2.Y)
+        Dim s1_x = p1.X - p0.X
+        Dim s1_y = p1.Y - p0.Y
+        Dim s2_x = p3.X - p2.X
+        Dim s2_y = p3.Y - p2.Y
 
         Dim s = (s1_x * s2_y - s2_x * s1_y)
         ' s is the cross product of the two directions; zero means the segments are parallel.
         If s = 0 Then Return False
         Dim s_pos = s > 0
 
-        Dim s3_x = CSng(p0.X - p2.X)
-        Dim s3_y = CSng(p0.Y - p2.Y)
+        Dim s3_x = p0.X - p2.X
+        Dim s3_y = p0.Y - p2.Y
 
         Dim t = (s1_x * s3_y - s1_y * s3_x)
         ' t and k must share the sign of s and not exceed it in size, which keeps the fraction
@@ -309,21 +309,21 @@ Public Class CoordHelper
         Dim biggerX As Single
         Dim smallerX As Single
         If pt1.X > pt2.X Then
-            biggerX = CSng(pt1.X)
-            smallerX = CSng(pt2.X)
+            biggerX = pt1.X
+            smallerX = pt2.X
         Else
-            biggerX = CSng(pt2.X)
-            smallerX = CSng(pt1.X)
+            biggerX = pt2.X
+            smallerX = pt1.X
         End If
 
         Dim biggerY As Single
         Dim smallerY As Single
         If pt1.Y > pt2.Y Then
-            biggerY = CSng(pt1.Y)
-            smallerY = CSng(pt2.Y)
+            biggerY = pt1.Y
+            smallerY = pt2.Y
         Else
-            biggerY = CSng(pt2.Y)
-            smallerY = CSng(pt1.Y)
+            biggerY = pt2.Y
+            smallerY = pt1.Y
         End If
 
         Dim w = biggerX - smallerX
@@ -335,8 +335,8 @@ Public Class CoordHelper
     'Returns angle of a line between two points
     ' from 0 to 360 degrees solid angle
     Public Shared Function GetAngleOfLineBetweenTwoPoints(p1 As Common.POINTAPI, p2 As Common.POINTAPI) As Single
-        Dim xDiff As Single = CSng(p2.X - p1.X)
-        Dim yDiff As Single = CSng(p2.Y - p1.Y)
+        Dim xDiff As Single = p2.X - p1.X
+        Dim yDiff As Single = p2.Y - p1.Y
         ' Atan2 returns -180 to 180; equal points give 0.
         Dim angle As Single = CSng(Math.Atan2(yDiff, xDiff) * (180 / Math.PI))
         Return ToSolidAngle(angle)

@@ -285,14 +285,14 @@ Public Class DrawGDIHelper
                 Else
                     diameter = 1
                 End If
-                path.AddArc((CInt(x - diameter)), ((rect.Y) + borderOffset), diameter, diameter, 270, 90)
+                path.AddArc((x - diameter), ((rect.Y) + borderOffset), diameter, diameter, 270, 90)
 
                 If LowerRounded Then
                     diameter = (adjustedRoundness * 2)
                 Else
                     diameter = 1
                 End If
-                path.AddArc(CInt(x - diameter), CInt(y - diameter), diameter, diameter, 0, 90)
+                path.AddArc(x - diameter, y - diameter, diameter, diameter, 0, 90)
 
                 If LowerRounded Then
                     diameter = (adjustedRoundness * 2)
@@ -356,7 +356,7 @@ Public Class DrawGDIHelper
     ''' </summary>
     Public Function DegreesToXY(degrees As Single, radius As Single, origin As Common.POINTAPI) As PointF
         Dim xy As System.Drawing.PointF = Nothing
-        Dim radians As Double = CDbl(degrees * System.Math.PI / 180)
+        Dim radians As Double = degrees * System.Math.PI / 180
         xy.X = CSng((Math.Cos(radians) * radius) + origin.X)
         xy.Y = CSng((System.Math.Sin(-radians) * radius) + origin.Y)
         Return xy

@@ -129,8 +129,8 @@ Namespace DesignSurface.Drawing
                     pt = MapToViewport(poly.Points2D(l_Index), mudt_ViewSystem)
                     ' Points2D now holds viewport coordinates instead of the projected ones.
                     poly.Points2D(l_Index) = pt
-                    poly.DrawingPoints(l_Index).X = CSng(pt.X)
-                    poly.DrawingPoints(l_Index).Y = CSng(pt.Y)
+                    poly.DrawingPoints(l_Index).X = pt.X
+                    poly.DrawingPoints(l_Index).Y = pt.Y
                 Next
             Next j
             Exit Sub
@@ -232,8 +232,8 @@ Namespace DesignSurface.Drawing
     End Function
     Private Sub AddToDrawCollection(ByVal pt As POINTAPI, ByVal pointCount As Integer, ByVal ClippingRegion As Rectangle, ByRef poly As type_PolygonCollection, ByVal isNewCollection As Boolean)
         ReDim Preserve poly.DrawingPoints(pointCount)
-        poly.DrawingPoints(pointCount).X = CSng(pt.X)
-        poly.DrawingPoints(pointCount).Y = CSng(pt.Y)
+        poly.DrawingPoints(pointCount).X = pt.X
+        poly.DrawingPoints(pointCount).Y = pt.Y
     End Sub
     Public Sub SetFill(index As Integer, IsFilled As Boolean)
         Dim poly As type_PolygonCollection = mudt_Collection(index)

@@ -114,7 +114,7 @@ Namespace DesignSurface.Drawing
                 line.Points2D(i) = MapToViewport(line.Points2D(i), mudt_ViewSystem)
             Next
             If ClippingRegion.Width = 0 Then
-                line.DrawingPoints = line.Points2D.Select(Function(q) New PointF(CSng(q.X), CSng(q.Y))).ToArray()
+                line.DrawingPoints = line.Points2D.Select(Function(q) New PointF(q.X, q.Y)).ToArray()
                 Continue For
             End If
             Dim pieces As New List(Of List(Of PointF))
@@ -127,11 +127,11 @@ Namespace DesignSurface.Drawing
                     If run Is Nothing Then
                         run = New List(Of PointF)
                         pieces.Add(run)
-                        If i > 0 AndAlso CoordHelper.GetNewPoint(line.Points2D(i - 1), pt, ClippingRegion, cut) Then run.Add(New PointF(CSng(cut.X), CSng(cut.Y)))
+                        If i > 0 AndAlso CoordHelper.GetNewPoint(line.Points2D(i - 1), pt, ClippingRegion, cut) Then run.Add(New PointF(cut.X, cut.Y))
                     End If
-                    run.Add(New PointF(CSng(pt.X), CSng(pt.Y)))
+                    run.Add(New PointF(pt.X, pt.Y))
                 Else
-                    If run IsNot Nothing AndAlso CoordHelper.GetNewPoint(line.Points2D(i - 1), pt, ClippingRegion, cut) Then run.Add(New PointF(CSng(cut.X), CSng(cut.Y)))
+                    If run IsNot Nothing AndAlso CoordHelper.GetNewPoint(line.Points2D(i - 1), pt, ClippingRegion, cut) Then run.Add(New PointF(cut.X, cut.Y))
                     run = Nothing
                 End If
             Next

@@ -106,7 +106,7 @@ Namespace DesignSurface.Drawing
         Dim c As Char
         Dim str As String = ""
         For x = 0 To l_UpperBound
-            c = ChrW(CType(br.ReadByte, Byte) + CType(br.ReadByte, Byte))
+            c = ChrW(br.ReadByte + br.ReadByte)
             str &= c
         Next x
         Return str
@@ -312,9 +312,9 @@ Namespace DesignSurface.Drawing
                     If .Points2D(index).isVisible = True Then
                         ' CalcNumber text is moved 2 pixels right and down from its point.
                         If .EntityType = DrawData.EntityTypes.CalcNumber Then
-                            g.DrawString(.s_Text(index), myFont, myBrush, CSng(.Points2D(index).X + .l_2DOffsetX + 2), CSng(.Points2D(index).Y + .l_2DOffsetY + 2))
+                            g.DrawString(.s_Text(index), myFont, myBrush, .Points2D(index).X + .l_2DOffsetX + 2, .Points2D(index).Y + .l_2DOffsetY + 2)
                         Else
-                            g.DrawString(.s_Text(index), myFont, myBrush, CSng(.Points2D(index).X + .l_2DOffsetX), CSng(.Points2D(index).Y + .l_2DOffsetY))
+                            g.DrawString(.s_Text(index), myFont, myBrush, .Points2D(index).X + .l_2DOffsetX, .Points2D(index).Y + .l_2DOffsetY)
                         End If
                     End If
                 Next
