@@ -2036,7 +2036,7 @@ Namespace DesignSurface
         If Not IsNothing(SelectedObject) Then
             Dim cg As GraphicObject = SelectedObject.Clone
             cg.Id = cg.CreateNewId
-            InjectNewItem(CType(cg, GraphicObject))
+            InjectNewItem(cg)
         End If
     End Sub
 #End Region

@@ -802,7 +802,7 @@ Partial Public Class ImageGraphic
                 ErrorText = "Insert Image Here"
                 ErrorColor = Color.Blue
             Else
-                g.DrawRectangle(New Pen(Color.Red, 1), CSng(Me.X), CSng(Me.Y), CSng(Me.Width), CSng(Me.Height))
+                g.DrawRectangle(New Pen(Color.Red, 1), Me.X, Me.Y, CSng(Me.Width), CSng(Me.Height))
             End If
 
             g.DrawString(ErrorText, SystemFonts.CaptionFont, New SolidBrush(ErrorColor), errorRect, sF2)
@@ -1760,11 +1760,11 @@ Partial Public Class ImageGraphic
             Dim bluePen As Pen = New Pen(Me.DesignSurface.DrawingHelper.GetSelectionColor(CYRINO.DesignSurface.Drawing.DrawGDIHelper.colorTypes.Focused), 2)
 
             ' draw the bounding box 
-            g.DrawLine(selPen, CSng(Me.X - 1), CSng(Me.Y - 2), CSng(Me.X + len1 + 1), CSng(Me.Y - 2))
+            g.DrawLine(selPen, Me.X - 1, Me.Y - 2, Me.X + len1 + 1, Me.Y - 2)
             ' The ticks mark len1 and len2. When no entry matched, they show the lengths from the
             ' final pass.
-            g.DrawLine(bluePen, CSng(Me.X + len1 + 1), CSng(Me.Y - 3), CSng(Me.X + len1 + 1), CSng(Me.Y + 2))
-            g.DrawLine(bluePen, CSng(Me.X + len2 + 1), CSng(Me.Y - 3), CSng(Me.X + len2 + 1), CSng(Me.Y + 2))
+            g.DrawLine(bluePen, Me.X + len1 + 1, Me.Y - 3, Me.X + len1 + 1, Me.Y + 2)
+            g.DrawLine(bluePen, Me.X + len2 + 1, Me.Y - 3, Me.X + len2 + 1, Me.Y + 2)
 
             scaleText = Me.m_Width & ", " & scaleRect.Width & ", " & len1 & ", " & ai
             bRect = New Rectangle(CInt(Me.X - 100), CInt(Me.Y - 100), CInt(sz.Width + 10), CInt(sz.Height + 24))

@@ -60,7 +60,7 @@ Namespace GraphicObjects
 
     <System.ComponentModel.Category("Appearance"), System.ComponentModel.Browsable(True), System.ComponentModel.ReadOnly(False), System.ComponentModel.Bindable(False), System.ComponentModel.DefaultValue("True"), System.ComponentModel.DesignOnly(False), System.ComponentModel.DisplayName("Text Align"), System.ComponentModel.Description("Text align within the object.")> Public Overridable Property TextAlign() As Enums.TextAlignments
         Get
-            Return CType(m_TextAlign, Enums.TextAlignments)
+            Return m_TextAlign
         End Get
         Set(ByVal Value As Enums.TextAlignments)
             m_TextAlign = Value

@@ -1848,7 +1848,7 @@ Namespace GraphicObjects
             xU.AddChildNode(xmlDef, "size", xU.FromSize(Me.GetSize))
             ' The title and header fonts below are written through their getters, so their sizes
             ' include this scale. TextFont is written unscaled.
-            xU.AddChildNode(xmlDef, "scale", xU.FromSingle(CSng(m_Scale)))
+            xU.AddChildNode(xmlDef, "scale", xU.FromSingle(m_Scale))
             xU.AddChildNode(xmlDef, "scrollposition", si)
             xU.AddChildNode(xmlDef, "VisibleRows", totalRowsInView)
 

@@ -347,7 +347,7 @@ Namespace GraphicObjects
         Dim sf As New StringFormat
         sf.Alignment = StringAlignment.Near
         sf.LineAlignment = StringAlignment.Center
-        Dim r As New Rectangle(Rect.X + CInt(Cells(0).VerticalPadding), Rect.Y + CInt(Cells(0).VerticalPadding), Rect.Width - CInt(Cells(0).VerticalPadding), Rect.Height - CInt(Cells(0).VerticalPadding))
+        Dim r As New Rectangle(Rect.X + Cells(0).VerticalPadding, Rect.Y + Cells(0).VerticalPadding, Rect.Width - Cells(0).VerticalPadding, Rect.Height - Cells(0).VerticalPadding)
         g.DrawString(GroupName, Cells(0).TextFontNoScale, New SolidBrush(Color.Black), r, sf)
         Return Rect.Height
     End Function

@@ -473,10 +473,10 @@ Partial Friend Class clsTableLoadDataSet
                     ' by 50 in a width of 110 give 0.55. With pixelsize 64 the scale is 0.32, and
                     ' the view is centred on a square of the larger side.
                     If pixelSize = -1 Then
-                        Dim ScaleFacotor As Single = CSng(width / BiggerView)
+                        Dim ScaleFacotor As Single = width / BiggerView
                         v.ScaleFactor = ScaleFacotor
                     Else
-                        Dim ScaleFacotor As Single = CSng(pixelSize / BiggerView)
+                        Dim ScaleFacotor As Single = pixelSize / BiggerView
                         v.ScaleFactor = ScaleFacotor
                         .CenterViewport(BiggerView, BiggerView, 0)
                     End If

@@ -39,7 +39,7 @@ Namespace GraphicObjects.Editors
 #Region "Properties"
         Public Property ImageOBJ As ImageGraphic
             Get
-                Return CType(Me.m_Image, ImageGraphic)
+                Return Me.m_Image
             End Get
             Set(ByVal value As ImageGraphic)
                 Me.m_Image = value
