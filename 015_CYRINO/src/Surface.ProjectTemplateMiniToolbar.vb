@@ -7,7 +7,7 @@ Public Class frmTemplateSave
     Private selectionLineIn As Single
     Dim InputUnit As String = "ft"
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmTemplateSave_Load(sender As Object, e As EventArgs) Handles Me.Load
         ' Any unit other than feet or inches is shown to the user as "M".
         If Not (surface.Surface.UnitOfMeasure = UOMs.Feet Or surface.Surface.UnitOfMeasure = UOMs.Inches) Then
             InputUnit = "M"
@@ -31,10 +31,10 @@ Public Class frmTemplateSave
             Dim dpi As Single = (img.Width * 1 / img.Image.Width)
             Dim pixelValueCm As Single = img.Width * 1 * dpi
             Dim selectionInPixles As Single = img.Width
-            Dim pixleValuePxAdjusted As Single = selectedPixelValue * dpi
+            Dim pixelValuePxAdjusted As Single = selectedPixelValue * dpi
             ' dpi cancels out, so factor is img.Width / selectedPixelValue: 800 / 200 = 4, and 2
             ' ft gives 24 * 4 = 96.
-            Dim factor As Single = pixelValueCm / pixleValuePxAdjusted
+            Dim factor As Single = pixelValueCm / pixelValuePxAdjusted
             actualSizeInInches = factor * value
             Dim valueIn = actualSizeInInches
 
