@@ -30,13 +30,11 @@ Public Class frmTemplateSave
             ' Ratio of displayed width to image pixel width, e.g. 800 / 1600 = 0.5.
             Dim dpi As Single = (img.Width * 1 / img.Image.Width)
             Dim pixelValueCm As Single = img.Width * 1 * dpi
-            Dim selectionInPixles As Single = img.Width
             Dim pixelValuePxAdjusted As Single = selectedPixelValue * dpi
             ' dpi cancels out, so factor is img.Width / selectedPixelValue: 800 / 200 = 4, and 2
             ' ft gives 24 * 4 = 96.
             Dim factor As Single = pixelValueCm / pixelValuePxAdjusted
             actualSizeInInches = factor * value
-            Dim valueIn = actualSizeInInches
 
 
             ' Callers read actualSizeInInches only after an OK result.
