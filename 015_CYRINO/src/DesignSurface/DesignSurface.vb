@@ -42,7 +42,7 @@ Namespace DesignSurface
     Private _CustomAction As String
     Private IsHovered As Boolean
     Private m_IsResizing As Boolean
-    Private renderTIme As Long
+    Private renderTime As Long
     Private Const MinimumGridSize As Single = 1
     Private dragOffset As Point = New Point(0, 0)
     Private lstPoint As Point
@@ -1594,7 +1594,7 @@ Namespace DesignSurface
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         If m_Updating Then Exit Sub
 
-        Dim startTIme As Long = timeGetTime
+        Dim startTime As Long = timeGetTime
         Dim grS As Graphics = e.Graphics
 
         Try
@@ -1643,10 +1643,10 @@ Namespace DesignSurface
             End If
             If pCount > 9999 Then pCount = 1
             pCount += 1
-            DrawTimesSum += timeGetTime - startTIme
+            DrawTimesSum += timeGetTime - startTime
             AverageDrawTime = DrawTimesSum / pCount
             If m_AllowDebug AndAlso m_MarginVisible Then
-                Dim t As String = String.Format("Stats: {0} ms | {1} ave ms | {2} render ms | count: {3} | buffered: {4}", (timeGetTime - startTIme).ToString("000"), AverageDrawTime.ToString("000"), renderTIme.ToString("000"), pCount.ToString("0000"), _
+                Dim t As String = String.Format("Stats: {0} ms | {1} ave ms | {2} render ms | count: {3} | buffered: {4}", (timeGetTime - startTime).ToString("000"), AverageDrawTime.ToString("000"), renderTime.ToString("000"), pCount.ToString("0000"), _
                                                 m_InvalidateCanvas.ToString.ToUpper & " | " & m_DragType.ToString & " | Zoom: " & (m_Zoom * 100)) & " | " & m_SurfaceBounds.ToString & " | " & zoomMode & " | " & Zoom & "Page Objects: " & oCount
                 If Not String.IsNullOrEmpty(_logs) Then
                     t &= vbCrLf & vbCrLf & "Log:" & vbCrLf & _logs
@@ -1840,14 +1840,14 @@ Namespace DesignSurface
 
 #Region "   Object Actions "
 
-    Public Sub DeleteSelectedObject(ByVal Promted As Boolean)
+    Public Sub DeleteSelectedObject(ByVal Prompted As Boolean)
         If Not Objects.TaskRequested("delete", Me, "") Then
             Exit Sub
         End If
         Dim statusText As String = "Object deleted"
         Dim intObjects As Int32 = SelectedItems.Count
         ' Deleting multiple items, display warning message
-        If intObjects > 1 And Promted = True Then
+        If intObjects > 1 And Prompted = True Then
             If MessageBox.Show("Are you sure you want to delete " & SelectedItems.Count & " page items.", "Page Item Delete", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) <> Windows.Forms.DialogResult.Yes Then
                 Exit Sub
             End If
@@ -2098,14 +2098,14 @@ Namespace DesignSurface
 
     End Sub
     Public Sub InvalidateNow()
-        Dim startTIme As Long = timeGetTime
+        Dim startTime As Long = timeGetTime
         Dim needsRefresh As Boolean = False
         For Each go As GraphicObject In Objects
             If go.InvalidateZoom(m_Zoom) Then
                 needsRefresh = True
             End If
         Next
-        renderTIme = timeGetTime - startTIme
+        renderTime = timeGetTime - startTime
         intTmrCount = 0
         bTrmRunning = False
         If needsRefresh Then Invalidate()
