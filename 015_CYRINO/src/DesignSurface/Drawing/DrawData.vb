@@ -143,7 +143,7 @@ Namespace DesignSurface.Drawing
         ''' Draw order sets stacking: images at the bottom, then polygons and polylines, then
         ''' points, with text last so it sits on top. Fast mode skips images, points and text.
         ''' </summary>
-        Public Sub Draw(ByVal g As System.Drawing.Graphics, x As Double, y As Double, Optional ByVal ToImage As Boolean = False, Optional ByVal Fast As Boolean = False, Optional ByVal scale As Single = 1, Optional ByVal noText As Boolean = False, Optional ByVal isCroppped As Boolean = False, Optional ByVal CropRect As Rectangle = Nothing, Optional ByVal EnableDrawingLayers As Boolean = False, Optional ByVal Layers As VSLLayers = Nothing)
+        Public Sub Draw(ByVal g As System.Drawing.Graphics, x As Double, y As Double, Optional ByVal ToImage As Boolean = False, Optional ByVal Fast As Boolean = False, Optional ByVal scale As Single = 1, Optional ByVal noText As Boolean = False, Optional ByVal isCropped As Boolean = False, Optional ByVal CropRect As Rectangle = Nothing, Optional ByVal EnableDrawingLayers As Boolean = False, Optional ByVal Layers As VSLLayers = Nothing)
 
             If ScaleFactor <> 0 AndAlso scale <> 0 Then
                 ' The effective scale is the caller's scale times the geometry factor. For
@@ -171,7 +171,7 @@ Namespace DesignSurface.Drawing
             ' mode.
             m_stackLine = 100
             If Fast = False Then
-                mcls_UDT_ImageCollection.Draw(g, isCroppped, CropRect, EnableDrawingLayers, Layers)
+                mcls_UDT_ImageCollection.Draw(g, isCropped, CropRect, EnableDrawingLayers, Layers)
             Else
                 m_stackLine = 150
             End If
@@ -180,18 +180,18 @@ Namespace DesignSurface.Drawing
             ' first, under the polylines.
             If m_IsIllustration = True Then
                 m_stackLine = 101
-                mcls_UDT_PolylineCollection.Draw(g, isCroppped, CropRect, EnableDrawingLayers, Layers)
+                mcls_UDT_PolylineCollection.Draw(g, isCropped, CropRect, EnableDrawingLayers, Layers)
                 m_stackLine = 102
-                mcls_UDT_PolygonCollection.Draw(g, False, isCroppped, CropRect, EnableDrawingLayers, Layers)
+                mcls_UDT_PolygonCollection.Draw(g, False, isCropped, CropRect, EnableDrawingLayers, Layers)
             Else
                 m_stackLine = 103
-                mcls_UDT_PolygonCollection.Draw(g, False, isCroppped, CropRect, EnableDrawingLayers, Layers) 'draw stuff to screen
+                mcls_UDT_PolygonCollection.Draw(g, False, isCropped, CropRect, EnableDrawingLayers, Layers) 'draw stuff to screen
                 m_stackLine = 104
-                mcls_UDT_PolylineCollection.Draw(g, isCroppped, CropRect, EnableDrawingLayers, Layers)
+                mcls_UDT_PolylineCollection.Draw(g, isCropped, CropRect, EnableDrawingLayers, Layers)
             End If
             m_stackLine = 105
             If Fast = False Then
-                mcls_UDT_PointCollection.Draw(g, isCroppped, CropRect, EnableDrawingLayers, Layers)
+                mcls_UDT_PointCollection.Draw(g, isCropped, CropRect, EnableDrawingLayers, Layers)
             End If
             m_stackLine = 105
             m_stackLine = 106
@@ -201,7 +201,7 @@ Namespace DesignSurface.Drawing
                 If scale <> 1 Then
                     mcls_UDT_TextCollection.Draw(g, scale, 0, 0, EnableDrawingLayers, Layers)
                 Else
-                    mcls_UDT_TextCollection.Draw(g, isCroppped, CropRect, EnableDrawingLayers, Layers)
+                    mcls_UDT_TextCollection.Draw(g, isCropped, CropRect, EnableDrawingLayers, Layers)
                 End If
             End If
             If ScaleFactor <> 0 Then

@@ -323,13 +323,13 @@ Public Class DrawGDIHelper
     ''' </summary>
     Private ReadOnly Property adjustedCurve(rect As Rectangle) As Integer
         Get
-            Dim rundheit As Integer = 3
+            Dim roundness As Integer = 3
             Dim adjusted_curve As Integer = 0
 
-            If rundheit > (rect.Width / 2) Then
+            If roundness > (rect.Width / 2) Then
                 adjusted_curve = DoubleToInt((rect.Width / 2))
             Else
-                adjusted_curve = rundheit
+                adjusted_curve = roundness
             End If
 
             If (adjusted_curve > (rect.Height / 2)) Then
