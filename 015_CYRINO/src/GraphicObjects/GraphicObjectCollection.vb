@@ -65,7 +65,7 @@ Namespace GraphicObjects
         g.ScaleTransform(Scale, Scale, Drawing2D.MatrixOrder.Append)
         g.TranslateTransform(PageRect.X * 0.96, PageRect.Y * 0.96)
 
-        Dim WasVisble As Boolean
+        Dim WasVisible As Boolean
         If ShowDrawData Then
             For Each p As GraphicObject In Me.InnerList
                 p.DrawData.Draw(g, p.X, p.Y, False, False)
@@ -74,8 +74,8 @@ Namespace GraphicObjects
             For Each p As GraphicObject In Me.InnerList
                 Try
                     'check is visible
-                    WasVisble = g.IsVisible(New Rectangle(p.X, p.Y, p.Width, p.Height))
-                    If WasVisble Then
+                    WasVisible = g.IsVisible(New Rectangle(p.X, p.Y, p.Width, p.Height))
+                    If WasVisible Then
                         result += 1
                         p.Draw(g)
                     End If

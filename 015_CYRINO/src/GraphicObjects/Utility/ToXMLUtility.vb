@@ -69,11 +69,11 @@ Namespace GraphicObjects.Utility
             parent.AppendChild(childNode)
             Return childNode
         End Function
-        Public Function AddChildNode(ByVal parent As System.Xml.XmlElement, ByVal name As String, ByVal value As String, ByVal FirstAtributeName As String, ByVal FirstAttributeValue As String) As System.Xml.XmlNode
+        Public Function AddChildNode(ByVal parent As System.Xml.XmlElement, ByVal name As String, ByVal value As String, ByVal FirstAttributeName As String, ByVal FirstAttributeValue As String) As System.Xml.XmlNode
             Dim childNode As System.Xml.XmlNode = xmlDocument.CreateElement(name.ToLower)
             childNode.InnerText = value & ""
-            If FirstAtributeName <> "" Then
-                AddAttribute(childNode, FirstAtributeName, FirstAttributeValue)
+            If FirstAttributeName <> "" Then
+                AddAttribute(childNode, FirstAttributeName, FirstAttributeValue)
             End If
             parent.AppendChild(childNode)
             Return childNode
