@@ -473,11 +473,11 @@ Partial Friend Class clsTableLoadDataSet
                     ' by 50 in a width of 110 give 0.55. With pixelsize 64 the scale is 0.32, and
                     ' the view is centred on a square of the larger side.
                     If pixelSize = -1 Then
-                        Dim ScaleFacotor As Single = width / BiggerView
-                        v.ScaleFactor = ScaleFacotor
+                        Dim scaleFactor As Single = width / BiggerView
+                        v.ScaleFactor = scaleFactor
                     Else
-                        Dim ScaleFacotor As Single = pixelSize / BiggerView
-                        v.ScaleFactor = ScaleFacotor
+                        Dim scaleFactor As Single = pixelSize / BiggerView
+                        v.ScaleFactor = scaleFactor
                         .CenterViewport(BiggerView, BiggerView, 0)
                     End If
                     .UpdateViewSystem(New Rectangle())
