@@ -1345,7 +1345,7 @@ Namespace DesignSurface
         For Each graphic_object As GraphicObject In Me.Objects
             new_surface.Objects.Add(DirectCast(graphic_object.Clone(), GraphicObject))
         Next
-        Return DirectCast(new_surface, Object)
+        Return new_surface
     End Function
 
     Public Sub SelectedSendFront()
