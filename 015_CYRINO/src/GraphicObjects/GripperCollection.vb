@@ -155,8 +155,7 @@ Namespace GraphicObjects
                 .IsCustom = True
                 ' The square text or image renderer gets fixed 10 by 10 bounds at the origin.
                 If Renderer = GripperItem.renderTypes.TextOrImage_Square Then
-                    Dim rre As Rectangle = New Rectangle(0, 0, 10, 10)
-                    .Bounds = rre
+                    .Bounds = New Rectangle(0, 0, 10, 10)
                 End If
             End With
 
