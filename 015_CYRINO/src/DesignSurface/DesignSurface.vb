@@ -125,28 +125,28 @@ Namespace DesignSurface
         m_CursorPos = _MousePT
         If selectionDragging Then
             SelectionDragHitLine = False
-            Dim gYt, gXd As Single
-            gYt = e.Y - SelectionStart.Y
-            gXd = e.X - SelectionStart.X
-            If gXd < 0 Then
+            Dim deltaY, deltaX As Single
+            deltaY = e.Y - SelectionStart.Y
+            deltaX = e.X - SelectionStart.X
+            If deltaX < 0 Then
                 selectionRect.Width = SelectionStart.X - e.X
                 selectionRect.X = SelectionStart.X - selectionRect.Width
             Else
-                selectionRect.Width = gXd
+                selectionRect.Width = deltaX
                 selectionRect.X = SelectionStart.X
             End If
-            If gYt <= 0 Then
+            If deltaY <= 0 Then
                 selectionRect.Y = e.Y
                 selectionRect.Height = SelectionStart.Y - selectionRect.Y
             Else
-                selectionRect.Height = gYt
+                selectionRect.Height = deltaY
                 selectionRect.Y = SelectionStart.Y
             End If
-            If gXd < 0 Then SelectionDragHitLine = True
+            If deltaX < 0 Then SelectionDragHitLine = True
             SelectedObject = Nothing
-            Dim gocz As Point = gscTogoc(e.X, e.Y)
+            Dim gocPoint As Point = gscTogoc(e.X, e.Y)
             Dim gocSize As Size = gscTogoc(selectionRect.Width, selectionRect.Height)
-            Dim t As String = "Selection -- X: " & Surface.GetScaleLabel_H(gocz.X) & ", Y: " & Surface.GetScaleLabel_V(gocz.Y) &
+            Dim t As String = "Selection -- X: " & Surface.GetScaleLabel_H(gocPoint.X) & ", Y: " & Surface.GetScaleLabel_V(gocPoint.Y) &
                 "   Width: " & Surface.GetScaleLabel_V(gocSize.Width) & ", Height: " & Surface.GetScaleLabel_V(gocSize.Height)
             RaiseEvent StatusUpdate(Me, New StatusUpdateEventArgs(StatusUpdateType.Selecting, SelectedObject, t, Nothing, Nothing))
             Invalidate()
