@@ -1286,7 +1286,7 @@ Namespace DesignSurface
             Return m_Zoom
         End Get
         Set(ByVal Value As Single)
-            If Value < 0.1 Then Value = m_ZoomMinimum
+            If Value < m_ZoomMinimum Then Value = m_ZoomMinimum
             If Value > 2.0 Then Value = 2.0
             m_Zoom = Math.Round(value, 2)
             m_ZoomChanged = True
