@@ -161,11 +161,11 @@ Partial Public Class PanelObject
     Public Function ReCalcLayout(ByVal Width As Single) As Single
         Dim Height As Single = 0.0
         Dim Y As Single
-        Dim x_go As GraphicObject = Nothing
+        Dim lastChild As GraphicObject = Nothing
         Dim oe As GraphicObjectCollection.GraphicObjectEnumerator = Me.ObjectCollection.GetEnumerator
         While oe.MoveNext
             Dim go As CYRINO.GraphicObjects.GraphicObject = oe.Current()
-            x_go = go
+            lastChild = go
             go.SetPosition(New Point(MyClass.X + MyClass.ItemPadding, Y + MyClass.Y + MyClass.ItemPadding), True)
             go.SetSize(New Point(Width - (MyClass.ItemPadding * 2), go.Height), True)
             Y += (MyClass.ItemPadding + go.Height)
@@ -179,11 +179,11 @@ Partial Public Class PanelObject
                 Dim ih = Me.Height - containerHeight
                 ' Stretch only changes the last child. A single child fills the panel minus the
                 ' padding: 150 - 10 = 140.
-                If Not (IsNothing(x_go)) Then
+                If Not (IsNothing(lastChild)) Then
                     If (Me.ObjectCollection.Count = 1) Then
-                        x_go.SetSize(New Point(x_go.Width, Me.Height - (MyClass.ItemPadding * 2)), True)
+                        lastChild.SetSize(New Point(lastChild.Width, Me.Height - (MyClass.ItemPadding * 2)), True)
                     Else
-                        x_go.SetSize(New Point(x_go.Width, x_go.Height + ih), True)
+                        lastChild.SetSize(New Point(lastChild.Width, lastChild.Height + ih), True)
                     End If
 
                 End If
@@ -265,13 +265,13 @@ Partial Public Class PanelObject
         ' Children are written in enumerator order, which loading replays, so the stacking order
         ' is kept.
         If Not IsNothing(Me.ObjectCollection) Then
-            Dim xbn As XmlElement = xmlDocument.CreateElement("objects")
+            Dim objectsNode As XmlElement = xmlDocument.CreateElement("objects")
             Dim oe As GraphicObjectCollection.GraphicObjectEnumerator = Me.ObjectCollection.GetEnumerator
             While oe.MoveNext
                 Dim go As GraphicObject = oe.Current()
-                xbn.AppendChild(go.ToXMLNode(xmlDocument, xU, Mode))
+                objectsNode.AppendChild(go.ToXMLNode(xmlDocument, xU, Mode))
             End While
-            xe.AppendChild(xbn)
+            xe.AppendChild(objectsNode)
         End If
         Return xe
     End Function
