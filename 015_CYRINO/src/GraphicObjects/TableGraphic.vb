@@ -1415,12 +1415,12 @@ Namespace GraphicObjects
                                                 Dim cgDrawH As Single = cell.DrawData.GeometryBounds.Height * cell.DrawData.ViewSystem3D.ScaleFactor
                                                 cpDrawH += cell.Bounds.Height * Scale / 2.0F - ((cgDrawH / 2.0F) * Scale / 2.0F)
                                                 X = CSng(Me.X + cell.Bounds.X * Scale)
-                                                Dim cpdrawW As Single = CSng(CSng(cell.DrawData.GeometryBounds.Width / 2.0 * cell.DrawData.ViewSystem3D.ScaleFactor) * (Scale / 2))
+                                                Dim cpDrawW As Single = CSng(CSng(cell.DrawData.GeometryBounds.Width / 2.0 * cell.DrawData.ViewSystem3D.ScaleFactor) * (Scale / 2))
                                                 Dim cgDrawW As Single = cell.DrawData.GeometryBounds.Width * cell.DrawData.ViewSystem3D.ScaleFactor
-                                                cpdrawW += cell.Bounds.Width * Scale / 2.0F - (cgDrawW / 2.0F) * Scale / 2.0F
+                                                cpDrawW += cell.Bounds.Width * Scale / 2.0F - (cgDrawW / 2.0F) * Scale / 2.0F
 
                                                 Try
-                                                    cell.DrawData.Draw(g, X + cpdrawW, Y + cpDrawH, False, False, 1, False, False, Nothing, False, Nothing)
+                                                    cell.DrawData.Draw(g, X + cpDrawW, Y + cpDrawH, False, False, 1, False, False, Nothing, False, Nothing)
                                                 Catch ex As Exception
 
                                                 End Try
