@@ -956,10 +956,10 @@ Partial Public Class ImageGraphic
 
         If Me.m_ErrorText <> "" Then
             ' display error
-            Dim strFmtErm As New StringFormat
-            strFmtErm.Alignment = StringAlignment.Center
-            strFmtErm.LineAlignment = StringAlignment.Center
-            g.DrawString(Me.m_ErrorText, SystemFonts.DefaultFont, Brushes.Red, Me.Bounds, strFmtErm)
+            Dim strFmtErr As New StringFormat
+            strFmtErr.Alignment = StringAlignment.Center
+            strFmtErr.LineAlignment = StringAlignment.Center
+            g.DrawString(Me.m_ErrorText, SystemFonts.DefaultFont, Brushes.Red, Me.Bounds, strFmtErr)
 
             g.DrawRectangle(New Pen(Color.Red, 1), Me.Bounds)
         End If
