@@ -252,8 +252,7 @@ Namespace GraphicObjects
         Set(ByVal value As Font)
             'UnscaleFont Value
             Dim sz = CSng(Math.Round(value.Size / Me.m_Scale, 1))
-            Dim f As Font = BuildFont(value, sz)
-            m_TextFont = f
+            m_TextFont = BuildFont(value, sz)
         End Set
     End Property
 
