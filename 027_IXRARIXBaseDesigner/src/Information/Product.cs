@@ -411,15 +411,15 @@ namespace IXRARIX.BaseDesigner.Information
                     {
                         // A leading "r" is swapped for "n" and retried; a two-letter result means
                         // the n-series rules recognised it.
-                        string third = LableFromCatalog("n" + cat.Substring(1));
-                        if (third.Length == 2)
-                            return third;
+                        string nSwappedLabel = LableFromCatalog("n" + cat.Substring(1));
+                        if (nSwappedLabel.Length == 2)
+                            return nSwappedLabel;
                     }
                     // Otherwise retry with "n" prepended; recursion ends because that call takes
                     // the "n" branch. Unmatched catalogs fall back to "SW" for "pts", else "OS".
-                    string secondaite = LableFromCatalog("n" + cat);
-                    if(secondaite.Length == 2)
-                        return secondaite;
+                    string nPrefixedLabel = LableFromCatalog("n" + cat);
+                    if(nPrefixedLabel.Length == 2)
+                        return nPrefixedLabel;
                     if(cat.Contains("pts"))
                         return "SW";
                     return "OS";
