@@ -919,12 +919,12 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
       {
         // The list starts with a line break so each "Label-Catalog" pair sits on its own line, for
         // example "A-n RM6".
-        var string1 = System.Environment.NewLine;
+        var typeList = System.Environment.NewLine;
         foreach (var prod in toRemove)
         {
-          string1 += prod.Label + "-" + prod.Catalog + System.Environment.NewLine;
+          typeList += prod.Label + "-" + prod.Catalog + System.Environment.NewLine;
         }
-        string message = string.Format("Are you sure you want to remove type {0} from the schedule and anywhere its placed?", string1);
+        string message = string.Format("Are you sure you want to remove type {0} from the schedule and anywhere its placed?", typeList);
         DialogResult result = UI.ShowMessageBox(
               "Delete Product",
               message,
