@@ -66,8 +66,7 @@ namespace IXRARIX.CADImportExport
             if (stream.CanSeek)
                 length = (int)Math.Min(length, Math.Max(0L, stream.Length - stream.Position));
             // One byte per character (ISO-8859-1), matching WriteRLEString.
-            string iso88591 = Encoding.GetEncoding("iso-8859-1").GetString(br.ReadBytes(length));
-            return iso88591;
+            return Encoding.GetEncoding("iso-8859-1").GetString(br.ReadBytes(length));
         }
 
         /// <summary>
