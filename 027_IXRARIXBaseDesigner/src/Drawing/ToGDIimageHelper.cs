@@ -49,8 +49,7 @@ namespace IXRARIX.BaseDesigner.Drawing
             }
             if (rescale != 1)
             {
-                var ret = ScheduleDesigner.BaseScheduleDesigner.ResizeImage(entImage, size, size);
-                return ret;
+                return ScheduleDesigner.BaseScheduleDesigner.ResizeImage(entImage, size, size);
             }
             return entImage;
         }

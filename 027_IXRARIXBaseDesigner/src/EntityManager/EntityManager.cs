@@ -2253,8 +2253,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
 
         public IEnumerable<IGrouping<int, ProductInsert>> GetProductsGroupedByID()
         {
-            var prods = products.Values.GroupBy(x => x.ProductID);
-            return prods;
+            return products.Values.GroupBy(x => x.ProductID);
         }
 
         public ProductInsert[] GetProductsByProductID(int id)

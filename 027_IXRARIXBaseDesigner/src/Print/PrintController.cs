@@ -45,8 +45,7 @@ namespace IXRARIX.BaseDesigner.Print
         public virtual Image GetPreviewImage(SizeF maxSize)
         {
             // The same placeholder image is returned regardless of maxSize.
-            Image img = Properties.Resources.missing_pieces;
-            return img;
+            return Properties.Resources.missing_pieces;
         }
 
         public virtual void Print(PrintPageEventArgs e)

@@ -260,14 +260,12 @@ namespace IXRARIX.Project
 
         public bool CanExecuteCommand(int CommandID, CommandArgs OptionalCommandArgs)
         {
-            bool returnValue = true;
-            return returnValue;
+            return true;
         }
 
         public bool ExecuteCommandComplete(int CommandID, CommandArgs OptionalCommandArgs)
         {
-            bool returnValue = true;
-            return returnValue;
+            return true;
         }
 
         #region Utility Functions

@@ -481,8 +481,7 @@ namespace IXRARIX.Project
                 if(panelEntity!=null && panelEntity is IXRARIX.BaseDesigner.Drawing.ProductInsert)
                 {
                     IXRARIX.BaseDesigner.Drawing.ProductInsert insert = (IXRARIX.BaseDesigner.Drawing.ProductInsert)panelEntity;
-                    IXRARIX.BaseDesigner.Information.Product p = this.project.ProductSchedule.GetProduct(insert.ProductID);
-                    return p;
+                    return this.project.ProductSchedule.GetProduct(insert.ProductID);
                 }
             }
 
