@@ -898,14 +898,14 @@ namespace IXRARIX.BaseDesigner.Drawing
                         x = (float)-(ent.Width * drawingScale * blockScale) / 2;
                     }
 
-                    var wipetRect = new System.Drawing.Rectangle((int)x, (int)y, (int)(ent.Width * drawingScale * blockScale), (int)measure.Height);
+                    var wipeoutRect = new System.Drawing.Rectangle((int)x, (int)y, (int)(ent.Width * drawingScale * blockScale), (int)measure.Height);
 
                     if (ent.HasWipeout)
                     {
-                        g.FillRectangle(wColor, wipetRect);
+                        g.FillRectangle(wColor, wipeoutRect);
                     }
 
-                    g.DrawString(ent.Content, font, lColor, wipetRect, drawFormat);
+                    g.DrawString(ent.Content, font, lColor, wipeoutRect, drawFormat);
                 }
                 else
                 {

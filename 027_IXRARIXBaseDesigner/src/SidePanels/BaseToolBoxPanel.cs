@@ -379,10 +379,10 @@ namespace IXRARIX.BaseDesigner.SidePanels
             // control first, so they read in ascending Position from the top. Clear also removes
             // the hidden expandablePanel1, which is only read for its ColorScheme. Empty groups
             // are left out.
-            var TG = this.Tools.ToolGroups.OrderByDescending(x => x.Position);
+            var orderedGroups = this.Tools.ToolGroups.OrderByDescending(x => x.Position);
             this.propPanel.Controls.Clear();
 
-            foreach (ToolGroup tg in TG)
+            foreach (ToolGroup tg in orderedGroups)
             {
                 if (tg.Tools.Count > 0)
                 {
