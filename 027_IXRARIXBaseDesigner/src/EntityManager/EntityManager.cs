@@ -2302,13 +2302,13 @@ namespace IXRARIX.BaseDesigner.EntityManager
                             double isize = -1;
                             foreach(Entity be in b.BlockReference.Symbol)
                             {
-                                var ib = be as ImageFrame;
-                                if(ib!=null)
+                                var symbolImage = be as ImageFrame;
+                                if(symbolImage!=null)
                                 {
                                     // The last ImageFrame in the symbol sets the size, scaled once
                                     // by the insert's ShapeScale. For example, a 10 by 20 frame at
                                     // scale 2 gives 400.
-                                    isize = ib.Width * ib.Length * b.ShapeScale;
+                                    isize = symbolImage.Width * symbolImage.Length * b.ShapeScale;
                                 }
                             }
                             if (isize > 0)

@@ -2649,17 +2649,17 @@ namespace IXRARIX.BaseDesigner.Information
 								if ( sp is Text )
 								{
 									var text = (Text)sp;
-									var itp = d.project.ProductSchedule.GetProduct( prod.ProductID );
+									var scheduleProduct = d.project.ProductSchedule.GetProduct( prod.ProductID );
 									// Tag text is "<name> P<child number>". It uses the insert
 									// name and falls back to the product label, or to "BR" when no
 									// product is found.
 									string newtext = string.Format( "{0} P{1}",
 										string.IsNullOrEmpty( prod.Name ) ? "BR" : prod.Name,
 										child.ChildNumber );
-									if ( itp != null )
+									if ( scheduleProduct != null )
 									{
 										newtext = string.Format( "{0} P{1}",
-											string.IsNullOrEmpty( prod.Name ) ? itp.Label : prod.Name,
+											string.IsNullOrEmpty( prod.Name ) ? scheduleProduct.Label : prod.Name,
 											child.ChildNumber );
 									}
 									if ( text.Content != newtext )
