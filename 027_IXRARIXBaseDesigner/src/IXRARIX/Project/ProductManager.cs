@@ -2316,10 +2316,10 @@ namespace IXRARIX.Project
                         //prods from rooms
                         foreach (var kvp in roomList)
                         {
-                            var subPods = kvp.Value.GroupBy(x => x.ProductID).OrderBy(x => x.Key);
-                            if (subPods != null)
+                            var roomProds = kvp.Value.GroupBy(x => x.ProductID).OrderBy(x => x.Key);
+                            if (roomProds != null)
                             {
-                                foreach (var g in subPods)
+                                foreach (var g in roomProds)
                                 {
                                     Information.ProductCount toAdd = new Information.ProductCount(GetProduct(g.Key), g.Count());
                                     toAdd.AddRoom(kvp.Key);
@@ -2342,10 +2342,10 @@ namespace IXRARIX.Project
                             }
                         }
 
-                        var subPods2 = notInRooms.Values.GroupBy(x => x.ProductID).OrderBy(x => x.Key);
-                        if (subPods2 != null)
+                        var notInRoomProds = notInRooms.Values.GroupBy(x => x.ProductID).OrderBy(x => x.Key);
+                        if (notInRoomProds != null)
                         {
-                            foreach (var g in subPods2)
+                            foreach (var g in notInRoomProds)
                             {
                                 Information.ProductCount toAdd = new Information.ProductCount(GetProduct(g.Key), g.Count());
                                 toAdd.Instances.AddRange(g);
@@ -2601,10 +2601,10 @@ namespace IXRARIX.Project
                             }
                         }
 
-                        var notIn2 = notInZones.Values.GroupBy(x => x.ProductID).OrderBy(x => x.Key);
-                        if (notIn2 != null)
+                        var notInZoneProds = notInZones.Values.GroupBy(x => x.ProductID).OrderBy(x => x.Key);
+                        if (notInZoneProds != null)
                         {
-                            foreach (var g in notIn2)
+                            foreach (var g in notInZoneProds)
                             {
                                 Information.ProductCount toAdd = new Information.ProductCount(GetProduct(g.Key), g.Count());
                                 toAdd.Instances.AddRange(g);
