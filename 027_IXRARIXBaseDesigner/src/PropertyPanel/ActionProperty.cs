@@ -177,7 +177,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
             this.btn3.Left = (this.btn2.Left + this.btn2.Width) + extraspace;
         }
 
-        private void buttonX1_Click(object sender, EventArgs e)
+        private void btnConfirm_Click(object sender, EventArgs e)
         {
             // Done completes the command currently shown.
             this.currentCommand.Execute();
@@ -273,7 +273,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
             this.btnConfirm.TabIndex = 10;
             this.btnConfirm.Text = "Done";
             this.btnConfirm.Tooltip = "Complete Command";
-            this.btnConfirm.Click += new EventHandler(this.buttonX1_Click);
+            this.btnConfirm.Click += new EventHandler(this.btnConfirm_Click);
             // 
             // btnCancel
             // 

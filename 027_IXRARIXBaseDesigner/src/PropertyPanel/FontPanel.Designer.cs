@@ -58,7 +58,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
             this.btnItalic.Size = new System.Drawing.Size(38, 23);
             this.btnItalic.Style = DevComponents.DotNetBar.eDotNetBarStyle.StyleManagerControlled;
             this.btnItalic.TabIndex = 7;
-            this.btnItalic.Click += new System.EventHandler(this.buttonX1_Click);
+            this.btnItalic.Click += new System.EventHandler(this.btnItalic_Click);
             // 
             // txtSize
             // 

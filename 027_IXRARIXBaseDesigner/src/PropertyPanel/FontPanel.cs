@@ -99,7 +99,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
             UpdateFont();
         }
 
-        private void buttonX1_Click(object sender, EventArgs e)
+        private void btnItalic_Click(object sender, EventArgs e)
         {
             UpdateFont();
         }

@@ -664,7 +664,7 @@ namespace IXRARIX.BaseDesigner.SidePanels
             this.txtSearch.Focus();
         }
 
-        private void buttonX1_Click_1(object sender, EventArgs e)
+        private void btnCancelSearch_Click(object sender, EventArgs e)
         {
             this.ClearSearch();
         }
@@ -1099,7 +1099,7 @@ namespace IXRARIX.BaseDesigner.SidePanels
             this.btnCancelSearch.SymbolSize = 12F;
             this.btnCancelSearch.TabIndex = 6;
             this.btnCancelSearch.Visible = false;
-            this.btnCancelSearch.Click += new System.EventHandler(this.buttonX1_Click_1);
+            this.btnCancelSearch.Click += new System.EventHandler(this.btnCancelSearch_Click);
             // 
             // txtSearch
             // 
