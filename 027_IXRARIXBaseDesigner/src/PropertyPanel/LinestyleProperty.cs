@@ -78,7 +78,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
             cmbWeight.Items.Add("5");
            
 
-            this.SizeChanged += NumericProperty_SizeChanged;
+            this.SizeChanged += LinestyleProperty_SizeChanged;
             // Picking a style, picking a weight or leaving the weight box all go through the same
             // commit path.
             cmbStyle.SelectedIndexChanged += CmbWeight_LostFocus;
@@ -93,7 +93,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
             HasPropertyChanges(false);
         }
 
-        private void NumericProperty_SizeChanged(object sender, EventArgs e)
+        private void LinestyleProperty_SizeChanged(object sender, EventArgs e)
         {
             int extra_space = 5;
             dpiScale = 1f;

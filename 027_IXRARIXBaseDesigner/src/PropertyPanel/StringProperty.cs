@@ -227,7 +227,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
         /// Accepting the dialog assigns Text, which raises TextChanged, so the next lost focus or
         /// Enter saves it.
         /// </summary>
-        private void btnSize_Click(object sender, EventArgs e)
+        private void btnEditor_Click(object sender, EventArgs e)
         {
             TextEditor ed = new TextEditor();
             ed.StartPosition = FormStartPosition.CenterParent;
@@ -297,7 +297,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
             this.btnEditor.TabIndex = 7;
             this.btnEditor.TabStop = false;
             this.btnEditor.Visible = false;
-            this.btnEditor.Click += new System.EventHandler(this.btnSize_Click);
+            this.btnEditor.Click += new System.EventHandler(this.btnEditor_Click);
             // 
             // tmrResize
             // 

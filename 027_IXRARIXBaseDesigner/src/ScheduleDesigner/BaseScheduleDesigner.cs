@@ -1007,7 +1007,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
       FillTable();
     }
 
-    private void btnNewNetwork_Click(object sender, EventArgs e)
+    private void btnButtonStation_Click(object sender, EventArgs e)
     {
       schedule.AddNewCustomControl(null);
       FillTable();
@@ -2127,7 +2127,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
       // 
       this.btnButtonStation.Name = "btnButtonStation";
       this.btnButtonStation.Text = "Button Station";
-      this.btnButtonStation.Click += new System.EventHandler(this.btnNewNetwork_Click);
+      this.btnButtonStation.Click += new System.EventHandler(this.btnButtonStation_Click);
       // 
       // btnNewLuminaire
       // 

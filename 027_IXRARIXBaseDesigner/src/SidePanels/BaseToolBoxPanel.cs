@@ -147,7 +147,7 @@ namespace IXRARIX.BaseDesigner.SidePanels
             }
             // This subscribes again on every call. The extra handlers only repeat the same
             // repositioning.
-            panelBorder.Resize += new EventHandler(PanelBack_Resize);
+            panelBorder.Resize += new EventHandler(PanelBorder_Resize);
 
             searchResults.BackgroundStyle.Border = DevComponents.DotNetBar.eStyleBorderType.None;
             searchResults.BackgroundStyle.BackColor = project.settings.PanelBackground;
@@ -159,7 +159,7 @@ namespace IXRARIX.BaseDesigner.SidePanels
 
         }
 
-        private void PanelBack_Resize(object sender, EventArgs e)
+        private void PanelBorder_Resize(object sender, EventArgs e)
         {
             // Keeps the result panel 4 px below the search bar. With the designer values Top 4 and
             // Height 44, it moves to 52.
@@ -496,7 +496,7 @@ namespace IXRARIX.BaseDesigner.SidePanels
 
             timer1.Interval = 10;
             timer1.Enabled = true;
-            PanelBack_Resize(null, null);
+            PanelBorder_Resize(null, null);
             this.ClearSearch();
         }
         /// <summary>
