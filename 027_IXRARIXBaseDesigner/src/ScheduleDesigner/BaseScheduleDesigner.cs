@@ -906,7 +906,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
           if (product.Type == Product.ObjectType.Wire)
           {
             message = "You cannot delete a wire type from the schedule";
-            DialogResult result2 = UI.ShowMessageBox("Cannot Delete", message, MessageBoxButtons.OK,
+            UI.ShowMessageBox("Cannot Delete", message, MessageBoxButtons.OK,
               MessageBoxIcon.Information, System.Windows.Forms.MessageBoxDefaultButton.Button1);
           }
           else
