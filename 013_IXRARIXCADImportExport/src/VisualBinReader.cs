@@ -482,8 +482,7 @@ namespace IXRARIX.CADImportExport
         {
             if (File.Exists(fileName))
             {
-                var bfArr = File.ReadAllBytes(fileName);
-                return Convert.ToBase64String(bfArr);
+                return Convert.ToBase64String(File.ReadAllBytes(fileName));
             }
 
             return null;
