@@ -201,13 +201,13 @@ namespace IXRARIX.BaseDesigner.Drawing
             }
             Vector3 cpDirection = new Vector3(-v.Y, v.X, 0);
 
-            var upper3 = new Polyline(-1, new Vector3[] { start, end });
-            for (int i = 0; i < upper3.Vertices.Length; i++) { upper3.Vertices[i].Z = 0; }
-            var basepoint = upper3.Vertices[0] + v * d / 2;
-            upper3.Scale(basepoint, 0.75, 0.75);
-            upper3.Move(cpDirection * (dynamic ? d / 4 : curveHeight));
+            var handleLine = new Polyline(-1, new Vector3[] { start, end });
+            for (int i = 0; i < handleLine.Vertices.Length; i++) { handleLine.Vertices[i].Z = 0; }
+            var basepoint = handleLine.Vertices[0] + v * d / 2;
+            handleLine.Scale(basepoint, 0.75, 0.75);
+            handleLine.Move(cpDirection * (dynamic ? d / 4 : curveHeight));
 
-            return upper3.Vertices;
+            return handleLine.Vertices;
         }
 
         private Vector3 EndCP(Vector3 end, Vector3 nexttoend)

@@ -737,10 +737,10 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
         {
           var bounds = aProduct.Model2D.GetBounds();
           Text txt = new Text(10000);
-          var basePoint2 = new Vector3();
+          var labelPoint = new Vector3();
           if (bounds != null)
-            basePoint2 = bounds.Basepoint;
-          txt.Basepoint = new Vector3(basePoint2.X, basePoint2.Y, 10);
+            labelPoint = bounds.Basepoint;
+          txt.Basepoint = new Vector3(labelPoint.X, labelPoint.Y, 10);
           txt.Content = aProduct.Label;
           txt.HorizontalAlignment = IXRARIX.BaseDesigner.Drawing.Text.HAlign.Center;
           txt.VerticalAlignment = IXRARIX.BaseDesigner.Drawing.Text.VAlign.Center;
