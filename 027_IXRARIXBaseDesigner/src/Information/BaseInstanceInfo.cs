@@ -107,7 +107,7 @@ namespace IXRARIX.BaseDesigner.Information
                 // A product instance found by the manager is cast to ProductInsert directly;
                 // anything else would throw here.
                 ProductInsert pi = (ProductInsert)c;
-                Product p = (Product)project.ProductSchedule.GetProduct(pi.ProductID);
+                Product p = project.ProductSchedule.GetProduct(pi.ProductID);
                 int displayID = project.DisplayIDManager.GetID(drawingID, ent.ID);
                 InstanceInfo info = null;
 

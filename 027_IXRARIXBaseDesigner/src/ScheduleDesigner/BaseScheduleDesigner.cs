@@ -109,7 +109,7 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
     {
       this.InitializeComponent();
       this.DesignerName = "schedule";
-      this.UndoRedo = new UndoController((BaseDesigner) this, 20);
+      this.UndoRedo = new UndoController(this, 20);
       this.schedule = project.ProductSchedule;
       this.project = project;
 
