@@ -866,32 +866,32 @@ namespace IXRARIX.Project
                 man == "lighting controls & design"
                 )
             {
-                string A = "";
+                string prefix = "";
                 if (man == "xpoint")
                 {
-                    A = "XP";
+                    prefix = "XP";
                 }
                 else if (man == "roam" || man == "roamview")
                 {
-                    A = "RM";
+                    prefix = "RM";
                 }
                 else if(man == "fresco")
                 {
-                    A = Information.Product.FrescoLabelFromCatalog(catalog);
+                    prefix = Information.Product.FrescoLabelFromCatalog(catalog);
                 }
                 else if (man == "lighting controls & design")
                 {
-                    A = Information.Product.LCandDLabelFromCatalog(catalog);
+                    prefix = Information.Product.LCandDLabelFromCatalog(catalog);
                 }
                 else
                 {
-                    A = Information.Product.LableFromCatalog(catalog);
+                    prefix = Information.Product.LableFromCatalog(catalog);
                 }
 
-                if (A.Length == 2)
-                    return A + NextLabelNumber(A, products).ToString();
+                if (prefix.Length == 2)
+                    return prefix + NextLabelNumber(prefix, products).ToString();
                 else
-                    return A;
+                    return prefix;
             }
             else
             {
