@@ -43,20 +43,20 @@ namespace IXRARIX.BaseDesigner.Drawing
         {
             // One vertex per whole degree: 0 to 90 gives 90 points, the last at 89. An end angle
             // below the start wraps past 0 degrees, as in ToLine.
-            var verticies = new Vector3[(int)(EndAngle >= StartAngle ? EndAngle - StartAngle : 360 - StartAngle + EndAngle)];
-            for(int i = 0; i < verticies.Length; i++)
+            var vertices = new Vector3[(int)(EndAngle >= StartAngle ? EndAngle - StartAngle : 360 - StartAngle + EndAngle)];
+            for(int i = 0; i < vertices.Length; i++)
             {
                 var degree = (StartAngle + i) * degreeToRadian;
 
-                verticies[i] = Basepoint + new Vector3(Math.Cos(degree) * Radius, Math.Sin(degree) * Radius, 0);
+                vertices[i] = Basepoint + new Vector3(Math.Cos(degree) * Radius, Math.Sin(degree) * Radius, 0);
                 if (Orientation != 0.0)
                 {
                     // Orientation turns each vertex about the centre after it is placed on the
                     // circle.
-                    verticies[i] = RotatePoint2D(Basepoint, verticies[i], Orientation);
+                    vertices[i] = RotatePoint2D(Basepoint, vertices[i], Orientation);
                 }
             }
-            return verticies;
+            return vertices;
         }
 
         /// <summary>
