@@ -356,7 +356,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
                     {
                         // The ring is looked up by the nearest defined height, e.g. keys 8 and 10
                         // with an insert at 9.4 pick 10.
-                        return AddRingLable(key, props.RingSymbols[key], height);
+                        return AddRingLabel(key, props.RingSymbols[key], height);
                     }
                 }
                 else if (props.FieldOfViewSymbols != null)
@@ -399,7 +399,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
         /// <param name="height"></param>
         /// <param name="ring"></param>
         /// <returns></returns>
-        private static Entity[] AddRingLable(int height, Entity[] ring, double actualHeight)
+        private static Entity[] AddRingLabel(int height, Entity[] ring, double actualHeight)
         {
 
             // A zero or negative key, a null ring or a ring with no arc returns the ring
