@@ -223,12 +223,12 @@ namespace IXRARIX.BaseDesigner.ScheduleDesigner
 
     public void AddTest()
     {
-      var lumt1 = schedule.CreateControl("A");
-      lumt1.Label = "A";
-      lumt1.Catalog = "n RM6";
-      lumt1.ShortDescription =
+      var sensor = schedule.CreateControl("A");
+      sensor.Label = "A";
+      sensor.Catalog = "n RM6";
+      sensor.ShortDescription =
         "High Bay 360° Sensor - Recessed Mount, Low Voltage, Passive Infrared (PIR)";
-      lumt1.Manufacturer = "nLight";
+      sensor.Manufacturer = "nLight";
     }
 
     private void EnableSelectionUI(bool enabled)
