@@ -539,18 +539,18 @@ namespace IXRARIX.BaseDesigner.Information
 				// remove all network products
 				if (roomProducts != null)
 				{
-					var temp = new List<ProductInsert>();
+					var nonNetworkProducts = new List<ProductInsert>();
 					var usedProducts = new List<int>();
 					foreach (var insert in roomProducts)
 					{
 						// Network-level inserts are marked as used, so they are never returned as
 						// the start of a room run.
 						if (!project.ProductSchedule.GetProduct(insert.ProductID).IsNetworkLevel())
-							temp.Add(insert);
+							nonNetworkProducts.Add(insert);
 						else
 							usedProducts.Add(insert.ID);
 					}
-					roomProducts = temp;
+					roomProducts = nonNetworkProducts;
 					if (roomProducts != null && roomProducts.Count > 0)
 					{
 						foreach (var dmx in roomProducts)
@@ -636,16 +636,16 @@ namespace IXRARIX.BaseDesigner.Information
 			if (designer != null && zone != null && zone.ProductsInZone != null)
 			{
 				var roomProducts = zone.ProductsInZone.ToList();
-				var temp = new List<ProductInsert>();
+				var nonNetworkProducts = new List<ProductInsert>();
 				var usedProducts = new List<int>();
 				foreach (var insert in zone.ProductsInZone)
 				{
 					if (!project.ProductSchedule.GetProduct(insert.ProductID).IsNetworkLevel())
-						temp.Add(insert);
+						nonNetworkProducts.Add(insert);
 					else
 						usedProducts.Add(insert.ID);
 				}
-				roomProducts = temp;
+				roomProducts = nonNetworkProducts;
 				if (roomProducts != null && roomProducts.Count > 0)
 				{
 					foreach (var dmx in roomProducts)
@@ -946,29 +946,29 @@ namespace IXRARIX.BaseDesigner.Information
 			{
 				// Creates a copy of the old parent under the chain. It takes the parent's node ID
 				// and the child's wire, so existing wires keep their connection ID.
-				ConnectionNode temp = new ConnectionNode(toBeReverse.Parent.ID, chain,
+				ConnectionNode reversedParent = new ConnectionNode(toBeReverse.Parent.ID, chain,
 					toBeReverse.Parent.Product, toBeReverse.DrawingID, toBeReverse.WireTypeID);
-				temp.WireID = toBeReverse.WireID;
+				reversedParent.WireID = toBeReverse.WireID;
 				// A node reached for reversal must already have a wire, because its spline is
 				// re-pointed and reversed.
-				if (temp.WireID == 0)
+				if (reversedParent.WireID == 0)
 					throw new Exception("Node does not have a valid wireID");
 				Spline s = (Spline)project.GetDrawing(toBeReverse.DrawingID)
-					.designManager.Entities.GetEntity(temp.WireID);
+					.designManager.Entities.GetEntity(reversedParent.WireID);
 				if (s != null)
 				{
 					reversed.Add(s.DeepCopy());
-					s.ConnectionID = temp.ID;
+					s.ConnectionID = reversedParent.ID;
 					s.Reverse();
 				}
 
-				temp.Children.Clear();
+				reversedParent.Children.Clear();
 
 				// Overwrites the old parent's lookup entry with the copy, since both have the same
 				// ID.
-				this.lookUp[temp.ID] = temp;
-				chain.Children.Add(temp);
-				ReverseNode(temp, toBeReverse.Parent, ref reversed);
+				this.lookUp[reversedParent.ID] = reversedParent;
+				chain.Children.Add(reversedParent);
+				ReverseNode(reversedParent, toBeReverse.Parent, ref reversed);
 			}
 			else
 			{
