@@ -289,17 +289,17 @@ namespace IXRARIX.CADImportExport
         //expects the layer to exist in the list before calling this function, this is robust to that unless a layer name is injected into the entity. 
         private Layer WriteColor(BinaryWriter bw, Entity ent, bool exportACADBlack = false)
         {
-            Layer temp = null;
+            Layer entLayer = null;
             // Entities whose layer ID is not in the flattened layer list are written as
             // layer-defined, the same as when no layers exist.
             if (fileLayers.Count() > 0 && fileLayerDict.ContainsKey(ent.Layer))
             {
-                temp = fileLayerDict[ent.Layer];
+                entLayer = fileLayerDict[ent.Layer];
             }
 
-            if (temp != null)
+            if (entLayer != null)
             {
-                if (temp.ColorMode == Layer.ColorModes.ByLayer)
+                if (entLayer.ColorMode == Layer.ColorModes.ByLayer)
                 {
                     BinaryFileWriter.WriteColor(bw, ent.Color, false, false, true, exportACADBlack);
                 }
@@ -316,7 +316,7 @@ namespace IXRARIX.CADImportExport
                 BinaryFileWriter.WriteColor(bw, ent.Color, false, false, true, exportACADBlack);
             }
 
-            return temp;
+            return entLayer;
         }
 
         //Collect the lines of the given block inserts, transformed into drawing space.
@@ -861,11 +861,11 @@ namespace IXRARIX.CADImportExport
                 BinaryFileWriter.WriteRLEString(bw, imf.Filename);
 
                 //always write out the layer that exists in the layer list. 
-                Layer temp = null;
+                Layer imageLayer = null;
                 if (fileLayers.Count() > 0 && fileLayerDict.ContainsKey(imf.Layer))
                 {
-                    temp = fileLayerDict[imf.Layer];
-                    BinaryFileWriter.WriteRLEString(bw, temp.Name);
+                    imageLayer = fileLayerDict[imf.Layer];
+                    BinaryFileWriter.WriteRLEString(bw, imageLayer.Name);
                 }
                 else
                 {
