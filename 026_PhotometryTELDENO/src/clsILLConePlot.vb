@@ -261,15 +261,15 @@ Friend Class clsILLConePlot
         For i = 0 To scale.Increments - 1
             labelRect = New RectangleF(gPlotrect.Left, (gPlotrect.Top + (leftStep * (i + 1))) - 13, recWidth, 13)
             Dim fcValue As Single = pFCCenter(i) * DC.Report.IllumMult
-            Dim worder As Single = 0
+            Dim decimalPlaces As Single = 0
             ' Decimal places shrink as the value grows: below 10 gives 2 places (7.456 →
             ' 7.46), below 100 gives 1 place, otherwise 0.
             If fcValue < 10 Then
-                worder = 2
+                decimalPlaces = 2
             ElseIf fcValue < 100 Then
-                worder = 1
+                decimalPlaces = 1
             End If
-            fcValue = ToPrettyNumber(fcValue, worder)
+            fcValue = ToPrettyNumber(fcValue, decimalPlaces)
             g.DrawString(fcValue & " " & DC.Report.IllumTag, fntFC3, _
                    New SolidBrush(Color.DarkBlue), labelRect, rText)
 
