@@ -241,8 +241,7 @@ Friend Class clsILLConePlot
         rText.Alignment = StringAlignment.Far
 
         labelRect = New RectangleF(gPlotrect.Left, recTop, recWidth, 13)
-        Dim MyRight As String = "Center Beam " & DC.Report.IllumTag
-        g.DrawString(MyRight, gdLegFont, New SolidBrush(ss.Color_TextData), labelRect, rText)
+        g.DrawString("Center Beam " & DC.Report.IllumTag, gdLegFont, New SolidBrush(ss.Color_TextData), labelRect, rText)
 
         labelRect = New RectangleF(gCenterX, recTop, ((gPlotrect.Width / 2) - 35), 13)
 
