@@ -248,8 +248,7 @@ Public Class PhotomTeldeno
 
     Public ReadOnly Property Version() As String
         Get
-            Dim ret As String = FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).FileMajorPart & "." & FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).FileMinorPart & "." & FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).FileBuildPart
-            Return ret
+            Return FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).FileMajorPart & "." & FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).FileMinorPart & "." & FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).FileBuildPart
         End Get
     End Property
 
@@ -601,8 +600,7 @@ Public Class PhotomTeldeno
                 newPlot.Transparent = MakeXParent 'Default True
                 newPlot.ShowTicks = ShowTicks
 
-                Dim MyImage As Image = newPlot.DrawPlot(Title, CdMaxHor, Cd0_180, Cd90_270, CdUser1, CdUser2, CdUser3, ShowHorizontalAxis)
-                Return MyImage
+                Return newPlot.DrawPlot(Title, CdMaxHor, Cd0_180, Cd90_270, CdUser1, CdUser2, CdUser3, ShowHorizontalAxis)
             Catch
                 ' Inside Catch, Err.Description holds the message of the caught exception.
                 Err.Raise(808, "PhotomTELDENO.MakePolarPlotToImage", "Error saving output(" & Err.Description & ")")
@@ -616,8 +614,7 @@ Public Class PhotomTeldeno
                 newPlot.Transparent = MakeXParent 'Default True
                 newPlot.ShowTicks = ShowTicks
 
-                Dim MyImage As Image = newPlot.DrawPlot(Title, CdMaxHor, Cd0_180, Cd90_270, CdUser1, CdUser2, CdUser3, ShowHorizontalAxis)
-                Return MyImage
+                Return newPlot.DrawPlot(Title, CdMaxHor, Cd0_180, Cd90_270, CdUser1, CdUser2, CdUser3, ShowHorizontalAxis)
             Catch
                 Err.Raise(808, "PhotomTELDENO.MakePolarPlotToImage", "Error saving output(" & Err.Description & ")")
                 Return Nothing
@@ -644,8 +641,7 @@ Public Class PhotomTeldeno
             newPlot.ShowLegend = ShowLegend
             newPlot.Transparent = MakeXParent 'Default True
             newPlot.ShowTicks = ShowTicks
-            Dim MyImage As Image = newPlot.DrawPlot(LegendStyle, BackColor, CdMaxHor, Cd0_180, Cd90_270, PlotWidth)
-            Return MyImage
+            Return newPlot.DrawPlot(LegendStyle, BackColor, CdMaxHor, Cd0_180, Cd90_270, PlotWidth)
         Catch
             Err.Raise(808, "PhotomTELDENO.MakeSimplePolarPlot", "Error saving output(" & Err.Description & ")")
             Return Nothing
