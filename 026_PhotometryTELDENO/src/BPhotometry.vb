@@ -34,7 +34,7 @@ Public Class BPhotometry : Inherits BasePhotometry
 
     Public ReadOnly Property IsAvailable() As Boolean
         Get
-            IsAvailable = CBool(Candelas.Length > 1)
+            IsAvailable = Candelas.Length > 1
         End Get
     End Property
 

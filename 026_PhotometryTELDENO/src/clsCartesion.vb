@@ -228,7 +228,7 @@ Friend Class clsCartesion
             If IndexVal <> -1 Then
                 gIsFirstPlot = True
                 For VerInd = 0 To DC.C.VerticalCount - 1
-                    cCoord(DC.C.Verticals(VerInd), DC.C.Horizontals(IndexVal), CSng(DC.C.Candelas(VerInd, IndexVal)))
+                    cCoord(DC.C.Verticals(VerInd), DC.C.Horizontals(IndexVal), DC.C.Candelas(VerInd, IndexVal))
                 Next VerInd
                 IsPlotLine(0) = True
             End If
@@ -239,7 +239,7 @@ Friend Class clsCartesion
             If IndexVal <> -1 Then
                 gIsFirstPlot = True
                 For VerInd = 0 To DC.C.VerticalCount - 1
-                    cCoord(DC.C.Verticals(VerInd), DC.C.Horizontals(IndexVal), CSng(DC.C.Candelas(VerInd, IndexVal)))
+                    cCoord(DC.C.Verticals(VerInd), DC.C.Horizontals(IndexVal), DC.C.Candelas(VerInd, IndexVal))
                 Next VerInd
                 IsPlotLine(1) = True
             End If
@@ -251,7 +251,7 @@ Friend Class clsCartesion
             If IndexVal <> -1 Then
                 gIsFirstPlot = True
                 For VerInd = 0 To DC.C.VerticalCount - 1
-                    cCoord(DC.C.Verticals(VerInd), DC.C.Horizontals(IndexVal), CSng(DC.C.Candelas(VerInd, IndexVal)))
+                    cCoord(DC.C.Verticals(VerInd), DC.C.Horizontals(IndexVal), DC.C.Candelas(VerInd, IndexVal))
                 Next VerInd
                 IsPlotLine(2) = True
             End If
@@ -263,7 +263,7 @@ Friend Class clsCartesion
             If IndexVal <> -1 Then
                 gIsFirstPlot = True
                 For VerInd = 0 To DC.C.VerticalCount - 1
-                    cCoord(DC.C.Verticals(VerInd), DC.C.Horizontals(IndexVal), CSng(DC.C.Candelas(VerInd, IndexVal)))
+                    cCoord(DC.C.Verticals(VerInd), DC.C.Horizontals(IndexVal), DC.C.Candelas(VerInd, IndexVal))
                 Next VerInd
                 IsPlotLine(3) = True
             End If
@@ -294,7 +294,7 @@ Friend Class clsCartesion
             gIsFirstPlot = True
             For VerInd = 0 To DC.B.VerticalCount - 1
                 ' Sweep along the verticals through the horizontal centre column.
-                cCoord(90 + DC.B.Verticals(VerInd), 90 + DC.B.Horizontals(DC.B.HorizontalCenterIndex), CSng(DC.B.Candelas(VerInd, DC.B.HorizontalCenterIndex)))
+                cCoord(90 + DC.B.Verticals(VerInd), 90 + DC.B.Horizontals(DC.B.HorizontalCenterIndex), DC.B.Candelas(VerInd, DC.B.HorizontalCenterIndex))
             Next VerInd
 
             PlotPen.Color = gc_Red
@@ -302,7 +302,7 @@ Friend Class clsCartesion
             gIsFirstPlot = True
             For VerInd = 0 To DC.B.HorizontalCount - 1
                 ' Sweep along the horizontals through the vertical centre row.
-                cCoord(90 + DC.B.Horizontals(VerInd), 90 + DC.B.Verticals(DC.B.VerticalCenterIndex), CSng(DC.B.Candelas(DC.B.VerticalCenterIndex, VerInd)))
+                cCoord(90 + DC.B.Horizontals(VerInd), 90 + DC.B.Verticals(DC.B.VerticalCenterIndex), DC.B.Candelas(DC.B.VerticalCenterIndex, VerInd))
             Next VerInd
 
             If Not DC.B.MaxCdHorIndex = DC.B.HorizontalCenterIndex And gShowMaxCA Then
@@ -311,7 +311,7 @@ Friend Class clsCartesion
                 PlotPen.DashPattern = dashValues
                 gIsFirstPlot = True
                 For VerInd = 0 To DC.B.VerticalCount - 1
-                    cCoord(90 + DC.B.Verticals(VerInd), 90 + DC.B.Horizontals(DC.B.MaxCdHorIndex), CSng(DC.B.Candelas(VerInd, DC.B.MaxCdHorIndex)))
+                    cCoord(90 + DC.B.Verticals(VerInd), 90 + DC.B.Horizontals(DC.B.MaxCdHorIndex), DC.B.Candelas(VerInd, DC.B.MaxCdHorIndex))
                 Next VerInd
                 IsPlotLine(2) = True
             End If
@@ -321,7 +321,7 @@ Friend Class clsCartesion
                 PlotPen.DashPattern = dashValues
                 gIsFirstPlot = True
                 For VerInd = 0 To DC.B.HorizontalCount - 1
-                    cCoord(90 + DC.B.Horizontals(VerInd), 90 + DC.B.Verticals(DC.B.MaxCdVertIndex), CSng(DC.B.Candelas(DC.B.MaxCdVertIndex, VerInd)))
+                    cCoord(90 + DC.B.Horizontals(VerInd), 90 + DC.B.Verticals(DC.B.MaxCdVertIndex), DC.B.Candelas(DC.B.MaxCdVertIndex, VerInd))
                 Next VerInd
                 IsPlotLine(3) = True
             End If

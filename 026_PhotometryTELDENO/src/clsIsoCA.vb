@@ -364,10 +364,10 @@ Class clsIsoCA
             PlotVal(i) = CSng((CDbl(p(i)) / 100) * DC.B.MaxCdValue)
             ' Narrow images show only the percentage, so legend text fits the two columns.
             If mWidth > 230 Then
-                PlotDetails(i) = CStr(DC.Report.CandelaAbbrev) & ": " & ToPrettyNumber(PlotVal(i), 0) & _
+                PlotDetails(i) = DC.Report.CandelaAbbrev & ": " & ToPrettyNumber(PlotVal(i), 0) & _
                                     ", " & ToPrettyNumber(CSng(p(i)), 0) & "%"
             Else
-                PlotDetails(i) = CStr(DC.Report.CandelaAbbrev) & ": " & ToPrettyNumber(CSng(p(i)), 0) & "%"
+                PlotDetails(i) = DC.Report.CandelaAbbrev & ": " & ToPrettyNumber(CSng(p(i)), 0) & "%"
             End If
 
         Next i
@@ -681,7 +681,7 @@ Class clsIsoCA
             y = legendTop + 48
             x = CSng(gPlotrect.Left - 9)
 
-            S = "Point of Max " & CStr(DC.Report.CandelaAbbrev) & ": " & _
+            S = "Point of Max " & DC.Report.CandelaAbbrev & ": " & _
                 ToPrettyNumber(DC.MaxCdFromOriginal, 1)
 
             DashPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Custom

@@ -570,7 +570,7 @@ Friend Class clsSimplePolarPlot
                             VertIndex = CInt(DC.C.MaxCdVertIndex)
                             ' The candela at the peak vertical angle is taken from each horizontal
                             ' plane, and the horizontal angle is plotted as the polar angle.
-                            vDist = CSng(DC.C.Candelas.Value(VertIndex, i)) * lDiv
+                            vDist = DC.C.Candelas.Value(VertIndex, i) * lDiv
                             vrad = vHA / 57.3
                             vcos = vDist * Math.Cos(vrad)
                             vSin = Math.Sqrt((vDist ^ 2) - (vcos ^ 2))
