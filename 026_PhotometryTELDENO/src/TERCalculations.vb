@@ -472,8 +472,8 @@ Public Class TERCalculations
                     If DC.C.HorizontalType = Enums.HorTypes.QUAD_90 Then Lumens = Lumens * 4
 
                     ' These multipliers scale a partial distribution up to the full luminaire.
-                    ' QUAD_90 is multiplied by 4, and BI_270 and type value 0 are multiplied by 2.
-                    If DC.C.HorizontalType = 0 Then Lumens = Lumens * 2
+                    ' QUAD_90 is multiplied by 4, and BI_180 and BI_270 are multiplied by 2.
+                    If DC.C.HorizontalType = Enums.HorTypes.BI_180 Then Lumens = Lumens * 2
                     If DC.C.HorizontalType = Enums.HorTypes.BI_270 Then Lumens = Lumens * 2
                     Total = Total + Lumens
 
