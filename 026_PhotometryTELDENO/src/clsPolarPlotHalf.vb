@@ -319,12 +319,12 @@ Friend Class clsPolarPlotHalf
 
     ''' <summary>
     ''' 0° points straight down, 90° to the right and 180° straight up, because screen y grows
-    ''' downward. 0.017453292 is π/180.
+    ''' downward. DTR is π/180.
     ''' </summary>
     Public Function PointFromCenter2(ByVal realAngle As Single, ByVal DistFromCenter As Single, ByVal Center As Point) As Point
         realAngle = 90.0! - realAngle
-        PointFromCenter2.X = CInt((Center.X + DistFromCenter * Math.Cos(realAngle * 0.017453292!)))
-        PointFromCenter2.Y = CInt((Center.Y + DistFromCenter * Math.Sin(realAngle * 0.017453292!)))
+        PointFromCenter2.X = CInt((Center.X + DistFromCenter * Math.Cos(realAngle * DTR)))
+        PointFromCenter2.Y = CInt((Center.Y + DistFromCenter * Math.Sin(realAngle * DTR)))
     End Function
 
     ''' <summary>
