@@ -418,7 +418,7 @@ Public Class WebTransorms
         Dim SA0 As Single
         Dim xf_NewHzAngle(DC.lVertNum, DC.lHorNum) As Single
         Dim xf_NewVtAngle(DC.lVertNum, DC.lHorNum) As Single
-        Dim xf_NewCandella(DC.lVertNum, DC.lHorNum) As Single
+        Dim xf_NewCandela(DC.lVertNum, DC.lHorNum) As Single
         Dim I_Flip As Integer
         Dim cp As modGlobal.type_3D
 

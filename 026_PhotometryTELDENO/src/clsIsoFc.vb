@@ -192,7 +192,7 @@ Friend Class clsIsoFC
         gTextFormat.Alignment = StringAlignment.Near
 
         'Plot area rect
-        Dim plotSide As Integer, top As Integer, width_ As Integer, heigth_ As Integer
+        Dim plotSide As Integer, top As Integer, width_ As Integer, height_ As Integer
         Dim sideMargin As Single                                'left and right margin between plot and edge of graph 
         sideMargin = 13
         Dim extraMargin As Single = 2
