@@ -92,9 +92,9 @@ Friend Class clsILLConePlot
         Dim rHeight As Single = 45
         Dim rTitle As New RectangleF(0, 1, (mWidth - 1), 17)
         ' The image height is 60% of its width.
-        Dim rPlotarea As Integer = CInt(mWidth * 0.6)
-        Dim rBody As New Rectangle(0, 0, mWidth - 1, rPlotarea - 1)
-        Dim b As New Bitmap(mWidth, rPlotarea)
+        Dim imageHeight As Integer = CInt(mWidth * 0.6)
+        Dim rBody As New Rectangle(0, 0, mWidth - 1, imageHeight - 1)
+        Dim b As New Bitmap(mWidth, imageHeight)
         g = Graphics.FromImage(b)
         SetDrawQuality(g)
 
