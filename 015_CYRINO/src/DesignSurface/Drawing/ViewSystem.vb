@@ -115,10 +115,10 @@ Namespace DesignSurface.Drawing
             mHorAngle = value
             ' 0.017453293 is pi/180 and converts degrees to radians: 90 gives a cosine of about 0
             ' and a sine of 1.
-            Dim result = System.Math.Cos(value * 0.017453293)
-            Dim result2 = System.Math.Sin(value * 0.017453293)
-            CosH = result
-            SinH = result2
+            Dim cosine = System.Math.Cos(value * 0.017453293)
+            Dim sine = System.Math.Sin(value * 0.017453293)
+            CosH = cosine
+            SinH = sine
         End Set
     End Property
     Public Property VerticalAngle() As Integer
@@ -128,10 +128,10 @@ Namespace DesignSurface.Drawing
         Set(value As Integer)
             ' Keeps CosV and SinV in step the same way HorizontalAngle does for CosH and SinH.
             mVertAngle = value
-            Dim result = System.Math.Cos(value * 0.017453293)
-            Dim result2 = System.Math.Sin(value * 0.017453293)
-            CosV = result
-            SinV = result2
+            Dim cosine = System.Math.Cos(value * 0.017453293)
+            Dim sine = System.Math.Sin(value * 0.017453293)
+            CosV = cosine
+            SinV = sine
         End Set
     End Property
 
