@@ -87,7 +87,7 @@ Namespace GraphicObjects.Utility
             Optional ByVal AddToSurface As Boolean = True, Optional ByVal ReplaceExisting As Boolean = False) As GraphicObject()
 
             Dim oName As String
-            Dim sn2 As System.Xml.XmlNode
+            Dim objectNode As System.Xml.XmlNode
             Dim fx As New FromXMLUtility
             fx.WorkingDirectory = DS.WorkingDirectory
             fx.ApplicationDirectory = DS.ApplicationDirectory
@@ -107,15 +107,15 @@ Namespace GraphicObjects.Utility
             DS.CancelAllActions()
 
             g = Nothing
-            For Each sn2 In sN.ChildNodes
-                If sn2.Name <> "previewimage" Then
+            For Each objectNode In sN.ChildNodes
+                If objectNode.Name <> "previewimage" Then
                     Try
-                        g = DS.Objects.CreateObjectFromName(sn2.Name)
+                        g = DS.Objects.CreateObjectFromName(objectNode.Name)
                         If Not IsNothing(g) Then
                             oName = g.Name
                             g.DesignSurface = DS
                             RaiseStatusEvent(oName & " - Create...")
-                            g.FromXMLNode(sn2, fx)
+                            g.FromXMLNode(objectNode, fx)
                             r = New Rectangle(g.X, g.Y, g.Width, g.Height)
                             Dim gId As Integer = g.Id
                             ' Only the top-level surface collection is searched, and only the
@@ -167,12 +167,12 @@ Namespace GraphicObjects.Utility
                         Else
                             ' An element name that no object type matches ends the load here. The
                             ' catch below rethrows it with this exception as the inner one.
-                            Throw New Exception(String.Format("Could not load graphic object(s) '{0}' from {1}.", sn2.Name, "Assembly"))
+                            Throw New Exception(String.Format("Could not load graphic object(s) '{0}' from {1}.", objectNode.Name, "Assembly"))
                         End If
                     Catch ex As Exception
                         Dim s As String
                         Try
-                            s = sn2.Name
+                            s = objectNode.Name
                         Catch ex2 As Exception
                             s = "<missing>"
                         End Try
