@@ -782,8 +782,8 @@ ComponentModel.Description("")> Public Overridable Property IsSelected() As Bool
         End Function
 
         Public Overridable Function GetPositionInContainer() As Point
-            Dim ptz As Point = TranslateOutContainer()
-            GetPositionInContainer = New Point(CInt(X - ptz.X), CInt(Y - ptz.Y))
+            Dim containerOrigin As Point = TranslateOutContainer()
+            GetPositionInContainer = New Point(CInt(X - containerOrigin.X), CInt(Y - containerOrigin.Y))
         End Function
         ''' <summary>
         ''' With no container, the point is snapped here and snapped again by the X/Y setters. With
@@ -801,9 +801,9 @@ ComponentModel.Description("")> Public Overridable Property IsSelected() As Bool
                     Me.Y = p.Y
                 End If
             Else
-                Dim ptz As Point = TranslateOutContainer()
-                Me.X = ptz.X + Value.X
-                Me.Y = ptz.Y + Value.Y
+                Dim containerOrigin As Point = TranslateOutContainer()
+                Me.X = containerOrigin.X + Value.X
+                Me.Y = containerOrigin.Y + Value.Y
             End If
 
         End Sub
