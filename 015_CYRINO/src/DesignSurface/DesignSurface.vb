@@ -1607,16 +1607,16 @@ Namespace DesignSurface
                 If m_InvalidateCanvas Then
                     m_InvalidateCanvas = False
                     LayoutReady = True
-                    Dim tbmp2 As Bitmap = New Bitmap(offsetRect.X + Me.Width, offsetRect.Y + Me.Height)
-                    Dim tgrH As Graphics = Graphics.FromImage(tbmp2)
-                    tgrH.Clear(Color.White)
-                    DrawGrid(tgrH)
+                    Dim fullBitmap As Bitmap = New Bitmap(offsetRect.X + Me.Width, offsetRect.Y + Me.Height)
+                    Dim fullGraphics As Graphics = Graphics.FromImage(fullBitmap)
+                    fullGraphics.Clear(Color.White)
+                    DrawGrid(fullGraphics)
                     Dim SourceRect As Rectangle = New Rectangle(0, 0, offsetRect.Width, offsetRect.Height)
-                    DrawMargins(tgrH, m_Zoom)
-                    Objects.DrawObjects2(tgrH, m_Zoom, SelectedItems.FocusedObject, SurfaceBounds)
+                    DrawMargins(fullGraphics, m_Zoom)
+                    Objects.DrawObjects2(fullGraphics, m_Zoom, SelectedItems.FocusedObject, SurfaceBounds)
                     _bmp = New Bitmap(offsetRect.Width, offsetRect.Height)
-                    Dim tgrH2 As Graphics = Graphics.FromImage(_bmp)
-                    tgrH2.DrawImage(tbmp2, SourceRect, offsetRect, GraphicsUnit.Pixel)
+                    Dim bufferGraphics As Graphics = Graphics.FromImage(_bmp)
+                    bufferGraphics.DrawImage(fullBitmap, SourceRect, offsetRect, GraphicsUnit.Pixel)
                 End If
                 If Not _bmp Is Nothing Then
                     grS.DrawImageUnscaled(_bmp, offsetRect.X, offsetRect.Y)
