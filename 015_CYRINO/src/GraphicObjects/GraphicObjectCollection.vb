@@ -323,16 +323,16 @@ NewTry:
     End Function
 
     Public Sub TimeTest()
-        Dim Time2 As Long, i As Integer, obj As GraphicObject
-        Time2 = timeGetTime
+        Dim startTime As Long, i As Integer, obj As GraphicObject
+        startTime = timeGetTime
         For i = 0 To Me.InnerList.Count - 1
             obj = Me.InnerList(i)
         Next
-        Time2 = timeGetTime
+        startTime = timeGetTime
         For Each obj In List
         Next
-        MsgBox("Time Test 2 ---- " & timeGetTime - Time2)
-        Time2 = timeGetTime
+        MsgBox("Time Test 2 ---- " & timeGetTime - startTime)
+        startTime = timeGetTime
     End Sub
 
     Private Function timeGetTime() As Long
