@@ -214,7 +214,6 @@ Namespace DesignSurface.Drawing
                 Select Case .PointStyle
                     Case GraphicObjects.Enums.PointStyles.Cross
                         .NumberPixels = .NumberPixels
-                        Dim nmb2 = .NumberPixels
                         ' CInt rounds the half-size offsets to whole pixels, for example center Y
                         ' 10 with 5 pixels gives 7.5 and 12.5, which round to 8 and 12.
                         g.DrawLine(myPen, CInt(center.X), CInt(center.Y - .NumberPixels / 2), CInt(center.X), CInt(center.Y + .NumberPixels / 2))
