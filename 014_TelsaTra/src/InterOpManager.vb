@@ -25,20 +25,20 @@ Public Class InterOpManager
             Dim PathsToCheck As New ArrayList
             Dim IDirsNotPermitted As New ArrayList
             Dim ErrorTypes As New ArrayList
-            For Each angularValue As String In PathsToCheck
-                If (Not IO.Directory.Exists(angularValue)) Then
+            For Each folder As String In PathsToCheck
+                If (Not IO.Directory.Exists(folder)) Then
                     Continue For
                 End If
                 Try
                     ' Write access is tested by creating and deleting a probe file. Any failure is
                     ' recorded as "Permission Denied" for that folder, and folders that do not
                     ' exist are skipped.
-                    Dim f As String = AddBackSlash(angularValue) & "temp.txt"
+                    Dim f As String = AddBackSlash(folder) & "temp.txt"
                     My.Computer.FileSystem.WriteAllText(f, "test file to check permissions", False)
                     File.Delete(f)
                 Catch ex As Exception
                     ErrorTypes.Add("Permission Denied")
-                    IDirsNotPermitted.Add(angularValue)
+                    IDirsNotPermitted.Add(folder)
                 End Try
             Next
 
@@ -48,8 +48,8 @@ Public Class InterOpManager
                 Dim errCount As Integer = 0
                 ' ErrorTypes and IDirsNotPermitted are filled in pairs, so the same index pairs
                 ' each error with its folder.
-                For Each angularValue As String In IDirsNotPermitted
-                    msg &= vbNewLine & ErrorTypes(errCount) & ":   " & angularValue
+                For Each folder As String In IDirsNotPermitted
+                    msg &= vbNewLine & ErrorTypes(errCount) & ":   " & folder
                     errCount += 1
                 Next
                 msg &= vbNewLine & vbNewLine &
