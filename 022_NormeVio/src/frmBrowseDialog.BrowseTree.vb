@@ -420,8 +420,8 @@ Partial Public Class frmBrowseDialog
     ''' request.
     ''' </summary>
     Private Async Function GetBrandsAsync() As Task(Of ArrayOfBrandItem)
-        Dim getBrnd = Await cloudClient.wsClient.GetBrandsAsync(cloudClient.APPKEY)
-        Return getBrnd.Body.GetBrandsResult
+        Dim brandsResponse = Await cloudClient.wsClient.GetBrandsAsync(cloudClient.APPKEY)
+        Return brandsResponse.Body.GetBrandsResult
     End Function
 
 
