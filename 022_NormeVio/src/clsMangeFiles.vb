@@ -207,9 +207,9 @@ Public Class clsMangeFiles
                         Catch ex As Exception
                         End Try
 
-                        Dim spectsheetID As Integer
+                        Dim specSheetID As Integer
                         Try
-                            spectsheetID = SQLDR("SpecSheetID") & ""
+                            specSheetID = SQLDR("SpecSheetID") & ""
                         Catch ex As Exception
                         End Try
 
@@ -240,7 +240,7 @@ Public Class clsMangeFiles
 
                         'SpecSheet
                         Try
-                            results = frm.cDataBase.UnPackFileAndCache(spectsheetID, "specsheet", directoryName, SQLCon, luminaireName, familyName, 0, False)
+                            results = frm.cDataBase.UnPackFileAndCache(specSheetID, "specsheet", directoryName, SQLCon, luminaireName, familyName, 0, False)
                         Catch ex As Exception
 
                         End Try
