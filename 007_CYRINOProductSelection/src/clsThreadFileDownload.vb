@@ -160,13 +160,13 @@ Public Class clsThreadFileDownload
                 fWstream.Write(buffer, 0, CInt(read))
                 stopWatch.Stop()
                 If cnt >= 5 Then
-                    Dim interval As Double
+                    Dim bytesPerSecond As Double
                     ' 20480 is five 4096-byte buffers. For example, 250 ms elapsed gives 81920
                     ' bytes/s, shown as 80 KB/s. Zero milliseconds gives Infinity, which is
                     ' skipped.
-                    interval = 20480 / (stopWatch.ElapsedMilliseconds / 1000)
-                    If Not Double.IsInfinity(interval) Then
-                        lastSpeed = interval
+                    bytesPerSecond = 20480 / (stopWatch.ElapsedMilliseconds / 1000)
+                    If Not Double.IsInfinity(bytesPerSecond) Then
+                        lastSpeed = bytesPerSecond
                     End If
                     stopWatch.Reset()
                     cnt = 0
