@@ -182,10 +182,10 @@ Public Class ProductDataBase
     End Property
     Public ReadOnly Property DBRegionTag() As String
         Get
-            Dim saReg As String = ""
+            Dim regionTag As String = ""
             If Globalization.CultureInfo.CurrentCulture.ToString.Contains("GB") Then
             End If
-            Return saReg
+            Return regionTag
         End Get
     End Property
     Public ReadOnly Property DBFileType() As String
