@@ -398,7 +398,7 @@ Partial Public Class frmBrowseDialog
     End Sub
 
     Private Sub BrowseList_KeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles BrowseList.KeyUp
-        _ShiftDown = False : _TELDENODown = False
+        _ShiftDown = False : _ControlDown = False
     End Sub
 
     Private Sub btnDownloadNow_Click(sender As Object, e As System.EventArgs) Handles btnDownloadNow.Click
@@ -407,7 +407,7 @@ Partial Public Class frmBrowseDialog
 
     Private Sub BrowseList_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles BrowseList.KeyDown
         If e.Shift Then _ShiftDown = True
-        If e.Control Then _TELDENODown = True
+        If e.Control Then _ControlDown = True
     End Sub
 
     Private Sub btnSearchTab_Click(sender As System.Object, e As System.EventArgs)

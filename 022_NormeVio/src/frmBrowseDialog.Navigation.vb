@@ -335,14 +335,14 @@ Partial Public Class frmBrowseDialog
         FillBrowseList(path, BrowseList, False, selectedFile)
         UISetBrowseCaption(path, BrowseList.Items.Count)
         BrowseList.Sort()
-        ' Sort runs before indexing, so selIndex must refer to the sorted order. _TELDENODown is set
+        ' Sort runs before indexing, so selIndex must refer to the sorted order. _ControlDown is set
         ' only around the programmatic selection. The change handler is then called directly to
         ' load the selected file.
         If BrowseList.Items.Count > 0 AndAlso selIndex >= 0 Then
-            _TELDENODown = True
+            _ControlDown = True
             BrowseList.Items(selIndex).Selected = True
             BrowseList.FocusedItem = BrowseList.Items(selIndex)
-            _TELDENODown = False
+            _ControlDown = False
             BrowseList_SelectedIndexChanged(BrowseList, Nothing)
             BrowseList.EnsureVisible(selIndex)
         End If

@@ -73,7 +73,7 @@ Partial Public Class frmBrowseDialog
     Private m_ReturnedFiles As String
     Private CurrentView As Views
     Private _ShiftDown As Boolean
-    Private _TELDENODown As Boolean
+    Private _ControlDown As Boolean
 
     Public lstSort As String 'sort by
     Public lstSort2 As String 'sort by
