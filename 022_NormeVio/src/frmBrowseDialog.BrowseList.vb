@@ -617,11 +617,11 @@ Partial Public Class frmBrowseDialog
         Cursor.Current = Cursors.WaitCursor
 
         Try
-            Dim myDirs() As String = Directory.GetFiles(MyDir)
+            Dim dirFiles() As String = Directory.GetFiles(MyDir)
             Dim ext As String = ""
 
 
-            For Each strFile In myDirs
+            For Each strFile In dirFiles
                 ext = Path.GetExtension(strFile).ToLower
 
                 If ext.EndsWith("ixrarix") OrElse ext.EndsWith("ldt") OrElse ext.EndsWith("sen") OrElse ext.EndsWith("sky") _
