@@ -256,18 +256,18 @@ Partial Public Class frmBrowseDialog
 
         UISetBrowseCaption(selNode.Text, "")
         Dim br As LocalBrandItem = CType(selNode.Tag, LocalBrandItem)
-        Dim isNatFileDisplayed As Boolean = True
+        Dim showBrandGallery As Boolean = True
         If cDataBase.DBExists(selNode.Text) Then
             If selNode.Nodes.Count = 1 AndAlso selNode.Nodes(0).Tag = "-1" Then
                 AdvTree1.BeginUpdate()
                 Dim ndFamily = threadFillStructure.FillProductStructure_Local(selNode, br, Settings.Items.LastWebpage, cDataBase.DBDirectory)
                 AdvTree1.EndUpdate()
                 If Not IsNothing(ndFamily) Then
-                    isNatFileDisplayed = False
+                    showBrandGallery = False
                     ShowPhotometryListing_Local(CType(ndFamily.Tag, LocalFamilyItem))
                 End If
             End If
-            If isNatFileDisplayed Then SetBrandGallery(selNode)
+            If showBrandGallery Then SetBrandGallery(selNode)
             SetWebBrandContent(br.Acronym, br.Name, "-1")
         Else
             ClearPreview()
