@@ -42,22 +42,22 @@ Partial Public Class frmBrowseDialog
             Using cmd
             Using PhotometryDR As SqlServerCe.SqlCeDataReader = cmd.ExecuteReader
             While PhotometryDR.Read
-                Dim tmp As New PhotometricItem
-                tmp.GUID = PhotometryDR("GUID").ToString
-                tmp.PhotometryID = PhotometryDR("PhotometryID").ToString
-                tmp.Manufac = PhotometryDR("Name").ToString
-                tmp.FamilyID = fam.ID
-                tmp.FamilyName = fam.Name
-                tmp.LumCat = PhotometryDR("LumCat").ToString
-                tmp.Luminaire = PhotometryDR("Luminaire").ToString
-                tmp.Lamp = PhotometryDR("LampCat").ToString
-                tmp.LampLumens = PhotometryDR("LampLumens").ToString
-                tmp.Distribution = PhotometryDR("Distribution").ToString
-                tmp.BrowseListID = fam.ID 'we don't want to reset lists
-                tmp.fileSource = frmBrowseDialog.FileSources.localDB
-                tmp.FileNameOnly = ""
-                tmp.File = ""
-                photomList.Add(tmp)
+                Dim photomItem As New PhotometricItem
+                photomItem.GUID = PhotometryDR("GUID").ToString
+                photomItem.PhotometryID = PhotometryDR("PhotometryID").ToString
+                photomItem.Manufac = PhotometryDR("Name").ToString
+                photomItem.FamilyID = fam.ID
+                photomItem.FamilyName = fam.Name
+                photomItem.LumCat = PhotometryDR("LumCat").ToString
+                photomItem.Luminaire = PhotometryDR("Luminaire").ToString
+                photomItem.Lamp = PhotometryDR("LampCat").ToString
+                photomItem.LampLumens = PhotometryDR("LampLumens").ToString
+                photomItem.Distribution = PhotometryDR("Distribution").ToString
+                photomItem.BrowseListID = fam.ID 'we don't want to reset lists
+                photomItem.fileSource = frmBrowseDialog.FileSources.localDB
+                photomItem.FileNameOnly = ""
+                photomItem.File = ""
+                photomList.Add(photomItem)
             End While
             PhotometryDR.Close()
             End Using
@@ -214,8 +214,8 @@ Partial Public Class frmBrowseDialog
         ' swallowed so the rest of the tree still builds.
         Try
 
-            Dim dirx() As String = Directory.GetDirectories(searchPath)
-            For Each s As String In dirx
+            Dim subDirs() As String = Directory.GetDirectories(searchPath)
+            For Each s As String In subDirs
                 RecurseDirectory(s.ToString, it, brandName, brandFolder)
             Next
 
@@ -243,8 +243,8 @@ Partial Public Class frmBrowseDialog
         ' swallowed so the rest of the tree still builds.
         Try
 
-            Dim dirx() As String = Directory.GetDirectories(searchPath)
-            For Each s As String In dirx
+            Dim subDirs() As String = Directory.GetDirectories(searchPath)
+            For Each s As String In subDirs
                 RecurseDirectory(s.ToString, it, brandName, brandFolder)
             Next
 
