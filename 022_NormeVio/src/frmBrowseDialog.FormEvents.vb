@@ -394,13 +394,13 @@ Partial Public Class frmBrowseDialog
         ' The switch shows the mode the client actually ended up in, not the stored setting.
         swCloudSwitcher.Value = (cloudClient.CurrentDataMode = IXRARIX.CloudServices.ProductDataClient.dataModes.cloud)
 
-        Dim icon1 As Bitmap = My.Resources.folder_horizontal_open
-        Dim hIcon As IntPtr = icon1.GetHicon()
+        Dim iconBitmap As Bitmap = My.Resources.folder_horizontal_open
+        Dim hIcon As IntPtr = iconBitmap.GetHicon()
         Using tmpIcon As Icon = System.Drawing.Icon.FromHandle(hIcon)
             Me.Icon = CType(tmpIcon.Clone(), Icon)
         End Using
         If Environment.OSVersion.Platform = PlatformID.Win32NT Then DestroyIcon(hIcon)
-        icon1.Dispose()
+        iconBitmap.Dispose()
 
         'set the applications data folder to reside in the coomon application data folder
         If String.IsNullOrEmpty(AppDataPath) Then
