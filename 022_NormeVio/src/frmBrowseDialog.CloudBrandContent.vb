@@ -195,15 +195,15 @@ Partial Public Class frmBrowseDialog
 
     Private Async Function GetBrandImagesAsync(brandAcronym As String) As Task(Of VisualPublicProdData.ArrayOfImageItem)
 
-        Dim prodImageReq = Await cloudClient.wsClient.GetProductImagesAsync(brandAcronym, Nothing, galleryThumbNailSize, cloudClient.APPKEY)
-        Return prodImageReq.Body.GetProductImagesResult
+        Dim imagesResponse = Await cloudClient.wsClient.GetProductImagesAsync(brandAcronym, Nothing, galleryThumbNailSize, cloudClient.APPKEY)
+        Return imagesResponse.Body.GetProductImagesResult
 
     End Function
 
     Private Async Function GetSearchWebpagesAsync(search As String) As Task(Of VisualPublicProdData.ArrayOfWebPageItem)
 
-        Dim searchReq = Await cloudClient.wsClient.SearchWebpagesAsync("", Nothing, search, 3000, cloudClient.APPKEY)
-        Return searchReq.Body.SearchWebpagesResult
+        Dim searchResponse = Await cloudClient.wsClient.SearchWebpagesAsync("", Nothing, search, 3000, cloudClient.APPKEY)
+        Return searchResponse.Body.SearchWebpagesResult
 
     End Function
 
