@@ -784,10 +784,10 @@ Public Class InterOpManager
         Try
             ' Load image.
             Dim _strm As New FileStream(OriginalFile, FileMode.Open)
-            Dim thumbnail As New Bitmap(_strm)
+            Dim image As New Bitmap(_strm)
 
-            thumbnail.Save(NewFile, ImageFormat.Jpeg)
-            thumbnail = Nothing
+            image.Save(NewFile, ImageFormat.Jpeg)
+            image = Nothing
 
             _strm.Close()
             Return True
@@ -799,11 +799,11 @@ Public Class InterOpManager
         Try
             ' Load image.
             Dim _strm As New FileStream(OriginalFile, FileMode.Open)
-            Dim thumbnail As New Bitmap(_strm)
+            Dim image As New Bitmap(_strm)
 
 
-            thumbnail.Save(NewFile, ImageFormat.Png)
-            thumbnail = Nothing
+            image.Save(NewFile, ImageFormat.Png)
+            image = Nothing
 
             _strm.Close()
             Return True
