@@ -509,10 +509,10 @@ Public Class InterOpManager
     Public Function DowloadRevitModel(ByVal ProductGUID As String, ByVal DestinationFolder As String, ByRef OutputRevitFile As String) As Boolean
         Dim Success As Boolean = False
         Dim strURLDownloadFile As String = ProductDataBase.ProductInfoURL & "?get=rfa&photomguid=" & ProductGUID
-        Dim str = New WebClient()
+        Dim client = New WebClient()
         ' The download stream is opened before the Try, so a network failure here reaches the
         ' caller without the "Download error" prefix.
-        Dim stream = str.OpenRead(strURLDownloadFile)
+        Dim stream = client.OpenRead(strURLDownloadFile)
         Try
             Dim z = New ZipInputStream(stream)
             Dim e = z.GetNextEntry()
