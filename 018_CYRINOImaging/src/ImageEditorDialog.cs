@@ -391,7 +391,7 @@ namespace CYRINO.Imaging
 
             Loading(true, $"Loading {Path.GetFileName(FileName)}...");
 
-            LastPath = Convert.ToString(Path.GetDirectoryName(FileName));
+            LastPath = Path.GetDirectoryName(FileName);
 
             initialFileName = FileName;
             MyFileName = FileName;
@@ -816,7 +816,7 @@ namespace CYRINO.Imaging
                 {
                     if ((parsedScale % 12) == 0)
                     {
-                        double denom = (double)parsedScale / (double)12;
+                        double denom = parsedScale / (double)12;
                         customScaleTextBox.Text = "1/" + denom.ToString() + "\"";
                     }
                     else
