@@ -884,14 +884,14 @@ namespace CYRINO.Imaging
                     }
                     else if (CustomScale.Contains("/") && CustomScale.Length >= 3)
                     {
-                        string[] temp = CustomScale.Split('/');
+                        string[] parts = CustomScale.Split('/');
 
-                        if (temp.Length == 2)
+                        if (parts.Length == 2)
                         {
                             fract = true;
 
-                            double.TryParse(NumbersOnly(temp[0], true), out num);
-                            double.TryParse(NumbersOnly(temp[1], true), out denom);
+                            double.TryParse(NumbersOnly(parts[0], true), out num);
+                            double.TryParse(NumbersOnly(parts[1], true), out denom);
 
                             if (num > 0.0 && denom > 0.0)
                             {
@@ -937,13 +937,13 @@ namespace CYRINO.Imaging
                     }
                     else if (CustomScale.Contains(":") && CustomScale.Length >= 3)
                     {
-                        string[] temp = CustomScale.Split(':');
-                        if (temp.Length == 2)
+                        string[] parts = CustomScale.Split(':');
+                        if (parts.Length == 2)
                         {
                             fract = true;
 
-                            double.TryParse(NumbersOnly(temp[0], true), out num);
-                            double.TryParse(NumbersOnly(temp[1], true), out denom);
+                            double.TryParse(NumbersOnly(parts[0], true), out num);
+                            double.TryParse(NumbersOnly(parts[1], true), out denom);
 
                             if (num > 0.0 && denom > 0.0)
                             {
