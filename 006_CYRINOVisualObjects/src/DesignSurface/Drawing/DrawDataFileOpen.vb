@@ -42,7 +42,7 @@ Namespace DesignSurface.Drawing
             Dim j As Integer
             Dim l_ModuleType As Integer
             Dim l_NumPointCollections As Long
-            Dim l_Pointer As Long
+            Dim l_ColorValue As Long
             Dim l_LineColor As Color
             Dim l_fnt As New Font("Arial", 8, FontStyle.Regular)
             Dim l_TextOffsetX As Long = 0
@@ -128,55 +128,55 @@ Namespace DesignSurface.Drawing
                     UpdateStatus("Geometry - Loading " & i & " arcs...", 1, 10)
                     For j = 0 To i - 1
                         l_Type = br.ReadInt32
-                        l_Pointer = br.ReadInt32
+                        l_ColorValue = br.ReadInt32
                         l_FillType = br.ReadInt32
                         l_FillColor = br.ReadInt32
-                        dd.CollectionPolyline.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, l_Type, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+                        dd.CollectionPolyline.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, l_Type, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
                     Next j
                     i = br.ReadInt32
                     UpdateStatus("Geometry - Loading " & i & " circles...", 3, 10)
                     For j = 0 To i - 1
                         l_Type = br.ReadInt32
-                        l_Pointer = br.ReadInt32
+                        l_ColorValue = br.ReadInt32
                         l_FillType = br.ReadInt32
                         l_FillColor = br.ReadInt32
-                        dd.CollectionPolygon.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, False, l_Type, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+                        dd.CollectionPolygon.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, l_Type, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
                     Next j
                     i = br.ReadInt32
                     UpdateStatus("Geometry - Loading " & i & " polylines...", 2, 10)
                     For j = 0 To i - 1
                         l_Type = br.ReadInt32
-                        l_Pointer = br.ReadInt32
+                        l_ColorValue = br.ReadInt32
                         l_FillType = br.ReadInt32
                         l_FillColor = br.ReadInt32
-                        dd.CollectionPolyline.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, l_Type, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+                        dd.CollectionPolyline.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, l_Type, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
                     Next j
                     i = br.ReadInt32
                     UpdateStatus("Geometry - Loading " & i & " polygons...", 3, 10)
                     For j = 0 To i - 1
                         l_Type = br.ReadInt32
-                        l_Pointer = br.ReadInt32
+                        l_ColorValue = br.ReadInt32
                         l_FillType = br.ReadInt32
                         l_FillColor = br.ReadInt32
-                        dd.CollectionPolygon.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, False, l_Type, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+                        dd.CollectionPolygon.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, l_Type, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
                     Next j
                     i = br.ReadInt32
                     UpdateStatus("Geometry - Loading " & i & " text...", 4, 10)
                     For j = 0 To i - 1
                         l_Type = br.ReadInt32
-                        l_Pointer = br.ReadInt32
+                        l_ColorValue = br.ReadInt32
                         l_FillType = br.ReadInt32
                         l_FillColor = br.ReadInt32
-                        dd.CollectionPolyline.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, l_Type, 0, DrawData.EntityTypes.Text, DrawData.LayerTypes.Geometry)
+                        dd.CollectionPolyline.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, l_Type, 0, DrawData.EntityTypes.Text, DrawData.LayerTypes.Geometry)
                     Next j
                     i = br.ReadInt32
                     UpdateStatus("Geometry - Loading " & i & " solids...", 5, 10)
                     For j = 0 To i - 1
                         l_Type = br.ReadInt32
-                        l_Pointer = br.ReadInt32
+                        l_ColorValue = br.ReadInt32
                         l_FillType = br.ReadInt32
                         l_FillColor = br.ReadInt32
-                        dd.CollectionPolygon.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, False, l_Type, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Solids)
+                        dd.CollectionPolygon.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, l_Type, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Solids)
                     Next j
 
                     l_CalcSurface = 0
@@ -202,10 +202,10 @@ Namespace DesignSurface.Drawing
                         CalcZones.AddCalcZone(l_LayerID, bo_UseElevation, udt_dBDistance)
 
 
-                        l_Pointer = br.ReadInt32
+                        l_ColorValue = br.ReadInt32
                         l_FillType = br.ReadInt32
                         l_FillColor = br.ReadInt32
-                        dd.CollectionPolygon.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, False, l_Type, l_LayerID, DrawData.EntityTypes.Grid, DrawData.LayerTypes.Zones)
+                        dd.CollectionPolygon.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, l_Type, l_LayerID, DrawData.EntityTypes.Grid, DrawData.LayerTypes.Zones)
 
                         'Calc points (points in polygons)
 
@@ -301,19 +301,19 @@ Namespace DesignSurface.Drawing
                         i = br.ReadInt32
                         'get surfaces from zone
                         For k As Integer = 0 To i - 1
-                            l_Pointer = br.ReadInt32
+                            l_ColorValue = br.ReadInt32
                             l_FillType = br.ReadInt32
                             l_FillColor = br.ReadInt32
-                            dd.CollectionPolygon.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, False, l_Type, l_LayerID, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Surfaces)
+                            dd.CollectionPolygon.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, l_Type, l_LayerID, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Surfaces)
                         Next k
 
                         'get exterior base (control the living space visibility)
                         i = br.ReadInt32
                         For k As Integer = 0 To i - 1
-                            l_Pointer = br.ReadInt32
+                            l_ColorValue = br.ReadInt32
                             l_FillType = br.ReadInt32
                             l_FillColor = br.ReadInt32
-                            dd.CollectionPolygon.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, False, l_Type, l_LayerID, DrawData.EntityTypes.ZoneOutline, DrawData.LayerTypes.Zones)
+                            dd.CollectionPolygon.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, l_Type, l_LayerID, DrawData.EntityTypes.ZoneOutline, DrawData.LayerTypes.Zones)
                         Next k
 
                         'get temperature points
@@ -328,15 +328,15 @@ Namespace DesignSurface.Drawing
                         ' Each group has a colour, a label string shared by all its positions, and
                         ' a count of polylines. Each polyline is followed by its label positions.
                         For k As Integer = 0 To i - 1
-                            l_Pointer = br.ReadInt32
-                            l_Color = dd.CollectionPoint.ColorFromLong(l_Pointer)
+                            l_ColorValue = br.ReadInt32
+                            l_Color = dd.CollectionPoint.ColorFromLong(l_ColorValue)
                             s_File = GetStringFromBytes(br)
                             Dim n As Integer = br.ReadInt32
 
                             Dim m As Integer
                             Dim l_LabelPositionCount As Integer
                             For m = 0 To n - 1
-                                dd.CollectionPolyline.AddSingleFromStream(br, l_Pointer, 2, 0, l_Type, l_LayerID, DrawData.EntityTypes.GridElevation, DrawData.LayerTypes.Events)
+                                dd.CollectionPolyline.AddSingleFromStream(br, l_ColorValue, 2, 0, l_Type, l_LayerID, DrawData.EntityTypes.GridElevation, DrawData.LayerTypes.Events)
                                 ' Each label position takes at least 12 bytes: three singles.
                                 l_LabelPositionCount = ReadCount(br, 12)
                                 ' Uses whatever font l_fnt holds at this point, which is the one
@@ -371,20 +371,20 @@ Namespace DesignSurface.Drawing
                         ' ignored Int32, and a model element polyline collection.
                         Dim pc As Integer = br.ReadInt32
                         For k As Integer = 0 To pc - 1
-                            l_Pointer = br.ReadInt32
+                            l_ColorValue = br.ReadInt32
                             l_FillType = br.ReadInt32
                             l_FillColor = br.ReadInt32
-                            dd.CollectionPolygon.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, False, l_Type, l_LayerID, DrawData.EntityTypes.SourceFootprint, DrawData.LayerTypes.CalcSurfaces)
-                            dd.CollectionPolygon.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, True, l_Type, l_LayerID, DrawData.EntityTypes.SourceFootprint, DrawData.LayerTypes.CalcSurfaces)
-                            dd.CollectionPolyline.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, l_Type, l_LayerID, DrawData.EntityTypes.SourceFootprint, DrawData.LayerTypes.CalcSurfaces)
+                            dd.CollectionPolygon.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, l_Type, l_LayerID, DrawData.EntityTypes.SourceFootprint, DrawData.LayerTypes.CalcSurfaces)
+                            dd.CollectionPolygon.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, True, l_Type, l_LayerID, DrawData.EntityTypes.SourceFootprint, DrawData.LayerTypes.CalcSurfaces)
+                            dd.CollectionPolyline.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, l_Type, l_LayerID, DrawData.EntityTypes.SourceFootprint, DrawData.LayerTypes.CalcSurfaces)
                             If br.ReadInt32 = 1 Then
                                 'add true source line on sources layer
-                                dd.CollectionPolyline.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, l_Type, l_LayerID, DrawData.EntityTypes.SourceCenterlineBack, DrawData.LayerTypes.CalcSurfaces)
+                                dd.CollectionPolyline.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, l_Type, l_LayerID, DrawData.EntityTypes.SourceCenterlineBack, DrawData.LayerTypes.CalcSurfaces)
                                 SourceCount = SourceCount + 1
                             End If
                             ' Read and ignored to stay aligned with the next collection.
                             br.ReadInt32()
-                            dd.CollectionPolyline.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, l_Type, l_LayerID, DrawData.EntityTypes.ModelElement, DrawData.LayerTypes.ModelElements)
+                            dd.CollectionPolyline.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, l_Type, l_LayerID, DrawData.EntityTypes.ModelElement, DrawData.LayerTypes.ModelElements)
                         Next k
 
                         Dim SourceCenter As New type_3D
@@ -405,19 +405,19 @@ Namespace DesignSurface.Drawing
                                 textAlign = TextAlignments.Center
                                 vertAlign = VerticalAlignments.Center
                         End Select
-                        ' The colour comes from the last l_Pointer read in the footprint loop.
+                        ' The colour comes from the last l_ColorValue read in the footprint loop.
                         ' With zero parts, it is the value left by the preceding section.
-                        dd.CollectionText.CreateNewTextCollection(1, fnt, dd.CollectionText.ColorFromLong(l_Pointer), textAlign, vertAlign, 0, l_Type, l_LayerID, DrawData.EntityTypes.SourceLabelLoc, True, DrawData.LayerTypes.CalcSurfaces)
+                        dd.CollectionText.CreateNewTextCollection(1, fnt, dd.CollectionText.ColorFromLong(l_ColorValue), textAlign, vertAlign, 0, l_Type, l_LayerID, DrawData.EntityTypes.SourceLabelLoc, True, DrawData.LayerTypes.CalcSurfaces)
                         dd.CollectionText.AddText(0, s_File, SourceCenter, 0, 0, TextAlignments.Middle, VerticalAlignments.Middle)
 
                         If br.ReadInt32 = 1 Then
                             'add true source line on sources layer
-                            l_Pointer = br.ReadInt32
+                            l_ColorValue = br.ReadInt32
                             l_FillType = br.ReadInt32
                             l_FillColor = br.ReadInt32
                             ' Node graphics go to layer id 0, not to the source's layer id.
-                            dd.CollectionPolygon.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, False, l_Type, 0, DrawData.EntityTypes.SourceNode, DrawData.LayerTypes.CalcSurfaces)
-                            dd.CollectionPolyline.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, l_Type, 0, DrawData.EntityTypes.SourceNode, DrawData.LayerTypes.CalcSurfaces)
+                            dd.CollectionPolygon.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, l_Type, 0, DrawData.EntityTypes.SourceNode, DrawData.LayerTypes.CalcSurfaces)
+                            dd.CollectionPolyline.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, l_Type, 0, DrawData.EntityTypes.SourceNode, DrawData.LayerTypes.CalcSurfaces)
                         End If
 
                         'look up distance path
@@ -425,10 +425,10 @@ Namespace DesignSurface.Drawing
                         ' Each path has a colour and a count of polylines. The fill colour passed
                         ' is the one left from the last record read.
                         For k As Integer = 0 To i - 1
-                            l_Pointer = br.ReadInt32
+                            l_ColorValue = br.ReadInt32
                             Dim l_PathPointCount As Integer = br.ReadInt32
                             For m As Integer = 0 To l_PathPointCount - 1
-                                dd.CollectionPolyline.AddSingleFromStream(br, l_Pointer, 1, l_FillColor, l_Type, l_LayerID, DrawData.EntityTypes.SourcePath, DrawData.LayerTypes.Calc_Paths)
+                                dd.CollectionPolyline.AddSingleFromStream(br, l_ColorValue, 1, l_FillColor, l_Type, l_LayerID, DrawData.EntityTypes.SourcePath, DrawData.LayerTypes.Calc_Paths)
                             Next m
                         Next k
                     Next j
@@ -438,7 +438,7 @@ Namespace DesignSurface.Drawing
                     i = br.ReadInt32
                     For j = 0 To i - 1
                         l_Type = 1
-                        l_Pointer = &HFF0000
+                        l_ColorValue = &HFF0000
                         l_FillType = 1
                         l_FillColor = 1
                         ' Each polygon takes at least 4 bytes: its vertex count.
@@ -460,7 +460,7 @@ Namespace DesignSurface.Drawing
                         Dim l_ElementCount As Integer = br.ReadInt32
                         For l As Integer = 0 To l_ElementCount - 1
                             l_Type = br.ReadInt32
-                            l_Pointer = br.ReadInt32
+                            l_ColorValue = br.ReadInt32
                             l_FillType = br.ReadInt32
                             l_FillColor = br.ReadInt32
                             ' Only indices 1 to 4 are used. Row 4 is read to keep the stream
@@ -495,7 +495,7 @@ Namespace DesignSurface.Drawing
                                     udt_PolygonTS(m).udt_Vertex(x) = VectorTransform(udt_Polygon(m).udt_Vertex(x), udt_Trans)
                                 Next x
                             Next m
-                            dd.CollectionPolyline.AddCollectionFromPolyLine(udt_PolygonTS, l_PolygonCount, l_Pointer, l_FillType, l_FillColor, l_Type, 0, DrawData.EntityTypes.ModelElement, DrawData.LayerTypes.ModelElements)
+                            dd.CollectionPolyline.AddCollectionFromPolyLine(udt_PolygonTS, l_PolygonCount, l_ColorValue, l_FillType, l_FillColor, l_Type, 0, DrawData.EntityTypes.ModelElement, DrawData.LayerTypes.ModelElements)
                         Next l
                     Next j
 
@@ -605,17 +605,17 @@ Namespace DesignSurface.Drawing
                         For j = 0 To i - 1
                             l_Type = br.ReadInt32
                             l_CalcZoneIDCounter = dd.CreateNewId() + 1
-                            l_Pointer = br.ReadInt32
+                            l_ColorValue = br.ReadInt32
                             l_FillType = br.ReadInt32
                             l_FillColor = br.ReadInt32
-                            dd.CollectionPolygon.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, False, l_Type, l_CalcZoneIDCounter, DrawData.EntityTypes.Grid, DrawData.LayerTypes.Zones)
+                            dd.CollectionPolygon.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, l_Type, l_CalcZoneIDCounter, DrawData.EntityTypes.Grid, DrawData.LayerTypes.Zones)
                             l_NumPointCollections = br.ReadInt32
 
                             For k As Integer = 0 To l_NumPointCollections - 1
-                                l_Pointer = br.ReadInt32
+                                l_ColorValue = br.ReadInt32
                                 l_FillType = br.ReadInt32
                                 l_FillColor = br.ReadInt32
-                                dd.CollectionPolygon.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, False, l_Type, l_CalcZoneIDCounter, DrawData.EntityTypes.Grid, DrawData.LayerTypes.Zones)
+                                dd.CollectionPolygon.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, l_Type, l_CalcZoneIDCounter, DrawData.EntityTypes.Grid, DrawData.LayerTypes.Zones)
                             Next k
                         Next j
                     Catch ex As Exception
@@ -630,34 +630,34 @@ Namespace DesignSurface.Drawing
                     'get source boundary
                     Dim n As Integer = br.ReadInt32
                     For i = 0 To n - 1
-                        l_Pointer = br.ReadInt32
+                        l_ColorValue = br.ReadInt32
                         l_FillType = br.ReadInt32
                         l_FillColor = br.ReadInt32
-                        dd.CollectionPolygon.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, False, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
-                        dd.CollectionPolygon.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, True, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
-                        dd.CollectionPolyline.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Sketch)
+                        dd.CollectionPolygon.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+                        dd.CollectionPolygon.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, True, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+                        dd.CollectionPolyline.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Sketch)
                         If br.ReadInt32 = 1 Then
                             'add true source line on sources layer
-                            dd.CollectionPolyline.AddSingleFromStream(br, l_Pointer, l_FillType, l_FillColor, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+                            dd.CollectionPolyline.AddSingleFromStream(br, l_ColorValue, l_FillType, l_FillColor, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
                         End If
                     Next i
                     If br.ReadInt32 = 1 Then
                         'add true source line on sources layer
-                        l_Pointer = br.ReadInt32
+                        l_ColorValue = br.ReadInt32
                         l_FillType = br.ReadInt32
                         l_FillColor = br.ReadInt32
-                        dd.CollectionPolygon.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, False, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
-                        dd.CollectionPolyline.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Sketch)
+                        dd.CollectionPolygon.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, False, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Geometry)
+                        dd.CollectionPolyline.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Sketch)
                     End If
 
                 ' Result files hold a single header followed by one polyline collection.
                 Case 2
                     'Result graphics
                     Me.UpdateStatus("Geometry - Loading point...")
-                    l_Pointer = br.ReadInt32
+                    l_ColorValue = br.ReadInt32
                     l_FillType = br.ReadInt32
                     l_FillColor = br.ReadInt32
-                    dd.CollectionPolyline.AddCollectionFromStream(br, l_Pointer, l_FillType, l_FillColor, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Sketch)
+                    dd.CollectionPolyline.AddCollectionFromStream(br, l_ColorValue, l_FillType, l_FillColor, 0, 0, DrawData.EntityTypes.Sketch, DrawData.LayerTypes.Sketch)
 
             End Select
             Finally
