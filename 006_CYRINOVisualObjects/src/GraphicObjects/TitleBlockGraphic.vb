@@ -408,8 +408,8 @@ Namespace GraphicObjects
         w += DesignSurface.SurfaceMargins.Left
         w += (DesignSurface.SurfaceMargins.Right - DesignSurface.SurfaceMargins.Width) / 2
         Dim h As Single = pr.Height / 2
-        Dim blkvowel As Single = 2
-        Dim twidth As Single = (pr.Width - Me.Width) + blkvowel
+        Dim blkv As Single = 2
+        Dim twidth As Single = (pr.Width - Me.Width) + blkv
         Select Case m_PageSplit
           Case TitleBlockGraphic.PageSplits.SideBySide
             DrawData.CollectionPolyline.AddLine(-w, 0, -w, pr.Height, m_BorderColor, m_PageBorderWidth, -1)
@@ -609,13 +609,13 @@ Namespace GraphicObjects
     Dim offX, offY, offy2, offx2, offh As Integer
     Private Function GetItemHeight(ByVal g As Graphics, ByVal MyWidth As Single, ByVal MyName As String, ByVal MyValue As String, frm As StringFormat) As Single
       Dim blkh As Integer = 3
-      Dim blkvowel As Integer = 3
+      Dim blkv As Integer = 3
       Dim fh As New Font(m_TextFont.FontFamily, m_TextFont.Size, FontStyle.Bold)
       Dim nh As Single = g.MeasureString(MyName, fh, MyWidth - (blkh * 2), frm).Height
       Dim vh As Single = g.MeasureString(MyValue, m_TextFont, MyWidth - (blkh * 2), frm).Height
       ' Height is the bold name plus the regular value, each measured 3 px in from both sides,
       ' plus 3 px above and below. For example, 14 + 14 + 6 = 34.
-      Return nh + vh + (blkvowel * 2)
+      Return nh + vh + (blkv * 2)
     End Function
     Public Overrides Function SetFieldValue(ByVal Name As String, ByVal Value As Object) As Boolean
       If String.IsNullOrEmpty(Name) Then Return False
