@@ -634,14 +634,14 @@ Namespace GraphicObjects
       ElseIf TypeOf Value Is Image Then
         If IsNothing(Value) Then Return False
       End If
-      Dim off As Boolean = False
+      Dim anyAccepted As Boolean = False
       Dim e As GraphicObjectCollection.GraphicObjectEnumerator = ObjectCollection.GetEnumerator
       Do While e.MoveNext
         Dim item As GraphicObject = e.Current
         ' Returns True if at least one panel accepted the field.
-        If TypeOf item Is PanelObject Then If DirectCast(item, PanelObject).SetFieldValue(Name, Value) = True Then off = True
+        If TypeOf item Is PanelObject Then If DirectCast(item, PanelObject).SetFieldValue(Name, Value) = True Then anyAccepted = True
       Loop
-      Return off
+      Return anyAccepted
     End Function
     Public Overrides Function HitTest(ByVal pt As System.Drawing.Point) As GraphicObject
       Dim enumer As GraphicObjectCollection.GraphicObjectEnumerator = ObjectCollection.GetEnumerator
