@@ -482,18 +482,18 @@ Namespace GraphicObjects
 						If Not IO.File.Exists(imageFileFullPath) Then
 
 							'try generating it since we don't have a thumbnail.
-							Dim imageobj As String = DesignSurface.WorkingDirectory & "Products\" & origfileLabel & "\image.jpg"
+							Dim sourceImagePath As String = DesignSurface.WorkingDirectory & "Products\" & origfileLabel & "\image.jpg"
 
 							' image.jpg is preferred, and image.png is tried only when no jpg
 							' exists.
-							If Not IO.File.Exists(imageobj) Then
-								imageobj = DesignSurface.WorkingDirectory & "Products\" & origfileLabel & "\image.png"
+							If Not IO.File.Exists(sourceImagePath) Then
+								sourceImagePath = DesignSurface.WorkingDirectory & "Products\" & origfileLabel & "\image.png"
 							End If
 
 							Try
 								'see if we can get an image loaded.
 								'use try since not every file would have an image. For now only loads in jpg or png.
-								Dim img As Image = Imaging.ImagingUtility.GetImageFromFile(imageobj)
+								Dim img As Image = Imaging.ImagingUtility.GetImageFromFile(sourceImagePath)
 
 								'first modify it if it's not a thumbnail
 								If img.Width > 150 Then
