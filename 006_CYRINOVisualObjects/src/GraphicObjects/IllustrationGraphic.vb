@@ -2937,7 +2937,7 @@ Namespace GraphicObjects
                         textExportScale = viewPortScale
                     End If
                     If viewPortScale < 1 And Not Me.isRendering Then
-                        textScale = CSng(1 / (viewPortScale))
+                        textScale = 1 / viewPortScale
                     Else
                         textScale = 1
                     End If
