@@ -1629,11 +1629,11 @@ Namespace GraphicObjects
         End Function
         Public Overloads Function LoadDataSet(Filename As String, ByRef CalcZones As Illustration_CalcZones) As Boolean
             Try
-                Dim ill As New DrawDataFileOpen
+                Dim dfo As New DrawDataFileOpen
                 ' A fresh DrawData is created for every load, so nothing from a previous file
                 ' remains.
                 DrawData = New DrawData(True)
-                ill.LoadGeometryFile(DrawData, Filename, CalcZones, ProjectResources)
+                dfo.LoadGeometryFile(DrawData, Filename, CalcZones, ProjectResources)
             Catch ex As Exception
                 Throw New Exception("Error at LoadDataSet. " & ex.Message & " " & ex.StackTrace)
 
