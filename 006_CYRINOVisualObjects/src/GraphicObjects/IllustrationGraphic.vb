@@ -3220,7 +3220,7 @@ Namespace GraphicObjects
                             lastUpdateType = ScaleModes.fromZoom
                         End If
                         Dim boundsAdjust As Integer = 0
-                        Dim maxExtensValue As Single = m_MaxExtents
+                        Dim maxExtentsValue As Single = m_MaxExtents
                         Dim maxScaleN As Single = maxInternalScale
                         Dim r As New Rectangle
                         If Me.CropData.isCropped Then
