@@ -559,7 +559,7 @@ Public Class frmLayout
         End Get
         Set(ByVal value As Page)
 
-            Dim XX As Page = Pages(SelectedPageIndex)
+            Dim currentPage As Page = Pages(SelectedPageIndex)
         End Set
     End Property
 
