@@ -310,18 +310,18 @@ Partial Public Class frmMain
     Private Sub DM_ItemClick(sender As Object, e As EventArgs)
 
         Dim objItem As BaseItem = CType(sender, BaseItem)
-        Dim bB As Boolean
+        Dim isChecked As Boolean
 
         ' Items other than ButtonItem always pass False as the checked state.
         If TypeOf (objItem) Is ButtonItem Then
 
-            bB = CType(objItem, ButtonItem).Checked
+            isChecked = CType(objItem, ButtonItem).Checked
 
         End If
 
         ' GlobalName is the command key, so renaming an item's GlobalName changes which command it
         ' runs.
-        ExecuteCommand(objItem.GlobalName, bB, "")
+        ExecuteCommand(objItem.GlobalName, isChecked, "")
 
     End Sub
 
