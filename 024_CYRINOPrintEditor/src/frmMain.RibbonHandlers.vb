@@ -512,7 +512,7 @@ Partial Public Class frmMain
         Dim lastColor As Color = SystemColors.WindowText
 
 
-        Dim tt = e.Node.Text
+        Dim nodeText = e.Node.Text
         e.Node.Text = "Updating..."
         tvIllLayers.BeginUpdate()
 
@@ -528,7 +528,7 @@ Partial Public Class frmMain
         ' otherwise.
         DirectCast(SelectedPage.DS.SelectedObject, IllustrationGraphic).UpdateLayersFromTreeview(tvIllLayers)
 
-        e.Node.Text = tt
+        e.Node.Text = nodeText
         tvIllLayers.EndUpdate()
         System.Windows.Forms.Application.DoEvents()
         PageForm.UpdatePreview()
@@ -548,8 +548,8 @@ Partial Public Class frmMain
         If cPaperSizes.SelectedIndex = -1 Or IsUpdating Then Exit Sub
 
         ' Both "custom" and "custom size" count as a custom selection.
-        Dim tt As String = LCase(cPaperSizes.Items(cPaperSizes.SelectedIndex).ToString)
-        Dim bolCustom As Boolean = tt = "custom" Or tt = "custom size"
+        Dim paperSizeName As String = LCase(cPaperSizes.Items(cPaperSizes.SelectedIndex).ToString)
+        Dim bolCustom As Boolean = paperSizeName = "custom" Or paperSizeName = "custom size"
 
 
         Dim psz As New clsPrintPageSizes
