@@ -407,11 +407,11 @@ Partial Public Class frmMain
             If IsUpdating Then Exit Sub
 
             Dim ds = fMain.SelectedPage.DS
-            Dim testval As String = cmbSnap.SelectedItem.ToString
+            Dim snapText As String = cmbSnap.SelectedItem.ToString
             ' Parsed with a fixed culture rather than the user's, so the result does not depend on
             ' regional settings. If parsing fails, the exception is swallowed and both SnapValue
             ' and SnapToGrid stay unchanged.
-            ds.Surface.SnapValue = Single.Parse(testval, New CultureInfo("es-US"))
+            ds.Surface.SnapValue = Single.Parse(snapText, New CultureInfo("es-US"))
             ds.Surface.SnapToGrid = True
             ds.Invalidate()
         Catch ex As Exception
