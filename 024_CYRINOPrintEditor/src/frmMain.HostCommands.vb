@@ -223,9 +223,8 @@ Partial Public Class frmMain
         Dim db As New ProductDataBase(fMain.CommonRootDataDir)
         Dim pu As New ProductDataBaseUpdates(db)
         pu.cDataBase = db
-        Dim brandsString As String = brandString
         ' A True result reloads the project so updated product data is used.
-        If pu.ShowDialog(brandsString) Then
+        If pu.ShowDialog(brandString) Then
             fMain.GeometryChangedComplete()
         End If
         Me.Cursor = Cursors.Default
