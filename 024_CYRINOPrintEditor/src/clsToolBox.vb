@@ -245,8 +245,7 @@ Public Class clsToolBox
 
         ImagingUtil = Nothing
         ' Only the button and the views gallery are passed on to the completion handler.
-        Dim argToReturn2 = New argStructure With {.drawingButton = btn, .viewsGallery = arg.viewsGallery}
-        e.Result = argToReturn2
+        e.Result = New argStructure With {.drawingButton = btn, .viewsGallery = arg.viewsGallery}
 
     End Sub
 
