@@ -295,7 +295,7 @@ Partial Public Class frmMain
         ToolBars = New clsToolBarUtility()
         ToolBox = New clsToolBox()
         Settings = New clsSettings()
-        Logging = New CYRINO.CHelpers.Logging(CType(1, CYRINO.CHelpers.Logging.Scope))
+        Logging = New CYRINO.CHelpers.Logging(CYRINO.CHelpers.Logging.Scope.Module)
         ExportBackStageClass = New clsBackStage_Export()
         PrintBackStageClass = New clsBackStage_Print()
         PrinterPaper = New udtPageSize()
