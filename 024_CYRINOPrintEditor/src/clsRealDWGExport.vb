@@ -62,7 +62,7 @@ Partial Public Class clsRealDWGExport
             End If
             ' Every page layer is added by the same name, which is what lets GetEntMngLayerID
             ' match page layers to CAD layers. Mode 0 is visible and 2 is invisible.
-            entMng.Layers.AddLayer(L.Name, Color.Blue, 0, lmode, Nothing)
+            entMng.Layers.AddLayer(L.Name, Color.Blue, Layer.ColorModes.ByEntity, lmode, Nothing)
         Next
 
 
