@@ -667,7 +667,7 @@ Partial Public Class clsRealDWGExport
             Dim valign As IXRARIX.BaseDesigner.Drawing.Text.VAlign = IXRARIX.BaseDesigner.Drawing.Text.VAlign.Default
             Dim oStyle As New IXRARIX.BaseDesigner.Drawing.LineStyle
             oStyle.Thickness = 1
-            oStyle.Style = 0
+            oStyle.Style = IXRARIX.BaseDesigner.Drawing.LineStyle.openGLStyles.SOLID
             ' White text is written as black.
             If textColor = Color.White Then textColor = Color.Black
 
