@@ -1103,7 +1103,7 @@ Public Class frmLayout
                 Dim loadedFromUserTemplate As Boolean = False
 
                 'now we also need to check if we have a user tempalte file
-                Dim newon As GraphicObjects.GraphicObject = Nothing
+                Dim newObject As GraphicObjects.GraphicObject = Nothing
                 Dim o As New CYRINO.GraphicObjects.Utility.ObjectsFromXML
                 Dim alternative As String = Item
                 Dim isAlternativeTable As Boolean = False
@@ -1112,8 +1112,8 @@ Public Class frmLayout
                     'Check for user template from map screen
                     If Item.ToLower = "template" Then
                         If File.Exists(sData) Then
-                            newon = o.GetObjectFromXMLFile(.DS, newon, sData)
-                            fMain.Panel1("Place new user template: " & newon.Name)
+                            newObject = o.GetObjectFromXMLFile(.DS, newObject, sData)
+                            fMain.Panel1("Place new user template: " & newObject.Name)
                             loadedFromUserTemplate = True
                         Else
                             .DS.EndUpdate()
@@ -1124,24 +1124,24 @@ Public Class frmLayout
                     Else
                         Try
 
-                            newon = .DS.Objects.CreateObjectFromName(Item.Replace(" ", "").ToLower)
+                            newObject = .DS.Objects.CreateObjectFromName(Item.Replace(" ", "").ToLower)
                             ' Reading Name throws if the name created nothing, which switches
                             ' to the statistics table below. Item is then used as that table's
                             ' name.
-                            Dim testnull As String = newon.Name
+                            Dim testnull As String = newObject.Name
                             alternative = Item
                         Catch ex As Exception
                             Dim alternative2 As String = "Light Level Statistics"
-                            newon = .DS.Objects.CreateObjectFromName(alternative2.Replace(" ", "").ToLower)
+                            newObject = .DS.Objects.CreateObjectFromName(alternative2.Replace(" ", "").ToLower)
                             isAlternativeTable = True
                         End Try
-                        newon.DesignSurface = .DS
+                        newObject.DesignSurface = .DS
                         ' A file named after the object in the user default folder takes
                         ' precedence over the factory default folder.
                         ' ObjectSaveAsTemplate(True) writes to that user file.
-                        Dim OtherPath As String = fMain.UserDefDir & newon.Name & ".xml"
+                        Dim OtherPath As String = fMain.UserDefDir & newObject.Name & ".xml"
                         If Not File.Exists(OtherPath) Then
-                            OtherPath = fMain.DefDir & newon.Name & ".xml"
+                            OtherPath = fMain.DefDir & newObject.Name & ".xml"
                         End If
                         ' For the statistics table fallback, sData names the table file inside
                         ' TableDir.
@@ -1150,7 +1150,7 @@ Public Class frmLayout
                         End If
                         If File.Exists(OtherPath) Then
                             Try
-                                newon = o.GetObjectFromXMLFile(.DS, newon, OtherPath)
+                                newObject = o.GetObjectFromXMLFile(.DS, newObject, OtherPath)
                                 fMain.Panel1("Place new default item: " & alternative)
                                 loadedFromUserTemplate = True
                             Catch ex As Exception
@@ -1163,11 +1163,11 @@ Public Class frmLayout
 
                     ' Tables not loaded from a template take their schema from TableDir, under
                     ' the object name. ObjectSaveAsFactory writes to that same path.
-                    schemaPath = fMain.TableDir & newon.Name & ".xml"
+                    schemaPath = fMain.TableDir & newObject.Name & ".xml"
                     If isAlternativeTable Then
-                        newon.DataSource = alternative & ".xml"
+                        newObject.DataSource = alternative & ".xml"
 
-                        With CType(newon, CYRINO.GraphicObjects.TableGraphic)
+                        With CType(newObject, CYRINO.GraphicObjects.TableGraphic)
                             .TitleText = alternative.Replace("_", " ")
 
                             If Not String.IsNullOrEmpty(sData) Then
@@ -1179,16 +1179,16 @@ Public Class frmLayout
                 End If
 skipSet:
 
-                If TypeOf newon Is CYRINO.GraphicObjects.TableGraphic And Not loadedFromUserTemplate Then
-                    With CType(newon, CYRINO.GraphicObjects.TableGraphic)
+                If TypeOf newObject Is CYRINO.GraphicObjects.TableGraphic And Not loadedFromUserTemplate Then
+                    With CType(newObject, CYRINO.GraphicObjects.TableGraphic)
                         .SchemaFile = schemaPath
                         'make sure you get the object first.
                         Try
 
-                            newon = o.GetObjectFromXMLFile(.DesignSurface, newon, .SchemaFile)
+                            newObject = o.GetObjectFromXMLFile(.DesignSurface, newObject, .SchemaFile)
 
                             If isAlternativeTable Then
-                                newon.DataSource = alternative & ".xml"
+                                newObject.DataSource = alternative & ".xml"
                                 .TitleText = alternative.Replace("_", " ")
                             End If
                             ' An sData value of "columns,rows" sizes a new table; for example,
@@ -1242,13 +1242,13 @@ skipSet:
                         Catch ex As Exception
                             SelectedPage.DS.EndUpdate()
 
-                            ErrorHandle("Could not load template: " & newon.Name & ".", ex, "Could not open template file: '" + .SchemaFile + "'.", "", False, True)
+                            ErrorHandle("Could not load template: " & newObject.Name & ".", ex, "Could not open template file: '" + .SchemaFile + "'.", "", False, True)
                             Return False
                         End Try
                     End With
-                ElseIf TypeOf newon Is TitleBlockGraphic Then
+                ElseIf TypeOf newObject Is TitleBlockGraphic Then
 
-                    Dim tb As TitleBlockGraphic = CType(newon, TitleBlockGraphic)
+                    Dim tb As TitleBlockGraphic = CType(newObject, TitleBlockGraphic)
                     Dim hasTitleBlock As Boolean = False
                     'Check the selected Pag and remove other title blocks
                     For Each gg As CYRINO.GraphicObjects.GraphicObject In SelectedPage.DS.Objects
@@ -1271,10 +1271,10 @@ skipSet:
                         UpdateTitleBlockFields(tb)
                     End If
 
-                ElseIf TypeOf newon Is IllustrationGraphic Then
+                ElseIf TypeOf newObject Is IllustrationGraphic Then
 
 
-                    Dim ill As IllustrationGraphic = CType(newon, IllustrationGraphic)
+                    Dim ill As IllustrationGraphic = CType(newObject, IllustrationGraphic)
                     ill.IsUpdating = True
                     ill.ShowLuminaireLabels = fMain.ProjectProps.DefShowLumLabels
                     ill.ShowLuminaireTemplates = fMain.ProjectProps.DefShowTemplates
@@ -1331,8 +1331,8 @@ skipSet:
                     ill.isInitialized = True
                     fMain.ProjectResources = ill.ProjectResources
                     ill.DesignSurface.ThrowPaintEvent()
-                ElseIf TypeOf newon Is SnapShotGraphic Then
-                    Dim s As SnapShotGraphic = CType(newon, SnapShotGraphic)
+                ElseIf TypeOf newObject Is SnapShotGraphic Then
+                    Dim s As SnapShotGraphic = CType(newObject, SnapShotGraphic)
                     Dim _altText As String = extraParameter
                     Dim _altPath As String = ""
 
@@ -1368,9 +1368,9 @@ skipSet:
                         s.SetImageFromFile(sData, False)
                     End If
 
-                ElseIf TypeOf newon Is ImageGraphic Then
+                ElseIf TypeOf newObject Is ImageGraphic Then
                     If Not loadedFromUserTemplate Then
-                        Dim s As ImageGraphic = CType(newon, ImageGraphic)
+                        Dim s As ImageGraphic = CType(newObject, ImageGraphic)
                         If Not (sData = "") AndAlso (File.Exists(sData)) Then
                             s.SetImageFromFile(sData, False)
                             s.Text = Path.GetFileNameWithoutExtension(sData)
@@ -1378,9 +1378,9 @@ skipSet:
                             s.DataSource = _data
                         End If
                     End If
-                ElseIf TypeOf newon Is NoteGraphic Then
+                ElseIf TypeOf newObject Is NoteGraphic Then
                     Try
-                        Dim s As NoteGraphic = CType(newon, NoteGraphic)
+                        Dim s As NoteGraphic = CType(newObject, NoteGraphic)
                         ' sData becomes the note text only when it is not an existing file
                         ' path.
                         If Not (sData = "") And (Not File.Exists(sData)) Then
@@ -1391,9 +1391,9 @@ skipSet:
                     Catch ex As Exception
 
                     End Try
-                ElseIf TypeOf newon Is BaseContainer Then
+                ElseIf TypeOf newObject Is BaseContainer Then
 
-                    Dim newcon As BaseContainer = CType(newon, BaseContainer)
+                    Dim newcon As BaseContainer = CType(newObject, BaseContainer)
                     Dim lbl As NoteGraphic = New NoteGraphic
                     ' A new container gets its own object collection, with one note placed at
                     ' (5,5) inside it.
@@ -1404,9 +1404,9 @@ skipSet:
                     newcon.ObjectCollection.Add(lbl)
                 End If
 
-                If newon.DataSource <> "" Then
-                    If (newon.DataSource = "") Then
-                        newon.DataSource = newon.Name & ".xml"
+                If newObject.DataSource <> "" Then
+                    If (newObject.DataSource = "") Then
+                        newObject.DataSource = newObject.Name & ".xml"
                     End If
                     loadedFromUserTemplate = True
                     Dim trueLoad As Boolean = True
@@ -1414,14 +1414,14 @@ skipSet:
                         trueLoad = False
                     End If
                     Try
-                        If Not newon.LoadDataSet(trueLoad) Then
+                        If Not newObject.LoadDataSet(trueLoad) Then
                             .DS.EndUpdate()
-                            ErrorHandle("Could not load data for " & newon.Name & ".", Nothing, "Could not open data file: '" & fMain.ProjectDirectory & newon.DataSource & "'.", "", False, True)
+                            ErrorHandle("Could not load data for " & newObject.Name & ".", Nothing, "Could not open data file: '" & fMain.ProjectDirectory & newObject.DataSource & "'.", "", False, True)
                             ' Exit Function here returns False, the default for Boolean.
                             Exit Function
                         End If
                     Catch ex As Exception
-                        ErrorHandle("Could not load data for " & newon.Name & ".", ex, "Could not open data set: '" & fMain.ProjectDirectory & newon.DataSource & "'.", "", False, True)
+                        ErrorHandle("Could not load data for " & newObject.Name & ".", ex, "Could not open data set: '" & fMain.ProjectDirectory & newObject.DataSource & "'.", "", False, True)
                         Exit Function
                     End Try
 
@@ -1429,7 +1429,7 @@ skipSet:
 
                 ' Every placed object gets a fresh Id, including objects read from a template
                 ' file.
-                newon.Id = newon.CreateNewId()
+                newObject.Id = newObject.CreateNewId()
 
                 'Drop into canvas
 
@@ -1437,20 +1437,20 @@ skipSet:
                     ' The where codes mark the last step reached; they are added to the
                     ' rethrown message.
                     where = "101"
-                    newon.X = x
-                    newon.Y = y
+                    newObject.X = x
+                    newObject.Y = y
 
-                    .DS.Objects.Add(newon)
+                    .DS.Objects.Add(newObject)
 
                     where = "101a"
-                    .DS.SelectedObject = newon
+                    .DS.SelectedObject = newObject
                     Me.Cursor = Cursors.Default
                 Else
 
                     where = "102"
 
-                    .DS.InjectNewItem(newon)
-                    If TypeOf newon Is TitleBlockGraphic Then
+                    .DS.InjectNewItem(newObject)
+                    If TypeOf newObject Is TitleBlockGraphic Then
                         .DS.NewItemAdded = False
                     End If
                 End If
@@ -1461,7 +1461,7 @@ skipSet:
 
                 where = "105"
 
-                fMain.PropertiesTELDENO.SetObject(newon, newon.Name)
+                fMain.PropertiesTELDENO.SetObject(newObject, newObject.Name)
                 fMain.IsBuzyUI = False
             Catch ex As Exception
                 ' Only the message text is carried over; the original exception is not
