@@ -426,9 +426,9 @@ Partial Public Class frmMain
             End Try
         End If
 
-        ' 0 is taken as the page tab. lstRibbon stores 0 or 1 for reuse by Home, so these numbers
-        ' must match the ToolPanels values of the page and insert tabs.
-        If d = 0 Then
+        ' lstRibbon stores 0 or 1 for reuse by Home, so these numbers must match the ToolPanels
+        ' values of the page and insert tabs.
+        If d = ToolPanels.page Then
             Me.pageRibbonTab.Select()
             Me.lstRibbon = 0
         ElseIf d = ToolPanels.insert Then
