@@ -157,7 +157,7 @@ Public Class frmLayout
                 ' A project unit of 0 means English; any other value means Metric. The project
                 ' unit is also copied into the page properties, so the project setting
                 ' overrides the page.
-                If fMain.ProjectProps.UnitOfMesaure = 0 Then
+                If fMain.ProjectProps.UnitOfMesaure = ProjectProperties.UOMs.English Then
                     .Surface.UnitOfMeasure = CYRINO.GraphicObjects.Enums.UOMs.English
                 Else
                     .Surface.UnitOfMeasure = CYRINO.GraphicObjects.Enums.UOMs.Metric
