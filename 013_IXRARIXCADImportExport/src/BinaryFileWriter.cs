@@ -114,7 +114,7 @@ namespace IXRARIX.CADImportExport
         /// </summary>
         public static void WriteInt(BinaryWriter bw, int i)
         {
-            bw.Write(System.Convert.ToInt32(i));
+            bw.Write(i);
         }
 
         /// <summary>

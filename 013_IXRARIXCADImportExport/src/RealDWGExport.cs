@@ -408,19 +408,19 @@ namespace IXRARIX.CADImportExport
         {
             //Write header, and then write out file. 
             //HEader information.
-            bw.Write((Int32)2); //Script Version
+            bw.Write(2); //Script Version
 
             //Write Metric by default.
-            bw.Write((Int32)0);
+            bw.Write(0);
 
             // Any extension other than .dwg, including none, is flagged as DXF.
             if (Path.GetExtension(fileName).ToLower() == ".dwg")
             {
-                bw.Write((Int32)0);
+                bw.Write(0);
             }
             else
             {
-                bw.Write((Int32)1); //For dxf
+                bw.Write(1); //For dxf
             }
 
             bw.Write(fileFormatEnum); //for DWG -->1
@@ -1050,7 +1050,7 @@ namespace IXRARIX.CADImportExport
                 }
                 else
                 {
-                    bw.Write((Int32)(0));
+                    bw.Write(0);
                 }
             }
         }
