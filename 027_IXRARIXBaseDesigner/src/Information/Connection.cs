@@ -2343,13 +2343,13 @@ namespace IXRARIX.BaseDesigner.Information
 		{
 			BaseDesigner d = project.GetDrawing(drawingID);
 			Entity[] wires = d.designManager.Entities.GetAllWires();
-			Dictionary<int, Entity> modfied = new Dictionary<int, Entity>();
+			Dictionary<int, Entity> modified = new Dictionary<int, Entity>();
 			foreach (var wire in wires)
 			{
 				IConnectable wireConnect = (IConnectable)wire;
 				// The result of this call is not used.
 				d.designManager.Entities.GetEntitiesByConnectionID(wireConnect.ConnectionID, true);
-				this.ResetWiresByID(wire, drawingID, wireConnect.ConnectionID, selected, ref modfied);
+				this.ResetWiresByID(wire, drawingID, wireConnect.ConnectionID, selected, ref modified);
 			}
 
 			// Catch case where user selected a product and does a move
@@ -2371,13 +2371,13 @@ namespace IXRARIX.BaseDesigner.Information
 							var connectedEnts = d.designManager.Entities.GetEntitiesByConnectionID(node.ID, true);
 							foreach (var connectedWire in connectedEnts)
 							{
-								this.ResetWiresByID(connectedWire, drawingID, node.ID, selected, ref modfied);
+								this.ResetWiresByID(connectedWire, drawingID, node.ID, selected, ref modified);
 							}
 						}
 					}
 				}
 			}
-			return modfied.Values.ToList();
+			return modified.Values.ToList();
 		}
 
 		/// <summary>
