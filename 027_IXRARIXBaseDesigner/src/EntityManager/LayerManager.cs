@@ -368,17 +368,17 @@ namespace IXRARIX.BaseDesigner.EntityManager
             // The fixed BridgeRuns ID is used, so calling this twice adds two layers with the same
             // ID.
             int id = (int)SystemLayers.BridgeRuns;
-            Layer newGuy = new Layer(id, "Bridge Runs", null, Layer.ColorModes.ByEntity, Layer.Modes.ByLayer);
+            Layer bridgeLayer = new Layer(id, "Bridge Runs", null, Layer.ColorModes.ByEntity, Layer.Modes.ByLayer);
             Layer parent = GetLayer((int)SystemLayers.Connections);
             if (parent != null)
             {
-                parent.AddChild(newGuy);
-                return newGuy;
+                parent.AddChild(bridgeLayer);
+                return bridgeLayer;
             }
 
             // This is reached only when there is no Connections layer. The detached layer is then
             // cached even though null is returned.
-            lookUp[id] = newGuy;
+            lookUp[id] = bridgeLayer;
             return null;
         }
 
