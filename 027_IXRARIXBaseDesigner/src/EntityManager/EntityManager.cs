@@ -2129,24 +2129,24 @@ namespace IXRARIX.BaseDesigner.EntityManager
                 placeholder = symbols.ToArray();
                 if (variation != null) { variation.Symbol = placeholder; }
             }
-            BlockDefinition bef = variation != null
+            BlockDefinition blockDef = variation != null
                 ? new BlockDefinition(IdentityManager.GetNewID(), variation.Symbol, variation.Attributes)
                 : new BlockDefinition(IdentityManager.GetNewID(), placeholder);
             if (this.SymbolType == ProductManager.SymbolVariation.Plan && prd.UseWipeoutPlan)
             {
-                AddWipeOut(bef);
+                AddWipeOut(blockDef);
             }
             // Devices go to layer 5, luminaires to layer 4, and everything else to layer 1.
             switch (prd.Type)
             {
                 case Product.ObjectType.Device:
-                    bef.Layer = 5;
+                    blockDef.Layer = 5;
                     break;
                 case Product.ObjectType.Luminaire:
-                    bef.Layer = 4;
+                    blockDef.Layer = 4;
                     break;
                 default:
-                    bef.Layer = 1;
+                    blockDef.Layer = 1;
                     break;
             }
 
@@ -2154,23 +2154,23 @@ namespace IXRARIX.BaseDesigner.EntityManager
             if (this.SensorPatternMgr.BaseBlkDefScale != 1 && prd.Type == Product.ObjectType.Device)
             {
                 List<Entity> ents = new List<Entity>();
-                foreach (Entity e in bef.Symbol)
+                foreach (Entity e in blockDef.Symbol)
                 {
                     var e2 = e.DeepCopy();
                     e2.Scale(new Vector3(), this.SensorPatternMgr.BaseBlkDefScale,this.SensorPatternMgr.BaseBlkDefScale);
                     ents.Add(e2);
                 }
-                bef.Symbol = ents.ToArray();
-                var x = bef.GetBounds();
+                blockDef.Symbol = ents.ToArray();
+                var x = blockDef.GetBounds();
 
             }
 
             // The block is registered with the pattern manager and in productBlocks before
             // returning. Later lookups through GetProductBlock depend on this.
-            this.SensorPatternMgr.AddBaseSymbol(prd.ID, bef);
-            productBlocks[bef.ID] = bef;
-            TrackAdd(bef);
-            return bef;
+            this.SensorPatternMgr.AddBaseSymbol(prd.ID, blockDef);
+            productBlocks[blockDef.ID] = blockDef;
+            TrackAdd(blockDef);
+            return blockDef;
         }
 
         internal static void AddWipeOut(BlockDefinition bd)
@@ -2222,17 +2222,17 @@ namespace IXRARIX.BaseDesigner.EntityManager
 
         public BlockDefinition CreateBlock(Entity[] ents, bool addToBlockList = true)
         {
-            BlockDefinition bef = new BlockDefinition(IdentityManager.GetNewID(), ents);
+            BlockDefinition blockDef = new BlockDefinition(IdentityManager.GetNewID(), ents);
             //should not be growing a layer manager unth user decides they need one
-            bef.Layer = 0;
+            blockDef.Layer = 0;
             // When addToBlockList is false, the definition is still tracked as added but cannot be
             // found through GetBlock.
             if (addToBlockList)
             {
-                blocks[bef.ID] = bef;
+                blocks[blockDef.ID] = blockDef;
             }
-            TrackAdd(bef);
-            return bef;
+            TrackAdd(blockDef);
+            return blockDef;
         }
 
 
