@@ -1110,12 +1110,12 @@ namespace IXRARIX.BaseDesigner.EntityManager
 
         public Dictionary<Room, List<ProductInsert>> GetProductsGroupedByRoom()
         {
-            Dictionary<Room, List<ProductInsert>> rips = new Dictionary<Room, List<ProductInsert>>();
+            Dictionary<Room, List<ProductInsert>> productsByRoom = new Dictionary<Room, List<ProductInsert>>();
             foreach (Room r in rooms.Values)
             {
-                rips.Add(r, GetRoomProducts(r));
+                productsByRoom.Add(r, GetRoomProducts(r));
             }
-            return rips;
+            return productsByRoom;
         }
 
         public Dictionary<int, Room> GetProductRoomList()

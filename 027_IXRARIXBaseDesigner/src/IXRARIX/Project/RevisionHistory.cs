@@ -211,15 +211,15 @@ namespace IXRARIX.Project
             // 26 or more, or below 0, gives an empty string.
             string text = "";
             int num = 0;
-            int num2 = 65;
-            while (num2 <= 90)
+            int letterCode = 65;
+            while (letterCode <= 90)
             {
                 if (num == id)
                 {
-                    text += ((char)num2).ToString();
+                    text += ((char)letterCode).ToString();
                     break;
                 }
-                num2++;
+                letterCode++;
                 num++;
             }
             return text;

@@ -565,9 +565,9 @@ namespace IXRARIX.Project
             {
                 if(cat.StartsWith("arp"))
                 {
-                    IXRARIX.BaseDesigner.Information.PanelScheduleInfo forarp = new IXRARIX.BaseDesigner.Information.PanelScheduleInfo(false);
-                    forarp.CreateRelayPanel(16, false, catalog);
-                    return forarp;
+                    IXRARIX.BaseDesigner.Information.PanelScheduleInfo relayPanel = new IXRARIX.BaseDesigner.Information.PanelScheduleInfo(false);
+                    relayPanel.CreateRelayPanel(16, false, catalog);
+                    return relayPanel;
                 }
             }
 
