@@ -411,7 +411,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
         public Room CreateRoom(Vector3[] verticies, string name, Color? c = null, LineStyle? ls = null) //2
         {
             Room rm = new Room(IdentityManager.GetNewID(), name, verticies);
-            rm.Layer = 3;
+            rm.Layer = (int)LayerManager.SystemLayers.Rooms;
             rm.Color = c ?? Color.Black;
             rm.Closed = true;
             AddToManager(rm.Layer, rm, Bucket.Rooms);
@@ -624,11 +624,11 @@ namespace IXRARIX.BaseDesigner.EntityManager
             // layers given to their block definitions in CreateProductBlock.
             if (product.Type == Product.ObjectType.Luminaire)
             {
-                newObj.Layer = 4;
+                newObj.Layer = (int)LayerManager.SystemLayers.Products_Luminaires;
             }
             else
             {
-                newObj.Layer = 5;
+                newObj.Layer = (int)LayerManager.SystemLayers.Products_Controls;
             }
 
             // The insert is registered before the labels are attached. The PID tag calls
@@ -2140,13 +2140,13 @@ namespace IXRARIX.BaseDesigner.EntityManager
             switch (prd.Type)
             {
                 case Product.ObjectType.Device:
-                    blockDef.Layer = 5;
+                    blockDef.Layer = (int)LayerManager.SystemLayers.Products_Controls;
                     break;
                 case Product.ObjectType.Luminaire:
-                    blockDef.Layer = 4;
+                    blockDef.Layer = (int)LayerManager.SystemLayers.Products_Luminaires;
                     break;
                 default:
-                    blockDef.Layer = 1;
+                    blockDef.Layer = (int)LayerManager.SystemLayers.Products;
                     break;
             }
 

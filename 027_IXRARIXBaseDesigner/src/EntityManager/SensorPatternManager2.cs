@@ -166,15 +166,15 @@ namespace IXRARIX.BaseDesigner.EntityManager
                         created = true;
                         if (product.Type == Product.ObjectType.Receptacle || product.Type == Product.ObjectType.Switch)
                         {
-                            baseBlock.Layer = 5;
+                            baseBlock.Layer = (int)LayerManager.SystemLayers.Products_Controls;
                         }
                         else if (product.Type == Product.ObjectType.Luminaire)
                         {
-                            baseBlock.Layer = 4;
+                            baseBlock.Layer = (int)LayerManager.SystemLayers.Products_Luminaires;
                         }
                         else
                         {
-                            baseBlock.Layer = 1;
+                            baseBlock.Layer = (int)LayerManager.SystemLayers.Products;
                         }
                     }
 
@@ -186,7 +186,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
                         // cached per product and height. With no pattern, the base block is
                         // returned and nothing is cached.
                         baseBlock = EntMgr.CreateBlock(CombineSymbols(baseBlock.Symbol, ring), false);
-                        baseBlock.Layer = 5;
+                        baseBlock.Layer = (int)LayerManager.SystemLayers.Products_Controls;
 
                         if (!PatternDefinitions.ContainsKey(product.ID))
                         {
@@ -212,15 +212,15 @@ namespace IXRARIX.BaseDesigner.EntityManager
                     BlockDefinition baseBlock = EntMgr.CreateProductBlock(product);
                     if (product.Type == Product.ObjectType.Receptacle || product.Type == Product.ObjectType.Switch)
                     {
-                        baseBlock.Layer = 5;
+                        baseBlock.Layer = (int)LayerManager.SystemLayers.Products_Controls;
                     }
                     else if (product.Type == Product.ObjectType.Luminaire)
                     {
-                        baseBlock.Layer = 4;
+                        baseBlock.Layer = (int)LayerManager.SystemLayers.Products_Luminaires;
                     }
                     else
                     {
-                        baseBlock.Layer = 1;
+                        baseBlock.Layer = (int)LayerManager.SystemLayers.Products;
                     }
                     BaseSymbols[product.ID] = baseBlock;
                     EntMgr.productBlocks[baseBlock.ID] = baseBlock;
