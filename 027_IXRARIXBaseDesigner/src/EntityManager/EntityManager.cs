@@ -454,7 +454,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
         }
 
         public Spline CreateSplineWire(Vector3 start, Vector3 end, bool dynamicHeight, double curveHeight,
-            Color? lineColor = null, LineStyle? lineStyle = null, int wireLayer = 2)
+            Color? lineColor = null, LineStyle? lineStyle = null, int wireLayer = (int)LayerManager.SystemLayers.Connections)
         {
             return CreateSpline(new Vector3[] { start, end },
                 Spline.CPsForWireArc(start, end, dynamicHeight, curveHeight),

@@ -2933,7 +2933,7 @@ namespace IXRARIX.BaseDesigner.Information
 					Product wireProd = project.ProductSchedule.GetProduct(node.WireTypeID);
 					LineStyle wireStyle = project.ProductSchedule.GetWireStyle(node.WireTypeID);
 					var wireColor = project.ProductSchedule.GetWireColor(node.WireTypeID);
-					int layerID = 2;
+					int layerID = (int)LayerManager.SystemLayers.Connections;
 					if (wireProd != null)
 					{
 						Layer wireLayer = designer.designManager.Entities.Layers.FindLayer(wireProd.Label, null);
