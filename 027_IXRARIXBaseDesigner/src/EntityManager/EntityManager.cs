@@ -2258,8 +2258,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
 
         public ProductInsert[] GetProductsByProductID(int id)
         {
-            var productsProduct = products.Values.Where(x => x.ProductID == id);
-            return productsProduct.ToArray();
+            return products.Values.Where(x => x.ProductID == id).ToArray();
         }
         
 
@@ -2798,8 +2797,7 @@ namespace IXRARIX.BaseDesigner.EntityManager
                 }
                 catch(Exception) { throw; }
 
-                byte[] arr = ms.ToArray();
-                return arr;
+                return ms.ToArray();
             }
         }
 

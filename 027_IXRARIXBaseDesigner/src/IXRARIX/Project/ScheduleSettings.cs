@@ -49,8 +49,7 @@ namespace IXRARIX.Project
 
         public string[] GetGroups()
         {
-            string[] arr = this.userFavorites.Keys.OrderBy(x => x).ToArray();
-            return arr;
+            return this.userFavorites.Keys.OrderBy(x => x).ToArray();
         }
 
         public string AddSchedule(string name, ProductManager pm)
