@@ -1308,8 +1308,7 @@ namespace IXRARIX.Project
                         // The text between the brackets must be an integer, or Convert throws and
                         // the import fails.
                         mask = Convert.ToInt32(aLayerName);
-                        Entity[] anAEs = entManager.RemoveLayer(layersToScan[i].ID);
-                        patterns.Add(mask, anAEs);
+                        patterns.Add(mask, entManager.RemoveLayer(layersToScan[i].ID));
                     }
                     else
                     {

@@ -240,8 +240,7 @@ namespace IXRARIX.Project
             IXRARIX.BaseDesigner.BaseDesigner designer = space.GetLayoutDesigner();
             if (designer != null)
             {
-                IXRARIX.BaseDesigner.Drawing.ProductInsert[] pig = designer.designManager.Entities.GetAllProducts();
-                Connections.WireDeleted(pig, designer.DesignerID);
+                Connections.WireDeleted(designer.designManager.Entities.GetAllProducts(), designer.DesignerID);
             }
             space.RemoveAllDesigners();
             Designs.Remove(space);
