@@ -33,7 +33,7 @@ namespace IXRARIX.BaseDesigner.Information
 		/// <summary>
 		/// The object that will handle ID creation for unique connections.
 		/// </summary>
-		IDManager PelriMex;
+		IDManager IDs;
 
 		/// <summary>
 		/// For quick searching of ConnectionMap this dictionary will keep track
@@ -68,7 +68,7 @@ namespace IXRARIX.BaseDesigner.Information
 		{
 			this.project = project;
 			ConnectionTree = new List<ConnectionNode>();
-			PelriMex = new IDManager(1);
+			IDs = new IDManager(1);
 			lookUp = new Dictionary<int, ConnectionNode>();
 		}
 
@@ -78,7 +78,7 @@ namespace IXRARIX.BaseDesigner.Information
 		public Connection()
 		{
 			ConnectionTree = new List<ConnectionNode>();
-			PelriMex = new IDManager(1);
+			IDs = new IDManager(1);
 			lookUp = new Dictionary<int, ConnectionNode>();
 		}
 
@@ -93,9 +93,9 @@ namespace IXRARIX.BaseDesigner.Information
 		protected void OnDeserialized()
 		{
 			// The ID manager must start above the highest stored ID before any new node is
-			// created, or new nodes would reuse existing PelriMex. GetHighestID also fills in
+			// created, or new nodes would reuse existing IDs. GetHighestID also fills in
 			// missing Parent links, which the later steps rely on.
-			this.PelriMex = new IDManager(GetHighestID());
+			this.IDs = new IDManager(GetHighestID());
 			BuildLookUp(this.ConnectionTree);
 			foreach (var astart in ConnectionTree)
 			{
@@ -392,7 +392,7 @@ namespace IXRARIX.BaseDesigner.Information
 		{
 			// The tree is shared with the other Connection object, not copied.
 			this.ConnectionTree = connectionMgr.ConnectionTree;
-			this.PelriMex = new IDManager(GetHighestID());
+			this.IDs = new IDManager(GetHighestID());
 			BuildLookUp(this.ConnectionTree);
 			UpdateProductInsertReferences(designer);
 		}
@@ -989,7 +989,7 @@ namespace IXRARIX.BaseDesigner.Information
 			if (Forwards.Children.Count == 1)
 			{
 				// continue forwards
-				ConnectionNode nw = new ConnectionNode(PelriMex.GetNewID(), null,
+				ConnectionNode nw = new ConnectionNode(IDs.GetNewID(), null,
 									Forwards.Product, Forwards.DrawingID, Forwards.Children[0].WireTypeID);
 				nw.WireID = Forwards.Children[0].WireID;
 
@@ -1022,7 +1022,7 @@ namespace IXRARIX.BaseDesigner.Information
 			else if (Forwards.Children.Count == 0)
 			{
 				// endpoint, start going backwards
-				ConnectionNode nw = new ConnectionNode(PelriMex.GetNewID(), null,
+				ConnectionNode nw = new ConnectionNode(IDs.GetNewID(), null,
 									Forwards.Product, Forwards.DrawingID, Forwards.WireTypeID);
 				nw.WireID = -1;
 
@@ -1134,7 +1134,7 @@ namespace IXRARIX.BaseDesigner.Information
 					// new custom connection then policy rules.
 					var p = this.project.ProductSchedule.GetProduct(products[0].ProductID);
 
-					ConnectionNode start = new ConnectionNode(PelriMex.GetNewID(), null,
+					ConnectionNode start = new ConnectionNode(IDs.GetNewID(), null,
 						products[0], drawingID, WireProductID);
 					// The new root goes into the lookup before ConnectNext but joins the tree only
 					// if the first link succeeds.
@@ -1320,7 +1320,7 @@ namespace IXRARIX.BaseDesigner.Information
 							curNode.GetChildCountForWireType(WireProductID) < targetMaxChildren &&
 							last.GetChildCountForWireType(WireProductID) < maxChildren)
 						{
-							ConnectionNode newNode = new ConnectionNode(PelriMex.GetNewID(), last,
+							ConnectionNode newNode = new ConnectionNode(IDs.GetNewID(), last,
 								curNode.Product, wire, drawingID, WireProductID);
 							last.Children.Add(newNode);
 							this.lookUp[newNode.ID] = newNode;
@@ -1348,7 +1348,7 @@ namespace IXRARIX.BaseDesigner.Information
 				{
 					if ( last.GetChildCountForWireType( WireProductID ) < maxChildren )
 					{
-						ConnectionNode newNode = new ConnectionNode( PelriMex.GetNewID(), last, prod, wire, drawingID, WireProductID );
+						ConnectionNode newNode = new ConnectionNode( IDs.GetNewID(), last, prod, wire, drawingID, WireProductID );
 						last.Children.Add( newNode );
 						this.lookUp[newNode.ID] = newNode;
 						return newNode;
@@ -1591,7 +1591,7 @@ namespace IXRARIX.BaseDesigner.Information
 
 				if (parentNode == null)
 				{
-					ConnectionNode cnn = new ConnectionNode(PelriMex.GetNewID(), null,
+					ConnectionNode cnn = new ConnectionNode(IDs.GetNewID(), null,
 											parent, parentDrawing, wireType);
 					this.lookUp[cnn.ID] = cnn;
 					// This overload does not take a wire and creates nodes with wire type 0, so
@@ -1671,7 +1671,7 @@ namespace IXRARIX.BaseDesigner.Information
 						curNode.GetChildCountForWireType(wireType) < targetMaxChildren &&
 						last.GetChildCountForWireType(wireType) < maxChildren)
 					{
-						ConnectionNode newNode = new ConnectionNode(PelriMex.GetNewID(), last,
+						ConnectionNode newNode = new ConnectionNode(IDs.GetNewID(), last,
 							curNode.Product, drawingID, 0);
 						last.Children.Add(newNode);
 						this.lookUp[newNode.ID] = newNode;
@@ -1696,7 +1696,7 @@ namespace IXRARIX.BaseDesigner.Information
 			{
 				if ( last.GetChildCountForWireType( wireType ) < maxChildren )
 				{
-					ConnectionNode newNode = new ConnectionNode( PelriMex.GetNewID(), last, prod, drawingID, 0 );
+					ConnectionNode newNode = new ConnectionNode( IDs.GetNewID(), last, prod, drawingID, 0 );
 					last.Children.Add( newNode );
 					this.lookUp[newNode.ID] = newNode;
 					return newNode;
@@ -2701,7 +2701,7 @@ namespace IXRARIX.BaseDesigner.Information
 					IConnectable c = (IConnectable)wire;
 					if ( copymap.ContainsKey( c.ConnectionID ) )
 					{
-						// Wires copied to the destination are re-pointed to the new node PelriMex.
+						// Wires copied to the destination are re-pointed to the new node IDs.
 						// Wires without a mapped node are removed at the end.
 						c.ConnectionID = copymap[c.ConnectionID].ID;
 					}
@@ -2741,7 +2741,7 @@ namespace IXRARIX.BaseDesigner.Information
 			{
 				if ( node.Parent == null )
 				{
-					copymap[node.ID] = new ConnectionNode( this.PelriMex.GetNewID(), null,
+					copymap[node.ID] = new ConnectionNode( this.IDs.GetNewID(), null,
 											 node.Product,
 											 destinationDesign, node.WireTypeID );
 				}
@@ -2749,7 +2749,7 @@ namespace IXRARIX.BaseDesigner.Information
 				{
 					if ( copymap.ContainsKey( node.Parent.ID ) )
 					{
-						copymap[node.ID] = new ConnectionNode( this.PelriMex.GetNewID(),
+						copymap[node.ID] = new ConnectionNode( this.IDs.GetNewID(),
 											 copymap[node.Parent.ID],
 											 node.Product,
 											 destinationDesign, node.WireTypeID );
@@ -2759,10 +2759,10 @@ namespace IXRARIX.BaseDesigner.Information
 					{
 						// The parent lies outside the copied drawing, so a stand-alone parent node
 						// with no wire type is created as the copy's root.
-						ConnectionNode p = new ConnectionNode( this.PelriMex.GetNewID(), null,
+						ConnectionNode p = new ConnectionNode( this.IDs.GetNewID(), null,
 											 node.Parent.Product,
 											 destinationDesign, -1 );
-						copymap[node.ID] = new ConnectionNode( this.PelriMex.GetNewID(), p,
+						copymap[node.ID] = new ConnectionNode( this.IDs.GetNewID(), p,
 											 node.Product,
 											 destinationDesign, node.WireTypeID );
 						p.Children.Add( copymap[node.ID] );
