@@ -16,15 +16,15 @@ namespace IXRARIX.BaseDesigner
         #endregion
 
         #region Methods
-        public void CommitUndoPoint(string WhatIsChanging, UndoRedo momento)
+        public void CommitUndoPoint(string WhatIsChanging, UndoRedo memento)
         {
             UndoCommandItem undoItem = new UndoCommandItem();
             undoItem.ID = rndClass.Next(10000, 199999);
             undoItem.Filename = string.Format("{0}undo_{1}_{2}.zip", designer.DesignerDataPath, "memento", undoItem.ID);
             undoItem.ChangeReason = WhatIsChanging;
-            undoItem.data = momento;
-            undoItem.model = momento.DefineMementoMetaInfo();
-            momento.RemoveSharedInformation(); // added to conserve space
+            undoItem.data = memento;
+            undoItem.model = memento.DefineMementoMetaInfo();
+            memento.RemoveSharedInformation(); // added to conserve space
             undoItem.SerializeToFile();
             if (undoItem != null)
             {

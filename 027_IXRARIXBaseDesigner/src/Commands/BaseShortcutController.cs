@@ -165,10 +165,10 @@ namespace IXRARIX.BaseDesigner.Commands
         }
 
 
-        public Shortcut GetShortcut(String key, Shortcut.KeyboardModifiers modifer)
+        public Shortcut GetShortcut(String key, Shortcut.KeyboardModifiers modifier)
         {
             key = key.ToUpper();	// Handle case of key
-            Shortcut obj = Shortcuts.Where(x => x.Key == key && x.KeyModifier == modifer).FirstOrDefault();
+            Shortcut obj = Shortcuts.Where(x => x.Key == key && x.KeyModifier == modifier).FirstOrDefault();
 
             return obj;
         }
