@@ -152,25 +152,19 @@ namespace IXRARIX.BaseDesigner.Commands
         public Shortcut GetShortcut(String cmdName)
         {
             // This comparison is case-sensitive, unlike ApplyShorcutKeys.
-            Shortcut obj = Shortcuts.Where(x => x.CommandName == cmdName).FirstOrDefault();
-
-            return obj;
+            return Shortcuts.Where(x => x.CommandName == cmdName).FirstOrDefault();
         }
 
         public Shortcut GetShortcutByName(String displayName)
         {
-            Shortcut obj = Shortcuts.Where(x => x.Name == displayName).FirstOrDefault();
-
-            return obj;
+            return Shortcuts.Where(x => x.Name == displayName).FirstOrDefault();
         }
 
 
         public Shortcut GetShortcut(String key, Shortcut.KeyboardModifiers modifier)
         {
             key = key.ToUpper();	// Handle case of key
-            Shortcut obj = Shortcuts.Where(x => x.Key == key && x.KeyModifier == modifier).FirstOrDefault();
-
-            return obj;
+            return Shortcuts.Where(x => x.Key == key && x.KeyModifier == modifier).FirstOrDefault();
         }
 
 
