@@ -453,13 +453,13 @@ namespace IXRARIX.BaseDesigner.EntityManager
                     {
                         // The label shows the insert height with at most two decimals, e.g. 9.456
                         // becomes "9.46" and 9 becomes "9".
-                        Text lable = new Text(maxid, string.Format("{0:0.##}", actualHeight));
-                        lable.Basepoint = loc;
-                        lable.Font = new System.Drawing.Font("Arial", 1); ;
-                        lable.HorizontalAlignment = Text.HAlign.Center;
-                        lable.VerticalAlignment = Text.VAlign.Center;
-                        lable.HasWipeout = true;
-                        newEnts.Add(lable);
+                        Text label = new Text(maxid, string.Format("{0:0.##}", actualHeight));
+                        label.Basepoint = loc;
+                        label.Font = new System.Drawing.Font("Arial", 1); ;
+                        label.HorizontalAlignment = Text.HAlign.Center;
+                        label.VerticalAlignment = Text.VAlign.Center;
+                        label.HasWipeout = true;
+                        newEnts.Add(label);
                     }
 
                     //move the entities slightly below the symbol
