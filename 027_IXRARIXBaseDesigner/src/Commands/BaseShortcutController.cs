@@ -7,15 +7,15 @@ namespace IXRARIX.BaseDesigner.Commands
     public class Shortcut
     {
         /// <summary>
-        /// These values are single choices, not flags; Ctrl with Shift has its own value, TELDENOShift.
+        /// These values are single choices, not flags; Ctrl with Shift has its own value, CTLShift.
         /// </summary>
         public enum KeyboardModifiers
         {
             none = 0,
             ALT = 1,
-            TELDENO = 2,
+            CTL = 2,
             SHIFT = 3,
-            TELDENOShift = 4,
+            CTLShift = 4,
         }
         public string Name { get; set; }
         public string CommandName { get; set; }
@@ -81,17 +81,17 @@ namespace IXRARIX.BaseDesigner.Commands
         {
             Shortcuts = new List<Shortcut>();
 
-            Shortcuts.Add(new Shortcut("Open", "none", "O", Shortcut.KeyboardModifiers.TELDENO, false));
-            Shortcuts.Add(new Shortcut("Save", "none", "S", Shortcut.KeyboardModifiers.TELDENO, false));
+            Shortcuts.Add(new Shortcut("Open", "none", "O", Shortcut.KeyboardModifiers.CTL, false));
+            Shortcuts.Add(new Shortcut("Save", "none", "S", Shortcut.KeyboardModifiers.CTL, false));
             // Two entries share the name "Save", so GetShortcutByName("Save") only ever returns
             // the Ctrl+S one.
-            Shortcuts.Add(new Shortcut("Save", "none", "S", Shortcut.KeyboardModifiers.TELDENOShift, false));
-            Shortcuts.Add(new Shortcut("Add Design", "none", "N", Shortcut.KeyboardModifiers.TELDENOShift, false));
-            Shortcuts.Add(new Shortcut("Add Print Page", "none", "P", Shortcut.KeyboardModifiers.TELDENOShift, false));
-            Shortcuts.Add(new Shortcut("Print", "none", "P", Shortcut.KeyboardModifiers.TELDENO, false));
-            Shortcuts.Add(new Shortcut("Quit", "none", "Q", Shortcut.KeyboardModifiers.TELDENO, false));
-            Shortcuts.Add(new Shortcut("Undo", "none", "Z", Shortcut.KeyboardModifiers.TELDENO, false));
-            Shortcuts.Add(new Shortcut("Redo", "none", "R", Shortcut.KeyboardModifiers.TELDENO, false));
+            Shortcuts.Add(new Shortcut("Save", "none", "S", Shortcut.KeyboardModifiers.CTLShift, false));
+            Shortcuts.Add(new Shortcut("Add Design", "none", "N", Shortcut.KeyboardModifiers.CTLShift, false));
+            Shortcuts.Add(new Shortcut("Add Print Page", "none", "P", Shortcut.KeyboardModifiers.CTLShift, false));
+            Shortcuts.Add(new Shortcut("Print", "none", "P", Shortcut.KeyboardModifiers.CTL, false));
+            Shortcuts.Add(new Shortcut("Quit", "none", "Q", Shortcut.KeyboardModifiers.CTL, false));
+            Shortcuts.Add(new Shortcut("Undo", "none", "Z", Shortcut.KeyboardModifiers.CTL, false));
+            Shortcuts.Add(new Shortcut("Redo", "none", "R", Shortcut.KeyboardModifiers.CTL, false));
 
 
 

@@ -154,10 +154,10 @@ namespace IXRARIX.BaseDesigner.Commands
             Shortcut.KeyboardModifiers shiftState = Shortcut.KeyboardModifiers.none;
             if (e.Control)
             {
-                shiftState = Shortcut.KeyboardModifiers.TELDENO;
+                shiftState = Shortcut.KeyboardModifiers.CTL;
             }
             // Only one modifier is kept: Alt wins over Shift and Shift over Control, so Ctrl+Shift
-            // never gives TELDENOShift here.
+            // never gives CTLShift here.
             if (e.Shift)
             {
                 shiftState = Shortcut.KeyboardModifiers.SHIFT;
