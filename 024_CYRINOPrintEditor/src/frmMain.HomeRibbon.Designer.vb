@@ -568,7 +568,7 @@ Partial Class frmMain
     Me.btnSave3.Name = "btnSave3"
     Me.btnSave3.Shortcuts.Add(DevComponents.DotNetBar.eShortcut.CtrlQ)
     Me.btnSave3.Text = "Save and Close"
-    Me.btnSave3.Tooltip = "Save and close print project (TELDENO+Q)"
+    Me.btnSave3.Tooltip = "Save and close print project (CTL+Q)"
     '
     'btnPrint2
     '
@@ -581,7 +581,7 @@ Partial Class frmMain
     Me.btnPrint2.Name = "btnPrint2"
     Me.btnPrint2.SubItemsExpandWidth = 14
     Me.btnPrint2.Text = "&Print"
-    Me.btnPrint2.Tooltip = "Print (TELDENO+P)"
+    Me.btnPrint2.Tooltip = "Print (CTL+P)"
     Me.btnPrint2.Visible = False
     '
     'btnPrintSetup
