@@ -279,9 +279,9 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
         private void BaseProperty_EnabledChanged(object sender, EventArgs e)
         {
             // Copies the row's Enabled state to every child control, including the label.
-            foreach (Control teldeno in this.Controls)
+            foreach (Control ctl in this.Controls)
             {
-                teldeno.Enabled = this.Enabled;
+                ctl.Enabled = this.Enabled;
             }
         }
 

@@ -90,7 +90,7 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
         /// Shows one axis (0 = X, 1 = Y, 2 = Z) across all selected objects. It shows "[...]" as
         /// soon as one rounded value differs from the first. With no objects it shows "0".
         /// </summary>
-        public void SetTextFields(TextBox teldeno, double val, int position)
+        public void SetTextFields(TextBox ctl, double val, int position)
         {
             int count = 0;
 
@@ -125,16 +125,16 @@ namespace IXRARIX.BaseDesigner.PropertyPanel
 
             if (allSame)
             {
-                teldeno.Text = lastValue.ToString();
+                ctl.Text = lastValue.ToString();
             }
             else
             {
-                teldeno.Text = "[...]";
+                ctl.Text = "[...]";
             }
 
             // Tag keeps the rendered text as the baseline that HasPropertyChanges compares
             // against.
-            teldeno.Tag = teldeno.Text;
+            ctl.Tag = ctl.Text;
         }
 
         private void txtBox_LostFocus(object sender, EventArgs e)

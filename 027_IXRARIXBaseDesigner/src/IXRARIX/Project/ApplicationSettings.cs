@@ -875,183 +875,183 @@ namespace IXRARIX.Project
                 }
             }
 
-            public void ThemeControl(ComboBox teldeno)
+            public void ThemeControl(ComboBox ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = PanelBackground;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = PanelBackground;
             }
 
-            public void ThemeControl(CheckBox teldeno)
+            public void ThemeControl(CheckBox ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
-                teldeno.FlatStyle = FlatStyle.Flat;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
+                ctl.FlatStyle = FlatStyle.Flat;
             }
             
-            public void ThemeControl(DevComponents.DotNetBar.Controls.CheckBoxX teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.Controls.CheckBoxX ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
             }
 
-            public void ThemeControl(Label teldeno)
+            public void ThemeControl(Label ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
             }
 
-            public void ThemeControl(Panel teldeno)
+            public void ThemeControl(Panel ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = PanelBackground;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = PanelBackground;
             }
 
-            public void ThemeControl(DevComponents.DotNetBar.ButtonX teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.ButtonX ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
             }
 
-            public void ThemeControl(Button teldeno)
+            public void ThemeControl(Button ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
-                teldeno.FlatStyle = FlatStyle.Flat;
-                teldeno.FlatAppearance.BorderSize = 1;
-                teldeno.FlatAppearance.BorderColor = BorderColor;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
+                ctl.FlatStyle = FlatStyle.Flat;
+                ctl.FlatAppearance.BorderSize = 1;
+                ctl.FlatAppearance.BorderColor = BorderColor;
             }
 
-            public void ThemeControl(DevComponents.DotNetBar.LabelX teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.LabelX ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
             }
 
-            public void ThemeControl(DevComponents.DotNetBar.ButtonItem teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.ButtonItem ctl)
             {
-                teldeno.ForeColor = FontColor;
+                ctl.ForeColor = FontColor;
 
             }
 
-            public void ThemeControl(DevComponents.DotNetBar.PanelEx teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.PanelEx ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
-                teldeno.Style.BackColor1.Color = BackGroundColor;
-                teldeno.Style.BackColor2.Color = BackGroundColor;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
+                ctl.Style.BackColor1.Color = BackGroundColor;
+                ctl.Style.BackColor2.Color = BackGroundColor;
             }
 
-            public void ThemeControl(DevComponents.DotNetBar.ItemPanel teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.ItemPanel ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
             }
 
-            public void ThemeControl(DevComponents.DotNetBar.Controls.TextBoxX teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.Controls.TextBoxX ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = PanelBackground;
-                teldeno.DisabledBackColor = PanelBackground;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = PanelBackground;
+                ctl.DisabledBackColor = PanelBackground;
                 // A borderless box stays borderless; any other border becomes a flat single line.
-                if(teldeno.BorderStyle != BorderStyle.None)
-                    teldeno.BorderStyle = BorderStyle.FixedSingle;
-                teldeno.Border.BorderColor = BorderColor;
-                teldeno.Border.BorderColor2 = BorderColor;
+                if(ctl.BorderStyle != BorderStyle.None)
+                    ctl.BorderStyle = BorderStyle.FixedSingle;
+                ctl.Border.BorderColor = BorderColor;
+                ctl.Border.BorderColor2 = BorderColor;
             }
 
-            public void ThemeControl(DevComponents.DotNetBar.TextBoxItem teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.TextBoxItem ctl)
             {
-                ThemeControl(teldeno.TextBox);
+                ThemeControl(ctl.TextBox);
             }
 
-            public void ThemeControl(DevComponents.DotNetBar.Controls.ComboBoxEx teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.Controls.ComboBoxEx ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
-                teldeno.FlatStyle = FlatStyle.Flat; ;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
+                ctl.FlatStyle = FlatStyle.Flat; ;
             }
 
-            public void ThemeControl(DevComponents.AdvTree.AdvTree teldeno)
+            public void ThemeControl(DevComponents.AdvTree.AdvTree ctl)
             {
-                teldeno.BackgroundStyle.BackColor = BackGroundColor;
-                teldeno.BackgroundStyle.BackColor2 = BackGroundColor;
-                teldeno.BackgroundStyle.BorderColor = BorderColor;
-                teldeno.BackgroundStyle.BorderColor2 = BorderColor;
-                teldeno.ForeColor = FontColor;
-                teldeno.Styles[0].TextColor = FontColor;
+                ctl.BackgroundStyle.BackColor = BackGroundColor;
+                ctl.BackgroundStyle.BackColor2 = BackGroundColor;
+                ctl.BackgroundStyle.BorderColor = BorderColor;
+                ctl.BackgroundStyle.BorderColor2 = BorderColor;
+                ctl.ForeColor = FontColor;
+                ctl.Styles[0].TextColor = FontColor;
             }
 
             /// <summary>
             /// Sub items are themed recursively, so nested combo items get the same colours.
             /// </summary>
-            public void ThemeControl(DevComponents.DotNetBar.ComboBoxItem teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.ComboBoxItem ctl)
             {
-                teldeno.LabelForeColor = FontColor;
+                ctl.LabelForeColor = FontColor;
 
-                ThemeControl(teldeno.ComboBoxEx);
+                ThemeControl(ctl.ComboBoxEx);
 
-                foreach (DevComponents.DotNetBar.ComboBoxItem dd in teldeno.SubItems)
+                foreach (DevComponents.DotNetBar.ComboBoxItem dd in ctl.SubItems)
                 {
                     ThemeControl(dd);
                 }
             }
             
-            public void ThemeSuperGrid(DevComponents.DotNetBar.SuperGrid.SuperGridControl teldeno)
+            public void ThemeSuperGrid(DevComponents.DotNetBar.SuperGrid.SuperGridControl ctl)
             {
-                teldeno.BackColor = PanelBackground;
-                teldeno.ForeColor = PanelBackground;
+                ctl.BackColor = PanelBackground;
+                ctl.ForeColor = PanelBackground;
 
-                teldeno.DefaultVisualStyles.GridPanelStyle.Background.Color1= PanelBackground;
-                teldeno.DefaultVisualStyles.GridPanelStyle.Background.Color2 = PanelBackground;
+                ctl.DefaultVisualStyles.GridPanelStyle.Background.Color1= PanelBackground;
+                ctl.DefaultVisualStyles.GridPanelStyle.Background.Color2 = PanelBackground;
 
-                teldeno.DefaultVisualStyles.CellStyles.Default.Background.Color1 = PanelBackground;
-                teldeno.DefaultVisualStyles.CellStyles.Default.Background.Color2 = PanelBackground;
-                teldeno.DefaultVisualStyles.CellStyles.Default.TextColor = FontColor;
-                teldeno.DefaultVisualStyles.CellStyles.ReadOnly.Background.Color1 = PanelBackground;
-                teldeno.DefaultVisualStyles.CellStyles.Default.Background.Color2 = PanelBackground;
-                teldeno.DefaultVisualStyles.CellStyles.Default.TextColor = FontColor;
-                teldeno.DefaultVisualStyles.HeaderStyles.Default.Background.Color1 = BackGroundColor;
-                teldeno.DefaultVisualStyles.HeaderStyles.Default.Background.Color2 = BackGroundColor;
-                teldeno.DefaultVisualStyles.HeaderStyles.Default.TextColor = FontColor;
-                teldeno.PrimaryGrid.DefaultVisualStyles.ColumnHeaderStyles.Default.Background.Color1 = BackGroundColor;
-                teldeno.PrimaryGrid.DefaultVisualStyles.ColumnHeaderStyles.Default.Background.Color2 = BackGroundColor;
-                teldeno.PrimaryGrid.DefaultVisualStyles.ColumnHeaderStyles.Default.TextColor = FontColor;
+                ctl.DefaultVisualStyles.CellStyles.Default.Background.Color1 = PanelBackground;
+                ctl.DefaultVisualStyles.CellStyles.Default.Background.Color2 = PanelBackground;
+                ctl.DefaultVisualStyles.CellStyles.Default.TextColor = FontColor;
+                ctl.DefaultVisualStyles.CellStyles.ReadOnly.Background.Color1 = PanelBackground;
+                ctl.DefaultVisualStyles.CellStyles.Default.Background.Color2 = PanelBackground;
+                ctl.DefaultVisualStyles.CellStyles.Default.TextColor = FontColor;
+                ctl.DefaultVisualStyles.HeaderStyles.Default.Background.Color1 = BackGroundColor;
+                ctl.DefaultVisualStyles.HeaderStyles.Default.Background.Color2 = BackGroundColor;
+                ctl.DefaultVisualStyles.HeaderStyles.Default.TextColor = FontColor;
+                ctl.PrimaryGrid.DefaultVisualStyles.ColumnHeaderStyles.Default.Background.Color1 = BackGroundColor;
+                ctl.PrimaryGrid.DefaultVisualStyles.ColumnHeaderStyles.Default.Background.Color2 = BackGroundColor;
+                ctl.PrimaryGrid.DefaultVisualStyles.ColumnHeaderStyles.Default.TextColor = FontColor;
 
-                teldeno.DefaultVisualStyles.GroupHeaderStyles.Default.Background.Color1 = BackGroundColor;
-                teldeno.DefaultVisualStyles.GroupHeaderStyles.Default.Background.Color2 = BackGroundColor;
-                teldeno.DefaultVisualStyles.GroupHeaderStyles.Default.TextColor = FontColor;
+                ctl.DefaultVisualStyles.GroupHeaderStyles.Default.Background.Color1 = BackGroundColor;
+                ctl.DefaultVisualStyles.GroupHeaderStyles.Default.Background.Color2 = BackGroundColor;
+                ctl.DefaultVisualStyles.GroupHeaderStyles.Default.TextColor = FontColor;
             }
 
-            public void ThemeControl(DevComponents.DotNetBar.ListBoxAdv teldeno)
+            public void ThemeControl(DevComponents.DotNetBar.ListBoxAdv ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
             }
 
-            public void ThemeControl(ListView teldeno)
+            public void ThemeControl(ListView ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = BackGroundColor;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = BackGroundColor;
             }
 
-            public void ThemeControl(TextBox teldeno)
+            public void ThemeControl(TextBox ctl)
             {
-                teldeno.ForeColor = FontColor;
-                teldeno.BackColor = PanelBackground;
-                if (teldeno.BorderStyle != BorderStyle.None)
-                    teldeno.BorderStyle = BorderStyle.FixedSingle;
+                ctl.ForeColor = FontColor;
+                ctl.BackColor = PanelBackground;
+                if (ctl.BorderStyle != BorderStyle.None)
+                    ctl.BorderStyle = BorderStyle.FixedSingle;
             }
 
-            public void ThemeControl(LinkLabel teldeno)
+            public void ThemeControl(LinkLabel ctl)
             {
                 // In the light theme links use plain blue. LinkColor is set to match ForeColor so
                 // the link does not show a separate colour.
                 if (User.Theme == ApplicationSettings.UserSettingsSection.Themes.Dark)
-                    teldeno.ForeColor = FontColor;
+                    ctl.ForeColor = FontColor;
                 else
-                    teldeno.ForeColor = Color.Blue;
-                teldeno.LinkColor = teldeno.ForeColor;
-                teldeno.BackColor = BackGroundColor;
+                    ctl.ForeColor = Color.Blue;
+                ctl.LinkColor = ctl.ForeColor;
+                ctl.BackColor = BackGroundColor;
             }
     }
 }
