@@ -498,10 +498,10 @@ Public Class TableSizeSelector
         Dim screenTop As Integer = currentScreen.Bounds.Y
         Dim screenRight As Integer = currentScreen.Bounds.X + currentScreen.Bounds.Width
         Dim screenBottom As Integer = currentScreen.Bounds.Y + currentScreen.Bounds.Height
-        Dim teldenoWidth As Integer = CalcWidth()
-        Dim teldenoHeight As Integer = CalcHeight()
+        Dim ctlWidth As Integer = CalcWidth()
+        Dim ctlHeight As Integer = CalcHeight()
 
-        If ((ParentRectangle.X + teldenoWidth) <= screenRight) Then
+        If ((ParentRectangle.X + ctlWidth) <= screenRight) Then
 
             If (ParentRectangle.X < screenLeft) Then
                 StartLocation.X = screenLeft
@@ -512,14 +512,14 @@ Public Class TableSizeSelector
             ' The direction flags are only ever cleared here and never set back to True in this
             ' class.
             DrawLeftToRight = False
-            StartLocation.X = ParentRectangle.Right - teldenoWidth
+            StartLocation.X = ParentRectangle.Right - ctlWidth
         End If
 
-        If ((ParentRectangle.Bottom + teldenoHeight) <= screenBottom) Then
+        If ((ParentRectangle.Bottom + ctlHeight) <= screenBottom) Then
             StartLocation.Y = ParentRectangle.Bottom
         Else
             DrawTopToBottom = False
-            StartLocation.Y = ParentRectangle.Y - teldenoHeight
+            StartLocation.Y = ParentRectangle.Y - ctlHeight
         End If
 
         Me.Location = StartLocation
