@@ -504,11 +504,11 @@ Public Class clsToolBox
         AddItemToToolBox(it)
     End Sub
 #End Region
-    Public Sub BuildPagesGallery(ByVal galTeldeno As GalleryContainer)
+    Public Sub BuildPagesGallery(ByVal galCtl As GalleryContainer)
         Dim NumberOfPages As Integer = 0
         Dim fileOpen As New clsFileOpen
 #Region "Add pages Gal"
-        With galTeldeno
+        With galCtl
             .AutoExpand = True
             .SubItems.Clear()
             .MinimumSize = New System.Drawing.Size(400, 400)
@@ -588,9 +588,9 @@ Public Class clsToolBox
         fMain.btnViews2.SubItems.Clear()
 
 
-        Dim galTeldeno As New GalleryContainer
-        galTeldeno.AutoExpand = True
-        With galTeldeno
+        Dim galCtl As New GalleryContainer
+        galCtl.AutoExpand = True
+        With galCtl
             .SubItems.Clear()
             .MinimumSize = New System.Drawing.Size(110, 170)
             .SubItems.Clear()
@@ -610,8 +610,8 @@ Public Class clsToolBox
 
         End With
 
-        fMain.btnViews.SubItems.Add(galTeldeno)
-        fMain.btnViews2.SubItems.Add(galTeldeno.Clone)
+        fMain.btnViews.SubItems.Add(galCtl)
+        fMain.btnViews2.SubItems.Add(galCtl.Clone)
 
     End Sub
     Private Structure viewItem
@@ -870,8 +870,8 @@ Public Class clsToolBox
         btnIllViews.SubItems.Clear()
 
 
-        Dim galTeldeno As New GalleryContainer
-        With galTeldeno
+        Dim galCtl As New GalleryContainer
+        With galCtl
             .MinimumSize = New System.Drawing.Size(175, 190)
             Dim padding As Integer = 12
             Dim btnNW = CreateButtonItemGraphicObject("NW", New IllustrationGraphic(IllustrationGraphic.IllustrationViews.GnlHorizon), "", IllustrationGraphic.IllustrationViews.GnlHorizon, "North West", True, False, padding)
@@ -906,7 +906,7 @@ Public Class clsToolBox
 
         End With
 
-        btnIllViews.SubItems.Add(galTeldeno)
+        btnIllViews.SubItems.Add(galCtl)
 
         Dim btnIllLayers = fMain.btnIllLayers
 
@@ -931,14 +931,14 @@ Public Class clsToolBox
     Public Sub GetSnapShots(ByVal btn As ButtonItem)
         Dim userViewsDir As String = fMain.ProjectDirectory & "views\"
 
-        Dim galTeldeno As New GalleryContainer
-        btn.SubItems.Add(galTeldeno)
+        Dim galCtl As New GalleryContainer
+        btn.SubItems.Add(galCtl)
         ' Each call adds another gallery to the button. The gallery opens to the right when the
         ' button is clicked.
         btn.PopupSide = ePopupSide.Right
         btn.AutoExpandOnClick = True
 
-        With galTeldeno
+        With galCtl
             .DefaultSize = New Size(500, 300)
             Dim imagesFound As Integer = 0
             If Directory.Exists(userViewsDir) Then
@@ -988,10 +988,10 @@ Public Class clsToolBox
 
 
         'Update Templates
-        Dim galTeldeno = fMain.galUserTemplates
-        galTeldeno.AutoExpand = True
-        galTeldeno.SubItems.Clear()
-        galTeldeno.MinimumSize = New System.Drawing.Size(400, 400)
+        Dim galCtl = fMain.galUserTemplates
+        galCtl.AutoExpand = True
+        galCtl.SubItems.Clear()
+        galCtl.MinimumSize = New System.Drawing.Size(400, 400)
         If Directory.Exists(fMain.UserObjectsDir) Then
 
             For Each file In Directory.GetFiles(fMain.UserObjectsDir, "*.xml")
@@ -1000,7 +1000,7 @@ Public Class clsToolBox
                 ' which then skips everything after this step.
                 img = fileOpen.GetObjectImageFromXMLFile(file)
                 If img Is Nothing Then img = My.Resources.favObject
-                galTeldeno.SubItems.Add(AddGalleryItemWithPreview(name, img, file, "template"))
+                galCtl.SubItems.Add(AddGalleryItemWithPreview(name, img, file, "template"))
                 NumberOfTemplatesFound += 1
             Next
         End If
@@ -1008,15 +1008,15 @@ Public Class clsToolBox
             Dim it As New LabelItem
             it.Text = "Empty"
             it.TextAlignment = System.Drawing.StringAlignment.Center
-            galTeldeno.SubItems.Add(it)
+            galCtl.SubItems.Add(it)
         End If
 
 
         'Update notes
-        galTeldeno = fMain.galUserNotes
-        galTeldeno.AutoExpand = True
-        galTeldeno.SubItems.Clear()
-        galTeldeno.MinimumSize = New System.Drawing.Size(400, 400)
+        galCtl = fMain.galUserNotes
+        galCtl.AutoExpand = True
+        galCtl.SubItems.Clear()
+        galCtl.MinimumSize = New System.Drawing.Size(400, 400)
         ' A Drawing Note.xml in the user folder takes precedence over the default one.
         file = fMain.UserDefDir & "Drawing Note.xml"
         If Not IO.File.Exists(file) Then
@@ -1025,7 +1025,7 @@ Public Class clsToolBox
         If IO.File.Exists(file) Then
             img = fileOpen.GetObjectImageFromXMLFile(file)
             If img Is Nothing Then img = My.Resources.favObject
-            galTeldeno.SubItems.Add(AddGalleryItemWithPreview("<b>Default</b>", img, file, "template"))
+            galCtl.SubItems.Add(AddGalleryItemWithPreview("<b>Default</b>", img, file, "template"))
         End If
 
         If IO.Directory.Exists(fMain.UserNotesDir) Then
@@ -1033,22 +1033,22 @@ Public Class clsToolBox
                 name = Path.GetFileNameWithoutExtension(file)
                 img = fileOpen.GetObjectImageFromXMLFile(file)
                 If img Is Nothing Then img = My.Resources.favObject
-                galTeldeno.SubItems.Add(AddGalleryItemWithPreview(name, img, file, "template"))
+                galCtl.SubItems.Add(AddGalleryItemWithPreview(name, img, file, "template"))
             Next
         End If
 
-        galTeldeno = fMain.galUserTitleBlocks2
-        galTeldeno.AutoExpand = True
-        galTeldeno.SubItems.Clear()
-        galTeldeno.MinimumSize = New System.Drawing.Size(400, 400)
+        galCtl = fMain.galUserTitleBlocks2
+        galCtl.AutoExpand = True
+        galCtl.SubItems.Clear()
+        galCtl.MinimumSize = New System.Drawing.Size(400, 400)
 
 
         ' Both title block galleries are cleared first. Buttons are added to galUserTitleBlocks1,
         ' and a clone of each goes to galUserTitleBlocks2.
-        galTeldeno = fMain.galUserTitleBlocks1
-        galTeldeno.AutoExpand = True
-        galTeldeno.SubItems.Clear()
-        galTeldeno.MinimumSize = New System.Drawing.Size(400, 400)
+        galCtl = fMain.galUserTitleBlocks1
+        galCtl.AutoExpand = True
+        galCtl.SubItems.Clear()
+        galCtl.MinimumSize = New System.Drawing.Size(400, 400)
 
         'Update Titleblock
         file = fMain.UserDefDir & "Title Block.xml"
@@ -1059,7 +1059,7 @@ Public Class clsToolBox
             img = fileOpen.GetObjectImageFromXMLFile(file)
             If img Is Nothing Then img = My.Resources.TitleBlock_16
             btn = AddGalleryItemWithPreview("<b>Default</b>", img, file, "template")
-            galTeldeno.SubItems.Add(btn)
+            galCtl.SubItems.Add(btn)
             fMain.galUserTitleBlocks2.SubItems.Add(btn.Clone)
         End If
 
@@ -1069,7 +1069,7 @@ Public Class clsToolBox
                 img = fileOpen.GetObjectImageFromXMLFile(file)
                 If img Is Nothing Then img = My.Resources.TitleBlock_16
                 btn = AddGalleryItemWithPreview(name, img, file, "template")
-                galTeldeno.SubItems.Add(btn)
+                galCtl.SubItems.Add(btn)
                 fMain.galUserTitleBlocks2.SubItems.Add(btn.Clone)
             Next
         End If
