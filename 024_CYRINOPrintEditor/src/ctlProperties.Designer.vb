@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class teldenoProperties
+Partial Class ctlProperties
     Inherits System.Windows.Forms.UserControl
 
     'UserControl overrides dispose to clean up the component list.
@@ -42,14 +42,14 @@ Partial Class teldenoProperties
         Me.AdvPropertyGrid1.TabIndex = 69
         Me.AdvPropertyGrid1.Text = "AdvPropertyGrid1"
         '
-        'teldenoProperties
+        'ctlProperties
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.SystemColors.Control
         Me.Controls.Add(Me.AdvPropertyGrid1)
         Me.Controls.Add(Me.ObjLabel)
-        Me.Name = "teldenoProperties"
+        Me.Name = "ctlProperties"
         Me.Size = New System.Drawing.Size(288, 349)
         CType(Me.AdvPropertyGrid1, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)

@@ -1,4 +1,4 @@
-Public Class teldenoProperties
+Public Class ctlProperties
 
     Inherits System.Windows.Forms.UserControl
 
@@ -118,12 +118,12 @@ Public Class teldenoProperties
         isFocused = True
     End Sub
 
-    Private Sub teldenoProperties_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ctlProperties_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
       
 
     End Sub
 
-    Private Sub teldenoProperties_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SizeChanged
+    Private Sub ctlProperties_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SizeChanged
 
         ' Equal margins on both sides: with Left 0 the label spans the full width.
         Me.ObjLabel.Width = Me.Width - (Me.ObjLabel.Left * 2)
