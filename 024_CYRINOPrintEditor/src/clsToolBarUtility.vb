@@ -227,7 +227,7 @@ Public Class clsToolBarUtility
                         .btnInsertImage.Enabled = Not tg.Columns(col).ReadOnly
                         .btnModifyImage.Enabled = Not tg.Columns(col).ReadOnly AndAlso Not IsNothing(tg.Rows(row).Cells(col).Image)
                         .btnClearImage.Enabled = Not tg.Columns(col).ReadOnly AndAlso Not IsNothing(tg.Rows(row).Cells(col).Image)
-                        If .PropertiesTELDENO.Visible Then .PropertiesTELDENO.SetObject(tg.SelectedCell, "Table Cell")
+                        If .PropertiesCTL.Visible Then .PropertiesCTL.SetObject(tg.SelectedCell, "Table Cell")
                         ' Rows cannot be inserted or removed when the table has bound rows.
                         .btnInsertRow.Enabled = Not tg.HasBoundRows
                         .btnRemoveRow.Enabled = Not tg.HasBoundRows
@@ -274,7 +274,7 @@ Public Class clsToolBarUtility
                             Case TextAlignments.Right
                                 .TextRight.Checked = True
                         End Select
-                        If .PropertiesTELDENO.Visible Then .PropertiesTELDENO.SetObject(tg.SelectedColumn, "Table Column")
+                        If .PropertiesCTL.Visible Then .PropertiesCTL.SetObject(tg.SelectedColumn, "Table Column")
                     Else
                         .bBackColor.SelectedColor = tg.TitleFillColor
                         .bLineColor.SelectedColor = tg.BorderColor
@@ -295,7 +295,7 @@ Public Class clsToolBarUtility
                         End Select
                         .btnAddImage.Visible = False
                         .btnRemoveRow.Enabled = False
-                        If .PropertiesTELDENO.Visible Then .PropertiesTELDENO.SetObject(tg, tg.Name)
+                        If .PropertiesCTL.Visible Then .PropertiesCTL.SetObject(tg, tg.Name)
                         ' -1 marks that no column applies. The checks below depend on this value.
                         col = -1
                     End If
@@ -671,7 +671,7 @@ Public Class clsToolBarUtility
             Dim GO As GraphicObject = fMain.SelectedPage.DS.SelectedObject
             fMain.IsBuzyUI = True
             If GO.Editor.Command(strCMD, bState, IData) Then
-                fMain.PropertiesTELDENO.RefreshProperties()
+                fMain.PropertiesCTL.RefreshProperties()
                 ' The item is marked changed only when the editor handled the command.
                 GO.HasChanges = True
                 bRet = True

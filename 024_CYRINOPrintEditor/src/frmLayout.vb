@@ -762,7 +762,7 @@ Public Class frmLayout
             Case "fontreset" : ResetPageFonts()
             Case "objecteditor"
                 fMain.ShowDockPanel(frmMain.DockPanels.props)
-                fMain.PropertiesTELDENO.SetObject(SelectedPage.DS)
+                fMain.PropertiesCTL.SetObject(SelectedPage.DS)
                 ShowEditor(SelectedPage.DS.SelectedObject)
 
             Case "exporttable"
@@ -786,7 +786,7 @@ Public Class frmLayout
                 ' When the property grid or a surface text box has focus, the keystroke is
                 ' sent to that control, so text is copied with the control's own clipboard
                 ' handling instead of copying objects.
-                If fMain.PropertiesTELDENO.isFocused Then
+                If fMain.PropertiesCTL.isFocused Then
                     SendKeys.Send("^C")
                 ElseIf fMain.SelectedPage.DS.TextBox1.Focused Or fMain.SelectedPage.DS.TextBox2.Focused Then
                     SendKeys.Send("^C")
@@ -796,7 +796,7 @@ Public Class frmLayout
             Case "copy2"
                 SelectedPage.DS.CopyAndPlaceObject()
             Case "cut"
-                If fMain.PropertiesTELDENO.isFocused Then
+                If fMain.PropertiesCTL.isFocused Then
                     SendKeys.Send("^X")
                 ElseIf fMain.SelectedPage.DS.TextBox1.Focused Or fMain.SelectedPage.DS.TextBox2.Focused Then
                     SendKeys.Send("^X")
@@ -804,7 +804,7 @@ Public Class frmLayout
                     ObjectCopy(True)
                 End If
             Case "paste"
-                If fMain.PropertiesTELDENO.isFocused Then
+                If fMain.PropertiesCTL.isFocused Then
                     SendKeys.Send("^V")
                 ElseIf fMain.SelectedPage.DS.TextBox1.Focused Or fMain.SelectedPage.DS.TextBox2.Focused Then
                     SendKeys.Send("^V")
@@ -1000,13 +1000,13 @@ Public Class frmLayout
 
         If e.Type = StatusUpdateType.SelectTemplateTool Then
             fMain.btnZoomWindow2.Checked = False
-            fMain.PropertiesTELDENO.RefreshProperties()
+            fMain.PropertiesCTL.RefreshProperties()
             UpdatePreview()
         ElseIf (e.Type = StatusUpdateType.UpdateThumbPreview) Then
             UpdatePreview()
         ElseIf (e.Type = StatusUpdateType.CancelToolEdit) Then
             fMain.btnZoomWindow2.Checked = False
-            fMain.PropertiesTELDENO.SetObject(Nothing, "")
+            fMain.PropertiesCTL.SetObject(Nothing, "")
 
         ElseIf (e.Type = StatusUpdateType.AddNewItem) Then
             ' A newly added image with no picture opens its editor. If the editor is not
@@ -1063,7 +1063,7 @@ Public Class frmLayout
         End Try
 
         fMain.EnableMenu(True)
-        fMain.PropertiesTELDENO.SetObject(pg.DS)
+        fMain.PropertiesCTL.SetObject(pg.DS)
 
         If hasSelection = False Then
             fMain.ShowRibbonTab(frmMain.ToolPanels.home)
@@ -1461,7 +1461,7 @@ skipSet:
 
                 where = "105"
 
-                fMain.PropertiesTELDENO.SetObject(newObject, newObject.Name)
+                fMain.PropertiesCTL.SetObject(newObject, newObject.Name)
                 fMain.IsBuzyUI = False
             Catch ex As Exception
                 ' Only the message text is carried over; the original exception is not

@@ -367,7 +367,7 @@ Partial Class frmMain
         Me.picBlueLine = New System.Windows.Forms.PictureBox()
         Me.tabPages = New System.Windows.Forms.Button()
         Me.TableSizeSelector1 = New CYRINO.PrintEditor.TableSizeSelector()
-        Me.PropertiesTELDENO = New CYRINO.PrintEditor.ctlProperties()
+        Me.PropertiesCTL = New CYRINO.PrintEditor.ctlProperties()
         Me.ribbonControl1.SuspendLayout()
         Me.insertRibbon.SuspendLayout()
         Me.layoutRibbon.SuspendLayout()

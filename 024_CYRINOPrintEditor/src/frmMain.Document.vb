@@ -161,7 +161,7 @@ Partial Public Class frmMain
 
         ' The properties control is only ever disabled here. Enabling it is left to other code.
         If b = False Then
-            PropertiesTELDENO.Enabled = False
+            PropertiesCTL.Enabled = False
         End If
 
     End Sub
@@ -395,10 +395,10 @@ Partial Public Class frmMain
         Me.Bar.SelectedDockTab = panel
 
         If panel = DockPanels.props Then
-            PropertiesTELDENO.EditEnable = True
-            PropertiesTELDENO.IsVisible = True
+            PropertiesCTL.EditEnable = True
+            PropertiesCTL.IsVisible = True
             ' Throws if no page is selected, since SelectedPage.DS is read without a check.
-            PropertiesTELDENO.SetObject(SelectedPage.DS)
+            PropertiesCTL.SetObject(SelectedPage.DS)
         End If
     End Sub
 

@@ -406,15 +406,15 @@ Partial Public Class frmMain
         ' panelLeftTabHost moves it there from its old parent.
         If tabKey = "properties" Then
             tb = tabProperties
-            panelLeftTabHost.Controls.Add(PropertiesTELDENO)
-            PropertiesTELDENO.Visible = True
-            PropertiesTELDENO.Dock = DockStyle.Fill
+            panelLeftTabHost.Controls.Add(PropertiesCTL)
+            PropertiesCTL.Visible = True
+            PropertiesCTL.Dock = DockStyle.Fill
             pagesPanel.Visible = False
         Else
             panelLeftTabHost.Controls.Add(pagesPanel)
             pagesPanel.Visible = True
             pagesPanel.Dock = DockStyle.Fill
-            PropertiesTELDENO.Visible = False
+            PropertiesCTL.Visible = False
 
         End If
 

@@ -36,7 +36,7 @@ Partial Class frmMain
     Friend WithEvents insertRibbon As DevComponents.DotNetBar.RibbonPanel
     Friend WithEvents insertRibbonTab As DevComponents.DotNetBar.RibbonTabItem
     Public WithEvents CommandFont As DevComponents.DotNetBar.Command
-    Friend WithEvents PropertiesTELDENO As ctlProperties
+    Friend WithEvents PropertiesCTL As ctlProperties
     Friend WithEvents item_283 As DevComponents.DotNetBar.ButtonItem
     Friend WithEvents item_284 As DevComponents.DotNetBar.ButtonItem
     Friend WithEvents item_285 As DevComponents.DotNetBar.ButtonItem

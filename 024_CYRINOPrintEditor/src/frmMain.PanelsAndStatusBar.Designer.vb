@@ -555,18 +555,18 @@ Partial Class frmMain
         Me.TableSizeSelector1.TextColor = System.Drawing.SystemColors.ControlText
         Me.TableSizeSelector1.Visible = False
         '
-        'PropertiesTELDENO
+        'PropertiesCTL
         '
-        Me.PropertiesTELDENO.BackColor = System.Drawing.SystemColors.Control
-        Me.PropertiesTELDENO.EditEnable = True
-        Me.PropertiesTELDENO.Font = New System.Drawing.Font("Segoe UI", 8.5!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.PropertiesTELDENO.IsVisible = False
-        Me.PropertiesTELDENO.Location = New System.Drawing.Point(19, 299)
-        Me.PropertiesTELDENO.Margin = New System.Windows.Forms.Padding(5)
-        Me.PropertiesTELDENO.Name = "PropertiesTELDENO"
-        Me.PropertiesTELDENO.Size = New System.Drawing.Size(123, 160)
-        Me.PropertiesTELDENO.TabIndex = 155
-        Me.PropertiesTELDENO.Visible = False
+        Me.PropertiesCTL.BackColor = System.Drawing.SystemColors.Control
+        Me.PropertiesCTL.EditEnable = True
+        Me.PropertiesCTL.Font = New System.Drawing.Font("Segoe UI", 8.5!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.PropertiesCTL.IsVisible = False
+        Me.PropertiesCTL.Location = New System.Drawing.Point(19, 299)
+        Me.PropertiesCTL.Margin = New System.Windows.Forms.Padding(5)
+        Me.PropertiesCTL.Name = "PropertiesCTL"
+        Me.PropertiesCTL.Size = New System.Drawing.Size(123, 160)
+        Me.PropertiesCTL.TabIndex = 155
+        Me.PropertiesCTL.Visible = False
         '
         'frmMain
         '
@@ -588,7 +588,7 @@ Partial Class frmMain
         Me.Controls.Add(Me.TableSizeSelector1)
         Me.Controls.Add(Me.DockSite2)
         Me.Controls.Add(Me.DockSite1)
-        Me.Controls.Add(Me.PropertiesTELDENO)
+        Me.Controls.Add(Me.PropertiesCTL)
         Me.Controls.Add(Me.ContextMenuBar1)
         Me.Controls.Add(Me.ribbonControl1)
         Me.Controls.Add(Me.DockSite3)

@@ -119,7 +119,7 @@ Partial Public Class frmMain
         Else
             ribbonControl1.AutoSize = False
         End If
-        PropertiesTELDENO.IsVisible = True
+        PropertiesCTL.IsVisible = True
         ' Settings is not created here, so it must be loaded before this method runs. ToolBox must
         ' also be set before InitializeToolBox is called below.
         InitialBrowseDir = Settings.Items.LastOpenPath
