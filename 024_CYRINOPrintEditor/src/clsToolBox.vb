@@ -596,7 +596,7 @@ Public Class clsToolBox
             .SubItems.Clear()
             ' The tag argument here is an IllustrationViews value. It is converted to its numeric
             ' string when passed, so Tag holds that number.
-            .SubItems.Add(AddGalleryItemGraphicObject("NW", New IllustrationGraphic(IllustrationGraphic.IllustrationViews.GnlHorizon), "", IllustrationGraphic.IllustrationViews.GnlHorizon, "North West", True, False))
+            .SubItems.Add(AddGalleryItemGraphicObject("NW", New IllustrationGraphic(IllustrationGraphic.IllustrationViews.NorthWest), "", IllustrationGraphic.IllustrationViews.NorthWest, "North West", True, False))
             .SubItems.Add(AddGalleryItemGraphicObject("North", New IllustrationGraphic(IllustrationGraphic.IllustrationViews.North), "", IllustrationGraphic.IllustrationViews.North, "", True, False))
             .SubItems.Add(AddGalleryItemGraphicObject("NE", New IllustrationGraphic(IllustrationGraphic.IllustrationViews.NorthEast), "", IllustrationGraphic.IllustrationViews.NorthEast, "North East", True, False))
             .SubItems.Add(AddGalleryItemGraphicObject("West", New IllustrationGraphic(IllustrationGraphic.IllustrationViews.West), "", IllustrationGraphic.IllustrationViews.West, "", True, False))
@@ -874,7 +874,7 @@ Public Class clsToolBox
         With galCtl
             .MinimumSize = New System.Drawing.Size(175, 190)
             Dim padding As Integer = 12
-            Dim btnNW = CreateButtonItemGraphicObject("NW", New IllustrationGraphic(IllustrationGraphic.IllustrationViews.GnlHorizon), "", IllustrationGraphic.IllustrationViews.GnlHorizon, "North West", True, False, padding)
+            Dim btnNW = CreateButtonItemGraphicObject("NW", New IllustrationGraphic(IllustrationGraphic.IllustrationViews.NorthWest), "", IllustrationGraphic.IllustrationViews.NorthWest, "North West", True, False, padding)
             AddHandler btnNW.Click, AddressOf cmbIllustrationViews_SelectedIndexChanged
             .SubItems.Add(btnNW)
             Dim btnN = CreateButtonItemGraphicObject("North", New IllustrationGraphic(IllustrationGraphic.IllustrationViews.North), "", IllustrationGraphic.IllustrationViews.North, "", True, False, padding)

@@ -156,7 +156,7 @@ Namespace GraphicObjects
             Custom
             Illustration_HiddenHidden
             ' Names the Print Editor uses for the views above.
-            GnlHorizon = NW
+            NorthWest = NW
             NorthEast = NE
             SouthEast = SE
             SouthWest = SW
