@@ -368,7 +368,7 @@ Partial Public Class frmMain
         Me.btnProjRefresh.ColorTable = DevComponents.DotNetBar.eButtonColor.Blue
         Me.btnProjRefresh.Command = Me.AppCommand
         Me.btnProjRefresh.CommandParameter = "refreshproj"
-        Me.btnProjRefresh.ImageFixedSize = New System.Drawing.Size(SWP_NOACTIVATE, SWP_NOACTIVATE)
+        Me.btnProjRefresh.ImageFixedSize = New System.Drawing.Size(16, 16)
         Me.btnProjRefresh.ImagePaddingHorizontal = 18
         Me.btnProjRefresh.ImagePaddingVertical = 10
         Me.btnProjRefresh.KeyTips = "T"

@@ -741,7 +741,7 @@ Partial Class frmMain
     Me.groupIllustration.LicenseKey = "F962CEC7-CD8F-4911-A9E9-CAB39962FC1F"
     Me.groupIllustration.Location = New System.Drawing.Point(1161, 0)
     Me.groupIllustration.Name = "groupIllustration"
-    Me.groupIllustration.Padding = New System.Windows.Forms.Padding(0, SWP_NOACTIVATE, 0, 0)
+    Me.groupIllustration.Padding = New System.Windows.Forms.Padding(0, 16, 0, 0)
     Me.groupIllustration.Size = New System.Drawing.Size(262, 98)
     Me.groupIllustration.Style = DevComponents.DotNetBar.eDotNetBarStyle.Office2007
     Me.groupIllustration.TabIndex = 55

@@ -33,7 +33,7 @@ Partial Class frmMain
         '
         Me.txtBottom.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.txtBottom.Items.AddRange(New Object() {"0", ".25", ".5", ".75", "1"})
-        Me.txtBottom.Location = New System.Drawing.Point(204, SWP_SHOWWINDOW)
+        Me.txtBottom.Location = New System.Drawing.Point(204, 64)
         Me.txtBottom.Name = "txtBottom"
         Me.txtBottom.Size = New System.Drawing.Size(54, 36)
         Me.txtBottom.TabIndex = 7
@@ -41,7 +41,7 @@ Partial Class frmMain
         'Label4
         '
         Me.Label4.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.Label4.Location = New System.Drawing.Point(116, SWP_SHOWWINDOW)
+        Me.Label4.Location = New System.Drawing.Point(116, 64)
         Me.Label4.Name = "Label4"
         Me.Label4.Size = New System.Drawing.Size(86, 20)
         Me.Label4.TabIndex = 6
@@ -70,14 +70,14 @@ Partial Class frmMain
         'txtTop
         '
         Me.txtTop.Items.AddRange(New Object() {"0", ".25", ".5", ".75", "1"})
-        Me.txtTop.Location = New System.Drawing.Point(56, SWP_SHOWWINDOW)
+        Me.txtTop.Location = New System.Drawing.Point(56, 64)
         Me.txtTop.Name = "txtTop"
         Me.txtTop.Size = New System.Drawing.Size(54, 36)
         Me.txtTop.TabIndex = 3
         '
         'Label3
         '
-        Me.Label3.Location = New System.Drawing.Point(8, SWP_SHOWWINDOW)
+        Me.Label3.Location = New System.Drawing.Point(8, 64)
         Me.Label3.Name = "Label3"
         Me.Label3.Size = New System.Drawing.Size(46, 20)
         Me.Label3.TabIndex = 2
@@ -118,7 +118,7 @@ Partial Class frmMain
         '
         Me.radLandScape.AutoSize = True
         Me.radLandScape.FlatStyle = System.Windows.Forms.FlatStyle.System
-        Me.radLandScape.Location = New System.Drawing.Point(8, SWP_SHOWWINDOW)
+        Me.radLandScape.Location = New System.Drawing.Point(8, 64)
         Me.radLandScape.Name = "radLandScape"
         Me.radLandScape.Size = New System.Drawing.Size(145, 33)
         Me.radLandScape.TabIndex = 88
@@ -286,7 +286,7 @@ Partial Class frmMain
         Me.status.ColorScheme.BarBackground2 = System.Drawing.Color.FromArgb(CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer), CType(CType(128, Byte), Integer))
         Me.status.ColorScheme.CustomizeBackground = System.Drawing.Color.FromArgb(CType(CType(224, Byte), Integer), CType(CType(224, Byte), Integer), CType(CType(224, Byte), Integer))
         Me.status.ColorScheme.CustomizeBackground2 = System.Drawing.Color.FromArgb(CType(CType(128, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(128, Byte), Integer))
-        Me.status.ColorScheme.ExplorerBarBackground = System.Drawing.Color.FromArgb(CType(CType(192, Byte), Integer), SWP_SHOWWINDOW, CType(CType(0, Byte), Integer))
+        Me.status.ColorScheme.ExplorerBarBackground = System.Drawing.Color.FromArgb(CType(CType(192, Byte), Integer), CType(CType(64, Byte), Integer), CType(CType(0, Byte), Integer))
         Me.status.ColorScheme.MenuUnusedBackground = System.Drawing.Color.FromArgb(CType(CType(192, Byte), Integer), CType(CType(0, Byte), Integer), CType(CType(192, Byte), Integer))
         Me.status.ColorScheme.PanelBackground = System.Drawing.Color.White
         Me.status.ColorScheme.PanelBackground2 = System.Drawing.Color.Maroon
@@ -464,7 +464,7 @@ Partial Class frmMain
         '
         'WarningBox1
         '
-        Me.WarningBox1.AutoCloseTimeout = SWP_NOACTIVATE
+        Me.WarningBox1.AutoCloseTimeout = 16
         Me.WarningBox1.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(230, Byte), Integer), CType(CType(159, Byte), Integer))
         Me.WarningBox1.ColorScheme = DevComponents.DotNetBar.Controls.eWarningBoxColorScheme.Yellow
         Me.WarningBox1.Dock = System.Windows.Forms.DockStyle.Top
@@ -542,7 +542,7 @@ Partial Class frmMain
         '
         Me.TableSizeSelector1.BackColor = System.Drawing.SystemColors.Window
         Me.TableSizeSelector1.CellSpacing = 4
-        Me.TableSizeSelector1.DisplayCellSize = SWP_NOACTIVATE
+        Me.TableSizeSelector1.DisplayCellSize = 16
         Me.TableSizeSelector1.DisplaySize = New System.Drawing.Size(8, 8)
         Me.TableSizeSelector1.ForeColor = System.Drawing.SystemColors.Control
         Me.TableSizeSelector1.Location = New System.Drawing.Point(150, 319)
