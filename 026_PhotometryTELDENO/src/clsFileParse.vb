@@ -166,7 +166,7 @@ Friend Class clsFileParse
             myString = List(0).ToUpper()
         End If
 
-        If myString.ToUpper.StartsWith("IXRARIX") Then
+        If myString.ToUpper.StartsWith("IESNA") Then
             ' FileDir95Int is -1 for the 2002 and 1995 formats and stays 1 otherwise.
             If InStr(myString, "2002") Then
                 DC.FileFormatType = FileFormatTypes.Format2002
@@ -181,8 +181,8 @@ Friend Class clsFileParse
             Else    ''If its labeled as IESNA but not 86,91,95,2000, or 2002 then set it to basic 1991
                 DC.FileFormatType = FileFormatTypes.Format1991
             End If
-        Else    ''If its not labeled as IXRARIX, set it to 1986, but parse it as though it were 1991 (same as photometryWin)
-            ' Text that does not start with IXRARIX is labelled 1986 but parsed with the same rules.
+        Else    ''If its not labeled as IESNA, set it to 1986, but parse it as though it were 1991 (same as photometryWin)
+            ' Text that does not start with IESNA is labelled 1986 but parsed with the same rules.
             DC.FileFormatType = FileFormatTypes.Format1986
         End If
 
@@ -439,7 +439,7 @@ Friend Class clsFileParse
                     IsTILTParsed = True
 
                     ''Used to build manufacturer, LumCat, etc if not set
-                    If DC.KeyWords.LUMINAIRE = "" And Not myString.StartsWith("IXRARIX") Then
+                    If DC.KeyWords.LUMINAIRE = "" And Not myString.StartsWith("IESNA") Then
                         DC.KeyWords.LUMINAIRE = TrimString(myString)
                     End If
 

@@ -16,7 +16,7 @@ Public Class PhotometryTests
     <Fact>
     Public Sub TypeBFileReadsBackWithEachCandelaOnItsAngle()
         Dim sb As New System.Text.StringBuilder
-        sb.AppendLine("IXRARIX:LM-63-2002").AppendLine("[TEST] TB").AppendLine("TILT=NONE").AppendLine("1 1000 1 19 5 1 1 1 1 0").AppendLine("1 1 20")
+        sb.AppendLine("IESNA:LM-63-2002").AppendLine("[TEST] TB").AppendLine("TILT=NONE").AppendLine("1 1000 1 19 5 1 1 1 1 0").AppendLine("1 1 20")
         sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) i * 10))).AppendLine("0 90 180 270 360")
         For Each f In {1.0, 1.2, 1.5, 1.8, 1.0}
             sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) Math.Round(f * Cd(i * 10, 0), 1))))
@@ -71,7 +71,7 @@ Public Class PhotometryTests
 
     Private Function KeywordFile() As String
         Dim sb As New System.Text.StringBuilder
-        sb.AppendLine("IXRARIX:LM-63-2002").AppendLine("[TEST] T100").AppendLine("[TESTLAB] LAB").AppendLine("[ISSUEDATE] 2020-01-01")
+        sb.AppendLine("IESNA:LM-63-2002").AppendLine("[TEST] T100").AppendLine("[TESTLAB] LAB").AppendLine("[ISSUEDATE] 2020-01-01")
         sb.AppendLine("[MANUFAC] ACME").AppendLine("[LUMCAT] AC-1").AppendLine("[LUMINAIRE] Test downlight").AppendLine("[LAMP] LED")
         sb.AppendLine("TILT=NONE").AppendLine("1 1000 1 19 3 1 1 1 1 0").AppendLine("1 1 20")
         sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) i * 10)))
@@ -297,7 +297,7 @@ Public Class PhotometryTests
 
     Private Function NarrowBeam() As PhotomTeldeno
         Dim sb As New System.Text.StringBuilder
-        sb.AppendLine("IXRARIX:LM-63-2002").AppendLine("[TEST] NB").AppendLine("TILT=NONE").AppendLine("1 1000 1 19 3 1 1 1 1 0").AppendLine("1 1 20")
+        sb.AppendLine("IESNA:LM-63-2002").AppendLine("[TEST] NB").AppendLine("TILT=NONE").AppendLine("1 1000 1 19 3 1 1 1 1 0").AppendLine("1 1 20")
         sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) i * 10))).AppendLine("0 45 90")
         For h = 0 To 2
             sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) If(i < 9, Math.Round(1000 * Math.Cos(i * Math.PI / 18) ^ 20, 1), 0))))
@@ -407,7 +407,7 @@ Public Class PhotometryLicenceTests
         Dim p As New PhotomTeldeno
         Assert.ThrowsAny(Of Exception)(Function() p.ValidateLicenseGUID("{00000000-0000-0000-0000-000000000000}"))
         Assert.False(modGlobal.IsValidated)
-        Assert.ThrowsAny(Of Exception)(Function() p.ParseFileFromString("IXRARIX:LM-63-2002", True))
+        Assert.ThrowsAny(Of Exception)(Function() p.ParseFileFromString("IESNA:LM-63-2002", True))
         modGlobal.IsValidated = True
     End Sub
 End Class
