@@ -175,8 +175,8 @@ Friend Class clsFileParse
         ' Overrides the value above only on the string path. On the file path List(0) is Nothing.
         If Not (IsNothing(List(0))) Then FirstLine = List(0).ToUpper
         ' A 2002 or 1995 marker sets FileDir95Int to -1, while every other format leaves it at 1.
-        ' An IXRARIX header with no year counts as 1991, and a file with no IXRARIX header counts as 1986.
-        If FirstLine.ToUpper.StartsWith("IXRARIX") Then
+        ' An IESNA header with no year counts as 1991, and a file with no IESNA header counts as 1986.
+        If FirstLine.ToUpper.StartsWith("IESNA") Then
             If InStr(FirstLine, "2002") <> 0 Then
                 DC.FileFormatType = Enums.FileFormatTypes.Format2002
                 DC.FileDir95Int = -1
@@ -426,7 +426,7 @@ Friend Class clsFileParse
 
                 ' In 1986-style files the first line is the luminaire description, unless a
                 ' keyword has already supplied one.
-                If DC.KeyWords.LUMINAIRE = "" And Not FirstLine.StartsWith("IXRARIX") Then DC.KeyWords.LUMINAIRE = TrimString(FirstLine)
+                If DC.KeyWords.LUMINAIRE = "" And Not FirstLine.StartsWith("IESNA") Then DC.KeyWords.LUMINAIRE = TrimString(FirstLine)
 
                 'ok for first line assignment that the code handles from any file format 1986-1995-2000-2002 etc
                 'current format start ixrarix tilt line then angles and factors then num lamp line etc
