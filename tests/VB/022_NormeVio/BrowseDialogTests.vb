@@ -80,7 +80,7 @@ Public Class BrowseDialogTests
         End Using
         Dim files = Directory.GetFiles(Path.Combine(proj, "products", "NL-DL6")).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n, StringComparer.Ordinal)
         Assert.Equal({"NL-DL6.ixrarix", "image.png", "model.vmf", "specsheet.pdf", "thumbnail.png"}, files)
-        Assert.StartsWith("IXRARIX:LM-63-2002", File.ReadAllText(Path.Combine(proj, "products", "NL-DL6", "NL-DL6.ixrarix")))
+        Assert.StartsWith("IESNA:LM-63-2002", File.ReadAllText(Path.Combine(proj, "products", "NL-DL6", "NL-DL6.ixrarix")))
         Assert.Contains("<filename>NL-DL6.ixrarix</filename>", File.ReadAllText(Path.Combine(data, "ProductData", "recent", "Recent.xml")))
     End Sub
 
@@ -127,7 +127,7 @@ Public Class BrowseDialogTests
     <Fact>
     Public Sub SavingADatabaseProductKeepsTheFileBytes()
         Dim data = SampleDataCopy(), proj = Path.Combine(data, "proj")
-        Dim blob = Text.Encoding.GetEncoding("iso-8859-1").GetBytes("IXRARIX:LM-63-2002" & vbLf & "[LUMINAIRE] Encastr" & ChrW(233) & vbLf)
+        Dim blob = Text.Encoding.GetEncoding("iso-8859-1").GetBytes("IESNA:LM-63-2002" & vbLf & "[LUMINAIRE] Encastr" & ChrW(233) & vbLf)
         Using con As New Data.SQLite.SQLiteConnection("Data Source=" & Path.Combine(data, "ProductData", "Northlight_sqlite.db") & ";Version=3;"), cmd As New Data.SQLite.SQLiteCommand("UPDATE Photometry SET FileBlob = @b", con)
             con.Open()
             cmd.Parameters.AddWithValue("@b", blob)

@@ -97,7 +97,7 @@ Public Class InterOpManagerTests
     <Fact>
     Public Sub PolarPlotAndKeywordCallsStayBehindThePhotometryLicence()
         Dim ies = Path.Combine(Dir, "l.ixrarix")
-        File.WriteAllText(ies, "IXRARIX:LM-63-2002" & vbCrLf & "TILT=NONE" & vbCrLf)
+        File.WriteAllText(ies, "IESNA:LM-63-2002" & vbCrLf & "TILT=NONE" & vbCrLf)
         PhotometryTELDENO.modGlobal.IsValidated = True
         ' The wrapper validates with its own placeholder key, which the library refuses.
         Dim ex = Assert.Throws(Of Exception)(Function() Iom.CreatePolarPlotImage(ies, Path.Combine(Dir, "p.jpg"), 100))
