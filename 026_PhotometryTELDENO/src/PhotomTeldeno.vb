@@ -69,7 +69,7 @@ Public Class PhotomTeldeno
 
     Public Function ParseFileFromString(ByVal Text As String, ByVal ParseComplete As Boolean, ByVal ApplyCdMultFactor As Boolean, ByVal FileType As Photometry.Enums.FileTypes, ByVal FileName As String) As String
         Dim ret As String = ""
-        Dim ext As String = ".ixrarix"
+        Dim ext As String = ".ies"
         If Not IsValidated Then Throw New Exception("License information not found.(PhotomTELDENO.UserLicense)")
         MyDeBug = ""
         Me.DataClass = New Photometry.DataClass(Me)
@@ -110,7 +110,7 @@ Public Class PhotomTeldeno
 
     ''' <summary>
     ''' This overload always parses as IXRARIX. It always overwrites DataClass.Filename with the
-    ''' keyword-derived name plus ".ixrarix".
+    ''' keyword-derived name plus ".ies".
     ''' </summary>
     Public Function ParseFileFromString(ByVal Text As String, ByVal ParseComplete As Boolean, Optional ByVal ApplyCdMultFactor As Boolean = True) As String
         Dim ret As String = ""
@@ -127,7 +127,7 @@ Public Class PhotomTeldeno
         Dim hp As New PhotometryTELDENO.clsFileHelper()
         If String.IsNullOrEmpty(FileName) Then FileName = Me.DataClass.KeyWords.TEST
         If String.IsNullOrEmpty(FileName) Then FileName = "PhotometricFile"
-        Me.DataClass.Filename = hp.NormalizeTextForFileName(FileName) & ".ixrarix"
+        Me.DataClass.Filename = hp.NormalizeTextForFileName(FileName) & ".ies"
         hp = Nothing
 
         InitOK = ret = ""

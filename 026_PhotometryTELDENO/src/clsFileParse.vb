@@ -43,7 +43,7 @@ Friend Class clsFileParse
         End If
 
         'Parse IXRARIX Files
-        If MyFileName.ToUpper.EndsWith(".IXRARIX") OrElse MyFileName.ToUpper.EndsWith(".SEN") OrElse MyFileName.ToUpper.EndsWith(".SKY") Then
+        If MyFileName.ToUpper.EndsWith(".IES") OrElse MyFileName.ToUpper.EndsWith(".SEN") OrElse MyFileName.ToUpper.EndsWith(".SKY") Then
 
             ''First Pass - Count number of lines
             Dim sLine As Integer

@@ -3,7 +3,7 @@ Imports PhotometryTELDENO
 Imports PhotometryTELDENO.Enums
 
 ' Tests of the photometry library (026) on three small files written here: a keyword-text file
-' (.ixrarix, LM-63 layout), a EULUMDAT file (.ldt) and an OWL file (.pho). Every test sets the
+' (.ies, LM-63 layout), a EULUMDAT file (.ldt) and an OWL file (.pho). Every test sets the
 ' licence flag itself (modGlobal.IsValidated) and so begins behind the licence check.
 Public Class PhotometryTests
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "photom026")
@@ -22,9 +22,9 @@ Public Class PhotometryTests
             sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) Math.Round(f * Cd(i * 10, 0), 1))))
         Next
         Dim p As New PhotomTeldeno
-        Assert.Equal("", p.ParseFile(Write("asym.ixrarix", sb.ToString), True))
+        Assert.Equal("", p.ParseFile(Write("asym.ies", sb.ToString), True))
         Dim original = CType(p.DataClass.B.Candelas.Clone(), Single(,))
-        Dim typeB = Path.Combine(Dir, "typeb.ixrarix")
+        Dim typeB = Path.Combine(Dir, "typeb.ies")
         Assert.True(p.SaveFile(typeB, CoordSystemTypes.TypeB))
         Dim q As New PhotomTeldeno
         Assert.Equal("", q.ParseFile(typeB, True))
@@ -79,7 +79,7 @@ Public Class PhotometryTests
         For Each h In {0, 45, 90}
             sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) Cd(i * 10, h))))
         Next
-        Return Write("lum.ixrarix", sb.ToString)
+        Return Write("lum.ies", sb.ToString)
     End Function
 
     Private Function EulumdatFile() As String
@@ -136,7 +136,7 @@ Public Class PhotometryTests
     Public Sub WrittenFilesReadBackToTheSameCandelaTable()
         Dim p = Loaded()
         Dim original = CType(p.DataClass.C.Candelas.Clone(), Single(,))
-        Dim ies = Path.Combine(Dir, "saved.ixrarix")
+        Dim ies = Path.Combine(Dir, "saved.ies")
         Assert.True(p.SaveFile(ies))
         Assert.Equal(p.SaveFileAsString(), File.ReadAllText(ies))
         Dim ldt = p.SaveFileAsEulumdatString()
@@ -257,7 +257,7 @@ Public Class PhotometryTests
     <Fact>
     Public Sub GlareTableOfARoundLuminaireHasValues()
         Dim p As New PhotomTeldeno
-        Assert.Equal("", p.ParseFile(Write("round.ixrarix", File.ReadAllText(KeywordFile()).Replace("3 1 1 1 1 0", "3 1 1 -1 -1 0")), True, True))
+        Assert.Equal("", p.ParseFile(Write("round.ies", File.ReadAllText(KeywordFile()).Replace("3 1 1 1 1 0", "3 1 1 -1 -1 0")), True, True))
         Dim glare = p.WriteGlareTable()
         Assert.Equal(19 + 7, System.Text.RegularExpressions.Regex.Matches(glare, "<TR>").Count)
         Assert.DoesNotContain(">NaN<", glare)
@@ -303,7 +303,7 @@ Public Class PhotometryTests
             sb.AppendLine(String.Join(" ", Enumerable.Range(0, 19).Select(Function(i) If(i < 9, Math.Round(1000 * Math.Cos(i * Math.PI / 18) ^ 20, 1), 0))))
         Next
         Dim p As New PhotomTeldeno
-        Assert.Equal("", p.ParseFile(Write("narrow.ixrarix", sb.ToString), True, True))
+        Assert.Equal("", p.ParseFile(Write("narrow.ies", sb.ToString), True, True))
         Return p
     End Function
 
@@ -362,14 +362,14 @@ Public Class PhotometryTests
     <Fact>
     Public Sub GlareTableDoesNotChangeWithTheRatedLampLumensAlone()
         Dim p As New PhotomTeldeno
-        Assert.Equal("", p.ParseFile(Write("lamp2000.ixrarix", File.ReadAllText(KeywordFile()).Replace("1 1000 1 19 3", "1 2000 1 19 3")), True, True))
+        Assert.Equal("", p.ParseFile(Write("lamp2000.ies", File.ReadAllText(KeywordFile()).Replace("1 1000 1 19 3", "1 2000 1 19 3")), True, True))
         Assert.Equal(Loaded().WriteGlareTable(), p.WriteGlareTable())
     End Sub
 
     <Fact>
     Public Sub UnevenQuadrantAsEulumdatListsTheCPlanesItsHeaderCounts()
         Dim p As New PhotomTeldeno
-        Assert.Equal("", p.ParseFile(Write("uneven.ixrarix", File.ReadAllText(KeywordFile()).Replace(vbLf & "0 45 90", vbLf & "0 30 90")), True, True))
+        Assert.Equal("", p.ParseFile(Write("uneven.ies", File.ReadAllText(KeywordFile()).Replace(vbLf & "0 45 90", vbLf & "0 30 90")), True, True))
         Dim ldt = p.SaveFileAsEulumdatString().Split({vbCrLf, vbLf}, StringSplitOptions.None)
         Dim mc = CInt(ldt(3)), ng = CInt(ldt(5))
         ' 42 header lines for one lamp set, then mc C angles, then the ng gamma angles
@@ -380,7 +380,7 @@ Public Class PhotometryTests
     Public Sub IncludedTiltOfOneAngleKeepsThePhotometry()
         Dim p As New PhotomTeldeno
         Dim tilt = "TILT=INCLUDE" & vbLf & "1" & vbLf & "1" & vbLf & "0" & vbLf & "1"
-        Assert.Equal("", p.ParseFile(Write("tilt1.ixrarix", File.ReadAllText(KeywordFile()).Replace("TILT=NONE", tilt)), True))
+        Assert.Equal("", p.ParseFile(Write("tilt1.ies", File.ReadAllText(KeywordFile()).Replace("TILT=NONE", tilt)), True))
         Assert.Equal(Cd(30, 45), p.DataClass.C.Candelas(3, 1))
     End Sub
 
@@ -388,7 +388,7 @@ Public Class PhotometryTests
     Public Sub FilesOfMoreThan32767LinesOpen()
         Dim p As New PhotomTeldeno
         Dim padding = String.Concat(Enumerable.Repeat(vbLf, 33000))
-        Assert.Equal("", p.ParseFile(Write("long.ixrarix", File.ReadAllText(KeywordFile()) & padding), True))
+        Assert.Equal("", p.ParseFile(Write("long.ies", File.ReadAllText(KeywordFile()) & padding), True))
         Assert.Equal(Cd(30, 45), p.DataClass.C.Candelas(3, 1))
         Assert.Equal("", p.ParseFile(Write("long.pho", File.ReadAllText(OwlFile()) & padding), True))
         Assert.Equal(500.0F, p.DataClass.C.MaxCdValue)
