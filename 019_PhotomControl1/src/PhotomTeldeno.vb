@@ -92,7 +92,7 @@ Public Class PhotomTeldeno
         'Opens and Parses the text file text return an object of type PhotometryData
         Dim FileReadResults As String = ""
         ' Default extension for a derived file name; the Eulumdat and OWL branches replace it.
-        Dim myExtension As String = ".ixrarix"
+        Dim myExtension As String = ".ies"
         If Not IsValidated Then Throw New Exception("License information not found.(PhotomTELDENO.UserLicense)")
         MyDeBug = ""
         DataClass = New DataClass
@@ -153,14 +153,14 @@ Public Class PhotomTeldeno
         InitOK = False
         Dim FileReader As New clsFileParse(DataClass)
         ' The reader always gets an empty file name here. The name below is therefore always
-        ' derived from LUMCAT, TEST or the fixed fallback, and it always ends in ".ixrarix".
+        ' derived from LUMCAT, TEST or the fixed fallback, and it always ends in ".ies".
         FileReadResults = FileReader.OpenFileFromString(Text, ParseComplete, , ApplyCdMultFactor, "")
         FileReader = Nothing
         Dim FileName As String = DataClass.KeyWords.LUMCAT
         Dim ch As New clsFileHelper
         If String.IsNullOrEmpty(FileName) Then FileName = DataClass.KeyWords.TEST
         If String.IsNullOrEmpty(FileName) Then FileName = "PhotometricFile"
-        DataClass.FileName = ch.NormalizeTextForFileName(FileName) & ".ixrarix"
+        DataClass.FileName = ch.NormalizeTextForFileName(FileName) & ".ies"
         ch = Nothing
         InitOK = FileReadResults = ""
         If DataClass.KeyWords.UVC <> "" Then UnitsOfIlumination = IlluminationTypes.UVC

@@ -74,8 +74,8 @@ Friend Class clsFileParse
             OpenFile = FpF.Openfile(MyFileName, ParseComplete, SearchText)
             FpF = Nothing
             Exit Function
-        ElseIf MyFileName.ToUpper.EndsWith(".IXRARIX") = False And MyFileName.ToUpper.EndsWith(".SEN") = False And MyFileName.ToUpper.EndsWith(".SKY") = False Then
-            ' Only .IXRARIX, .SEN and .SKY files get past this point to the parser in this class.
+        ElseIf MyFileName.ToUpper.EndsWith(".IES") = False And MyFileName.ToUpper.EndsWith(".SEN") = False And MyFileName.ToUpper.EndsWith(".SKY") = False Then
+            ' Only .IES, .SEN and .SKY files get past this point to the parser in this class.
             Throw New System.Exception("Not a valid photometric file: '" & System.IO.Path.GetFileName(MyFileName) & "'. Cannot open file.")
         End If
 
