@@ -337,7 +337,7 @@ Public Class UnpackProducts
             ' Example: base C:\Data and catalog "AB 12" give C:\Data\PrintEditor\Products\AB_12\.
             prodDirectory = AddBackSlash(prodDirectory) & "PrintEditor\Products\" & RemoveInvalidURLChars(pf.Catalog, True) & "\"
             Dim IXRARIXFileName As String = pf.Catalog.Replace(" - ", "_")
-            IXRARIXFileName = NormalizeTextForFileName(IXRARIXFileName) & ".ixrarix"
+            IXRARIXFileName = NormalizeTextForFileName(IXRARIXFileName) & ".ies"
 
             Try
                 If Not IO.Directory.Exists(prodDirectory) Then

@@ -51,7 +51,7 @@ Public Class clsMangeFiles
                     item.FileNameOnly = SQLDR("Filename").ToString()
 
                     directoryName = m_ProjectDirectory & "products\" & item.FileNameOnly & "\"
-                    item.File = directoryName & item.FileNameOnly & ".ixrarix"
+                    item.File = directoryName & item.FileNameOnly & ".ies"
                     Try
                         If Not Directory.Exists(directoryName) Then
                             Directory.CreateDirectory(directoryName)
@@ -92,7 +92,7 @@ Public Class clsMangeFiles
                         item.File = directoryName & filePrefix & prodData.Lamp
                         b3DFile = True
                     Else
-                        item.File = directoryName & filePrefix & ".ixrarix"
+                        item.File = directoryName & filePrefix & ".ies"
                     End If
 
                     'create any needed directories
@@ -549,7 +549,7 @@ Public Class clsMangeFiles
                 Dim SQLDR As SqlCeDataReader = SQLCmd.ExecuteReader
                 SQLDR.Read()
 
-                item.FileNameOnly = frm.cDataBase.RemoveInvalidURLChars(item.LumCat, True) & ".ixrarix"
+                item.FileNameOnly = frm.cDataBase.RemoveInvalidURLChars(item.LumCat, True) & ".ies"
                 item.File = ExportFolder & item.FileNameOnly
                 Try
                     If Not Directory.Exists(ExportFolder) Then

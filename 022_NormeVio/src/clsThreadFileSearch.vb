@@ -124,8 +124,8 @@ Public Class clsThreadFileSearch
                 'Point the progress bar to the current location
                 threadWorker.ReportProgress(0, "Searching " & intFilesSearched & " photometrics files...")
                 For Each strFile As String In files
-                    ' Only .IXRARIX, .LDT and .SEN files count, in any letter case.
-                    If strFile.ToUpper.EndsWith(".IXRARIX") Or strFile.ToUpper.EndsWith(".LDT") Or strFile.ToUpper.EndsWith(".SEN") Then
+                    ' Only .IES, .LDT and .SEN files count, in any letter case.
+                    If strFile.ToUpper.EndsWith(".IES") Or strFile.ToUpper.EndsWith(".LDT") Or strFile.ToUpper.EndsWith(".SEN") Then
                         intFilesSearched += 1
                         Dim intPos As Integer
 

@@ -485,7 +485,7 @@ Partial Public Class frmBrowseDialog
             pItem.FileNameOnly = Path.GetFileName(strFile)
             pItem.File = strFile
             ' A file with no catalogue keyword falls back to its name without extension, so
-            ' "A12.ixrarix" is listed as "A12".
+            ' "A12.ies" is listed as "A12".
             If pItem.LumCat = "" Then
                 pItem.LumCat = Path.GetFileNameWithoutExtension(strFile)
 
@@ -624,7 +624,7 @@ Partial Public Class frmBrowseDialog
             For Each strFile In dirFiles
                 ext = Path.GetExtension(strFile).ToLower
 
-                If ext.EndsWith("ixrarix") OrElse ext.EndsWith("ldt") OrElse ext.EndsWith("sen") OrElse ext.EndsWith("sky") _
+                If ext.EndsWith("ies") OrElse ext.EndsWith("ldt") OrElse ext.EndsWith("sen") OrElse ext.EndsWith("sky") _
                 OrElse ext.EndsWith("prodpkg") Then
                     If AddFileToBrowseList(strFile, MyDir) Then
                         ' selectedFile must be the full path with the same case to match. selIndex
@@ -704,7 +704,7 @@ Partial Public Class frmBrowseDialog
                     Dim ext As String = Path.GetExtension(strFile).ToLower
 
                     ' Package files are left out of the recent list, unlike the browse list.
-                    If ext.EndsWith("ixrarix") OrElse ext.EndsWith("ldt") OrElse ext.EndsWith("sen") OrElse ext.EndsWith("sky") Then
+                    If ext.EndsWith("ies") OrElse ext.EndsWith("ldt") OrElse ext.EndsWith("sen") OrElse ext.EndsWith("sky") Then
                         AddFileToBrowseList(strFile, MyDir)
 
                     End If

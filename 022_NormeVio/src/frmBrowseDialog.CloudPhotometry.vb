@@ -132,7 +132,7 @@ Partial Public Class frmBrowseDialog
             Dim i As Integer = 0
             For Each f As String In s
                 ext = IO.Path.GetExtension(f).ToLower
-                If ext.EndsWith(".ixrarix") Or ext.EndsWith(".ldt") Or ext.EndsWith(".pho") Or ext.EndsWith(".prodpkg") Then
+                If ext.EndsWith(".ies") Or ext.EndsWith(".ldt") Or ext.EndsWith(".pho") Or ext.EndsWith(".prodpkg") Then
                     If i = 0 Then SelectedItems.Clear()
                     Dim item As New PhotometricItem()
                     item.File = f

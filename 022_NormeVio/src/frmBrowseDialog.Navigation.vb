@@ -300,7 +300,7 @@ Partial Public Class frmBrowseDialog
 
     Public Sub SelectLocalFiles()
         Dim FDlg As New OpenFileDialog
-        FDlg.Filter = "Photometric Files (*.ixrarix, *.ldt, *.pho, *.prodpkg)|*.ixrarix;*.ldt;*.pho;*.prodpkg;"
+        FDlg.Filter = "Photometric Files (*.ies, *.ldt, *.pho, *.prodpkg)|*.ies;*.ldt;*.pho;*.prodpkg;"
         FDlg.FilterIndex = 0
         FDlg.Multiselect = True
         FDlg.Title = "Select Photometric File..."

@@ -76,12 +76,12 @@ Public Class BrowseDialogTests
 
             Assert.Equal({"NL-DL6"}, listed)
             Dim prod = Path.Combine(proj, "products", "NL-DL6")
-            Assert.Equal(Path.Combine(prod, "NL-DL6.ixrarix"), dlg.ReturnedFiles.TrimEnd(";"c).Replace("\", "/"))
+            Assert.Equal(Path.Combine(prod, "NL-DL6.ies"), dlg.ReturnedFiles.TrimEnd(";"c).Replace("\", "/"))
         End Using
         Dim files = Directory.GetFiles(Path.Combine(proj, "products", "NL-DL6")).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n, StringComparer.Ordinal)
-        Assert.Equal({"NL-DL6.ixrarix", "image.png", "model.vmf", "specsheet.pdf", "thumbnail.png"}, files)
-        Assert.StartsWith("IESNA:LM-63-2002", File.ReadAllText(Path.Combine(proj, "products", "NL-DL6", "NL-DL6.ixrarix")))
-        Assert.Contains("<filename>NL-DL6.ixrarix</filename>", File.ReadAllText(Path.Combine(data, "ProductData", "recent", "Recent.xml")))
+        Assert.Equal({"NL-DL6.ies", "image.png", "model.vmf", "specsheet.pdf", "thumbnail.png"}, files)
+        Assert.StartsWith("IESNA:LM-63-2002", File.ReadAllText(Path.Combine(proj, "products", "NL-DL6", "NL-DL6.ies")))
+        Assert.Contains("<filename>NL-DL6.ies</filename>", File.ReadAllText(Path.Combine(data, "ProductData", "recent", "Recent.xml")))
     End Sub
 
     <Fact>
@@ -137,7 +137,7 @@ Public Class BrowseDialogTests
             dlg.SelectedItems.Add(New TelsaTra.frmBrowseDialog.PhotometricItem With {.GUID = SampleGuid, .Manufac = "Northlight", .LumCat = "NL-DL6", .fileSource = TelsaTra.frmBrowseDialog.FileSources.localDB})
             Call New TelsaTra.clsMangeFiles(proj & "/").CreateResultsFile(dlg, Nothing)
         End Using
-        Assert.Equal(blob, File.ReadAllBytes(Path.Combine(proj, "products", "NL-DL6", "NL-DL6.ixrarix")))
+        Assert.Equal(blob, File.ReadAllBytes(Path.Combine(proj, "products", "NL-DL6", "NL-DL6.ies")))
     End Sub
 
     <Fact>

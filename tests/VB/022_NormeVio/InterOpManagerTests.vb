@@ -65,7 +65,7 @@ Public Class InterOpManagerTests
         Dim prod = Path.Combine(proj, "PrintEditor", "Products", "NL-DL6")
         Assert.Equal(Path.GetFullPath(prod & "/"), Path.GetFullPath(outDir))
         Assert.Equal({"image.png", "model.vmf", "specsheet.pdf", "thumbnail.png"}, Directory.GetFiles(prod).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
-        Assert.Equal("PrintEditor\Products\NL-DL6\thumbnail.jpg", Iom.GetLuminaireThumbnailRef("x\NL-DL6.ixrarix"))
+        Assert.Equal("PrintEditor\Products\NL-DL6\thumbnail.jpg", Iom.GetLuminaireThumbnailRef("x\NL-DL6.ies"))
 
         Dim listed = Iom.GetFilesToDelete(Path.Combine(proj, "PrintEditor"), True).Split(","c)
         Assert.Equal(3, listed.Length)
@@ -96,7 +96,7 @@ Public Class InterOpManagerTests
 
     <Fact>
     Public Sub PolarPlotAndKeywordCallsStayBehindThePhotometryLicence()
-        Dim ies = Path.Combine(Dir, "l.ixrarix")
+        Dim ies = Path.Combine(Dir, "l.ies")
         File.WriteAllText(ies, "IESNA:LM-63-2002" & vbCrLf & "TILT=NONE" & vbCrLf)
         PhotometryTELDENO.modGlobal.IsValidated = True
         ' The wrapper validates with its own placeholder key, which the library refuses.
