@@ -864,7 +864,7 @@ Public Class InterOpManager
         Dim Result As String = ""
         Try
 
-            ' This path is relative to the project folder. For "C:\x\ABC.ixrarix" it is
+            ' This path is relative to the project folder. For "C:\x\ABC.ies" it is
             ' "PrintEditor\Products\ABC\thumbnail.jpg".
             Result = "PrintEditor\Products\" & IO.Path.GetFileNameWithoutExtension(ixrarixFile) & "\thumbnail.jpg"
         Catch ex As Exception
