@@ -481,7 +481,7 @@ Public Class clsFileOpen
 
                         ' The folder name is the sanitised base name. If that folder is missing,
                         ' the raw base name with "_" turned into "." is tried instead, so
-                        ' "ABC_1_2.ixrarix" gives "ABC.1.2". If that is missing too, the folder
+                        ' "ABC_1_2.ies" gives "ABC.1.2". If that is missing too, the folder
                         ' takes the name that the pruning below keeps.
                         Dim DataFolder As String = fMain.PageForm.SelectedPage.DS.WorkingDirectory & "Products\" & PDB.RemoveInvalidURLChars(IO.Path.GetFileNameWithoutExtension(ProductFilename), True) & "\"
 
@@ -505,23 +505,23 @@ Public Class clsFileOpen
 
                         Dim fileExtension As String = IO.Path.GetExtension(Filename)
                         Try
-                            ' A file without an extension is renamed to .ixrarix. If the move fails,
+                            ' A file without an extension is renamed to .ies. If the move fails,
                             ' the name stays as it was.
                             If fileExtension = "" Then
-                                IO.File.Move(Filename, Filename & ".ixrarix")
-                                Filename = Filename & ".ixrarix"
+                                IO.File.Move(Filename, Filename & ".ies")
+                                Filename = Filename & ".ies"
                             End If
                         Catch ex As Exception
 
                         End Try
                         ' As a last resort, the project folder one level above PrintEditor is
-                        ' searched for a .ixrarix file whose name starts with the schedule's base
+                        ' searched for a .ies file whose name starts with the schedule's base
                         ' name. The first match in GetFiles order wins. StartsWith here is
                         ' case-sensitive despite Option Compare Text.
                         If Not System.IO.File.Exists(Filename) Then
                             Dim projectFolder As String = fMain.PageForm.SelectedPage.DS.WorkingDirectory.Replace("\PrintEditor\", "\")
                             Dim pfFilename As String = IO.Path.GetFileNameWithoutExtension(ProductFilename)
-                            Dim fArray As String() = IO.Directory.GetFiles(projectFolder, "*.ixrarix")
+                            Dim fArray As String() = IO.Directory.GetFiles(projectFolder, "*.ies")
                             Dim fileNameCheck As Boolean = False
                             For Each tfile As String In fArray
                                 If System.IO.Path.GetFileName(tfile).StartsWith(pfFilename) Then
@@ -537,7 +537,7 @@ Public Class clsFileOpen
 
                             Dim validFilename As String = IO.Path.GetFileNameWithoutExtension(ProductFilename)
                             ' Drops a trailing "(...)" copy suffix from the name. For example,
-                            ' "Lum A(2).ixrarix" gives "Lum A" plus ".ixrarix", which is "Lum A.ixrarix".
+                            ' "Lum A(2).ies" gives "Lum A" plus ".ies", which is "Lum A.ies".
                             Dim sp As Integer = validFilename.LastIndexOf("(")
                             Try
                                 If sp >= 0 Then validFilename = validFilename.Substring(0, sp)

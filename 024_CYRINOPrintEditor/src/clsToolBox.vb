@@ -78,7 +78,7 @@ Public Class clsToolBox
                         If String.IsNullOrEmpty(ixrarixName) Then ixrarixName = frmLs.GetElementValue("iesfile", Lum)
                         ' The product folder name comes from the photometric file name: spaces
                         ' become underscores and the extension is dropped. For example, "Wall Pack
-                        ' 2.ixrarix" gives Products\Wall_Pack_2.
+                        ' 2.ies" gives Products\Wall_Pack_2.
                         Dim altName = Path.GetFileNameWithoutExtension(ixrarixName.Replace(" ", "_"))
                         Dim catalogPath = productsPath & altName
 
