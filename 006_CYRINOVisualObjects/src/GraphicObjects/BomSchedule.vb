@@ -335,8 +335,8 @@ Namespace GraphicObjects
 				For Each row As TableRow In Me.Rows
 
 					' The product folder is the file name without extension, with spaces turned
-					' into underscores. For example, "My Lamp.ixrarix" is looked up as
-					' Products\My_Lamp\My Lamp.ixrarix, and the file itself keeps its spaces.
+					' into underscores. For example, "My Lamp.ies" is looked up as
+					' Products\My_Lamp\My Lamp.ies, and the file itself keeps its spaces.
 					Dim origfileLabel As String = IO.Path.GetFileNameWithoutExtension(row.Cells(iFilenameColumnIndex).Text).Replace(" ", "_")
 					Dim fullfilepath As String = DesignSurface.WorkingDirectory & "Products\" & origfileLabel & "\" & IO.Path.GetFileName(row.Cells(iFilenameColumnIndex).Text)
 
@@ -351,7 +351,7 @@ Namespace GraphicObjects
 							' An extensionless file with the lowercased name is renamed into
 							' place. Any failure is ignored and the parent-directory search below
 							' runs.
-							Rename(fullfilepath.ToLower.Replace(".ixrarix", ""), fullfilepath)
+							Rename(fullfilepath.ToLower.Replace(".ies", ""), fullfilepath)
 							System.Threading.Thread.Sleep(500)
 						Catch ex As Exception
 
@@ -362,10 +362,10 @@ Namespace GraphicObjects
 							'get one directory up to look for the file.
 							Dim updir As String = CYRINO.CHelpers.FileIO.GoUpOneDirectory(Me.DesignSurface.WorkingDirectory)
 							Dim fn As String = IO.Path.GetFileNameWithoutExtension(fullfilepath)
-							' Any .ixrarix file in the parent directory whose name starts with the
+							' Any .ies file in the parent directory whose name starts with the
 							' base name qualifies. With several matches, the last one in the list
 							' returned by GetFiles wins.
-							Dim files() As String = IO.Directory.GetFiles(updir, "*.ixrarix")
+							Dim files() As String = IO.Directory.GetFiles(updir, "*.ies")
 
 							For Each f As String In files
 								If IO.Path.GetFileNameWithoutExtension(f).StartsWith(fn) Then

@@ -49,13 +49,13 @@ Namespace CYRINO006
         Public Sub LuminaireScheduleLoadsItsRowsThenStopsAtThePhotometryLicence()
             Dim ds = IllustrationTests.NewSurface()
             File.WriteAllText(ds.WorkingDirectory & "Luminaire Schedule.xml",
-                "<dataset><row id='1'><filename>Lamp A.ixrarix</filename></row></dataset>")
+                "<dataset><row id='1'><filename>Lamp A.ies</filename></row></dataset>")
             Dim sched = Place(ds, New LuminaireSchedule, "Luminaire Schedule.xml", {"filename", "distribution", "plot", "image", "manufacturer", "lumens", "lumensperlamp"})
             PhotometryTELDENO.modGlobal.IsValidated = True
             Dim ex = Assert.ThrowsAny(Of Exception)(Function() sched.LoadDataSet(True))
             Assert.Contains("License key not found", ex.Message)
             Assert.False(PhotometryTELDENO.modGlobal.IsValidated)
-            Assert.Equal({"Lamp A.ixrarix"}, Texts(sched, "filename"))
+            Assert.Equal({"Lamp A.ies"}, Texts(sched, "filename"))
         End Sub
 
         <Fact>
