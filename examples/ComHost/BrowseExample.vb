@@ -1,7 +1,7 @@
 ' `ComHost.exe browse <dataFolder> <projectFolder>`: creates TelsaTra.Interop.InterOpManager (014_TelsaTra) by its ProgId, as
 ' the host program does, and calls InitializeDialogs; then opens the product browse dialog (TelsaTra.frmBrowseDialog) on the
 ' brand databases in <dataFolder>\ProductData (sample: 022_NormeVio/data) with local product data, prints ReturnedFiles (the
-' .ixrarix files written under <projectFolder>\products\) and calls the wrapper's other per-product methods on them.
+' .ies files written under <projectFolder>\products\) and calls the wrapper's other per-product methods on them.
 Module BrowseExample
 
     Public Sub Run(args As String())
