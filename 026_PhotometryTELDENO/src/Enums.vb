@@ -88,10 +88,9 @@ Public Class Enums
         HTML
     End Enum
     Public Enum FileTypes
-        IXRARIX
+        IESNA91
         Eulumdat
         OWLPhotometry
-        IESNA91 = IXRARIX
     End Enum
     Public Enum FileFormatTypes
         Format2002
