@@ -1,7 +1,7 @@
 Public Class Enums
 
     Public Enum FileTypes As Integer
-        IXRARIX
+        IESNA91
         Eulumdat
         OWLPhotometry
     End Enum

@@ -99,7 +99,7 @@ Public Class PhotomTeldeno
         InitOK = False
         Dim FileReader As clsFileParse
         ' Each format has its own reader, and all of them write into the same new DataClass.
-        If FileType = FileTypes.IXRARIX Then
+        If FileType = FileTypes.IESNA91 Then
             FileReader = New clsFileParse(DataClass)
             FileReadResults = FileReader.OpenFileFromString(Text, ParseComplete, , ApplyCdMultFactor, FileName)
             FileReader = Nothing
