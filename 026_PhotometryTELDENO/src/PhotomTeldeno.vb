@@ -182,7 +182,7 @@ Public Class PhotomTeldeno
     Public Function SaveFile(ByVal FileName As String, ByVal CoordType As PhotometryTELDENO.Enums.CoordSystemTypes, Optional ByVal MeasureUnit As PhotometryTELDENO.Enums.DistanceTypes = Photometry.Enums.DistanceTypes.Feet) As Boolean
         If Not IsValidated Then Err.Raise(&H80040000, "PhotomTELDENO.UserLicense", "This feature is not supported by the current user license scheme.")
         Dim FileBuild As New PhotometryTELDENO.clsFileBuild(Me.DataClass)
-        Dim sFile As String = FileBuild.BuildFile_IXRARIX(CType(CoordType, Photometry.clsFileBuild.CoordSystem), MeasureUnit)
+        Dim sFile As String = FileBuild.BuildFile_IES(CType(CoordType, Photometry.clsFileBuild.CoordSystem), MeasureUnit)
         ' StreamWriter(path) creates or overwrites the file and writes UTF-8 without a byte order
         ' mark.
         Dim Writer As New StreamWriter(FileName)
@@ -199,7 +199,7 @@ Public Class PhotomTeldeno
     Public Function SaveFile(ByVal FileName As String) As Boolean
         If Not IsValidated Then Err.Raise(&H80040000, "PhotomTELDENO.UserLicense", "This feature is not supported by the current user license scheme.")
         Dim FileBuild As New PhotometryTELDENO.clsFileBuild(Me.DataClass)
-        Dim sFile As String = FileBuild.BuildFile_IXRARIX(CType(Me.DataClass.PhotometryType, Photometry.clsFileBuild.CoordSystem), Me.DataClass.UOM)
+        Dim sFile As String = FileBuild.BuildFile_IES(CType(Me.DataClass.PhotometryType, Photometry.clsFileBuild.CoordSystem), Me.DataClass.UOM)
         Dim Writer As New StreamWriter(FileName)
         Writer.Write(sFile)
         Writer.Flush()
@@ -213,7 +213,7 @@ Public Class PhotomTeldeno
     Public Function SaveFileAsString() As String
         If Not IsValidated Then Err.Raise(&H80040000, "PhotomTELDENO.UserLicense", "This feature is not supported by the current user license scheme.")
         Dim FileBuild As New PhotometryTELDENO.clsFileBuild(Me.DataClass)
-        Dim sFile As String = FileBuild.BuildFile_IXRARIX(CType(Me.DataClass.PhotometryType, Photometry.clsFileBuild.CoordSystem), Me.DataClass.UOM)
+        Dim sFile As String = FileBuild.BuildFile_IES(CType(Me.DataClass.PhotometryType, Photometry.clsFileBuild.CoordSystem), Me.DataClass.UOM)
         Return sFile
     End Function
 

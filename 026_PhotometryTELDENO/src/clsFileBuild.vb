@@ -17,9 +17,9 @@ Friend Class clsFileBuild
 
 
     ''' <summary>
-    ''' Build a formatted IXRARIX file text string
+    ''' Build a formatted IES file text string
     ''' </summary>
-    Public Function BuildFile_IXRARIX(ByVal CoordType As CoordSystem, ByVal UOMType As Enums.DistanceTypes) As String
+    Public Function BuildFile_IES(ByVal CoordType As CoordSystem, ByVal UOMType As Enums.DistanceTypes) As String
         Dim LumSpacing As String = " "
         ' Wrapping threshold for the angle and candela rows. LumSpacing separates every value.
         Dim MaxCharLength As Integer = 76
