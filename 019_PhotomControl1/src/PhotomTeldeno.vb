@@ -243,7 +243,7 @@ Public Class PhotomTeldeno
         Dim FileBuilder As New clsFileBuild(DataClass)
         ' The caller chooses CoordType and MeasureUnit here; the one-argument overload takes both
         ' from the loaded data.
-        Dim strSave As String = FileBuilder.BuildFile_IXRARIX(CoordType, MeasureUnit)
+        Dim strSave As String = FileBuilder.BuildFile_IES(CoordType, MeasureUnit)
         ' This StreamWriter constructor overwrites an existing file and writes UTF-8 without a
         ' byte order mark.
         Dim sw As New IO.StreamWriter(FileName)
@@ -267,7 +267,7 @@ Public Class PhotomTeldeno
         Dim FileBuilder As New clsFileBuild(DataClass)
         ' Uses the photometry type and unit of measure the data already carry, so the output keeps
         ' the loaded data's own coordinate type and unit.
-        Dim strSave As String = FileBuilder.BuildFile_IXRARIX(DataClass.PhotometryType, DataClass.UOM)
+        Dim strSave As String = FileBuilder.BuildFile_IES(DataClass.PhotometryType, DataClass.UOM)
 
         Dim sw As New IO.StreamWriter(FileName)
         sw.Write(strSave)
@@ -287,7 +287,7 @@ Public Class PhotomTeldeno
         Dim FileBuilder As New clsFileBuild(DataClass)
         ' Same build call as SaveFile(FileName), so the returned string matches what that overload
         ' writes to disk.
-        Dim Result As String = FileBuilder.BuildFile_IXRARIX(DataClass.PhotometryType, DataClass.UOM)
+        Dim Result As String = FileBuilder.BuildFile_IES(DataClass.PhotometryType, DataClass.UOM)
         FileBuilder = Nothing
         Return Result
     End Function

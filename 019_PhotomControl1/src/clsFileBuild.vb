@@ -15,21 +15,21 @@ Friend Class clsFileBuild
     End Enum
 
     ''' <summary>
-    ''' Generates the photometry data in an IXRARIX file.
+    ''' Generates the photometry data in an IES file.
     ''' </summary>
     ''' <param name="CoordType">The coordinate type (B or C)</param>
     ''' <param name="UOMType">The output distance units type</param>
-    ''' <returns>The string containing the full IXRARIX file.</returns>
-    Public Function BuildFile_IXRARIX(ByVal CoordType As CoordSystem, ByVal UOMType As Enums.DistanceTypes) As String
+    ''' <returns>The string containing the full IES file.</returns>
+    Public Function BuildFile_IES(ByVal CoordType As CoordSystem, ByVal UOMType As Enums.DistanceTypes) As String
         Dim i, J As Integer, NewData As String, NewLineChar As String, MaxLineLength As Integer
         Dim Vert As Single, Horiz As Single, Cds As Single, lulength As Single, luwidth As Single, luheight As Single
-        Dim IXRARIXType As Integer, TotNumVerts As Integer, TotNumHorizs As Integer, LumTotal As Single
+        Dim iesType As Integer, TotNumVerts As Integer, TotNumHorizs As Integer, LumTotal As Single
 
         NewLineChar = " "
         MaxLineLength = 76
 
         ' The photometric type field is 1 for Type C and 2 for Type B.
-        If CoordType = CoordSystem.TypeC Then IXRARIXType = 1 Else IXRARIXType = 2
+        If CoordType = CoordSystem.TypeC Then iesType = 1 Else iesType = 2
 
         lulength = dc.LuminousLength
         luwidth = dc.LuminousWidth
@@ -123,7 +123,7 @@ Friend Class clsFileBuild
         ' Field order is lamps, lumens, multiplier, vertical count, horizontal count, photometric
         ' type, units, then width before length, then height.
         sb.AppendLine(cString(dc.NumOfLamps) & NewLineChar & cString(LumTotal) & NewLineChar & cString(dc.CandelaMult) & NewLineChar & _
-                      CStr(TotNumVerts) & NewLineChar & CStr(TotNumHorizs) & NewLineChar & CStr(IXRARIXType) & NewLineChar & _
+                      CStr(TotNumVerts) & NewLineChar & CStr(TotNumHorizs) & NewLineChar & CStr(iesType) & NewLineChar & _
                       cString(UOMType) & NewLineChar & cString(luwidth) & NewLineChar & cString(lulength) & NewLineChar & cString(luheight))
         sb.AppendLine(cString(dc.BallastFactor) & NewLineChar & "1" & NewLineChar & cString(dc.InputWattage))
 
