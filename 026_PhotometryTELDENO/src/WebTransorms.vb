@@ -1190,16 +1190,16 @@ Public Class WebTransorms
         ReDim Preserve lVertA(numVerts)
         Dim xf_CandelaMirrored(numVerts, lHorNum) As Single
 
-        Dim IxrarixIndex As Integer = numVerts - 1
+        Dim iesIndex As Integer = numVerts - 1
         Dim mirrorIndex As Integer = 0
         For i = DC.lVertNum - 1 To 0 Step -1
             Dim TMPa As Single = DC.lVertA(i)
-            lVertA(IxrarixIndex) = TMPa
+            lVertA(iesIndex) = TMPa
             For j = 0 To DC.lHorNum - 1
-                xf_CandelaMirrored(IxrarixIndex, j) = DC.lData(i, j)
+                xf_CandelaMirrored(iesIndex, j) = DC.lData(i, j)
             Next
             lVertA(mirrorIndex) = 180 - TMPa
-            IxrarixIndex -= 1
+            iesIndex -= 1
             mirrorIndex += 1
         Next
 
