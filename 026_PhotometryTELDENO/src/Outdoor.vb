@@ -214,7 +214,7 @@ Public Class Outdoor
 
 #Region "Quadrilateral Symmetry"
     ''' <summary>
-    ''' IXRARIX Roadway Guidelines have a term called "Quadrilateral Symmetric".  This property checks any type of luminaire to compute that value.
+    ''' IES Roadway Guidelines have a term called "Quadrilateral Symmetric".  This property checks any type of luminaire to compute that value.
     ''' "At least the following percentage difference of the total luminous flux in successive 45° horizontal zones for luminaires providing Quadrilateral symmetric light distribution." Return TRUE or FALSE.
     ''' </summary>
     ''' <value></value>
@@ -1153,7 +1153,7 @@ dtimeexit:
         Return MaxCandela
     End Function
 
-#Region "New IXRARIX LCS"
+#Region "New IES LCS"
 
     ''' <summary>
     ''' Integrates the whole sphere on a grid of 2.5° horizontal by 1° vertical, which is 144 x

@@ -109,7 +109,7 @@ Public Class PhotomTeldeno
     End Function
 
     ''' <summary>
-    ''' This overload always parses as IXRARIX. It always overwrites DataClass.Filename with the
+    ''' This overload always parses as IES. It always overwrites DataClass.Filename with the
     ''' keyword-derived name plus ".ies".
     ''' </summary>
     Public Function ParseFileFromString(ByVal Text As String, ByVal ParseComplete As Boolean, Optional ByVal ApplyCdMultFactor As Boolean = True) As String
@@ -208,7 +208,7 @@ Public Class PhotomTeldeno
     End Function
 
     ''' <summary>
-    ''' This builds the same IXRARIX text as SaveFile(FileName) but returns it without touching disk.
+    ''' This builds the same IES text as SaveFile(FileName) but returns it without touching disk.
     ''' </summary>
     Public Function SaveFileAsString() As String
         If Not IsValidated Then Err.Raise(&H80040000, "PhotomTELDENO.UserLicense", "This feature is not supported by the current user license scheme.")

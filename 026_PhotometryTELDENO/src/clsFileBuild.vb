@@ -249,7 +249,7 @@ Friend Class clsFileBuild
                 sb.AppendLine(WorkString)
 
             Else
-                'ixrarix coordinate format counts from 90 down to 0 and is opposite of standard photometry coordinates
+                'ies coordinate format counts from 90 down to 0 and is opposite of standard photometry coordinates
                 WorkString = ""
                 For Z As Integer = 0 To dc.B.VerticalCount - 1
                     ' Writes the angles last to first. For example, stored 0, 45, 90 is written as

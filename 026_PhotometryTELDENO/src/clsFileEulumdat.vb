@@ -343,8 +343,8 @@ Friend Class clsFileEulumdat
         'This function will rotate the Original 0-360 coordinate system to -180 to 180
         'Simular to Type C rotation
         'Used to handle different LDT (Int2) coord systems
-        ' LDT uses a C0->0-359.x system, IXRARIX uses -180 180
-        'LDT horizontal angles start at 90 degrees east (i.e. TInt3 or IXRARIX 90 degrees)
+        ' LDT uses a C0->0-359.x system, IES uses -180 180
+        'LDT horizontal angles start at 90 degrees east (i.e. TInt3 or IES 90 degrees)
         'Int0 start at front meaning 90 east plus 90 clockwise for 180
 
         Dim tempData(DC.lVertNum, DC.lHorNum) As Single

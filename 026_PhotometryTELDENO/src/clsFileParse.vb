@@ -1,6 +1,6 @@
 Imports System.IO
 
-''Class for scanning IXRARIX files
+''Class for scanning IES files
 Friend Class clsFileParse
 #Region "Variables"
     Protected DC As DataClass 'Pointer to common data class
@@ -42,7 +42,7 @@ Friend Class clsFileParse
             Return owl.Openfile(MyFileName, ParseComplete, SearchText)
         End If
 
-        'Parse IXRARIX Files
+        'Parse IES Files
         If MyFileName.ToUpper.EndsWith(".IES") OrElse MyFileName.ToUpper.EndsWith(".SEN") OrElse MyFileName.ToUpper.EndsWith(".SKY") Then
 
             ''First Pass - Count number of lines
@@ -609,7 +609,7 @@ Friend Class clsFileParse
 
         Dim sType As String   'Distance type (either Metric or Standard)
 
-        ' cSlot follows the IXRARIX field order after TILT: 0 lamps, 1 lumens per lamp, 2 multiplier,
+        ' cSlot follows the IES field order after TILT: 0 lamps, 1 lumens per lamp, 2 multiplier,
         ' 3 and 4 angle counts, 5 photometric type, 6 units, 7 to 9 dimensions, 10 ballast factor,
         ' 12 input watts, 13 to 15 the lists. Slot 11 has no case, so that value is skipped.
         ' Negative slots are used only for included tilt data.
