@@ -131,7 +131,7 @@ Friend Class clsFileEulumdat
         r = 0 : L = 0
 
         'MISC KEYWORDS
-        DC.KeyWords.MISCFILEKEYWORDS = "[OTHER] Conv Eulumdat to IXRARIX-C"
+        DC.KeyWords.MISCFILEKEYWORDS = "[OTHER] Conv Eulumdat to IES-C"
 
         'intialiaze some variables
 

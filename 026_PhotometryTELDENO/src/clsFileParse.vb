@@ -498,7 +498,7 @@ Friend Class clsFileParse
 
         ''Check to see is something exploded
         If Not IsTILTParsed Then
-            Err.Raise(vbObjectError, "Parse.ParseTILT", "IXRARIX parse cannot find TILT label in current file.")
+            Err.Raise(vbObjectError, "Parse.ParseTILT", "IES parse cannot find TILT label in current file.")
         Else
             If _ScaleMax = 0 Then
                 Err.Raise(vbObjectError, "Parse.ParseTILT", "File parse was unable to find or calculate CA table.")
