@@ -597,7 +597,7 @@ Friend Class COU
             '   result only creates a condition that the formula must
             '   handle to match it.
 
-            '   This formula is taken from the IXRARIX Lighting Handbook
+            '   This formula is taken from the IES Lighting Handbook
             '   Sixth Edition pg. 8-14, formula 8-11.
 
             GetCUValue = (sumlo + lPcc * sumhi) / (1 - lPcc * lPfc)
@@ -792,7 +792,7 @@ Friend Class COU
         WR(17) = 0
 
         'Constants
-        'CUA: IXRARIX constant "A" used in new zonal lumen method
+        'CUA: IES constant "A" used in new zonal lumen method
         CUA(0) = 0.0 : CUA(1) = 0.041 : CUA(2) = 0.07
         ' CUA and CUB must stay equal to GetConst_A and GetConst_B shifted down by one index.
         CUA(3) = 0.1 : CUA(4) = 0.136 : CUA(5) = 0.19

@@ -16,7 +16,7 @@ Public Class DataClass
 
     Protected mSymmetry As Enums.Symmetry
 
-    Protected mFileName As String               'full path name of originating ixrarix file
+    Protected mFileName As String               'full path name of originating ies file
     Protected mLampLUTotal As Single
     Protected mNumOfLamps As Single
     Protected mCandelaMult As Single
@@ -49,7 +49,7 @@ Public Class DataClass
 
     Public PhotometryType As Enums.FormatTypes            'after reading file, what photometry style was found (CandMult or CandRelative numbers)
     Public PhotometryTypeStr As String          'string name of Type-C,B,A photometry
-    Public FileFormatType As Enums.FileFormatTypes = Enums.FileFormatTypes.Format2002           'which version of the IXRARIX file format specification (LM-63, 1986, 1995, etc)
+    Public FileFormatType As Enums.FileFormatTypes = Enums.FileFormatTypes.Format2002           'which version of the IES file format specification (LM-63, 1986, 1995, etc)
     Public FileDir95Int As Int32 = 1            '1=no fileinclude pathes.  
 
     ''' <summary>
@@ -346,7 +346,7 @@ Public Class DataClass
     End Property
 
     Public ReadOnly Property EfficiencyFromOriginal() As Single
-        'Based on the absolute data in the ixrarix file (through the Type-C or Type-B calculations),
+        'Based on the absolute data in the ies file (through the Type-C or Type-B calculations),
         'not on the multiplier setting alone
 
         Get
@@ -425,7 +425,7 @@ Public Class DataClass
         End Set
     End Property
 
-    Public Property FileString() As String                  'unmodified low-level keyword/values of ixrarix file
+    Public Property FileString() As String                  'unmodified low-level keyword/values of ies file
         Get
             Return mFileString
         End Get

@@ -81,11 +81,11 @@ Public Class PhotomTeldeno
     ''' <summary>
     ''' Reads the photometric data in the <paramref name="Text"></paramref> string and populates the DataClass.
     ''' </summary>
-    ''' <param name="text">The string containing the IXRARIX file.</param>
+    ''' <param name="text">The string containing the IES file.</param>
     ''' <param name="ParseComplete">False(0) NOT required for most applications. Most data is parsed into the DataClass for every value photometric value.</param>
     ''' <param name="ApplyCdMultFactor">False(0) Do not Apply CdMultFactor to CandelaTables(required to show Grads measurements per lumens in photometric data sets using factored Cd units(EG LEDs)</param>
     ''' <param name="FileType">The photometric file definition.</param>
-    ''' <param name="FileName">The name of the file that the IXRARIX data was loaded from.</param>
+    ''' <param name="FileName">The name of the file that the IES data was loaded from.</param>
     ''' <returns>If successful, returns an empty string (""), Otherwise, returns an error message.</returns>
     ''' <remarks></remarks>
     Public Function ParseFileFromString(ByVal Text As String, ByVal ParseComplete As Boolean, ByVal ApplyCdMultFactor As Boolean, ByVal FileType As FileTypes, ByVal FileName As String) As String
@@ -137,7 +137,7 @@ Public Class PhotomTeldeno
     ''' <summary>
     ''' Reads the photometric data in the <paramref name="Text"></paramref> file and populates the DataClass.
     ''' </summary>
-    ''' <param name="Text">The string containing the IXRARIX file.</param>
+    ''' <param name="Text">The string containing the IES file.</param>
     ''' <param name="ParseComplete">False(0) NOT required for most applications. Most data is parsed into the DataClass for every value photometric value.</param>
     ''' <param name="ApplyCdMultFactor">False(0) Do not Apply CdMultFactor to CandelaTables(required to show Grads measurements per lumens in photometric data sets using factored Cd units(EG LEDs)</param>
     ''' <returns>If successful, returns an empty string (""), Otherwise, returns an error message.</returns>
@@ -278,9 +278,9 @@ Public Class PhotomTeldeno
         Return True
     End Function
     ''' <summary>
-    ''' Creates an IXRARIX file from the data in the DataClass and returns the file as a string.
+    ''' Creates an IES file from the data in the DataClass and returns the file as a string.
     ''' </summary>
-    ''' <returns>A complete IXRARIX file as a string.</returns>
+    ''' <returns>A complete IES file as a string.</returns>
     ''' <remarks>Values of LumWatts are not preserved.</remarks>
     Public Function SaveFileAsString() As String
         If Not IsValidated Then Err.Raise(vbObjectError, "PhotomTELDENO.UserLicense", "This feature is not supported by the current user license scheme.")

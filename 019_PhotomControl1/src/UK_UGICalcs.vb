@@ -146,7 +146,7 @@ Partial Public Class UK_UGICalcs
                                       ByVal xl_NumRI As Long, _
                                       ByRef xf_RI() As Single, _
                                       ByRef xf_ZonalMultipliers(,) As Single)
-        'table of zonal multipliers to use with the old IXRARIX says use the standard room indexes & multipliers
+        'table of zonal multipliers to use with the old IES says use the standard room indexes & multipliers
 
         Dim ll_RICount As Long
         Dim ll_ZoneCount As Long

@@ -72,7 +72,7 @@ Friend Class clsFileEulumdat
             r = 0
             cc = 0
 
-            DC.KeyWords.MISCFILEKEYWORDS = "[OTHER] Conv Eulumdat to IXRARIX-C"
+            DC.KeyWords.MISCFILEKEYWORDS = "[OTHER] Conv Eulumdat to IES-C"
             DC.UOM = Enums.DistanceTypes.Feet
             DC.PhotometryTypeStr = "C"
             DC.PhotometryType = Enums.FormatTypes.TypeC

@@ -1,7 +1,7 @@
 Option Explicit On
 Imports System.IO
 ''' <summary>
-''' Reads IXRARIX-style photometric text into the shared DataClass. Keyword lines come first. Everything
+''' Reads IES-style photometric text into the shared DataClass. Keyword lines come first. Everything
 ''' after the TILT line is a stream of numbers, and SelectVar routes each one by the position
 ''' counter cSlot.
 ''' </summary>
@@ -63,7 +63,7 @@ Friend Class clsFileParse
 
         'Open pho file
         If MyFileName.ToUpper.EndsWith(".LDT") Or MyFileName.ToUpper.EndsWith(".ELD") Or MyFileName.ToUpper.EndsWith(".REL") Then '20070610 ELD files from LightMaster
-            ' These extensions go to their own readers and return at once. None of the IXRARIX parsing
+            ' These extensions go to their own readers and return at once. None of the IES parsing
             ' below runs for them.
             Dim FpF As New clsFileEulumdat(DC)
             OpenFile = FpF.Openfile(MyFileName, ParseComplete, SearchText)
@@ -429,7 +429,7 @@ Friend Class clsFileParse
                 If DC.KeyWords.LUMINAIRE = "" And Not FirstLine.StartsWith("IESNA") Then DC.KeyWords.LUMINAIRE = TrimString(FirstLine)
 
                 'ok for first line assignment that the code handles from any file format 1986-1995-2000-2002 etc
-                'current format start ixrarix tilt line then angles and factors then num lamp line etc
+                'current format start ies tilt line then angles and factors then num lamp line etc
                 'any of 
                 'photo filename
                 'tilt=
@@ -500,7 +500,7 @@ Friend Class clsFileParse
 
         ' _ScaleMax stays 0 when no candela value above 0 was read.
         If Not blnRef Then
-            Err.Raise(vbObjectError, "Parse.ParseTILT", "IXRARIX parse cannot find TILT label in current file.") 'WARNING
+            Err.Raise(vbObjectError, "Parse.ParseTILT", "IES parse cannot find TILT label in current file.") 'WARNING
         ElseIf _ScaleMax = 0 Then
             Err.Raise(vbObjectError, "Parse.ParseTILT", "File parse was unable to find or calculate CA table.") 'WARNING
         End If
@@ -599,8 +599,8 @@ Friend Class clsFileParse
     Private Function SelectVar(ByRef sValue As Single) As Boolean
         'proto file does not need to call this if not a tilt data file, does this whole routine
         'Protos files call this with ParseLine for comparitive files
-        'All data in same format as IXRARIX File
-        'Find section of IXRARIX file containing CA table, and use that data to set the variables.
+        'All data in same format as IES File
+        'Find section of IES file containing CA table, and use that data to set the variables.
         '# of tilt angles, angle value, multiplier.
         '# lamps, installed lumens/lamp; loss,; vert. #, horiz. #, CA quadrant;
         'Move through E variables, and then the list of BD:s
