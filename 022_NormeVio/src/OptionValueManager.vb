@@ -322,7 +322,7 @@ Public Class OptionValueManager
 End Class
 Public Class UnpackProducts
     ''' <summary>
-    ''' Writes the IXRARIX file and downloads the image and documents into a per-catalog folder, then
+    ''' Writes the IES file and downloads the image and documents into a per-catalog folder, then
     ''' returns that folder. If no file is found, the path is returned as passed in.
     ''' </summary>
     Public Function GetProductFilesByGUID(productGUID As String, BrandName As String, prodDirectory As String) As String
@@ -336,8 +336,8 @@ Public Class UnpackProducts
         If Not IsNothing(pf) Then
             ' Example: base C:\Data and catalog "AB 12" give C:\Data\PrintEditor\Products\AB_12\.
             prodDirectory = AddBackSlash(prodDirectory) & "PrintEditor\Products\" & RemoveInvalidURLChars(pf.Catalog, True) & "\"
-            Dim IXRARIXFileName As String = pf.Catalog.Replace(" - ", "_")
-            IXRARIXFileName = NormalizeTextForFileName(IXRARIXFileName) & ".ies"
+            Dim iesFileName As String = pf.Catalog.Replace(" - ", "_")
+            iesFileName = NormalizeTextForFileName(iesFileName) & ".ies"
 
             Try
                 If Not IO.Directory.Exists(prodDirectory) Then
@@ -347,7 +347,7 @@ Public Class UnpackProducts
 
             End Try
 
-            IO.File.WriteAllBytes(prodDirectory & IXRARIXFileName, pf.FileBlob)
+            IO.File.WriteAllBytes(prodDirectory & iesFileName, pf.FileBlob)
 
             If Not String.IsNullOrEmpty(pf.ImageURL) Then
                 Dim webItem As New clsThreadFileDownload.structDownloads

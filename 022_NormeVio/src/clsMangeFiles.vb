@@ -103,7 +103,7 @@ Public Class clsMangeFiles
                     Catch ex As Exception
                     End Try
 
-                    'download ixrarix content
+                    'download ies content
                     frm.ProgressUpdate2(prodData.Catalog & " downloading additional content...")
                     If b3DFile Then
                         File.WriteAllBytes(item.File, prodData.FileBlob)
@@ -436,8 +436,8 @@ Public Class clsMangeFiles
     ''' <summary>
     ''' Looks for auxillary files that follow the naming convention: image.jpg and specsheet.pdf
     ''' </summary>
-    Public Function SaveExtraFiles(ixrarixFileName As String, newDir As String, frm As frmBrowseDialog, specSheet As String) As Boolean
-        Dim srcDir = Path.GetDirectoryName(ixrarixFileName)
+    Public Function SaveExtraFiles(iesFileName As String, newDir As String, frm As frmBrowseDialog, specSheet As String) As Boolean
+        Dim srcDir = Path.GetDirectoryName(iesFileName)
 
         'copy the small image file
         Dim srcImage = srcDir & "\image.jpg"
@@ -476,12 +476,12 @@ Public Class clsMangeFiles
         End If
 
 
-        If ixrarixFileName.ToLower.EndsWith(".sky") Then
-            Dim folderDir As String = System.IO.Path.GetDirectoryName(ixrarixFileName) & "\"
+        If iesFileName.ToLower.EndsWith(".sky") Then
+            Dim folderDir As String = System.IO.Path.GetDirectoryName(iesFileName) & "\"
             Dim ctrl As New PhotometryTELDENO.PhotomTeldeno()
             ctrl.ValidateLicenseGUID("{PHOTOMETRY-LICENSE-GUID-PLACEHOLDER}")
             Try
-                ctrl.ParseFile(ixrarixFileName, True, True)
+                ctrl.ParseFile(iesFileName, True, True)
             Catch ex As Exception
             End Try
             'Grab _KEYWORD fields
