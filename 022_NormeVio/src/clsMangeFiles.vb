@@ -527,7 +527,7 @@ Public Class clsMangeFiles
         Return Nothing
     End Function
 
-    Public Sub ExportIXRARIXFiles(frm As frmBrowseDialog, list As List(Of frmBrowseDialog.PhotometricItem))
+    Public Sub ExportIESFiles(frm As frmBrowseDialog, list As List(Of frmBrowseDialog.PhotometricItem))
         If list.Count = 0 Then
             MessageBox.Show("Nothing selected to export")
             Exit Sub

@@ -116,7 +116,7 @@ Partial Public Class frmBrowseDialog
         For Each lItem As ListViewItem In BrowseList.Items
             productList.Add(CType(lItem.Tag, PhotometricItem))
         Next
-        fileManager.ExportIXRARIXFiles(Me, productList)
+        fileManager.ExportIESFiles(Me, productList)
 
     End Sub
 
