@@ -73,13 +73,13 @@ Public Class clsToolBox
                     Next
                     If AddCatalog Then
                         catalogNumbers.Add(catalog)
-                        Dim ixrarixName = frmLs.GetElementValue("filename", Lum)
+                        Dim iesName = frmLs.GetElementValue("filename", Lum)
                         ' Falls back to the iesfile element when filename is empty.
-                        If String.IsNullOrEmpty(ixrarixName) Then ixrarixName = frmLs.GetElementValue("iesfile", Lum)
+                        If String.IsNullOrEmpty(iesName) Then iesName = frmLs.GetElementValue("iesfile", Lum)
                         ' The product folder name comes from the photometric file name: spaces
                         ' become underscores and the extension is dropped. For example, "Wall Pack
                         ' 2.ies" gives Products\Wall_Pack_2.
-                        Dim altName = Path.GetFileNameWithoutExtension(ixrarixName.Replace(" ", "_"))
+                        Dim altName = Path.GetFileNameWithoutExtension(iesName.Replace(" ", "_"))
                         Dim catalogPath = productsPath & altName
 
                         ' The folder is recorded in productsDir as soon as it exists, even if no
