@@ -731,11 +731,11 @@ Public Class InterOpManager
             Throw New Exception("Cannot create model image. " & ex.Message)
         End Try
     End Function
-    Public Function CreatePolarPlotImage(ixrarixFile As String, ByRef jpgImageFileName As String, pixelWidth As Integer) As Boolean
+    Public Function CreatePolarPlotImage(iesFile As String, ByRef jpgImageFileName As String, pixelWidth As Integer) As Boolean
         Try
             Dim photom As New PhotomTeldeno
             photom.ValidateLicenseGUID("YOUR_PHOTOMETRY_LICENSE_KEY")
-            photom.ParseFile(ixrarixFile, True, True)
+            photom.ParseFile(iesFile, True, True)
             Dim bm As Bitmap = photom.MakeSimplePolarPlotToImage(PhotometryTELDENO.Enums.LegendStyle.NEMA, Color.White, True, True, True, pixelWidth, True, True, 290, True)
             ' Save thumbnail directly to file.
             bm.Save(jpgImageFileName, ImageFormat.Jpeg)
@@ -745,11 +745,11 @@ Public Class InterOpManager
         End Try
     End Function
 
-    Public Function GetDistributionFromKeyword(ixrarixFile As String) As String
+    Public Function GetDistributionFromKeyword(iesFile As String) As String
         Try
             Dim photom As New PhotomTeldeno
             photom.ValidateLicenseGUID("YOUR_PHOTOMETRY_LICENSE_KEY")
-            photom.ParseFile(ixrarixFile, True, True)
+            photom.ParseFile(iesFile, True, True)
             Dim Result As String = photom.DataClass.KeyWords.DISTRIBUTION
             photom = Nothing
             GC.Collect()
@@ -758,11 +758,11 @@ Public Class InterOpManager
             Return ""
         End Try
     End Function
-    Public Function GetEfficiencyFromKeyword(ixrarixFile As String) As String
+    Public Function GetEfficiencyFromKeyword(iesFile As String) As String
         Try
             Dim photom As New PhotomTeldeno
             photom.ValidateLicenseGUID("YOUR_PHOTOMETRY_LICENSE_KEY")
-            photom.ParseFile(ixrarixFile, True, True)
+            photom.ParseFile(iesFile, True, True)
 
             ' CInt rounds halves to even, so an efficiency of 72.5 gives "72%" and 73.5 gives
             ' "74%". A parse failure returns "" rather than throwing.
@@ -811,12 +811,12 @@ Public Class InterOpManager
             Throw New Exception("Cannot save image as PNG. " & ex.Message)
         End Try
     End Function
-    Public Function GetLuminaireThumbnail_PNG(ixrarixFile As String, ProjectDir As String, pixelHeight As Integer) As String
+    Public Function GetLuminaireThumbnail_PNG(iesFile As String, ProjectDir As String, pixelHeight As Integer) As String
         Dim Result As String = ""
         Try
 
 
-            Dim newFile As String = AddBackSlash(ProjectDir) & GetLuminaireThumbnailRef(ixrarixFile)
+            Dim newFile As String = AddBackSlash(ProjectDir) & GetLuminaireThumbnailRef(iesFile)
             ' Load image.
             Dim _strm As New FileStream(newFile, FileMode.Open)
             Dim image As New Bitmap(_strm)
@@ -849,24 +849,24 @@ Public Class InterOpManager
             Return ""
         End Try
     End Function
-    Public Function GetLuminaireThumbnailFile(ixrarixFile As String, ProjectDir As String) As String
+    Public Function GetLuminaireThumbnailFile(iesFile As String, ProjectDir As String) As String
         Dim Result As String = ""
         Try
 
 
-            Result = AddBackSlash(ProjectDir) & GetLuminaireThumbnailRef(ixrarixFile)
+            Result = AddBackSlash(ProjectDir) & GetLuminaireThumbnailRef(iesFile)
         Catch ex As Exception
 
         End Try
         Return Result
     End Function
-    Public Function GetLuminaireThumbnailRef(ixrarixFile As String) As String
+    Public Function GetLuminaireThumbnailRef(iesFile As String) As String
         Dim Result As String = ""
         Try
 
             ' This path is relative to the project folder. For "C:\x\ABC.ies" it is
             ' "PrintEditor\Products\ABC\thumbnail.jpg".
-            Result = "PrintEditor\Products\" & IO.Path.GetFileNameWithoutExtension(ixrarixFile) & "\thumbnail.jpg"
+            Result = "PrintEditor\Products\" & IO.Path.GetFileNameWithoutExtension(iesFile) & "\thumbnail.jpg"
         Catch ex As Exception
 
         End Try
@@ -915,14 +915,14 @@ Public Class InterOpManager
         Return DPI
     End Function
 
-    Public Function GetLuminaireModelDWG(ByVal ixrarixFile As String, ByVal VisualProjectDir As String) As String
+    Public Function GetLuminaireModelDWG(ByVal iesFile As String, ByVal VisualProjectDir As String) As String
         ' Returns "" when model.dwg is not present in the product folder.
-        Dim result As String = AddBackSlash(VisualProjectDir) & "PrintEditor\Products\" & IO.Path.GetFileNameWithoutExtension(ixrarixFile) & "\model.dwg"
+        Dim result As String = AddBackSlash(VisualProjectDir) & "PrintEditor\Products\" & IO.Path.GetFileNameWithoutExtension(iesFile) & "\model.dwg"
         If Not IO.File.Exists(result) Then result = ""
         Return result
     End Function
-    Public Function HasLuminaireModelDWG(ByVal ixrarixFile As String, ByVal VisualProjectDir As String) As Boolean
-        Dim result As String = AddBackSlash(VisualProjectDir) & "PrintEditor\Products\" & IO.Path.GetFileNameWithoutExtension(ixrarixFile) & "\model.dwg"
+    Public Function HasLuminaireModelDWG(ByVal iesFile As String, ByVal VisualProjectDir As String) As Boolean
+        Dim result As String = AddBackSlash(VisualProjectDir) & "PrintEditor\Products\" & IO.Path.GetFileNameWithoutExtension(iesFile) & "\model.dwg"
         Return IO.File.Exists(result)
     End Function
     ''' <summary>
