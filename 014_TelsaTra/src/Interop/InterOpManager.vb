@@ -113,8 +113,8 @@ Public Class InterOpManager
     ''' jpgImageFileName is ByRef, so the caller's variable can come back holding a different path
     ''' than the one passed in.
     ''' </summary>
-    <System.Diagnostics.DebuggerStepThrough()> Public Overridable Function CreatePolarPlotImage(ByVal ixrarixFile As String, ByRef jpgImageFileName As String, ByVal pixelWidth As Integer) As Boolean
-        Return CType(FormInstance, Global.TelsaTra.InterOpManager).CreatePolarPlotImage(ixrarixFile, jpgImageFileName, pixelWidth)
+    <System.Diagnostics.DebuggerStepThrough()> Public Overridable Function CreatePolarPlotImage(ByVal iesFile As String, ByRef jpgImageFileName As String, ByVal pixelWidth As Integer) As Boolean
+        Return CType(FormInstance, Global.TelsaTra.InterOpManager).CreatePolarPlotImage(iesFile, jpgImageFileName, pixelWidth)
     End Function
 
     <System.Diagnostics.DebuggerStepThrough()> Public Overridable Function ConvertImagetoJPG(ByVal OriginalFile As String, ByVal NewFile As String) As Boolean
@@ -125,28 +125,28 @@ Public Class InterOpManager
         Return CType(FormInstance, Global.TelsaTra.InterOpManager).ConvertImagetoPNG(OriginalFile, NewFile)
     End Function
 
-    <System.Diagnostics.DebuggerStepThrough()> Public Overridable Function GetLuminaireThumbnail_PNG(ByVal ixrarixFile As String, ByVal ProjectDir As String, ByVal pixelHeight As Integer) As String
-        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetLuminaireThumbnail_PNG(ixrarixFile, ProjectDir, pixelHeight)
+    <System.Diagnostics.DebuggerStepThrough()> Public Overridable Function GetLuminaireThumbnail_PNG(ByVal iesFile As String, ByVal ProjectDir As String, ByVal pixelHeight As Integer) As String
+        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetLuminaireThumbnail_PNG(iesFile, ProjectDir, pixelHeight)
     End Function
 
-    <System.Diagnostics.DebuggerStepThrough()> Public Overridable Function GetLuminaireThumbnailFile(ByVal ixrarixFile As String, ByVal ProjectDir As String) As String
-        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetLuminaireThumbnailFile(ixrarixFile, ProjectDir)
+    <System.Diagnostics.DebuggerStepThrough()> Public Overridable Function GetLuminaireThumbnailFile(ByVal iesFile As String, ByVal ProjectDir As String) As String
+        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetLuminaireThumbnailFile(iesFile, ProjectDir)
     End Function
 
-    <System.Diagnostics.DebuggerStepThrough()> Public Overridable Function GetLuminaireThumbnailRef(ByVal ixrarixFile As String) As String
-        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetLuminaireThumbnailRef(ixrarixFile)
+    <System.Diagnostics.DebuggerStepThrough()> Public Overridable Function GetLuminaireThumbnailRef(ByVal iesFile As String) As String
+        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetLuminaireThumbnailRef(iesFile)
     End Function
 
     <System.Diagnostics.DebuggerStepThrough()> Public Overridable Function GetFilesToDelete(ByVal PrintProjectDir As String, ByVal DeleteFilesNow As Boolean) As String
         Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetFilesToDelete(PrintProjectDir, DeleteFilesNow)
     End Function
 
-    <System.Diagnostics.DebuggerStepThrough()> Public Function GetDistributionFromKeyword(ByVal ixrarixFile As String) As String
-        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetDistributionFromKeyword(ixrarixFile)
+    <System.Diagnostics.DebuggerStepThrough()> Public Function GetDistributionFromKeyword(ByVal iesFile As String) As String
+        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetDistributionFromKeyword(iesFile)
     End Function
 
-    <System.Diagnostics.DebuggerStepThrough()> Public Function GetEfficiencyFromKeyword(ByVal ixrarixFile As String) As String
-        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetEfficiencyFromKeyword(ixrarixFile)
+    <System.Diagnostics.DebuggerStepThrough()> Public Function GetEfficiencyFromKeyword(ByVal iesFile As String) As String
+        Return CType(FormInstance, Global.TelsaTra.InterOpManager).GetEfficiencyFromKeyword(iesFile)
     End Function
 
 
