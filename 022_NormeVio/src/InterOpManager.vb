@@ -665,11 +665,11 @@ Partial Public Class InterOpManager
     End Function
 
     <Microsoft.InteropFormTools.InteropFormMethodAttribute()>
-    Public Function CreatePolarPlotImage(ixrarixFile As String, ByRef jpgImageFileName As String, pixelWidth As Integer) As Boolean
+    Public Function CreatePolarPlotImage(iesFile As String, ByRef jpgImageFileName As String, pixelWidth As Integer) As Boolean
         Try
             Dim pc As New PhotometryTELDENO.PhotomTeldeno
             pc.ValidateLicenseGUID("{PHOTOMETRYCTL-LICENSE-GUID-PLACEHOLDER}")
-            pc.ParseFile(ixrarixFile, True, True)
+            pc.ParseFile(iesFile, True, True)
             Dim polarImage As Bitmap = CType(pc.MakeSimplePolarPlotToImage(LegendStyle.EasyByCandelas, Color.White, True, True,
                                             True, pixelWidth, True, True, 290, True), Bitmap)
 
@@ -681,11 +681,11 @@ Partial Public Class InterOpManager
     End Function
 
     <Microsoft.InteropFormTools.InteropFormMethodAttribute()>
-    Public Function GetDistributionFromKeyword(ixrarixFile As String) As String
+    Public Function GetDistributionFromKeyword(iesFile As String) As String
         Try
             Dim pc As New PhotometryTELDENO.PhotomTeldeno
             pc.ValidateLicenseGUID("{PHOTOMETRYCTL-LICENSE-GUID-PLACEHOLDER}")
-            pc.ParseFile(ixrarixFile, True, True)
+            pc.ParseFile(iesFile, True, True)
 
             Dim distro As String = pc.DataClass.KeyWords.DISTRIBUTION
 
@@ -700,11 +700,11 @@ Partial Public Class InterOpManager
     End Function
 
     <Microsoft.InteropFormTools.InteropFormMethodAttribute()>
-    Public Function GetEfficiencyFromKeyword(ixrarixFile As String) As String
+    Public Function GetEfficiencyFromKeyword(iesFile As String) As String
         Try
             Dim pc As New PhotometryTELDENO.PhotomTeldeno
             pc.ValidateLicenseGUID("{PHOTOMETRYCTL-LICENSE-GUID-PLACEHOLDER}")
-            pc.ParseFile(ixrarixFile, True, True)
+            pc.ParseFile(iesFile, True, True)
 
             Dim eff As String = CInt(pc.DataClass.EfficiencyFromOriginal) & "%"
 
@@ -749,12 +749,12 @@ Partial Public Class InterOpManager
     End Function
 
     <Microsoft.InteropFormTools.InteropFormMethodAttribute()>
-    Public Function GetLuminaireThumbnail_PNG(ixrarixFile As String, ProjectDir As String, pixelHeight As Integer) As String
+    Public Function GetLuminaireThumbnail_PNG(iesFile As String, ProjectDir As String, pixelHeight As Integer) As String
         Dim ret As String = ""
         Dim thumbnailFile As String = ""
 
         Try
-            Dim SourceFile As String = AddBackSlash(ProjectDir) & GetLuminaireThumbnailRef(ixrarixFile)
+            Dim SourceFile As String = AddBackSlash(ProjectDir) & GetLuminaireThumbnailRef(iesFile)
 
             Dim loadedImage As New FileStream(SourceFile, FileMode.Open)
             Dim originalImage As New Bitmap(loadedImage)
@@ -791,11 +791,11 @@ Partial Public Class InterOpManager
     End Function
 
     <Microsoft.InteropFormTools.InteropFormMethodAttribute()>
-    Public Function GetLuminaireThumbnailFile(ixrarixFile As String, ProjectDir As String) As String
+    Public Function GetLuminaireThumbnailFile(iesFile As String, ProjectDir As String) As String
 
         Dim ret As String = ""
         Try
-            ret = AddBackSlash(ProjectDir) & GetLuminaireThumbnailRef(ixrarixFile)
+            ret = AddBackSlash(ProjectDir) & GetLuminaireThumbnailRef(iesFile)
         Catch ex As Exception
 
         End Try
@@ -804,11 +804,11 @@ Partial Public Class InterOpManager
     End Function
 
     <Microsoft.InteropFormTools.InteropFormMethodAttribute()>
-    Public Function GetLuminaireThumbnailRef(ixrarixFile As String) As String
+    Public Function GetLuminaireThumbnailRef(iesFile As String) As String
 
         Dim ret As String = ""
         Try
-            ret = "PrintEditor\Products\" & Path.GetFileNameWithoutExtension(ixrarixFile) & "\thumbnail.jpg"
+            ret = "PrintEditor\Products\" & Path.GetFileNameWithoutExtension(iesFile) & "\thumbnail.jpg"
         Catch ex As Exception
 
         End Try
@@ -853,9 +853,9 @@ Partial Public Class InterOpManager
         Return dpi
     End Function
     <Microsoft.InteropFormTools.InteropFormMethodAttribute()>
-    Public Function GetLuminaireModelDWG(ixrarixFile As String, VisualProjectDir As String) As String
+    Public Function GetLuminaireModelDWG(iesFile As String, VisualProjectDir As String) As String
 
-        Dim newDwgFile As String = AddBackSlash(VisualProjectDir) & "PrintEditor\Products\" & Path.GetFileNameWithoutExtension(ixrarixFile) & "\model.dwg"
+        Dim newDwgFile As String = AddBackSlash(VisualProjectDir) & "PrintEditor\Products\" & Path.GetFileNameWithoutExtension(iesFile) & "\model.dwg"
 
         If Not File.Exists(newDwgFile) Then
             newDwgFile = ""
@@ -865,9 +865,9 @@ Partial Public Class InterOpManager
     End Function
 
     <Microsoft.InteropFormTools.InteropFormMethodAttribute()>
-    Public Function HasLuminaireModelDWG(ixrarixFile As String, VisualProjectDir As String) As Boolean
+    Public Function HasLuminaireModelDWG(iesFile As String, VisualProjectDir As String) As Boolean
 
-        Dim newDwgFile As String = AddBackSlash(VisualProjectDir) & "PrintEditor\Products\" & Path.GetFileNameWithoutExtension(ixrarixFile) & "\model.dwg"
+        Dim newDwgFile As String = AddBackSlash(VisualProjectDir) & "PrintEditor\Products\" & Path.GetFileNameWithoutExtension(iesFile) & "\model.dwg"
 
         Dim exists As Boolean = File.Exists(newDwgFile)
 

@@ -141,8 +141,8 @@ Public Class InterOpManager
   ''' alters the exported signature and drops any name the target writes back.
   ''' </summary>
   <DebuggerStepThrough()> _
-  Public Overridable Function CreatePolarPlotImage(ByVal ixrarixFile As String, ByRef jpgImageFileName As String, ByVal pixelWidth As Integer) As Boolean
-    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).CreatePolarPlotImage(ixrarixFile, jpgImageFileName, pixelWidth)
+  Public Overridable Function CreatePolarPlotImage(ByVal iesFile As String, ByRef jpgImageFileName As String, ByVal pixelWidth As Integer) As Boolean
+    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).CreatePolarPlotImage(iesFile, jpgImageFileName, pixelWidth)
   End Function
 
   <DebuggerStepThrough()> _
@@ -156,8 +156,8 @@ Public Class InterOpManager
   End Function
 
   <DebuggerStepThrough()> _
-  Public Overridable Function GetLuminaireThumbnail_PNG(ByVal ixrarixFile As String, ByVal ProjectDir As String, ByVal pixelHeight As Integer) As String
-    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).GetLuminaireThumbnail_PNG(ixrarixFile, ProjectDir, pixelHeight)
+  Public Overridable Function GetLuminaireThumbnail_PNG(ByVal iesFile As String, ByVal ProjectDir As String, ByVal pixelHeight As Integer) As String
+    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).GetLuminaireThumbnail_PNG(iesFile, ProjectDir, pixelHeight)
   End Function
 
   ''' <summary>
@@ -165,16 +165,16 @@ Public Class InterOpManager
   ''' file download in the caller app.
   ''' </summary>
   <DebuggerStepThrough()> _
-  Public Overridable Function GetLuminaireThumbnailFile(ByVal ixrarixFile As String, ByVal ProjectDir As String) As String
-    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).GetLuminaireThumbnailFile(ixrarixFile, ProjectDir)
+  Public Overridable Function GetLuminaireThumbnailFile(ByVal iesFile As String, ByVal ProjectDir As String) As String
+    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).GetLuminaireThumbnailFile(iesFile, ProjectDir)
   End Function
   ''' <summary>
   ''' The returned string is a reference form. GetLuminaireThumbnailFile above is the variant that
   ''' takes ProjectDir and yields a file name.
   ''' </summary>
   <DebuggerStepThrough()> _
-  Public Overridable Function GetLuminaireThumbnailRef(ByVal ixrarixFile As String) As String
-    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).GetLuminaireThumbnailRef(ixrarixFile)
+  Public Overridable Function GetLuminaireThumbnailRef(ByVal iesFile As String) As String
+    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).GetLuminaireThumbnailRef(iesFile)
   End Function
 
   <DebuggerStepThrough()> _
@@ -183,13 +183,13 @@ Public Class InterOpManager
   End Function
 
   <DebuggerStepThrough()>
-  Public Function GetDistributionFromKeyword(ByVal ixrarixFile As String) As String
-    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).GetDistributionFromKeyword(ixrarixFile)
+  Public Function GetDistributionFromKeyword(ByVal iesFile As String) As String
+    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).GetDistributionFromKeyword(iesFile)
   End Function
 
   <DebuggerStepThrough()>
-  Public Function GetEfficiencyFromKeyword(ByVal ixrarixFile As String) As String
-    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).GetEfficiencyFromKeyword(ixrarixFile)
+  Public Function GetEfficiencyFromKeyword(ByVal iesFile As String) As String
+    Return DirectCast(MyBase.FormInstance, NormeVio.InterOpManager).GetEfficiencyFromKeyword(iesFile)
   End Function
 
   ''' <summary>
