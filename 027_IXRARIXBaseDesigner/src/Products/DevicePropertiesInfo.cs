@@ -163,7 +163,7 @@ namespace IXRARIX.BaseDesigner.Products
         public int VisualID { get; set; }
 
         [Browsable(false)]
-        [DisplayName("IXRARIX File")]
+        [DisplayName("IES File")]
         [Category("Luminaire")]
         public string PhotoFileBase64 { get; set; }
         [Browsable(false)]
