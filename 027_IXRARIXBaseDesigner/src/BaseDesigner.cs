@@ -524,15 +524,14 @@ namespace IXRARIX.BaseDesigner
         /// <param name="cmd">the command to execute</param>
         public void StartCommand(BaseCommand cmd)
         {
+            // The selection is carried over from the previous command, if there was one, so the
+            // new tool works on the same items. It is read before the cancel, as the status handler
+            // sets currentCommand to null.
+            var existing = currentCommand != null ? currentCommand.selectedEnties : cmd.selectedEnties;
             if (currentCommand != null)
             {
-                // The old command is cancelled first. Its status handler may set currentCommand to
-                // null, which is why existing is read after the cancel.
                 currentCommand.Cancel();
             }
-            // The selection is carried over from the previous command, if there was one, so the
-            // new tool works on the same items.
-            var existing = currentCommand != null ? currentCommand.selectedEnties : cmd.selectedEnties;
             SetSavedCmdProps(cmd);
             currentCommand = cmd;
             currentCommand.designer = this;

@@ -75,6 +75,20 @@ namespace CYRINO.Tests.BaseDesigner
         }
 
         [Fact]
+        public void StartingACommandCarriesOverTheActiveCommandsSelection()
+        {
+            Project project = TestProject.Create(TestProject.NewFolder());
+            var designer = new Layout(new Design("D", "", 6, project), project);
+            var first = new MoveCommand(designer);
+            Polyline line = designer.EntManager.CreateLine(new[] { new Vector3(0, 0, 0), new Vector3(1, 0, 0) });
+            first.selectedEnties.Add(line);
+            designer.StartCommand(first);
+            var second = new MoveCommand(designer);
+            designer.StartCommand(second);
+            Assert.Same(line, Assert.Single(second.selectedEnties));
+        }
+
+        [Fact]
         public void NewUndoPointAfterUndoClearsRedo()
         {
             Project project = TestProject.Create(TestProject.NewFolder());
