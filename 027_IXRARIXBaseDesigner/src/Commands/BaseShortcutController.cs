@@ -100,8 +100,6 @@ namespace IXRARIX.BaseDesigner.Commands
             Shortcuts.Add(new Shortcut("Line", "Line", "L", true));
             Shortcuts.Add(new Shortcut("Text", "Text", "T", true));
             Shortcuts.Add(new Shortcut("Circle", "Circle", "C", Shortcut.KeyboardModifiers.SHIFT, true));
-            // Rectangle and Room both use Alt+R; lookup by key returns whichever comes first in
-            // this list.
             Shortcuts.Add(new Shortcut("Rectangle", "Rectangle2pt", "R", Shortcut.KeyboardModifiers.ALT, true));
             Shortcuts.Add(new Shortcut("Polygon", "ClosedPolyline", "P", true));
             Shortcuts.Add(new Shortcut("Copy", "Copy", "C", Shortcut.KeyboardModifiers.none, true));
@@ -111,7 +109,7 @@ namespace IXRARIX.BaseDesigner.Commands
 
             Shortcuts.Add(new Shortcut("Connect", "wire2", "X", Shortcut.KeyboardModifiers.none, true));
 
-            Shortcuts.Add(new Shortcut("Room", "RoomRectangular2pt", "R", Shortcut.KeyboardModifiers.ALT, true));
+            Shortcuts.Add(new Shortcut("Room", "RoomRectangular2pt", "R", Shortcut.KeyboardModifiers.none, true));
 
             Shortcuts.Add(new Shortcut("Zone", "ZoneRectangle2pt", "Z", Shortcut.KeyboardModifiers.none, true));
             Shortcuts.Add(new Shortcut("Toggle Sensor Paterns", "ToggleSensorPatterns", "F5", Shortcut.KeyboardModifiers.none, true));

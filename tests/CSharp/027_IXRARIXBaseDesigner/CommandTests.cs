@@ -89,6 +89,13 @@ namespace CYRINO.Tests.BaseDesigner
         }
 
         [Fact]
+        public void EveryDefaultShortcutIsFoundByItsOwnKey()
+        {
+            var shortcuts = new BaseShortcutController();
+            Assert.All(shortcuts.Shortcuts, s => Assert.Same(s, shortcuts.GetShortcut(s.Key, s.KeyModifier)));
+        }
+
+        [Fact]
         public void NewUndoPointAfterUndoClearsRedo()
         {
             Project project = TestProject.Create(TestProject.NewFolder());
