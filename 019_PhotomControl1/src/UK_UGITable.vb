@@ -363,18 +363,15 @@ Partial Public Class UK_UGITable
         lf_TotalLumens = DC.LampLUTotal
         lf_LumenTotal = DC.C.LumenZoneTotal
 
-        ' These two lines replace the values set just above: from here lf_TotalLumens is the
-        ' lumen-zone total and lf_LumenTotal the lamp total.
-        lf_TotalLumens = DC.C.LumenZoneTotal
-        lf_LumenTotal = DC.LampLUTotal
         'CALCULATE TOTAL AVERAGE UPWARD FLUX & DISTRIBUTION OF LUMENS BETWEEN SURFACES
         ReDim lf_UpwardFlux(0 To ml_NumRoomSets - 1)
         ReDim lf_OtherUpward(0 To ml_NumRoomSets - 1)
         ReDim lf_InternalDown(0 To ml_NumRoomSets - 1)
 
         For ll_WidthCount = 0 To ml_NumRoomSets - 1
-            ' Fractions of lf_TotalLumens, e.g. total 1000, zone sum 800, weighted sum 500 and
-            ' lamp total 1000 give 0.5, 0.3 and 0.2. A zero total gives infinite or NaN fractions.
+            ' Fractions of lf_TotalLumens, e.g. lamp total 1000, zone sum 800, weighted sum 500
+            ' and luminaire total 1000 give 0.5, 0.3 and 0.2. A zero total gives infinite or NaN
+            ' fractions.
             lf_UpwardFlux(ll_WidthCount) = lf_DirectUP(ll_WidthCount) / lf_TotalLumens
             lf_OtherUpward(ll_WidthCount) = (lf_SumIntensity / lf_TotalLumens) - lf_UpwardFlux(ll_WidthCount)
             If lf_OtherUpward(ll_WidthCount) < 0 Then lf_OtherUpward(ll_WidthCount) = 0
