@@ -924,7 +924,7 @@ Namespace DesignSurface
     Public Overridable Sub LoadFromFile(ByVal fileName As String)
         Try
             Dim FileStr As String = fileName
-            Dim binaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+            Dim binaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter() With {.Binder = New SurfaceFileBinder()}
             Using binaryStream As New System.IO.FileStream(FileStr, IO.FileMode.Open)
                 m_drawingObjects = DirectCast(binaryFormatter.Deserialize(binaryStream), GraphicObjectCollection)
             End Using
@@ -947,6 +947,26 @@ Namespace DesignSurface
         End Using
         RaiseEvent StatusUpdate(Me, New StatusUpdateEventArgs(StatusUpdateType.FileSaved, SelectedObject, String.Format("Graphic Surface saved to file {0}", fileName), Nothing, Nothing))
     End Sub
+
+    ''' <summary>
+    ''' A surface file may name only this assembly's types and the framework types its items hold
+    ''' (lists, pictures, fonts, colours and geometry); any other type stops the load.
+    ''' </summary>
+    Private Class SurfaceFileBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+        Private Shared ReadOnly FrameworkTypes As Type() = {GetType(ArrayList), GetType(List(Of )), GetType(Bitmap), GetType(System.Drawing.Imaging.Metafile), GetType(Font), GetType(FontStyle), GetType(GraphicsUnit), GetType(Color), GetType(Point), GetType(PointF), GetType(Size), GetType(SizeF), GetType(Rectangle)}
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim t As Type = Type.GetType(typeName & ", " & assemblyName)
+            If Not IsAllowed(t) Then Throw New System.Runtime.Serialization.SerializationException("A surface file may not hold the type " & typeName)
+            Return t
+        End Function
+        Private Shared Function IsAllowed(ByVal t As Type) As Boolean
+            If t Is Nothing Then Return False
+            If t.IsArray Then Return IsAllowed(t.GetElementType())
+            If t.IsGenericType Then Return Array.IndexOf(FrameworkTypes, t.GetGenericTypeDefinition()) >= 0 AndAlso t.GetGenericArguments().All(AddressOf IsAllowed)
+            Return t.Assembly Is GetType(DesignSurface).Assembly OrElse t.IsPrimitive OrElse t Is GetType(String) OrElse Array.IndexOf(FrameworkTypes, t) >= 0
+        End Function
+    End Class
 
 
 #End Region
@@ -1341,7 +1361,7 @@ Namespace DesignSurface
     Public Overridable Function Clone() As Object
         Dim new_surface As DesignSurface
         new_surface = DirectCast(Me.MemberwiseClone, DesignSurface)
-        new_surface.Objects.Clear()
+        new_surface.Objects = New GraphicObjectCollection(new_surface, Nothing)
         For Each graphic_object As GraphicObject In Me.Objects
             new_surface.Objects.Add(DirectCast(graphic_object.Clone(), GraphicObject))
         Next

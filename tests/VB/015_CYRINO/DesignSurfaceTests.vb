@@ -41,6 +41,16 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub CloneCopiesTheItemsAndLeavesTheOriginalItsOwn()
+            Dim ds As New TestSurface()
+            Dim l = TwoLabels(ds)
+            Dim c = DirectCast(ds.Clone(), CYRINO.DesignSurface.DesignSurface)
+            Assert.Equal(l, ds.Objects.Cast(Of GraphicObject).ToArray())
+            Assert.Equal({"one", "two"}, c.Objects.Cast(Of LabelGraphic).Select(Function(o) o.Text).ToArray())
+            Assert.DoesNotContain(l(0), c.Objects.Cast(Of GraphicObject))
+        End Sub
+
+        <Fact>
         Public Sub ZoomKeysWheelAndFitChangeTheZoomAndReportIt()
             Dim ds As New TestSurface()
             Dim zooms As New List(Of Single)
