@@ -64,6 +64,16 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub CloneLeavesTheOriginalsCollectionsOnItsOwnViewSystem()
+            Dim dd As New DrawData(True)
+            dd.ViewSystem3D = New ViewSystem
+            Dim c = DirectCast(dd.Clone(), DrawData)
+            Assert.Same(dd.ViewSystem3D, dd.CollectionPolygon.ViewSystem3D)
+            Assert.Same(dd.ViewSystem3D, dd.CollectionText.ViewSystem3D)
+            Assert.Same(c.ViewSystem3D, c.CollectionPolygon.ViewSystem3D)
+        End Sub
+
+        <Fact>
         Public Sub PointsStillDrawAfterABinarySaveAndLoad()
             Dim dd As New DrawData(False)
             dd.CollectionPoint.AddSingle(New Point(80, 20), Color.Green, 9, Enums.PointStyles.Point, 1)

@@ -256,13 +256,14 @@ Namespace DesignSurface.Drawing
 
             Dim n As DrawData = MemberwiseClone()
 
-            n.ViewSystem3D = ViewSystem3D.Clone()
             n.CollectionPolygon = DirectCast(CollectionPolygon.Clone(), UDT_PolygonCollection)
             n.CollectionPolyline = DirectCast(CollectionPolyline.Clone(), UDT_PolylineCollection)
             n.CollectionPoint = DirectCast(CollectionPoint.Clone(), UDT_PointCollection)
 
             n.mcls_UDT_TextCollection = DirectCast(mcls_UDT_TextCollection.Clone(), UDT_TextCollection)
             n.mcls_UDT_ImageCollection = DirectCast(mcls_UDT_ImageCollection.Clone(), UDT_ImageCollection)
+            ' Set last, so that the copy's own collections, not the original's, take its view system.
+            n.ViewSystem3D = ViewSystem3D.Clone()
             Return n
 
 
