@@ -551,7 +551,7 @@ NewTry:
 
     Public Sub RemoveRange(value As SelectedObjsCollection)
         For i As Integer = 0 To value.Count - 1
-            RemoveAt(i)
+            Remove(value.Item(i))
         Next
     End Sub
 

@@ -51,6 +51,15 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub RemoveRangeTakesOutTheSelectedItems()
+            Dim ds As New TestSurface()
+            Dim l = TwoLabels(ds)
+            ds.SelectedItems.Add(ds.Place(New LabelGraphic With {.Text = "three"}, 96, 400))
+            ds.Objects.RemoveRange(ds.SelectedItems)
+            Assert.Equal(l, ds.Objects.Cast(Of GraphicObject).ToArray())
+        End Sub
+
+        <Fact>
         Public Sub ZoomKeysWheelAndFitChangeTheZoomAndReportIt()
             Dim ds As New TestSurface()
             Dim zooms As New List(Of Single)
