@@ -299,6 +299,9 @@ Namespace GraphicObjects
       ' The clone gets a new Id so it does not share identity with the source.
       t.Id = t.CreateNewId
       Dim p As TitleBlockGraphic = t
+      ' MemberwiseClone copies the collection reference, so the clone gets a collection of its own
+      ' for the cloned panels.
+      p.ObjectCollection = New GraphicObjectCollection(DesignSurface, p)
       Dim enumer As GraphicObjectCollection.GraphicObjectEnumerator = MyBase.objectCollection.GetEnumerator
       Do While enumer.MoveNext()
         Dim o As GraphicObject = enumer.Current

@@ -32,6 +32,12 @@ Namespace CYRINO006
             Assert.True(blank.SetFieldValue("projectname", "Other"))
             Assert.True(tb.CopyFieldsToTitleBlock(tb, blank))
             Assert.Equal("Office 2", CType(CType(blank.ObjectCollection(0), PanelObject).ObjectCollection(0), LabelGraphic).Text)
+
+            ' A clone holds copies of the panels in a collection of its own; the source keeps its one panel.
+            Dim twin = CType(tb.Clone(), TitleBlockGraphic)
+            Assert.Equal(1, tb.ObjectCollection.Count)
+            Assert.Equal(1, twin.ObjectCollection.Count)
+            Assert.NotSame(panel, twin.ObjectCollection(0))
         End Sub
 
         <Fact>
