@@ -237,14 +237,13 @@ Public Class ProductDataBase
             m_Conn = New SQLiteConnection(cnn)
             m_Conn.Open()
 
-            ' The brand lookup uses the untrimmed name. A padded name finds no Brands row and
-            ' reads as Compatibility 0, so the file would be deleted.
-            If Not GetDBProperties(companyName, m_Conn).isCompatible Then
+            ' The brand lookup and the delete use the trimmed name, the same one as the file.
+            If Not GetDBProperties(companyName.Trim, m_Conn).isCompatible Then
                 m_Conn.Close()
                 m_Conn = Nothing
                 ' After this delete the brand counts as not installed until its data is downloaded
                 ' again.
-                DBDelete(companyName)
+                DBDelete(companyName.Trim)
                 hasConnError = True
             End If
             GetDBConnection = m_Conn
@@ -321,7 +320,7 @@ Public Class ProductDataBase
             drProd.Close()
         Catch ex As Exception
         End Try
-        conn.Close()
+        If Not conn Is Nothing Then conn.Close()
         Return PhotID
     End Function
     ''' <summary>
@@ -344,7 +343,7 @@ Public Class ProductDataBase
             drProd.Close()
         Catch ex As Exception
         End Try
-        conn.Close()
+        If Not conn Is Nothing Then conn.Close()
         Return PhotID
     End Function
 
@@ -514,7 +513,7 @@ Public Class ProductDataBase
     Public Function UnPackFileAndCache(ByVal FileID As Integer, ByVal JustAName As String, ByVal ToDirectory As String, ByVal BrandName As String, ByVal Family As String, ByVal PhotomID As Integer, ByVal AddTrackUrl As Boolean) As String
         Dim conn As SQLiteConnection = GetDBConnection(BrandName)
         Dim retFile = UnPackFileAndCache(FileID, JustAName, ToDirectory, conn, BrandName, Family, PhotomID, AddTrackUrl)
-        conn.Close()
+        If Not conn Is Nothing Then conn.Close()
         Return retFile
     End Function
     ''' <summary>

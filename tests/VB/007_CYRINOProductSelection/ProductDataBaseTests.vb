@@ -47,4 +47,23 @@ Public Class ProductDataBaseTests
         Assert.Equal(New Byte() {4, 7, 7}, File.ReadAllBytes(Path.Combine(prod, "model.vmf")))
         Directory.Delete(root, True)
     End Sub
+
+    <Fact>
+    Public Sub PaddedBrandNameFindsItsDatabaseAndAnIncompatibleOneGivesMinusOne()
+        Dim root As String = Path.Combine(Path.GetTempPath(), "pdb" & Guid.NewGuid.ToString("N"))
+        Dim g As String = "{6F1C2A3B-0000-4000-8000-00000000ABCE}"
+        MakeBrandDB(root, "BrandA", g)
+        Dim db As New ProductDataBase(root)
+        Assert.Equal(10, db.GetPhotomIDByGUID(" BrandA ", g))
+        Assert.True(db.DBExists("BrandA"))
+
+        ' A database below the lowest compatibility is deleted, and the lookup answers -1.
+        Using c As New SQLiteConnection("Data Source=" & db.GetDBFileName("BrandA") & ";Version=3;")
+            c.Open()
+            Call New SQLiteCommand("UPDATE Brands SET Compatibility = 1", c).ExecuteNonQuery()
+        End Using
+        Assert.Equal(-1, db.GetPhotomIDByGUID("BrandA", g))
+        Assert.False(db.DBExists("BrandA"))
+        Directory.Delete(root, True)
+    End Sub
 End Class
