@@ -74,6 +74,7 @@ Public Class InterOpManager
             ' this setting cannot host ShowDialog.
             bthread.SetApartmentState(Threading.ApartmentState.STA)
             bthread.Start()
+            Return True
 
         Catch ex As Exception
 
@@ -456,12 +457,13 @@ Public Class InterOpManager
                     End Try
                 Else
                     ' The bytes are read up front so the decoded image does not hold the source
-                    ' file open.
+                    ' file open. The copy is made while the stream is still open, as the image
+                    ' needs it.
                     Dim bytes As Byte() = System.IO.File.ReadAllBytes(InputImageOrPDF)
                     Using Ms As New MemoryStream(bytes)
                         img = Image.FromStream(Ms)
+                        bmp = New Bitmap(img)
                     End Using
-                    bmp = New Bitmap(img)
                 End If
             Catch ex As Exception
                 Throw New Exception("Cannot open original bmp file. " & ex.Message)

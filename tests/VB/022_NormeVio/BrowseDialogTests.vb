@@ -29,7 +29,7 @@ Public Class BrowseDialogTests
         ' dialogs built at once upset Mono's drawing).
         Dim fMain = GetType(TelsaTra.frmBrowseDialog).Assembly.GetType("TelsaTra.modMain").GetField("fMain")
         fMain.SetValue(Nothing, Nothing)
-        Call New TelsaTra.Interop.InterOpManager().InitializeDialogs()
+        Assert.True(New TelsaTra.Interop.InterOpManager().InitializeDialogs())
         For i = 1 To 200
             If fMain.GetValue(Nothing) IsNot Nothing AndAlso CType(fMain.GetValue(Nothing), Form).IsDisposed Then Exit For
             Threading.Thread.Sleep(50)
