@@ -79,6 +79,7 @@ Partial Public Class InterOpManager
             thread1 = New System.Threading.Thread(AddressOf DoWork)
             thread1.SetApartmentState(Threading.ApartmentState.STA)
             thread1.Start()
+            Return True
         Catch ex As Exception
 
         End Try
@@ -386,8 +387,8 @@ Partial Public Class InterOpManager
                     Dim bytes As Byte() = System.IO.File.ReadAllBytes(InputImageOrPDF)
                     Using ms As System.IO.MemoryStream = New IO.MemoryStream(bytes)
                         OriginalImage = System.Drawing.Image.FromStream(ms)
+                        B = New Bitmap(OriginalImage)
                     End Using
-                    B = New Bitmap(OriginalImage)
                 End If
             Catch ex As Exception
                 Throw New Exception("Cannot open original bmp file. " & ex.Message)
