@@ -21,8 +21,8 @@ Public Class clsExport
 #Region "Publish Wizard"
 
     ''' <summary>
-    ''' Shows the save dialog, deletes any file already at the chosen path, then remembers the
-    ''' format and folder for next time.
+    ''' Shows the save dialog, deletes any file already at the chosen path, remembers the format
+    ''' and folder for next time, then exports the selected page to that file.
     ''' </summary>
     Public Sub ExportWizard()
 
@@ -33,8 +33,9 @@ Public Class clsExport
             fSave.InitialDirectory = fMain.Settings.Items.LastExportDir
             fSave.SupportMultiDottedExtensions = True
             fSave.FileName = IO.Path.GetFileNameWithoutExtension(fMain.ProjectProps.FileName)
-            fSave.Filter = "AutoCAD 2008 Drawing|*.dwg|AutoCAD 2000 Drawing|*.dwg|AutoCAD R14 Drawing|*.dwg|AutoCAD 2000 DXF|*.dxf|AutoCAD R14 DXF|*.dxf|Windows Metafile|*.wmf|Multi-Page Tiff|*.tif|JPeg Image|*.jpg|PNG Image|*.png|Bitmap Image|*.bmp|PDF|*.pdf"
-            ' Overrides the index set above. SaveFileDialog filter indexes start at 1.
+            fSave.Filter = "AutoCAD 2008 Drawing|*.dwg|AutoCAD 2000 Drawing|*.dwg|AutoCAD R14 Drawing|*.dwg|AutoCAD 2000 DXF|*.dxf|AutoCAD R14 DXF|*.dxf|JPeg Image|*.jpg|PNG Image|*.png|Bitmap Image|*.bmp"
+            ' Overrides the index set above. SaveFileDialog filter indexes start at 1 and follow
+            ' GetFileTypes, which ExportNow and the backstage export page read them by.
             fSave.FilterIndex = fMain.Settings.Items.LastExportFormat
 
 
@@ -56,6 +57,7 @@ Public Class clsExport
                 ' folder and format.
                 fMain.Settings.Items.LastExportFormat = iFilterIndex
                 fMain.Settings.Items.LastExportDir = IO.Path.GetDirectoryName(sFileName)
+                ExportNow(fMain.SelectedPage.DS, sFileName, iFilterIndex)
             End If
 
             fSave.Dispose()
