@@ -23,13 +23,13 @@ Partial Public Class frmMain
     ''' below, and wFlags takes the SWP_ constants combined with Or.
     ''' </summary>
     Private Declare Sub SetWindowPos Lib "User32" (
-       ByVal hWnd As Long,
-       ByVal hWndInsertAfter As Long,
-       ByVal X As Long,
-       ByVal Y As Long,
-       ByVal cx As Long,
-       ByVal cy As Long,
-       ByVal wFlags As Long)
+       ByVal hWnd As IntPtr,
+       ByVal hWndInsertAfter As IntPtr,
+       ByVal X As Integer,
+       ByVal Y As Integer,
+       ByVal cx As Integer,
+       ByVal cy As Integer,
+       ByVal wFlags As Integer)
 
 
     Public GraphicLibrary As clsGraphicLibrary
