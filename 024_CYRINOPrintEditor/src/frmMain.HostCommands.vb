@@ -445,7 +445,7 @@ Module modMain
     Public fMain As frmMain
     Public DBug As Boolean = False
     Public isTestDirectory As Boolean = False
-    Private Declare Function LockWindowUpdateWin32 Lib "user32" Alias "LockWindowUpdate" (ByVal hwndLock As Long) As Long
+    Private Declare Function LockWindowUpdateWin32 Lib "user32" Alias "LockWindowUpdate" (ByVal hwndLock As IntPtr) As Integer
     ''' <summary>
     ''' user32 is there only on Windows; elsewhere (Mono on Linux) painting is not held and 0 is returned.
     ''' </summary>
