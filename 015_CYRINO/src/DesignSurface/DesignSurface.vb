@@ -1605,7 +1605,7 @@ Namespace DesignSurface
     Private SelectionStart As Point
     Private SelectionDragHitLine As Boolean
 
-    Private Declare Function LockWindowUpdateWin32 Lib "user32" Alias "LockWindowUpdate" (ByVal hwndLock As Long) As Long
+    Private Declare Function LockWindowUpdateWin32 Lib "user32" Alias "LockWindowUpdate" (ByVal hwndLock As IntPtr) As Integer
     Public Function LockWindowUpdate(ByVal hwndLock As Long) As Long
         If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return 0
         Return LockWindowUpdateWin32(hwndLock)
