@@ -33,9 +33,9 @@ Public Class clsExport
             fSave.InitialDirectory = fMain.Settings.Items.LastExportDir
             fSave.SupportMultiDottedExtensions = True
             fSave.FileName = IO.Path.GetFileNameWithoutExtension(fMain.ProjectProps.FileName)
-            fSave.Filter = "AutoCAD 2008 Drawing|*.dwg|AutoCAD 2000 Drawing|*.dwg|AutoCAD R14 Drawing|*.dwg|AutoCAD 2000 DXF|*.dxf|AutoCAD R14 DXF|*.dxf|JPeg Image|*.jpg|PNG Image|*.png|Bitmap Image|*.bmp"
-            ' Overrides the index set above. SaveFileDialog filter indexes start at 1 and follow
-            ' GetFileTypes, which ExportNow and the backstage export page read them by.
+            ' Built from GetFileTypes, which ExportNow and the backstage export page read the index by.
+            fSave.Filter = String.Join("|", GetFileTypes.Select(Function(t) t.Name & "|*" & t.Extension))
+            ' Overrides the index set above. SaveFileDialog filter indexes start at 1.
             fSave.FilterIndex = fMain.Settings.Items.LastExportFormat
 
 
