@@ -72,20 +72,33 @@ Public Class ProductDownloadsTests
     ''' </summary>
     Private Shared Sub OnUiThread(work As Action)
         Dim ui As New Thread(Sub()
-                                 Dim here As New Control, auto As Boolean = WindowsFormsSynchronizationContext.AutoInstall
+                                 Dim here As New Control
                                  here.CreateControl()
-                                 SynchronizationContext.SetSynchronizationContext(New ControlContext(here))
-                                 WindowsFormsSynchronizationContext.AutoInstall = False
                                  Try
-                                     work()
+                                     PostingTo(here, work)
                                  Finally
-                                     WindowsFormsSynchronizationContext.AutoInstall = auto
                                      here.Dispose()
                                  End Try
                              End Sub) With {.IsBackground = True}
         ui.SetApartmentState(ApartmentState.STA)
         ui.Start()
         Assert.True(ui.Join(60000), "dialog did not finish")
+    End Sub
+
+    ''' <summary>
+    ''' Runs work with this thread's posts (and no WinForms context of its own) going to target's thread; the 022 and
+    ''' 024 tests use it too.
+    ''' </summary>
+    Friend Shared Sub PostingTo(target As Control, work As Action)
+        Dim auto As Boolean = WindowsFormsSynchronizationContext.AutoInstall, context = SynchronizationContext.Current
+        SynchronizationContext.SetSynchronizationContext(New ControlContext(target))
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        Try
+            work()
+        Finally
+            WindowsFormsSynchronizationContext.AutoInstall = auto
+            SynchronizationContext.SetSynchronizationContext(context)
+        End Try
     End Sub
 
     ''' <summary>Posts to the thread of a control (the 024 tests use it too).</summary>

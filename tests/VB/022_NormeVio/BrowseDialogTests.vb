@@ -117,21 +117,16 @@ Public Class BrowseDialogTests
         Using dlg As New TelsaTra.frmBrowseDialog With {.cloudClient = New IXRARIX.CloudServices.ProductDataClient(IXRARIX.CloudServices.ProductDataClient.dataModes.cloud)}
             ' The search's completion is posted to this thread, not to the thread of the process's first control (see
             ' 007's download test).
-            Dim here As New Control, auto As Boolean = WindowsFormsSynchronizationContext.AutoInstall, context = Threading.SynchronizationContext.Current
-            here.CreateControl()
-            Threading.SynchronizationContext.SetSynchronizationContext(New ProductDownloadsTests.ControlContext(here))
-            WindowsFormsSynchronizationContext.AutoInstall = False
-            Try
-                dlg.SearchProducts_Cloud("downlight")
-                For i = 1 To 400
-                    If dlg.txtCloudSearch.Enabled Then Exit For
-                    Application.DoEvents() : Threading.Thread.Sleep(50)
-                Next
-            Finally
-                WindowsFormsSynchronizationContext.AutoInstall = auto
-                Threading.SynchronizationContext.SetSynchronizationContext(context)
-                here.Dispose()
-            End Try
+            Using here As New Control
+                here.CreateControl()
+                ProductDownloadsTests.PostingTo(here, Sub()
+                                                          dlg.SearchProducts_Cloud("downlight")
+                                                          For i = 1 To 400
+                                                              If dlg.txtCloudSearch.Enabled Then Exit For
+                                                              Application.DoEvents() : Threading.Thread.Sleep(50)
+                                                          Next
+                                                      End Sub)
+            End Using
             Assert.True(dlg.txtCloudSearch.Enabled)
         End Using
     End Sub

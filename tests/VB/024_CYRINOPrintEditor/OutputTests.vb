@@ -245,10 +245,6 @@ Public Class OutputTests
         Dim script As String = Path.Combine(work, "script.xml"), oldUrl As String = CYRINO.ProductSelection.ProductDataBase.ProductInfoURL
         File.WriteAllText(script, "<brands><brand name=""BrandA"" acronym=""BA"" url=""http://127.0.0.1:9/a.exe"" dlname=""a.exe"" param="""" datemodified=""2024-05-01"" /></brands>")
         CYRINO.ProductSelection.ProductDataBase.ProductInfoURL = New Uri(script).AbsoluteUri
-        ' Completion of the dialog's download is posted to this thread (see 007's download test).
-        Dim auto As Boolean = WindowsFormsSynchronizationContext.AutoInstall, context = SynchronizationContext.Current
-        SynchronizationContext.SetSynchronizationContext(New ProductDownloadsTests.ControlContext(main))
-        WindowsFormsSynchronizationContext.AutoInstall = False
         Dim listed As String = Nothing
         OnDialog(Function(f)
                      Dim lv As ListView = Member(f, "ListView1")
@@ -258,10 +254,9 @@ Public Class OutputTests
                      Return True
                  End Function)
         Try
-            main.ShowProductUpdates() ' the bar's "Update"
+            ' Completion of the dialog's download is posted to this thread (see 007's download test).
+            ProductDownloadsTests.PostingTo(main, Sub() main.ShowProductUpdates()) ' the bar's "Update"
         Finally
-            WindowsFormsSynchronizationContext.AutoInstall = auto
-            SynchronizationContext.SetSynchronizationContext(context)
             CYRINO.ProductSelection.ProductDataBase.ProductInfoURL = oldUrl
         End Try
         Assert.Equal("BrandA,True,Not Installed", listed)
