@@ -10,6 +10,7 @@ Imports DevComponents.DotNetBar
 ''' through the program's own routing: AppInsertCommand / frmMain.ExecuteCommand / frmLayout.ExecuteCommand.
 ''' </summary>
 Public Class InsertAndFilesTests
+    Implements IDisposable
 
     Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
 
@@ -24,9 +25,16 @@ Public Class InsertAndFilesTests
         Next
     End Sub
 
-    ''' <summary>What the user does in each modal dialog the program opens. A timer on the test's thread finds the dialog;
-    ''' the answer runs from the message loop, so a dialog the answer opens is answered in its turn.</summary>
+    ''' <summary>After each test, a failed one too: its user stops answering and its windows close, so no later test meets them.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        User.Live.ToList().ForEach(Sub(u) u.Stop())
+        Application.OpenForms.OfType(Of frmMain).Where(Function(m) Not m.InvokeRequired).ToList().ForEach(Sub(m) m.Dispose())
+    End Sub
+
+    ''' <summary>What the user does in each modal dialog the program opens on the test's thread (not another test's). A timer
+    ''' on that thread finds the dialog; the answer runs from the message loop, so a dialog the answer opens is answered in its turn.</summary>
     Private Class User
+        Public Shared ReadOnly Live As New List(Of User)
         Public FileName As String = "", TemplateName As String = "", PdfPage As Integer = 1, Reply As String = "Yes"
         Public ReadOnly Seen As New List(Of String)
         Private ReadOnly answered As New HashSet(Of Form), firstSeen As New Dictionary(Of Form, Date)
@@ -35,10 +43,11 @@ Public Class InsertAndFilesTests
         Public Sub New()
             AddHandler timer.Tick, AddressOf Look
             timer.Start()
+            Live.Add(Me)
         End Sub
 
         Private Sub Look(sender As Object, e As EventArgs)
-            For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not answered.Contains(x)).ToArray()
+            For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) Not x.InvokeRequired AndAlso x.Modal AndAlso x.Visible AndAlso Not answered.Contains(x)).ToArray()
                 Dim answer As Action = Nothing
                 Select Case f.GetType().Name
                     Case "ErrorReport"
@@ -75,6 +84,7 @@ Public Class InsertAndFilesTests
 
         Public Sub [Stop]()
             timer.Dispose()
+            Live.Remove(Me)
         End Sub
     End Class
 
@@ -211,7 +221,7 @@ Public Class InsertAndFilesTests
         Assert.Contains("<labelgraphic ", xml)
         Assert.Contains("<synctitleblocks>0</synctitleblocks>", xml)
         main.ExecuteCommand("saveas", False)
-        Assert.Equal("SAVEASCOMPLETE", sent())
+        Assert.Equal("SAVEASCOMPLETE", sent() & String.Concat(user.Seen)) ' with the report of a failed save, if there is one
 
         ' Templates: the selected label as a user template and as the default label; the page as a template and as the default page.
         main.SelectedPage.DS.SelectedObject = main.SelectedPage.DS.Objects.Item(main.SelectedPage.DS.Objects.Count - 1)

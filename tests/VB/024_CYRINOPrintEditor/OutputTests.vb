@@ -15,7 +15,7 @@ Public Class OutputTests
     Private Shared Sub OnDialog(answer As Func(Of Form, Boolean))
         Dim t As New System.Windows.Forms.Timer With {.Interval = 200}, until As Date = Date.Now.AddSeconds(60)
         AddHandler t.Tick, Sub()
-                               Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Modal AndAlso x.Visible)
+                               Dim f = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) Not x.InvokeRequired AndAlso x.Modal AndAlso x.Visible)
                                If Date.Now < until AndAlso (f Is Nothing OrElse Not answer(f)) Then Return
                                t.Stop() : t.Dispose()
                                If Date.Now >= until Then f?.Close()

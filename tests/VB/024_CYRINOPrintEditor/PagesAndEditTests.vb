@@ -17,7 +17,7 @@ Public Class PagesAndEditTests
         Dim t As New Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms
-                                   If f.Modal AndAlso f.Visible AndAlso queue.Count > 0 Then
+                                   If Not f.InvokeRequired AndAlso f.Modal AndAlso f.Visible AndAlso queue.Count > 0 Then
                                        Dim a() As String = queue.Dequeue().Split("|"c)
                                        If a.Length = 2 Then f.Controls.OfType(Of TextBox)().First().Text = a(0)
                                        f.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = a.Last()).PerformClick()
