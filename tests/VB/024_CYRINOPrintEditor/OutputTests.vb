@@ -139,7 +139,7 @@ Public Class OutputTests
         main.Settings.Items.LastExportFormat = 7
         OnDialog(Function(f)
                      OnDialog(Function(g)
-                                  Dim ask = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Modal AndAlso x.Visible AndAlso x IsNot f)
+                                  Dim ask = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) Not x.InvokeRequired AndAlso x.Modal AndAlso x.Visible AndAlso x IsNot f)
                                   CType(ask?.AcceptButton, Button)?.PerformClick()
                                   Return ask IsNot Nothing
                               End Function)
