@@ -1567,7 +1567,7 @@ Namespace GraphicObjects
                     cropRect.Width = CropData.rect.Width * DesignSurface.Zoom * Factor
                     cropRect.Height = CropData.rect.Height * DesignSurface.Zoom * Factor
                     dd.Draw(g, -cropRect.X + 6, -cropRect.Y + 6, True, False, 1, True, CropData.isCropped, cropRect, DesignSurface.EnableDrawingLayers, DesignSurface.Layers)
-                    If True Then
+                    If False Then
                         Dim fnt As New Font("Segue UI", 12, FontStyle.Bold)
                         Dim sf As New StringFormat
                         sf.Alignment = StringAlignment.Near

@@ -81,6 +81,16 @@ Namespace CYRINO006
             Dim cut = CType(ds.Objects(1), IllustrationGraphic)
             Assert.True(cut.CropData.isCropped)
             Assert.Equal("A", ill.CutSectionList.Single().Title)
+            ill.RenderMode = IllustrationGraphic.RenderModes.RenderToBitmap
+            ed.Command("crop", False) ' in place, on a bitmap-mode view
+            ed.MouseDown(e, New Point(CInt(ill.X) + 50, CInt(ill.Y) + 50))
+            ed.MouseMove(e, New Point(CInt(ill.X) + 250, CInt(ill.Y) + 200))
+            ed.MouseUp(e, New Point(CInt(ill.X) + 250, CInt(ill.Y) + 200))
+            Dim bmp As New Bitmap(1100, 850)
+            Using g = Graphics.FromImage(bmp)
+                ill.Draw(g)
+            End Using
+            Assert.DoesNotContain(Enumerable.Range(0, 1100 * 850).Select(Function(i) bmp.GetPixel(i Mod 1100, i \ 1100)), Function(c) c.R > 150 AndAlso c.G < 80) ' no red text over the view
         End Sub
     End Class
 End Namespace
