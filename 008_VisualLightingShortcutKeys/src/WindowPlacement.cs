@@ -23,7 +23,7 @@ namespace VisualLightingShortcutKeys
         #region Window placement save/restore
 
         [DllImport("user32.dll", SetLastError = true)]
-        private static extern bool GetWindowPlacement(IntPtr hWnd, out WINDOWPLACEMENT lpwndpl);
+        private static extern bool GetWindowPlacement(IntPtr hWnd, ref WINDOWPLACEMENT lpwndpl);
 
         private static readonly UTF8Encoding encoding = new UTF8Encoding();
         private static readonly XmlSerializer serializer = new XmlSerializer(typeof(WINDOWPLACEMENT));
@@ -83,7 +83,8 @@ namespace VisualLightingShortcutKeys
         {
             IntPtr hwnd = new WindowInteropHelper(window).Handle;
             WINDOWPLACEMENT windowPlacement = new WINDOWPLACEMENT();
-            GetWindowPlacement(hwnd, out windowPlacement);
+            windowPlacement.length = Marshal.SizeOf(typeof(WINDOWPLACEMENT));
+            GetWindowPlacement(hwnd, ref windowPlacement);
             using (var memoryStream = new MemoryStream())
             {
                 using (var xmlTextWriter = new XmlTextWriter(memoryStream, Encoding.UTF8))
