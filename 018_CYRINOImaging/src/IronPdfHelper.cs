@@ -196,7 +196,7 @@ namespace CYRINO.Imaging
                 int totalPages = Math.Min(pdfDocument.PageCount, maxPages);
                 // Page indexes 0 up to N-1, as in the other methods.
                 List <int>pageNumbers=  Enumerable.Range(0, totalPages).ToList();
-                return pdfDocument.ToBitmap(horizontalResolution, null, pageNumbers, horizontalResolution).ToList();
+                return pdfDocument.ToBitmap(horizontalResolution, null, pageNumbers, 96).ToList();
             }
         }
 

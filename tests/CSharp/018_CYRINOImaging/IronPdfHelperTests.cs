@@ -40,6 +40,9 @@ namespace CYRINO.Tests.Imaging
             Assert.Equal(Path.Combine(dir, "fw1.png"), file);
             using (var bmp = new Bitmap(file))
                 Assert.Equal(new Size(36, 72), bmp.Size);
+            // A packet's pages are limited to the width and drawn at screen resolution, not at that many dots per inch.
+            foreach (var page in IronPdfHelper.PDFPagesToImages(Pdf, 2, ImageFormat.Png, 1200))
+                Assert.Equal(96, page.HorizontalResolution);
         }
     }
 }
