@@ -3099,9 +3099,9 @@ namespace IXRARIX.BaseDesigner.Information
 						}
 						else
 						{
-							// The first entry for a wire type stores the raw length without the
-							// multiplier or the user length; only later entries use them.
-							totals[child.WireTypeID] = len;
+							// The first entry for a wire type takes the user length or the
+							// multiplier by the same rule as later entries.
+							totals[child.WireTypeID] = userLengths && child.UserDistanceToParent > 0 ? child.UserDistanceToParent : len * multiplier;
 						}
 					}
 					if (child.HasChildren)

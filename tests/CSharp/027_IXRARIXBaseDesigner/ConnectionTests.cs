@@ -36,6 +36,8 @@ namespace CYRINO.Tests.BaseDesigner
             Assert.Equal(50, cable.QuantityDetail.Keys.Single());
             List<AuditMessage> audit = new ConnectionAudit(project).PerformAudit();
             Assert.Contains(audit, m => m.Title == "Low Power");
+            node.Parent.DrawingID = layout.DesignerID + 1; // the chain comes in from another drawing
+            Assert.Equal(100, project.Connections.WireSchedule(true, 2.0, layout.DesignerID).Single().Quantity);
         }
 
         [Fact]
