@@ -257,8 +257,10 @@ Friend Class clsFileEulumdat
 
 
             '3/30/2014 fix for weird symmetry
-            If tempH > 300 Then
-                DC.lhorA(DC.lHorNum - 1) = 360.0
+            ' A full circle that stops short of 360 gets a closing 360 plane in the spare element
+            ' after its last plane, which keeps its own angle. C0's candelas are copied to it below.
+            If tempH > 300 And tempH < 360 Then
+                DC.lhorA(DC.lHorNum) = 360.0
             End If
 
             '45 is last line, vertical start at line 46 (0 ref)'
@@ -313,6 +315,12 @@ Friend Class clsFileEulumdat
 
                 Next r
             Next c
+            If DC.lhorA(DC.lHorNum) = 360 Then
+                For r = 0 To DC.lVertNum - 1
+                    DC.lData(r, DC.lHorNum) = DC.lData(r, 0)
+                Next r
+                DC.lHorNum = DC.lHorNum + 1
+            End If
 
             Select Case Symmetry
                 Case 0

@@ -50,6 +50,24 @@ Public Class PhotometryTests
     End Sub
 
     <Fact>
+    Public Sub EulumdatFullCircleKeepsItsLastPlaneAndClosesAt360()
+        Dim lines As New List(Of String) From {"ACME", "1", "0", "12", "30", "2", "90", "R1", "EUL luminaire", "EUL-3", "full.ldt", "2020",
+            "600", "600", "80", "500", "500", "0", "0", "0", "0", "100", "80", "1", "0", "1", "1", "LED", "1000", "4000", "80", "25"}
+        lines.AddRange(Enumerable.Repeat("0.5", 10))
+        lines.AddRange(Enumerable.Range(0, 12).Select(Function(i) CStr(i * 30)))
+        lines.AddRange({"0", "90"})
+        For i = 0 To 11 ' C plane i * 30 holds 100 + 10 * i at both gamma angles
+            lines.AddRange({CStr(100 + i * 10), CStr(100 + i * 10)})
+        Next
+        Dim p As New PhotomTeldeno
+        Assert.Equal("", p.ParseFileFromString(String.Join(vbCrLf, lines) & vbCrLf, True, True, FileTypes.Eulumdat, "full.ldt"))
+        ' Turned by 270 degrees, C90 lands on 0, C330 on 240 and C60 on 330, and 360 repeats 0.
+        Dim c = p.DataClass.C
+        Assert.Equal(Enumerable.Range(0, 13).Select(Function(i) CSng(i * 30)), c.Horizontals)
+        Assert.Equal({130, 140, 150, 160, 170, 180, 190, 200, 210, 100, 110, 120, 130}, Enumerable.Range(0, 13).Select(Function(h) CInt(c.Candelas(1, h))))
+    End Sub
+
+    <Fact>
     Public Sub OwlTextWithoutAFinalLineBreakKeepsItsLastLine()
         Dim p As New PhotomTeldeno
         Assert.Equal("", p.ParseFile(OwlFile(), True))
