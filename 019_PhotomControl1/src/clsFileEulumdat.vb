@@ -188,9 +188,10 @@ Friend Class clsFileEulumdat
           maxting = DC.lhorA(cc)
         End If
         Next
-        ' A table reaching past 300 degrees has its last angle set to 360, so it closes the full
-        ' circle.
-        If maxting > 300 Then DC.lhorA(DC.lHorNum - 1) = 360
+        ' A table reaching past 300 degrees but short of 360 gets a closing 360 plane in the spare
+        ' element after its last plane, which keeps its own angle, so it closes the full circle.
+        ' C0's candelas are copied to it once they are read.
+        If maxting > 300 And maxting < 360 Then DC.lhorA(DC.lHorNum) = 360
 
 
             cStep = "Create angles arrays, vertical"
@@ -237,6 +238,12 @@ Friend Class clsFileEulumdat
                     cRow += 1
                 Next V
             Next h
+            If DC.lhorA(DC.lHorNum) = 360 Then
+                For V = 0 To DC.lVertNum - 1
+                    DC.lData(V, DC.lHorNum) = DC.lData(V, 0)
+                Next V
+                DC.lHorNum += 1
+            End If
         Select Case iSymmetry
             Case 0
                 'Verify layout
