@@ -853,9 +853,9 @@ Public Class CPhotometry : Inherits BasePhotometry
                     SumVert = SumVert + Me.Candelas(j, Me.HorizontalCount - 1) * Interval
                     TotalInterval = 180
                 Else
-                    ' For a full circle, the end weights use the gap across 360 back to the first
-                    ' angle.
-                    Interval = (360 - Me.Horizontals(Me.HorizontalCount - 1) + Me.Horizontals(0)) / 2
+                    ' For a full circle, each end weight takes half the gap across 360 back to the
+                    ' first angle plus half its inner interval.
+                    Interval = (360 - Me.Horizontals(Me.HorizontalCount - 1) + Me.Horizontals(1)) / 2
                     SumVert = Me.Candelas(j, 0) * Interval
                     Interval = (360 + Me.Horizontals(0) - Me.Horizontals(Me.HorizontalCount - 2)) / 2
                     SumVert = SumVert + Me.Candelas(j, Me.HorizontalCount - 1) * Interval
