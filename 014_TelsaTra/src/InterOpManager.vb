@@ -536,9 +536,12 @@ Public Class InterOpManager
                     Directory.CreateDirectory(directoryName)
                 End If
 
-                Using stream_writer = File.Create(p)
-                    StreamUtils.Copy(z, stream_writer, buffer)
-                End Using
+                ' A directory entry has no data; its folder was made above.
+                If Not e.IsDirectory Then
+                    Using stream_writer = File.Create(p)
+                        StreamUtils.Copy(z, stream_writer, buffer)
+                    End Using
+                End If
                 e = z.GetNextEntry()
                 ' When the archive holds several .rfa entries, the last one extracted wins. If
                 ' there are none, OutputRevitFile keeps whatever the caller passed in.

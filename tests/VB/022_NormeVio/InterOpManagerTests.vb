@@ -79,6 +79,7 @@ Public Class InterOpManagerTests
     Public Sub DownloadsRevitModelZipAndSkipsEntriesLeavingTheFolder()
         Dim zip As New MemoryStream()
         Using z As New ZipOutputStream(zip)
+            z.PutNextEntry(New ZipEntry("fam/")) ' a directory entry, as ordinary zips hold
             For Each name In {"fam/lum.rfa", "../outside.rfa"}
                 z.PutNextEntry(New ZipEntry(name))
                 z.Write({1, 2, 3}, 0, 3)
