@@ -486,9 +486,11 @@ Partial Public Class InterOpManager
                     Directory.CreateDirectory(theDirectory)
                 End If
 
-                Using streamWriter As FileStream = File.Create(fileName)
-                    StreamUtils.Copy(stream, streamWriter, data)
-                End Using
+                If Not theEntry.IsDirectory Then
+                    Using streamWriter As FileStream = File.Create(fileName)
+                        StreamUtils.Copy(stream, streamWriter, data)
+                    End Using
+                End If
 
                 theEntry = stream.GetNextEntry()
 
