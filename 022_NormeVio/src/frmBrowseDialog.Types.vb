@@ -165,9 +165,8 @@ Partial Public Class frmBrowseDialog
 
 
 
-    ' Only a result count above one builds the gallery; a single match falls through to the
-    ' photometry search, as does none.
-    If iwebpageList.Count > 1 Then
+    ' Any matching page builds the gallery; with none the photometry search runs instead.
+    If iwebpageList.Count > 0 Then
 
       Dim prevBrand As String = ""
       For Each page In iwebpageList.ToArray

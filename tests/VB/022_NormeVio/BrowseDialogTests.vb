@@ -132,6 +132,36 @@ Public Class BrowseDialogTests
     End Sub
 
     <Fact>
+    Public Sub ACloudSearchWithOneMatchShowsThatPage()
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start() : Dim port = CType(l.LocalEndpoint, Net.IPEndPoint).Port : l.Stop()
+        ' The stand-in is started and stopped on a thread of its own: it leaves an ambient transaction on its thread (see CloudCallTests).
+        Dim host As New CloudServer.CloudHost(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CloudServerData"), Path.Combine(Path.GetTempPath(), "s022" & Guid.NewGuid.ToString("N")))
+        Dim th As New Threading.Thread(Sub() host.Start(port))
+        th.Start() : th.Join()
+        Dim page As DevComponents.DotNetBar.LabelItem = Nothing
+        Using dlg As New TelsaTra.frmBrowseDialog With {.cloudClient = New IXRARIX.CloudServices.ProductDataClient(IXRARIX.CloudServices.ProductDataClient.dataModes.cloud)}
+            ' The client is pointed at the stand-in, whose catalogue has one page named DL4.
+            GetType(IXRARIX.CloudServices.ProductDataClient).GetField("_client", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(dlg.cloudClient,
+                New IXRARIX.CloudServices.VisualPublicProdData.VisualProductDataServiceSoapClient(New ServiceModel.BasicHttpBinding(), New ServiceModel.EndpointAddress(host.ProductDataURL)))
+            Using here As New Control
+                here.CreateControl()
+                ProductDownloadsTests.PostingTo(here, Sub()
+                                                          dlg.SearchProducts_Cloud("DL4")
+                                                          For i = 1 To 400
+                                                              page = dlg.itPnlThumbnails.Items.OfType(Of DevComponents.DotNetBar.LabelItem).FirstOrDefault(Function(it) it.Text = "DL4")
+                                                              If page IsNot Nothing AndAlso page.Image IsNot Nothing Then Exit For
+                                                              Application.DoEvents() : Threading.Thread.Sleep(50)
+                                                          Next
+                                                      End Sub)
+            End Using
+        End Using
+        th = New Threading.Thread(Sub() host.Dispose())
+        th.Start() : th.Join()
+        Assert.NotNull(page?.Image)
+    End Sub
+
+    <Fact>
     Public Sub SavingADatabaseProductKeepsTheFileBytes()
         Dim data = SampleDataCopy(), proj = Path.Combine(data, "proj")
         Dim blob = Text.Encoding.GetEncoding("iso-8859-1").GetBytes("IESNA:LM-63-2002" & vbLf & "[LUMINAIRE] Encastr" & ChrW(233) & vbLf)
