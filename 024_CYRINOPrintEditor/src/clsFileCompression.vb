@@ -72,9 +72,8 @@ Public Class clsFileCompression
                 Dim StreamContents(CType(FileStream.Length - 1, Integer)) As Byte
                 FileStream.Read(StreamContents, 0, StreamContents.Length)
 
-                ' The entry is named with the path exactly as GetFiles returned it, including the
-                ' directory part.
-                Dim entry As ICSharpCode.SharpZipLib.Zip.ZipEntry = New ICSharpCode.SharpZipLib.Zip.ZipEntry(fi)
+                ' The entry is named by the file's name alone, as it lies directly in dir.
+                Dim entry As ICSharpCode.SharpZipLib.Zip.ZipEntry = New ICSharpCode.SharpZipLib.Zip.ZipEntry(IO.Path.GetFileName(fi))
                 entry.DateTime = DateTime.Now
                 ' Size is taken before the file stream is closed.
                 entry.Size = FileStream.Length

@@ -154,6 +154,21 @@ Public Class OutputTests
     End Sub
 
     <Fact>
+    Public Sub ZipOfAFolderNamesItsFilesInside()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "pe024-" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(dir)
+        File.WriteAllText(Path.Combine(dir, "Project.xml"), "<project/>")
+        OnDialog(Function(f)
+                     CType(f.AcceptButton, Button)?.PerformClick() ' "Operation complete"
+                     Return True
+                 End Function)
+        Call New clsFileCompression().ZipDirectory(dir, dir & ".zip")
+        Using zip As New ICSharpCode.SharpZipLib.Zip.ZipFile(dir & ".zip")
+            Assert.Equal("Project.xml", zip(0).Name)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HostCommandsInTheProjectFolderAreCarriedOut()
         Dim work As String = Nothing, main = StartOnShippedData(work)
         Dim folder As String = main.ProjectDirectory, toHost As String = Path.Combine(folder, "cmdfromprinteditor.txt")
