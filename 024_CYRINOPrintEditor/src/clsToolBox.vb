@@ -30,6 +30,11 @@ Public Class clsToolBox
     ''' the button is touched.
     ''' </summary>
     Private Sub productsWorker_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles productsWorker.DoWork
+        ' The button and the form's buttons belong to the window's thread, so the work runs there.
+        If fMain.InvokeRequired Then
+            fMain.Invoke(New MethodInvoker(Sub() productsWorker_DoWork(sender, e)))
+            Exit Sub
+        End If
 
         Dim arg = CType(e.Argument, argStructure)
         Dim btn = arg.drawingButton

@@ -238,6 +238,22 @@ Public Class OutputTests
         Assert.Contains("License key not found", report)
         Assert.False(PhotometryTELDENO.modGlobal.IsValidated)
         Assert.False(Directory.Exists(Path.Combine(main.ProjectDirectory, "Products")))
+        ' Opened again (the same report), the schedule's products are listed: none downloaded, so the products
+        ' buttons go off, on the window's thread.
+        Dim offThread As Boolean = False
+        For Each b As Object In {Member(main, "btnProducts"), main.btnProducts2}
+            AddHandler CType(Member(b, "View"), ToolStripItem).EnabledChanged, Sub() offThread = offThread Or main.InvokeRequired
+        Next
+        report = Nothing
+        OnDialog(Function(f)
+                     report = Texts(f)
+                     f.Close()
+                     Return True
+                 End Function)
+        main.ProjectOpen(Path.Combine(main.ProjectDirectory, "Project.xml"))
+        WaitFor(Function() Not main.btnProducts2.Enabled, 10)
+        Assert.Equal({False, False}, {main.btnProducts2.Enabled, offThread})
+        Assert.Contains("License key not found", report)
         ' Its "Reloading Project" window stays open until a reload without the schedule gets through.
         File.Delete(Path.Combine(main.ProjectDirectory, "Luminaire Schedule.xml"))
         main.ExecuteCommand("refreshproj", False)
