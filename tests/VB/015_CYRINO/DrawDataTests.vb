@@ -74,6 +74,20 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub PlainTextStartsANewLineAtEachBreakAndACloneKeepsEveryLine()
+            Dim tc As New UDT_TextCollection
+            Dim font As New Font("Verdana", 10)
+            Using bmp As New Bitmap(10, 10), g = Graphics.FromImage(bmp)
+                tc.AddPlainText("ab" & vbCrLf & "cd" & vbCr & "ef", New Rectangle(0, 0, 300, 100), font, Color.Black, Enums.TextAlignments.Left, Enums.VerticalAlignments.Near, 0, 0, g)
+                Assert.Equal({"ab", "cd", "ef"}, tc.TextCollection(0).s_Text)
+                Dim copy = DirectCast(tc.Clone(), UDT_TextCollection).TextCollection(0)
+                Assert.Equal({"ab", "cd", "ef"}, copy.s_Text)
+                Assert.Equal(tc.TextCollection(0).Points2D.Select(Function(p) p.Y), copy.Points2D.Select(Function(p) p.Y))
+                Assert.Equal(CSng(font.Height * 3), tc.GetTextHeight("ab" & vbLf & "cd" & vbCr & "ef", g, font, 300, 100))
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub PointsStillDrawAfterABinarySaveAndLoad()
             Dim dd As New DrawData(False)
             dd.CollectionPoint.AddSingle(New Point(80, 20), Color.Green, 9, Enums.PointStyles.Point, 1)

@@ -36,8 +36,9 @@ Namespace DesignSurface.Drawing
         Public DrawingPoints() As PointF
 
         ''' <summary>
-        ''' Copies the data into fresh arrays sized by Points3D, so only that many lines are copied.
-        ''' TextFont is shared by reference, and isCropped is reset to False.
+        ''' Copies the data into fresh arrays sized by s_Text, so every line is copied, also the
+        ''' wrapped lines of plain text, which has a single 3D point. TextFont is shared by
+        ''' reference, and isCropped is reset to False.
         ''' </summary>
         Public Function Clone() As type_TextCollection
             Dim X1, X2 As Integer
@@ -62,16 +63,16 @@ Namespace DesignSurface.Drawing
 
             Clone.Bounds = Bounds
 
-            X1 = Points3D.Length
-            ReDim Clone.Points3D(X1 - 1)
+            X1 = s_Text.Length
+            ReDim Clone.Points3D(Points3D.Length - 1)
             ReDim Clone.Points2D(X1 - 1)
             ReDim Clone.DrawingPoints(X1 - 1)
             ReDim Clone.s_Text(X1 - 1)
             For X2 = 0 To X1 - 1
-                Clone.Points3D(X2) = Common.Assign3D(Points3D(X2).X, Points3D(X2).Y, Points3D(X2).Z)
-                ' Points2D is rebuilt from the 3D X and Y rather than copied, so screen positions
-                ' must be recomputed after cloning. DrawingPoints is sized but left empty.
-                Clone.Points2D(X2) = New Common.POINTAPI(Points3D(X2).X, Points3D(X2).Y)
+                If X2 < Points3D.Length Then Clone.Points3D(X2) = Common.Assign3D(Points3D(X2).X, Points3D(X2).Y, Points3D(X2).Z)
+                ' Points2D is copied by X and Y, so each line keeps its place; isVisible starts
+                ' True again. DrawingPoints is sized but left empty.
+                Clone.Points2D(X2) = New Common.POINTAPI(Points2D(X2).X, Points2D(X2).Y)
                 Clone.s_Text(X2) = s_Text(X2)
             Next X2
         End Function
@@ -383,7 +384,9 @@ Namespace DesignSurface.Drawing
             b_IsReturn = Left(xs_Text, 1) = vbCr Or Left(xs_Text, 1) = vbCrLf Or Left(xs_Text, 1) = vbLf
             If b_IsReturn Then
                 returnCount += 1
-                If returnCount = 1 Then
+                ' Only the carriage return of a first CR LF pair is taken here; the break itself
+                ' is taken below.
+                If returnCount = 1 AndAlso xs_Text.StartsWith(vbCrLf) Then
                     xs_Text = xs_Text.Remove(0, 1)
                 End If
             End If
@@ -397,7 +400,7 @@ Namespace DesignSurface.Drawing
             If size.Width >= BoundsWidth Then
                 If b_IsReturn Then
                     xs_Text = xs_Text.Substring(1, xs_Text.Length - 1)
-                    xs_Text = xs_Text.Replace(vbCr, "")
+                    xs_Text = xs_Text.Replace(vbCrLf, vbLf)
                     xs_Text = xs_Text.Replace(vbCrLf, "")
 
                 Else
@@ -490,7 +493,9 @@ Namespace DesignSurface.Drawing
 
             If b_IsReturn Then
                 returnCount += 1
-                If returnCount = 1 Then
+                ' Only the carriage return of a first CR LF pair is taken here; the break itself
+                ' is taken below.
+                If returnCount = 1 AndAlso xs_Text.StartsWith(vbCrLf) Then
                     xs_Text = xs_Text.Remove(0, 1)
                 End If
             End If
@@ -506,7 +511,7 @@ Namespace DesignSurface.Drawing
             If b_IsReturn Or size.Width >= BoundsWidth Then
                 If b_IsReturn Then
                     xs_Text = xs_Text.Substring(1, xs_Text.Length - 1)
-                    xs_Text = xs_Text.Replace(vbCr, "")
+                    xs_Text = xs_Text.Replace(vbCrLf, vbLf)
                     xs_Text = xs_Text.Replace(vbCrLf, "")
 
                 Else
