@@ -386,7 +386,8 @@ Partial Public Class ImageGraphic
     <System.ComponentModel.Description("")> _
     Public Shadows Property Scale() As String
         Get
-            ' 1 (one) is always 100% scale
+            ' 1 (one) is always 100% scale. With no image loaded yet there is no scale to give.
+            If Me.m_Image Is Nothing Then Return ""
             Return CInt(Me.Width / Me.m_Image.Width * 100) & "%"
 
         End Get
@@ -613,10 +614,11 @@ Partial Public Class ImageGraphic
     Public Overrides Function LoadDataSet(ByVal FirstTimeLoaded As Boolean) As Boolean
 
         Try
-            ' This is True unless something throws. Bitmap load failures are swallowed, so only
-            ' metafile errors or a missing surface give False.
-            Me.SetImageFromFile(Me.DesignSurface.WorkingDirectory & Me.DataSource, False)
-            Return True
+            ' This is False when the image cannot be loaded from the data source or its
+            ' alternative and the object holds no image either, or when a metafile error or a
+            ' missing surface throws. An image set before, such as from the file an insert
+            ' picked, stays and counts.
+            Return Me.SetImageFromFile(Me.DesignSurface.WorkingDirectory & Me.DataSource, False) OrElse Not Me.m_Image Is Nothing
         Catch ex As Exception
             Return False
         End Try
@@ -630,8 +632,7 @@ Partial Public Class ImageGraphic
     ''' <param name="CopyImageFile">Indicates if the image file should be copied to the working directory.</param>
     ' ----------------------------------------------------------------------
     Public Function SetImageFromFile(ByVal FileName As String, ByVal CopyImageFile As Boolean) As Boolean
-        ' The result is False only when the copy fails. A failed bitmap load still returns this
-        ' value.
+        ' The result is False when the copy fails or the bitmap cannot be loaded.
         Dim Result As Boolean = True
 
         ' copy imagefile
@@ -690,10 +691,11 @@ Partial Public Class ImageGraphic
 
             ' open the file
             Try
-                ' Failures are swallowed and the previous image stays.
+                ' On a failure the previous image stays and False is returned.
                 Me.Image = CYRINO.Imaging.ImagingUtility.GetImageFromFile(FileName)
                 Return True
             Catch ex As Exception
+                Result = False
             End Try
 
         End If

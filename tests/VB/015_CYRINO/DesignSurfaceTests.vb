@@ -101,6 +101,21 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub AnImageWithNoPictureYetShowsItsScaleWhileMouseResized()
+            Dim ds As New TestSurface()
+            Dim img = ds.Place(New ImageGraphic, 480, 96)
+            img.SetSize(New Size(96, 96), True)
+            ds.Click(500, 120)
+            Using bmp As New Bitmap(1100, 850), g = Graphics.FromImage(bmp)
+                img.GripperItems.DrawGrippers(g, 1)
+                Dim grip = img.GripperItems.Cast(Of GripperItem).First(Function(gi) gi.GripType = Enums.GripTypes.Size_SE).Bounds
+                ds.Press(grip.X + grip.Width \ 2, grip.Y + grip.Height \ 2)
+                Assert.True(ds.IsMouseResizing)
+                img.Draw(g)
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub InPlaceTextEditorWritesTheTypedTextIntoTheLabel()
             Using f As New Form With {.Width = 900, .Height = 700}
                 Dim ds As New TestSurface With {.Dock = DockStyle.Fill}

@@ -14,6 +14,9 @@ Namespace CYRINO015
             OnMouseDown(New MouseEventArgs(button, 1, x, y, 0))
             OnMouseUp(New MouseEventArgs(button, 1, x, y, 0))
         End Sub
+        Public Sub Press(x As Integer, y As Integer)
+            OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+        End Sub
         Public Sub Drag(x1 As Integer, y1 As Integer, x2 As Integer, y2 As Integer)
             OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, x1, y1, 0))
             OnMouseMove(New MouseEventArgs(MouseButtons.Left, 0, x2, y2, 0))

@@ -51,6 +51,16 @@ Namespace CYRINO015
         End Sub
 
         <Fact>
+        Public Sub AnImageBoundToAMissingFileReportsItsDataNotLoaded()
+            Dim ds As New TestSurface()
+            Using pic As New Bitmap(30, 20) : pic.Save(ds.WorkingDirectory & "logo.png", Drawing.Imaging.ImageFormat.Png) : End Using
+            Dim img = ds.Place(New ImageGraphic With {.DataSource = "missing.png"}, 48, 48)
+            Assert.False(img.LoadDataSet(False))
+            img.DataSource = "logo.png"
+            Assert.True(img.LoadDataSet(False))
+        End Sub
+
+        <Fact>
         Public Sub ObjectsFromXmlFileAndStringAddTheItemsToTheSurface()
             Dim ds As New TestSurface()
             Dim lbl = ds.Place(New LabelGraphic With {.Text = "from file"}, 10, 10)
