@@ -131,6 +131,10 @@ Namespace CYRINO015
                 layers.m_LayersList.First(Function(l) l.Type = DrawData.LayerTypes.Illustration).Visible = False
                 dd.Draw(g, 0, 0, EnableDrawingLayers:=True, Layers:=layers)
                 Assert.Equal(Color.White.ToArgb(), bmp.GetPixel(25, 25).ToArgb())
+                g.TranslateTransform(5, 5)
+                Dim fresh As New DrawData(False)
+                fresh.Draw(g, 0, 0, scale:=0)
+                Assert.Equal(5.0F, g.Transform.OffsetX)
             End Using
         End Sub
     End Class

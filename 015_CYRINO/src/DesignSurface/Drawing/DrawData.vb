@@ -204,7 +204,7 @@ Namespace DesignSurface.Drawing
                     mcls_UDT_TextCollection.Draw(g, isCropped, CropRect, EnableDrawingLayers, Layers)
                 End If
             End If
-            If ScaleFactor <> 0 Then
+            If ScaleFactor <> 0 AndAlso scale <> 0 Then
                 g.EndContainer(gCon)
                 ' Under Mono the clip keeps this container's offset after EndContainer (later IsVisible tests
                 ' fail); setting the restored transform again puts it back.
