@@ -41,8 +41,13 @@ Namespace GraphicObjects
 #End Region
 
 #Region "Object Drawing Functions"
+    ''' <summary>
+    ''' The copy holds the same objects in a list of its own, so adding or removing on it leaves
+    ''' this collection as it is.
+    ''' </summary>
     Public Overridable Function Clone() As GraphicObjectCollection
-        Return Me.MemberwiseClone
+        Clone = New GraphicObjectCollection(m_DesignSurface, m_Container)
+        Clone.InnerList.AddRange(Me.InnerList)
     End Function
 
     ''' <summary>
@@ -280,6 +285,8 @@ NewTry:
         Dim TopObjs As New ArrayList
         For Each Obj As GraphicObject In FoundObjs
             If Obj.Y <= CurrentY Then
+                ' A higher row found later drops the objects kept from lower rows.
+                If Obj.Y < CurrentY Then TopObjs.Clear()
                 CurrentY = Obj.Y
                 TopObjs.Add(Obj) 'There could be more than one object at the same row
             End If

@@ -45,6 +45,9 @@ Namespace CYRINO015
             Dim ds As New TestSurface()
             Dim l = TwoLabels(ds)
             Dim c = DirectCast(ds.Clone(), CYRINO.DesignSurface.DesignSurface)
+            Dim list = ds.Objects.Clone()
+            list.Remove(l(0))
+            Assert.Equal({l(1)}, list.Cast(Of GraphicObject).ToArray())
             Assert.Equal(l, ds.Objects.Cast(Of GraphicObject).ToArray())
             Assert.Equal({"one", "two"}, c.Objects.Cast(Of LabelGraphic).Select(Function(o) o.Text).ToArray())
             Assert.DoesNotContain(l(0), c.Objects.Cast(Of GraphicObject))
@@ -98,6 +101,19 @@ Namespace CYRINO015
             Assert.Equal(1, deleted)
             ds.SelectAll()
             Assert.Equal(2, ds.SelectedItems.Count)
+        End Sub
+
+        <Fact>
+        Public Sub TabStepsDownThePageRowByRow()
+            Dim ds As New TestSurface()
+            Dim top = ds.Place(New LabelGraphic With {.Text = "top"}, 96, 96)
+            Dim low = ds.Place(New LabelGraphic With {.Text = "low"}, 48, 480)
+            Dim mid = ds.Place(New LabelGraphic With {.Text = "mid"}, 480, 240)
+            ds.Click(100, 100)
+            ds.Key(Keys.Tab)
+            Assert.Same(mid, ds.SelectedObject)
+            ds.Key(Keys.Tab)
+            Assert.Same(low, ds.SelectedObject)
         End Sub
 
         <Fact>
