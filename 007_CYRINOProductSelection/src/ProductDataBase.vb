@@ -531,6 +531,7 @@ Public Class ProductDataBase
             Dim ext As String = (fileReader("Extension")).ToString & ""
             ext = ext.Replace(".", "")
             retFileFullName = ToDirectory & JustAName & "." & ext 'The full path name of the unpacked file
+            If Not IO.Directory.Exists(ToDirectory) Then IO.Directory.CreateDirectory(ToDirectory)
 
             ' For example, brand "BrandA" and family "Down Light" give DBDirectory &
             ' "downloads\BrandA\Down_Light\".

@@ -45,6 +45,11 @@ Public Class ProductDataBaseTests
         Assert.Equal(New Byte() {2, 7, 7}, File.ReadAllBytes(Path.Combine(prod, "image.jpg")))
         Assert.Equal(New Byte() {3, 7, 7}, File.ReadAllBytes(Path.Combine(prod, "specsheet.pdf")))
         Assert.Equal(New Byte() {4, 7, 7}, File.ReadAllBytes(Path.Combine(prod, "model.vmf")))
+
+        ' A target folder that doesn't exist yet is made for the unpacked file.
+        Dim newDir As String = Path.Combine(root, "new") & "/"
+        Assert.Equal(newDir & "specsheet.pdf", db.UnPackFileAndCache(3, "specsheet", newDir, "BrandA", "Down Light", 10, False))
+        Assert.Equal(New Byte() {3, 7, 7}, File.ReadAllBytes(newDir & "specsheet.pdf"))
         Directory.Delete(root, True)
     End Sub
 
