@@ -150,12 +150,13 @@ namespace Eng_KDop
 
                     var startTemp = new KDop(group, splitLevel);
 
-                    // The whole-solid center is added once per group, so the key depends on the
-                    // solid's position after the origin transform as well as on its group count.
-                    // startTemp is built but never feeds into the key.
+                    // The whole-solid center is added once per group, and each group adds its face
+                    // count and its own box bounds (each weighted by its index), so groups of
+                    // different shapes give different keys.
                     key += (
                             Math.Round(center.X, 2) + Math.Round(center.Y, 2) + Math.Round(center.Z, 2)
                            );
+                    key += group.Count() + startTemp.Distances.Select((d, i) => Math.Round(d, 2) * (i + 1)).Sum();
                 }
                 #endregion
 

@@ -45,6 +45,19 @@ namespace CYRINO.Tests.EngKDop
         }
 
         [Fact]
+        public void SameNamedSolidsWithDifferentGroupShapesKeepTheirOwnFaces()
+        {
+            List<Eng_KDop.Polygon> Faces(float x, float s) => GeometryFile.Cube(x, 0, 0, s).Select(f => new Eng_KDop.Polygon(f.Select(v => new Eng_KDop.XYZ(v[0], v[1], v[2])).ToArray(), new Eng_KDop.XYZ(0, 0, 1), 7, 0, 0.5f)).ToList();
+            Eng_KDop.SolidStruct Solid(int id, float x, float s) => new Eng_KDop.SolidStruct { id = id, name = "s", group_faces = { Faces(0, 1), Faces(x, s) },
+                transformToOrigin = new System.Windows.Media.Media3D.Matrix3D(1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 10, 0, 0, 1) };
+            var perform = typeof(Eng_KDop.Polygon).Assembly.GetType("Eng_KDop.Program").GetMethod("PerformKDOPS");
+
+            var output = (IEnumerable<Eng_KDop.SolidStruct>)perform.Invoke(null, new object[] { new[] { Solid(1, 2, 1), Solid(2, 2.5f, 0.5f) } }); // same overall box, colours and group count
+
+            Assert.Equal(12.5, output.Single(s => s.id == 2).group_faces[1].SelectMany(p => p.vertexArray).Min(v => v.X), 4);
+        }
+
+        [Fact]
         public void APlaneThroughBothArmsOfAUShapedFaceLeavesTwoPieces()
         {
             var u = new[] { (0, 0), (3, 0), (3, 3), (2, 3), (2, 1), (1, 1), (1, 3), (0, 3) }.Select(p => new Eng_KDop.XYZ(p.Item1, p.Item2, 0)).ToArray();
