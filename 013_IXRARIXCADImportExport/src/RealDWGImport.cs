@@ -1130,6 +1130,18 @@ namespace IXRARIX.CADImportExport
             return 1;
         }
 
+        /// <summary>
+        /// Stands in for System.Drawing's ColorTranslator in this class: the table's codes have their
+        /// leading zeros dropped ("#FF" is 0000FF), so each is padded to six digits before it is read.
+        /// </summary>
+        private static class ColorTranslator
+        {
+            public static Color FromHtml(string code)
+            {
+                return System.Drawing.ColorTranslator.FromHtml("#" + code.TrimStart('#').PadLeft(6, '0'));
+            }
+        }
+
         private void CreateAutoCADColors()
         {
             // The table uses Add, so it must be filled once per instance. A second call on the
@@ -1390,6 +1402,9 @@ namespace IXRARIX.CADImportExport
             AutoCADColor.Add(253, ColorTranslator.FromHtml("#BABABA"));
             AutoCADColor.Add(254, ColorTranslator.FromHtml("#DCDCDC"));
             AutoCADColor.Add(255, ColorTranslator.FromHtml("#FFFFFF"));
+            // Entries 10 to 249 are stored blue, green, red, so their red and blue are swapped back.
+            for (int i = 10; i < 250; i++)
+                AutoCADColor[i] = Color.FromArgb(AutoCADColor[i].B, AutoCADColor[i].G, AutoCADColor[i].R);
         }
     }
 }

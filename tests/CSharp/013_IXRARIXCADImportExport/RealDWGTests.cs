@@ -46,4 +46,22 @@ public class RealDWGTests
         Assert.Equal(Text.HAlign.Center, text.HorizontalAlignment);
         Assert.Equal("Walls", back.Layers.FindLayer(text.Layer).Name);
     }
+
+    [Fact]
+    public void StandardColourIndicesImportAsTheirColours()
+    {
+        string dir = Path.Combine(Path.GetTempPath(), "cad013 " + Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
+        Directory.CreateDirectory(dir);
+        Environment.SetEnvironmentVariable("REALDWG_CONVERTER", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RealDWGConverter.exe"));
+        string Line(int aci, int y) => $"0\nLINE\n8\nL\n62\n{aci}\n10\n0\n20\n{y}\n11\n9\n21\n{y}\n";
+        File.WriteAllText(dir + "aci.dxf", "0\nSECTION\n2\nTABLES\n0\nLAYER\n2\nL\n62\n30\n70\n0\n0\nENDSEC\n0\nSECTION\n2\nENTITIES\n"
+            + Line(10, 1) + Line(28, 2) + Line(240, 3) + Line(256, 4) + "0\nENDSEC\n0\nEOF\n");
+
+        EntityManager back = new RealDWGImport().RealDWGImportFile(dir + "aci.dxf", dir, 1.0);
+        Directory.Delete(dir, true);
+
+        // 10 red, 28 dark brown, 240 red with some blue; the last takes its layer's 30, orange
+        Assert.Equal(new[] { Color.FromArgb(255, 0, 0), Color.FromArgb(38, 9, 0), Color.FromArgb(255, 0, 63), Color.FromArgb(255, 127, 0) }.Select(c => c.ToArgb()),
+            back.GetAllType<Polyline>().OrderBy(l => l.Vertices[0].Y).Select(l => l.Color.ToArgb()));
+    }
 }
