@@ -507,9 +507,9 @@ Friend Class clsFileBuild
             sb.AppendLine("1.00")
         Next
 
-        ' Uneven spacing: the stored angles are written, then extended by adding stored angles to
-        ' the last one, stopping at 360. Indexes past the stored list throw, and the empty Catch
-        ' skips them.
+        ' Uneven spacing: the stored angles are written, then extended to NumCs angles by adding
+        ' the last one, then its multiples, to each stored angle from the second onward, stopping
+        ' at 360. For example, one quadrant of 0, 30, 90 adds 120, 180, 210, 270 and 300.
         If HorizAng = 0.0 Then
             For i = 0 To dc.C.HorizontalCount - 1
                 sb.AppendLine(cString(dc.C.Horizontals(i)))
@@ -517,9 +517,9 @@ Friend Class clsFileBuild
             Dim cycles As Integer = NumCs - dc.C.HorizontalCount
             Dim LastAngle As Single = dc.C.Horizontals(dc.C.HorizontalCount - 1)
             Dim b As Integer = 0
-            For i = 0 To cycles
+            For i = 0 To cycles - 1
                 Try
-                    Dim newAngle As Single = dc.C.Horizontals(i + 1) + LastAngle
+                    Dim newAngle As Single = dc.C.Horizontals((i Mod (dc.C.HorizontalCount - 1)) + 1) + LastAngle * ((i \ (dc.C.HorizontalCount - 1)) + 1)
                     If newAngle <= 360 Then
                         sb.AppendLine(cString(newAngle))
                     End If
