@@ -72,15 +72,15 @@ Public Class CPhotometry
         End Get
     End Property
 
-    Public ReadOnly Property CandelaValue_Beam() As Short
+    Public ReadOnly Property CandelaValue_Beam() As Single
         Get
-            ' The implicit Short conversion rounds to even and overflows from a MaxCdValue of
-            ' about 65535 up (327675 for the field value).
+            ' Beam threshold is half the peak and the field threshold a tenth: a 70000 cd peak
+            ' gives 35000 cd and 7000 cd.
             Return MaxCdValue * 0.5
         End Get
     End Property
 
-    Public ReadOnly Property CandelaValue_Field() As Short
+    Public ReadOnly Property CandelaValue_Field() As Single
         Get
             Return MaxCdValue * 0.1
         End Get

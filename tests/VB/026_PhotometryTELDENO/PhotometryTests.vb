@@ -300,6 +300,13 @@ Public Class PhotometryTests
     End Sub
 
     <Fact>
+    Public Sub BeamAndFieldCandelaOfAPeakAbove65535AreHalfAndATenth()
+        Dim c As New CPhotometry(New DataClass) With {.MaxCdValue = 70001}
+        Assert.Equal(35000.5F, c.CandelaValue_Beam, 1)
+        Assert.Equal(7000.1F, c.CandelaValue_Field, 1)
+    End Sub
+
+    <Fact>
     Public Sub CusAtRoomCavityRatio0AreEqualAcrossThe70CeilingBlock()
         Dim cou As New COU(Loaded().DataClass)
         cou.COMPUTE_CUs()
