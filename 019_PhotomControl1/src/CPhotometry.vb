@@ -67,16 +67,16 @@ Public Class CPhotometry : Inherits BasePhotometry
         End Get
     End Property
 
-    Public ReadOnly Property CandelaValue_Beam() As Short
+    Public ReadOnly Property CandelaValue_Beam() As Single
         Get
-            ' CShort throws OverflowException when half the peak exceeds 32767, e.g. a peak of
-            ' 70000 cd.
-            CandelaValue_Beam = CShort(MaxCdValue * 0.5)
+            ' Beam threshold is half the peak and the field threshold a tenth: a 70000 cd peak
+            ' gives 35000 cd and 7000 cd.
+            CandelaValue_Beam = CSng(MaxCdValue * 0.5)
         End Get
     End Property
-    Public ReadOnly Property CandelaValue_Field() As Short
+    Public ReadOnly Property CandelaValue_Field() As Single
         Get
-            CandelaValue_Field = CShort(MaxCdValue * 0.1)
+            CandelaValue_Field = CSng(MaxCdValue * 0.1)
         End Get
     End Property
     Public ReadOnly Property TotalZonalLumens() As Single
