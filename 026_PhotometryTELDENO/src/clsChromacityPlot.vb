@@ -29,8 +29,8 @@ Friend Class clsChromacityPlot
     End Structure
 
     Private Structure POINTAPI
-        Dim x As Long
-        Dim y As Long
+        Dim x As Integer
+        Dim y As Integer
     End Structure
 
     ''' <summary>
@@ -47,10 +47,10 @@ Friend Class clsChromacityPlot
     Private XB, YB, ZB As Single
     Const DegSymb As String = "°"
 
-    Private Declare Function CreatePolygonRgn Lib "gdi32" (ByVal lpPoint As POINTAPI,
-                                                           ByVal nCount As Long,
-                                                           ByVal nPolyFillMode As Long) As Integer
-    Public Declare Function DeleteObject Lib "gdi32" (ByVal hObject As Long) As Long
+    Private Declare Function CreatePolygonRgn Lib "gdi32" (ByVal lpPoint() As POINTAPI,
+                                                           ByVal nCount As Integer,
+                                                           ByVal nPolyFillMode As Integer) As IntPtr
+    Public Declare Function DeleteObject Lib "gdi32" (ByVal hObject As IntPtr) As Integer
 
     ' Return 1 if (X, Y) is in region hRgn.
     Public Declare Function PtInRegion Lib "gdi32" (ByVal hRgn As Long,
@@ -418,7 +418,7 @@ Friend Class clsChromacityPlot
         ' Filling treats the outline as closed, with a straight edge from the last point back to
         ' the first.
         Dim my_region As New Region(my_path)
-        Dim hRgn As Long = CreatePolygonRgn(pts(0), pts.Length, 1)
+        Dim hRgn As IntPtr = CreatePolygonRgn(pts, pts.Length, 1)
 
         ' Draw the color map.
         Dim y_xyz As Single
@@ -454,6 +454,7 @@ Friend Class clsChromacityPlot
             Loop While x_xyz <= 1
             y_xyz = y_xyz + 0.005
         Loop While y_xyz <= 1
+        DeleteObject(hRgn)
 
     End Sub
 
