@@ -42,12 +42,12 @@ Friend Class clsChromacityPlot
     End Structure
 
     Private Structure POINTAPI
-        Dim x As Long
-        Dim y As Long
+        Dim x As Integer
+        Dim y As Integer
     End Structure
 
-    Private Declare Function CreatePolygonRgn Lib "gdi32" (ByVal lpPoint As POINTAPI, ByVal nCount As Long, ByVal nPolyFillMode As Long) As Integer
-    Declare Function DeleteObject Lib "gdi32" (ByVal hObject As Long) As Long
+    Private Declare Function CreatePolygonRgn Lib "gdi32" (ByVal lpPoint() As POINTAPI, ByVal nCount As Integer, ByVal nPolyFillMode As Integer) As IntPtr
+    Declare Function DeleteObject Lib "gdi32" (ByVal hObject As IntPtr) As Integer
     Declare Function PtInRegion Lib "gdi32" (ByVal hRgn As Long, ByVal x As Long, ByVal y As Long) As Long
 
     Const DegSymb As String = "°"
@@ -434,7 +434,7 @@ Friend Class clsChromacityPlot
         Dim MyRegion As New Region(gpa)
 
         'write the outline of CIE diagram
-        Dim Score As Long = CreatePolygonRgn(region_list(0), region_list.Length, 1) 'Outlining, Score is not used
+        Dim Score As IntPtr = CreatePolygonRgn(region_list, region_list.Length, 1) 'Outlining, Score is not used to clip
 
         ' Each loop takes 201 steps, so about 40,401 pixels are tested against the outline region.
         For iy As Single = 0 To 1 Step 0.005 'half percent interval
@@ -468,6 +468,7 @@ Friend Class clsChromacityPlot
                 End If
             Next
         Next
+        DeleteObject(Score)
 
     End Sub
 
