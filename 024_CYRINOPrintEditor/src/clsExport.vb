@@ -165,14 +165,16 @@ Public Class clsExport
         ' The 1x1 32bpp bitmap only supplies a reference DC for the new metafile.
         Dim screenGraphics As Graphics = Graphics.FromImage(New Bitmap(1, 1, System.Drawing.Imaging.PixelFormat.Format32bppArgb))
         Dim dc As IntPtr = screenGraphics.GetHdc()
-        Dim emfGraphics As Graphics = Graphics.FromImage(New Metafile(stream, dc))
+        Dim emf As New Metafile(stream, dc)
+        Dim emfGraphics As Graphics = Graphics.FromImage(emf)
 
         emfGraphics.DrawImage(meta, 0, 0, meta.Width, meta.Height)
+        ' Disposing the graphics and the metafile writes the recorded data to the stream.
+        emfGraphics.Dispose()
+        emf.Dispose()
         screenGraphics.ReleaseHdc(dc)
         stream.Close()
-        ' GetBuffer returns the whole underlying array, which can be longer than the recorded
-        ' data.
-        byteMetafile = stream.GetBuffer()
+        byteMetafile = stream.ToArray()
         Return byteMetafile
 
     End Function
@@ -210,8 +212,8 @@ Public Class clsExport
                 For k = 1 To NumPages
                     fMain.Panel1("Creating layers...(" & k & ")")
                     Application.DoEvents()
-                    Dim frm As frmLayout = fMain.pagesList.Items(k).Tag
-                    Dim bmp2 As Bitmap = DS.SaveAsUtility.ToImage(DS)
+                    Dim frm As frmLayout.Page = fMain.PageForm.Pages(fMain.pagesList.Items(k).Tag)
+                    Dim bmp2 As Bitmap = frm.DS.SaveAsUtility.ToImage(frm.DS)
                     ' 23 is EncoderValue.FrameDimensionPage. It adds each image as a new page.
                     encoderParameter = New EncoderParameter(encoder, 23L)
                     encoderParameters.Param(0) = encoderParameter
