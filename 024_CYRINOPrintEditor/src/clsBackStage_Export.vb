@@ -168,17 +168,6 @@ Public Class clsBackStage_Export
                 isUpdating = True
                 filterIndex = dialog.FilterIndex
                 Dim fName = dialog.FileName
-                ' An existing file is deleted before export. If it is locked, the user is told and
-                ' nothing is saved.
-                If File.Exists(fName) Then
-                    Try
-                        File.Delete(fName)
-                    Catch ex As Exception
-                        MsgBox("Cannot delete the existing file. Maybe locked or in-use." & vbNewLine & "Try export with a different file name.", MsgBoxStyle.Critical, "Export")
-                        isUpdating = False
-                        Exit Sub
-                    End Try
-                End If
                 ' The format and the folder are remembered for the next export.
                 fMain.Settings.Items.LastExportFormat = filterIndex
                 fMain.Settings.Items.LastExportDir = Path.GetDirectoryName(fName)
@@ -214,6 +203,16 @@ Public Class clsBackStage_Export
         Dim mb = fMain
         ' Accents are stripped from the file name before export.
         mb.txtExportFileName.Text = FileHelper.RemoveAccents(mb.txtExportFileName.Text)
+        ' An existing file is deleted before export. If it is locked, the user is told and
+        ' nothing is saved.
+        If File.Exists(mb.txtExportFileName.Text) Then
+            Try
+                File.Delete(mb.txtExportFileName.Text)
+            Catch ex As Exception
+                MsgBox("Cannot delete the existing file. Maybe locked or in-use." & vbNewLine & "Try export with a different file name.", MsgBoxStyle.Critical, "Export")
+                Exit Sub
+            End Try
+        End If
         EnableUI(False)
         ShowBuzy(True)
         ' Lets the disabled controls and the busy indicator paint before the export blocks the UI

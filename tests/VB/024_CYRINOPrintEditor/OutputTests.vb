@@ -132,21 +132,31 @@ Public Class OutputTests
         Assert.Contains("</head><table><tr><td", html)
         Assert.Contains(table.Columns(0).HeaderText & "</td>", html)
 
-        ' The export command's dialog, on a PNG already there: the page replaces it (a second timer
-        ' confirms the overwrite question that the dialog's OK asks).
+        ' The save dialogs, on a PNG already there (a second timer confirms the overwrite question
+        ' that the dialog's OK asks).
         Dim png As String = Path.Combine(work, "wizard.png")
+        Dim saveAs = Sub() OnDialog(Function(f)
+                                        OnDialog(Function(g)
+                                                     Dim ask = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) Not x.InvokeRequired AndAlso x.Modal AndAlso x.Visible AndAlso x IsNot f)
+                                                     CType(ask?.AcceptButton, Button)?.PerformClick()
+                                                     Return ask IsNot Nothing
+                                                 End Function)
+                                        f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = png
+                                        CType(f.AcceptButton, Button).PerformClick()
+                                        Return True
+                                    End Function)
+        ' The backstage's file button only picks the name: the file stays until Export replaces it.
+        File.WriteAllText(png, "old")
+        main.cmbExportType.SelectedIndex = 6
+        saveAs()
+        Click(main.btnExportFileName)
+        Assert.Equal("old", File.ReadAllText(png))
+        Click(main.btnExportNow)
+        Assert.Equal("PNG", Text.Encoding.ASCII.GetString(File.ReadAllBytes(png), 1, 3))
+        ' The export command's dialog: the page replaces the file.
         File.WriteAllText(png, "old")
         main.Settings.Items.LastExportFormat = 7
-        OnDialog(Function(f)
-                     OnDialog(Function(g)
-                                  Dim ask = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) Not x.InvokeRequired AndAlso x.Modal AndAlso x.Visible AndAlso x IsNot f)
-                                  CType(ask?.AcceptButton, Button)?.PerformClick()
-                                  Return ask IsNot Nothing
-                              End Function)
-                     f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = png
-                     CType(f.AcceptButton, Button).PerformClick()
-                     Return True
-                 End Function)
+        saveAs()
         main.ExecuteCommand("export", True)
         Assert.True(File.Exists(png))
         Assert.Equal("PNG", Text.Encoding.ASCII.GetString(File.ReadAllBytes(png), 1, 3))
