@@ -76,6 +76,9 @@ namespace CYRINO.Tests.BaseDesigner
             project.History.RemoveRevision(0);
             project.History.AddHistory("third issue");
             Assert.Equal(2, project.History.Revisions.Select(r => r.ID).Distinct().Count());
+            while (project.History.Revisions.Count < 29)
+                project.History.AppendHistoryStateDuringSave();
+            Assert.Equal("AD", project.History.GetCurrentRev());
 
             var table = project.SOOManager.GetSpaceConfigurationsDataTable();
             Assert.Equal(24, table.Rows.Count);

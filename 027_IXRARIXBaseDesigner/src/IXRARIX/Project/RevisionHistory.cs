@@ -207,8 +207,10 @@ namespace IXRARIX.Project
         }
         protected string GetRevFromID(int id)
         {
-            // Maps an entry index to one letter: 0 gives "A", 1 gives "B", 25 gives "Z". Any id of
-            // 26 or more, or below 0, gives an empty string.
+            // Maps an entry index to letters: 0 gives "A", 1 gives "B", 25 gives "Z", 26 gives "AA",
+            // 27 gives "AB". An id below 0 gives an empty string.
+            if (id >= 26)
+                return GetRevFromID(id / 26 - 1) + GetRevFromID(id % 26);
             string text = "";
             int num = 0;
             int letterCode = 65;
