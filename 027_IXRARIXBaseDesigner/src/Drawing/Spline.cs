@@ -26,10 +26,10 @@ namespace IXRARIX.BaseDesigner.Drawing
         public bool Closed;
 
         /// <summary>
-        /// Every knot is followed by two control points, so index % 3 == 0 marks a knot. For 3
-        /// knots open: k0, c0, c0, k1, c1, c2, k2.
+        /// Each segment takes four slots, knot, cp, cp, knot, so a knot shared by two segments
+        /// appears twice. For 3 knots open: k0, c0, c0, k1, k1, c1, c1, k2.
         /// </summary>
-        public Vector3[] CombinedKnotsCps; // Order: knot, cp, cp, knot, cp, cp, knot, etc
+        public Vector3[] CombinedKnotsCps; // Order: knot, cp, cp, knot, knot, cp, cp, knot, etc
 
         public Spline(int id) : base(id)
         {
@@ -47,12 +47,13 @@ namespace IXRARIX.BaseDesigner.Drawing
             for (int i = 0; i < CombinedKnotsCps.Length; i++)
             {
                 // Splits the combined array back out, so the input is expected to follow the knot,
-                // cp, cp layout.
-                if (i % 3 == 0)
+                // cp, cp, knot layout of each segment; a segment's end knot is skipped unless it is
+                // the last one, since the next segment repeats it.
+                if (i % 4 == 0 || i == CombinedKnotsCps.Length - 1)
                 {
                     knots.Add(CombinedKnotsCps[i]);
                 }
-                else
+                else if (i % 4 != 3)
                 {
                     ControlPoints.Add(CombinedKnotsCps[i]);
                 }

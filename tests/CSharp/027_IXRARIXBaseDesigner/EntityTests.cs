@@ -45,6 +45,8 @@ namespace CYRINO.Tests.BaseDesigner
             Assert.Equal("Walls", back.Layers.GetLayer(layer.ID).Name);
             Assert.Equal(new Vector3(3, 3, 9), back.Products.Single().Basepoint);
             Assert.Equal(3, back.GetAllType<PDF>().Single().File.Height);
+            Spline curve = em.CreateSpline(new[] { V(0, 0), V(3, 3), V(6, 0) });
+            Assert.Equal(curve.Knots, em.CreateSplinePtsAndCps(curve.CombinedKnotsCps).Knots);
         }
 
         [Fact]
