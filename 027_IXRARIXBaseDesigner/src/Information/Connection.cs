@@ -393,6 +393,7 @@ namespace IXRARIX.BaseDesigner.Information
 			// The tree is shared with the other Connection object, not copied.
 			this.ConnectionTree = connectionMgr.ConnectionTree;
 			this.IDs = new IDManager(GetHighestID());
+			this.lookUp.Clear();
 			BuildLookUp(this.ConnectionTree);
 			UpdateProductInsertReferences(designer);
 		}
@@ -1962,7 +1963,7 @@ namespace IXRARIX.BaseDesigner.Information
 						EntityManager.EntityManager emgr = this.project.GetDrawing( node.DrawingID )
 							.designManager.Entities;
 						Entity[] cents = emgr.GetEntitiesByConnectionID( connectionID );
-						changes.RemovedEnts( drawingID, cents );
+						changes.RemovedEnts( node.DrawingID, cents );
 						emgr.RemoveEntities( cents );
 
 						if ( node.Parent != null )
@@ -2116,6 +2117,8 @@ namespace IXRARIX.BaseDesigner.Information
 							changes.AddedEnt( children[i].DrawingID, wire );
 							children[i].ReParentNode( node.Parent, wire );
 						}
+						else
+							children[i].ReParentNode( node.Parent );
 					}
 					this.RemoveFromLookUps( node );
 					node.Parent.Children.Remove( node );

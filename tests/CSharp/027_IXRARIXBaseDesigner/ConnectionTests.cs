@@ -38,6 +38,33 @@ namespace CYRINO.Tests.BaseDesigner
             Assert.Contains(audit, m => m.Title == "Low Power");
             node.Parent.DrawingID = layout.DesignerID + 1; // the chain comes in from another drawing
             Assert.Equal(100, project.Connections.WireSchedule(true, 2.0, layout.DesignerID).Single().Quantity);
+            project.Connections.SetConnectionTree(new Connection(project), layout);
+            Assert.Null(project.Connections.FindConnectionByID(node.ID));
+        }
+
+        [Fact]
+        public void DeletingChainPartsKeepsTreeAndChanges()
+        {
+            Project project = TestProject.Create(TestProject.NewFolder());
+            var layout = TestProject.AddLayout(project, 3, 33);
+            var other = TestProject.AddLayout(project, 4, 34);
+            ProductManager pm = project.ProductSchedule;
+            Product a = pm.AddNewScheduleItem(pm.CreateControl("A"));
+            a.Catalog = "NPODM";
+            var em = layout.EntManager;
+            ProductInsert[] p = { em.AddProductLocation(new Vector3(0, 0, 9), a), em.AddProductLocation(new Vector3(30, 0, 9), a), em.AddProductLocation(new Vector3(60, 0, 9), a) };
+            var wires = new List<Spline> { em.CreateSplineWire(p[0].Basepoint, p[1].Basepoint, true, 1), em.CreateSplineWire(p[1].Basepoint, p[2].Basepoint, true, 1) };
+            var reversed = new List<Entity>();
+            ConnectionNode last = project.Connections.AddConnections2(p, wires, 33, pm.GetDefaultWireType().ID, ref reversed);
+            em.CreateSplineWire(p[0].Basepoint, p[1].Basepoint, true, 1).ConnectionID = last.Parent.ID; // a second wire piece
+            project.Connections.WireDeleted(new Entity[] { p[1] }, 33);
+            Assert.Equal(p[0].ID, last.Parent.Product.ID);
+
+            last.Parent.DrawingID = 34; // the chain comes in from the other drawing
+            em.CreateSplineWire(p[0].Basepoint, p[2].Basepoint, true, 1).ConnectionID = last.ID;
+            Spline bridge = other.EntManager.CreateSplineWire(p[0].Basepoint, p[2].Basepoint, true, 1);
+            bridge.ConnectionID = last.ID;
+            Assert.Contains(33, project.Connections.WireDeleted(new Entity[] { bridge }, 34).ChangedDesigns);
         }
 
         [Fact]
