@@ -83,6 +83,9 @@ Namespace CYRINO015
                 Dim copy = DirectCast(tc.Clone(), UDT_TextCollection).TextCollection(0)
                 Assert.Equal({"ab", "cd", "ef"}, copy.s_Text)
                 Assert.Equal(tc.TextCollection(0).Points2D.Select(Function(p) p.Y), copy.Points2D.Select(Function(p) p.Y))
+                Dim dd As New DrawData(False) With {.CollectionText = tc}
+                Dim lines = DirectCast(dd.Clone(), DrawData).CollectionText.TextCollection(0).Points2D
+                Assert.Equal(copy.Points2D.Skip(1).Select(Function(p) p.Y), lines.Skip(1).Select(Function(p) p.Y))
                 Assert.Equal(CSng(font.Height * 3), tc.GetTextHeight("ab" & vbLf & "cd" & vbCr & "ef", g, font, 300, 100))
             End Using
         End Sub

@@ -653,9 +653,9 @@ Namespace DesignSurface.Drawing
         With Me
             For X1 = 0 To ml_NumberCollections - 1
                 With .mudt_Collection(X1)
-                    ' Projects the first l_NumberTexts 3D points, so Points3D must have at least
-                    ' that many entries.
-                    For X2 = 0 To .l_NumberTexts - 1
+                    ' Projects one 3D point a line as far as there are 3D points. Plain text has one,
+                    ' so its wrapped lines keep the places CreateCharacterWrapWidth gave them.
+                    For X2 = 0 To Math.Min(.l_NumberTexts, .Points3D.Length) - 1
                         .Points2D(X2) = LogicalWIndow.Convert3DtoLogicalCoordinate(.Points3D(X2), mudt_ViewSystem)
                     Next X2
                 End With
