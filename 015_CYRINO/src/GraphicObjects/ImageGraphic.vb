@@ -1353,15 +1353,15 @@ Partial Public Class ImageGraphic
             End Try
 
             ' file does not exist in the working folder
-            If Not System.IO.File.Exists(fileName) Then
+            If Not System.IO.File.Exists(fileName) AndAlso System.IO.File.Exists(Me.DesignSurface.WorkingDirectory & "views.xml") Then
                 ' look for the same file name in the views folder
                 Dim XMLdocView As New Xml.XmlDocument
                 Dim viewFileName As String = System.IO.Path.GetFileName(fileName).ToLower
 
                 Dim viewsDir As String = Me.DesignSurface.WorkingDirectory & "views\"
 
-                ' This load is not guarded. When the resolved file is missing, views.xml with a
-                ' /views root must exist, or FromXMLNode throws.
+                ' Without views.xml there is nothing to look up. When it exists it must have a
+                ' /views root, or FromXMLNode throws.
                 XMLdocView.Load(Me.DesignSurface.WorkingDirectory & "views.xml")
 
                 Dim XMLnodeViews As Xml.XmlNode = XMLdocView.SelectSingleNode("/views")

@@ -56,6 +56,11 @@ Namespace CYRINO015
             Using pic As New Bitmap(30, 20) : pic.Save(ds.WorkingDirectory & "logo.png", Drawing.Imaging.ImageFormat.Png) : End Using
             Dim img = ds.Place(New ImageGraphic With {.DataSource = "missing.png"}, 48, 48)
             Assert.False(img.LoadDataSet(False))
+            ' With no views.xml beside the page either, the copy loads and shows the placeholder.
+            Dim doc As New XmlDocument
+            Dim copy As New ImageGraphic With {.DesignSurface = ds}
+            copy.FromXMLNode(img.ToXMLNode(doc, New ToXMLUtility(doc), Enums.XMLSaveModes.Full), New FromXMLUtility)
+            Assert.Null(copy.Image)
             img.DataSource = "logo.png"
             Assert.True(img.LoadDataSet(False))
         End Sub
