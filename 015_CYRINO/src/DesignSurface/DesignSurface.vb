@@ -320,7 +320,7 @@ Namespace DesignSurface
                         Else
                             If Not IsNothing(SelectedObject) AndAlso o IsNot SelectedObject Then
                                 SelectedObject.CancelEdit()
-                                m_MoveFrom = gscTogoc(SelectedObject.GetPosition)
+                                m_MoveFrom = SelectedObject.GetPosition
                                 m_lastSize = New Size(SelectedObject.Width, SelectedObject.Height)
                             End If
                             If Not SelectedItems.Contains(o) Then SelectedItems.ClearSelections(False)
@@ -397,7 +397,7 @@ Namespace DesignSurface
                             Cursor = Cursors.Hand
                         ElseIf m_DragType = GripTypes.Move Then
                             If Not IsNothing(SelectedObject) Then
-                                m_MoveFrom = gscTogoc(SelectedObject.GetPosition)
+                                m_MoveFrom = SelectedObject.GetPosition
                                 Cursor = Cursors.NoMove2D
                                 dragOffset.X = SelectedObject.X - origLocation.X
                                 dragOffset.Y = SelectedObject.Y - origLocation.Y
@@ -560,7 +560,7 @@ Namespace DesignSurface
             Dim origLocation As Point = gscTogoc(e.Location)
             origLocation.X = origLocation.X - (m_SurfaceBounds.X * 0.96)
             origLocation.Y = origLocation.Y - (m_SurfaceBounds.Y * 0.96)
-            Dim diffPoint As Point = gscTogoc(srcObject.GetPosition)
+            Dim diffPoint As Point = srcObject.GetPosition
             Dim IsMove As Boolean
             ' Get difference between positions to see if this is a move or just a click
             If (Surface.GetCoordDiff(m_MoveFrom.X, diffPoint.X) > 0 Or Surface.GetCoordDiff(m_MoveFrom.Y, diffPoint.Y) > 0) AndAlso IsNothing(srcObject.ContainerObject) Then
@@ -681,7 +681,7 @@ Namespace DesignSurface
                 SelectedItems.InvalidateObjects()
                 Undo_CommitPoint("Item(s) " & m_DragType.ToString)
             Else
-                Dim diffPoint As Point = gscTogoc(srcObject.GetPosition)
+                Dim diffPoint As Point = srcObject.GetPosition
                 ' Get difference between positions to see if this is a move or just a click
                 If Surface.GetCoordDiff(m_MoveFrom.X, diffPoint.X) > 0 Or Surface.GetCoordDiff(m_MoveFrom.Y, diffPoint.Y) > 0 Then
                     If Not srcObject.Locked Then Undo_CommitPoint("Item Move")
@@ -697,7 +697,7 @@ Namespace DesignSurface
                 Exit Sub
             End If
             If Not srcObject Is Nothing Then
-                Dim diffPoint As Point = gscTogoc(srcObject.GetPosition)
+                Dim diffPoint As Point = srcObject.GetPosition
                 ' Get difference between positions to see if this is a move or just a click
                 If Surface.GetCoordDiff(m_MoveFrom.X, diffPoint.X) > 0 Or Surface.GetCoordDiff(m_MoveFrom.Y, diffPoint.Y) > 0 Then
                     Undo_CommitPoint("Item Move")
@@ -799,7 +799,7 @@ Namespace DesignSurface
         If Not IsNothing(SelectedObject) Then
             If SelectedObject.IsEditing Then
                 If SelectedObject.Editor.KeyPress(keyData) Then
-                    Exit Function
+                    Return True
                 End If
             End If
         End If
@@ -904,6 +904,7 @@ Namespace DesignSurface
             Case Else
                 Return MyBase.ProcessCmdKey(msg, keyData)
         End Select
+        Return True
     End Function
 
     Private Sub DesignSurface_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) _

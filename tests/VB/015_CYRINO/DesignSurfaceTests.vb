@@ -86,9 +86,9 @@ Namespace CYRINO015
             Dim img = ds.Place(New ImageGraphic With {.Image = New Bitmap(10, 10)}, 480, 96)
             img.SetSize(New Size(96, 96), True)
             ds.Click(500, 120)
-            ds.Key(Keys.Right)
+            Assert.True(ds.Key(Keys.Right))
             Assert.Equal(492.0F, img.X)
-            ds.Key(Keys.Tab)
+            Assert.True(ds.Key(Keys.Tab))
             Assert.Same(l(1), ds.SelectedObject)
             Assert.Contains(img, ds.SelectedItems.Cast(Of GraphicObject))
             ds.Key(Keys.Escape)
@@ -101,6 +101,19 @@ Namespace CYRINO015
             Assert.Equal(1, deleted)
             ds.SelectAll()
             Assert.Equal(2, ds.SelectedItems.Count)
+        End Sub
+
+        <Fact>
+        Public Sub EscapeDuringAMoveAtAZoomPutsTheItemBack()
+            Dim ds As New TestSurface()
+            Dim img = ds.Place(New ImageGraphic With {.Image = New Bitmap(10, 10)}, 480, 96)
+            img.SetSize(New Size(96, 96), True)
+            ds.Zoom = 2
+            ds.Press(CInt((500 + ds.SurfaceBounds.X * 0.96) * 2), CInt((120 + ds.SurfaceBounds.Y * 0.96) * 2))
+            Assert.Equal(Enums.GripTypes.Move, ds.DragType)
+            img.SetPosition(New Point(600, 300), True)
+            ds.Key(Keys.Escape)
+            Assert.Equal(New Point(480, 96), img.GetPosition())
         End Sub
 
         <Fact>
