@@ -7,7 +7,6 @@ using System.Diagnostics;
 using System.IO;
 using System.Windows.Forms;
 using Color = System.Drawing.Color;
-using ColorTranslator = System.Drawing.ColorTranslator;
 
 namespace IXRARIX.CADImportExport
 {
